@@ -1,0 +1,88 @@
+''' <summary>
+''' Public instance fields rather than constants, so each message or display name can be reassigned
+''' at runtime before it is shown.
+''' </summary>
+Public Class Strings
+
+#Region "Translator Errors"
+    Public PLEASE_WAIT As String = "Please wait!"
+    Public GET_PROVIDERS_FAIL As String = "Failed to get a list of providers. Check internet connection!"
+    Public NO_PROVIDERS_FOUND As String = "No translation providers found."
+    Public TRANSLATE_FAILED As String = "Failed to send text for translation. Check internet connection!"
+    Public SELECT_INPUT_LANG As String = "Please select an input language."
+    Public SELECT_OUTPUT_LANG As String = "Please select an output language."
+#End Region
+
+#Region "Language Names"
+    ''' <summary>
+    ''' GetLangs collects every public field named lng_ plus a code, so adding a language only needs
+    ''' another such field.
+    ''' </summary>
+    Public lng_ar As String = "Arabic"
+    Public lng_bg As String = "Bulgarian"
+    Public lng_ca As String = "Catalan"
+    Public lng_zh_CHS As String = "Chinese (Simplified)"
+    Public lng_zh_CHT As String = "Chinese (Traditional)"
+    Public lng_hr As String = "Croatian"
+    Public lng_cs As String = "Czech"
+    Public lng_da As String = "Danish"
+    Public lng_nl As String = "Dutch"
+    Public lng_en As String = "English"
+    Public lng_et As String = "Estonian"
+    Public lng_fi As String = "Finnish"
+    Public lng_fr As String = "French"
+    Public lng_de As String = "German"
+    Public lng_el As String = "Greek"
+    Public lng_ht As String = "ht"
+    Public lng_he As String = "Hebrew"
+    Public lng_hi As String = "Hindi"
+    Public lng_mww As String = "mww"
+    Public lng_hu As String = "Hungarian"
+    Public lng_id As String = "Indonesian"
+    Public lng_it As String = "Italian"
+    Public lng_ja As String = "Japanese"
+    Public lng_ko As String = "Korean"
+    Public lng_lv As String = "Latvian"
+    Public lng_lt As String = "Lithuanian"
+    Public lng_ms As String = "Malay"
+    Public lng_no As String = "Norwegian"
+    Public lng_fa As String = "Persian"
+    Public lng_pl As String = "Polish"
+    Public lng_pt As String = "Portuguese"
+    Public lng_ro As String = "Romanian"
+    Public lng_ru As String = "Russian"
+    Public lng_sk As String = "Slovak"
+    Public lng_sl As String = "Slovenian"
+    Public lng_es As String = "Spanish"
+    Public lng_sv As String = "Swedish"
+    Public lng_th As String = "Thai"
+    Public lng_tr As String = "Turkish"
+    Public lng_uk As String = "Ukrainian"
+    Public lng_ur As String = "Urdu"
+    Public lng_vi As String = "Vietnamese"
+
+    ''' <summary>
+    ''' Maps code to display name, e.g. field lng_zh_CHS gives key "zh_CHS" with value "Chinese
+    ''' (Simplified)".
+    ''' </summary>
+    Friend Function GetLangs() As Dictionary(Of String, String)
+        Dim lngs As New Dictionary(Of String, String)
+        ' GetFields() without flags returns public fields only, so a lng_ field made Private or
+        ' turned into a property drops out. Field order is not guaranteed.
+        Dim fields() As Reflection.FieldInfo = Me.GetType.GetFields()
+
+        For Each field As Reflection.FieldInfo In fields
+            If field.Name.StartsWith("lng_") Then
+                ' A lng_ field left as Nothing throws here.
+                Dim val As String = field.GetValue(Me).ToString
+                ' Substring(4) strips the "lng_" prefix. Field names are unique, so Add never
+                ' meets a duplicate key.
+                lngs.Add(field.Name.Substring(4).Replace("-"c, "_"c), val)
+            End If
+        Next
+
+        Return lngs
+    End Function
+#End Region
+
+End Class

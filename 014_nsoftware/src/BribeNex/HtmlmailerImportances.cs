@@ -1,0 +1,11 @@
+namespace nsoftware.BribeNex {
+	/// <summary>
+	/// High is one and low is three, so a bigger value means lower importance.
+	/// </summary>
+	public enum HtmlmailerImportances {
+		miUnspecified = 0,
+		miHigh = 1,
+		miNormal = 2,
+		miLow = 3
+	}
+}

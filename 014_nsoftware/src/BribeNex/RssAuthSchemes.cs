@@ -1,0 +1,9 @@
+namespace nsoftware.BribeNex {
+	/// <summary>
+	/// Zero, the default for an unset field, selects Basic authentication.
+	/// </summary>
+	public enum RssAuthSchemes {
+		authBasic = 0,
+		authDigest = 1
+	}
+}

@@ -1,0 +1,10 @@
+namespace nsoftware.BribeNex {
+	/// <summary>
+	/// Starts at one, so a zeroed field is not a valid version.
+	/// </summary>
+	public enum SnmpagentSNMPVersions {
+		snmpverV1 = 1,
+		snmpverV2c = 2,
+		snmpverV3 = 3
+	}
+}

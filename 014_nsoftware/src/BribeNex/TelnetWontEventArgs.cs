@@ -1,0 +1,22 @@
+namespace nsoftware.BribeNex{
+  using nsoftware.core;
+  using nsoftware.core.j2cs;
+  using System;
+  
+  /// <summary>
+  /// The event args class for Telnet.
+  /// </summary>
+  public class TelnetWontEventArgs : EventArgs
+  {
+    /// <summary>
+    /// The remote side states that it will not enable this option.
+    /// </summary>
+    internal int _OptionCode;
+    /// <summary>
+    ///  The code of the Telnet option that the remote site is telling this site it will not use.
+    /// </summary>
+    public int OptionCode{get{return _OptionCode;}}
+
+    public TelnetWontEventArgs(){}
+  }
+}

@@ -1,0 +1,10 @@
+namespace nsoftware.BribeNex {
+	/// <summary>
+	/// Zero, the default, means redirects are never followed.
+	/// </summary>
+	public enum WebdavFollowRedirects {
+		frNever = 0,
+		frAlways = 1,
+		frSameScheme = 2
+	}
+}

@@ -1,0 +1,38 @@
+namespace nsoftware.BribeNex {
+  using System;
+  
+  /// <summary>
+  ///   The event arguments for the OnConnected event.
+  /// </summary>
+  public class WhoisConnectedEventArgs : System.EventArgs {
+    /// <summary>
+    /// Set by the component before the event is raised; callers only read it through the property
+    /// below.
+    /// </summary>
+    internal int _StatusCode;
+    
+    /// <summary>
+    ///   The status code returned from the server.
+    /// </summary>
+    public int StatusCode {
+      get {
+        int retVal = this._StatusCode;
+        return retVal;
+      }
+    }
+      /// <summary>
+      /// Filled from the core string type when the event is dispatched.
+      /// </summary>
+      internal string _Description;
+    
+    /// <summary>
+    ///   The description of the event.
+    /// </summary>
+    public string Description {
+      get {
+        string retVal = this._Description;
+        return retVal;
+      }
+    }
+  }
+}

@@ -1,0 +1,62 @@
+using nsoftware.core;
+using nsoftware.core.j2cs;
+
+namespace nsoftware.core
+{
+    internal class FeedTextInput : FeedElement
+    {
+        internal FeedTextInput()
+        {
+            FeedTextInput textInput = this;
+            FeedField[] fields = new FeedField[5];
+            fields[0] = new FeedField(ipw61s.e("textInput"), 0, 0);
+            fields[1] = new FeedField(ipw61s.e("title"), 7, 7);
+            fields[2] = new FeedField(ipw61s.e("description"), 7, 7);
+            fields[3] = new FeedField(ipw61s.e("name"), 7, 7);
+            fields[4] = new FeedField(ipw61s.e("link"), 7, 7);
+            textInput.Fields = fields;
+        }
+
+        public override ipw61s ToXml(int version, bool includeExtensions, int valueFormat)
+        {
+            ipw61r builder;
+            int index;
+            ipw61s message;
+            int extensionIndex;
+            ipw61s result;
+            if (!this.HasContent())
+            {
+                result = ipw61s.e("");
+            }
+            else
+            {
+                builder = new ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <textInput"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
+                for (index = 1; index < this.Fields.Length; index++)
+                {
+                    if (this.Fields[index].HasContent() && this.Fields[index].IsSupported(version))
+                    {
+                        builder.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("      "), this.Fields[index].ToXml(valueFormat)), ipw61s.e("\r\n"))));
+                    }
+                    else if (this.Fields[index].IsRequired(version))
+                    {
+                        message = ipw61s.l(ipw61s.l(ipw61s.e("A field required by the current feed version is missing (textinput/"), this.Fields[index].Name), ipw61s.e(")."));
+                        throw new FeedException(234, message);
+                    }
+                }
+
+                if (includeExtensions)
+                {
+                    for (extensionIndex = 0; extensionIndex < this.ExtensionFields.g(); extensionIndex++)
+                    {
+                        builder.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("      "), ((FeedField)this.ExtensionFields.b(extensionIndex)).ToXml(valueFormat)), ipw61s.e("\r\n"))));
+                    }
+                }
+
+                builder.i("    </textInput>\r\n");
+                result = builder.g();
+            }
+
+            return result;
+        }
+    }
+}

@@ -1,0 +1,6 @@
+''' <summary>
+''' Controls and layout come from InitializeComponent in the designer partial.
+''' </summary>
+Public Class PrintText
+
+End Class
