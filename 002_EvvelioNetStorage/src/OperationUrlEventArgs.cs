@@ -1,5 +1,3 @@
-using Evvelio.Net.Storage.Api;
-
 namespace Evvelio.Net.Storage {
 	/// <summary>
 	/// Carries the share link and its expiry string exactly as the server returned them.

@@ -45,6 +45,7 @@ namespace Evvelio.Net.Storage
         public StorageProvider()
         {
             control = new Control();
+            control.CreateControl();
             this.CurrentFolder = null;
             root = null;
             State = StorageProviderState.Idle;

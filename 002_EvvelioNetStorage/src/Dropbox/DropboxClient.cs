@@ -1,7 +1,6 @@
 using System;
 using System.Net;
 using Evvelio.Net.Storage.Tools;
-using Evvelio.Net.Storage.Api;
 using System.Collections;
 using Evvelio.Net.Storage.Dropbox.API;
 using System.IO;
@@ -110,12 +109,11 @@ namespace Evvelio.Net.Storage.Dropbox {
 						return;
 					}
 
-					// create a dropbox entry from the meta data - we can just replace the current folder
+					// a listing has no path of its own, so the current folder keeps its entry and
+					// takes the listed children
 					if(!CurrentFolder.IsRoot) {
-						Entry parent = CurrentFolder.Parent;
-						parent.RemoveChild(CurrentFolder);
-						CurrentFolder = new DropboxEntry(meta as Hashtable, culture);
-						parent.AddChild(CurrentFolder);
+						CurrentFolder.RemoveAll();
+						CurrentFolder.SetContents(new DropboxEntry(meta as Hashtable, culture).Children);
 					} else {
 						root = new DropboxEntry(meta as Hashtable, culture, true);
 						CurrentFolder = root;

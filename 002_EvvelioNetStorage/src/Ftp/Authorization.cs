@@ -97,8 +97,8 @@ namespace Evvelio.Net.Storage.Ftp
 
         private FtpResult DetectFeatures(Connection connection)
         {
-            var response = connection.SendCommand("FEAT");
-            response = connection.SendCommand("OPTS UTF8 ON");
+            var features = connection.SendCommand("FEAT");
+            var response = connection.SendCommand("OPTS UTF8 ON");
 
             // The encoding switches to UTF-8 only if the server accepts the option. Otherwise the
             // connection keeps its current encoding.
@@ -107,7 +107,7 @@ namespace Evvelio.Net.Storage.Ftp
                 connection.Encoding = Encoding.UTF8;
             }
 
-            foreach (var featureLine in response.Lines)
+            foreach (var featureLine in features.Lines)
             {
                 if (featureLine.Contains("MLST"))
                 {
