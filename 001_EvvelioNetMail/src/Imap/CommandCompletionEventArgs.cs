@@ -1,6 +1,6 @@
 using System;
 
-namespace Evvelio.Net.Mail.Imap
+namespace Evvelio.Net.Mail
 {
     /// <summary>
     /// Carries the status of a finished command.

@@ -29,8 +29,8 @@ namespace Evvelio.Net.Mail.Imap
 				ThrowHelper.ArgumentNull("password");
 
 			return string.Format("LOGIN {0} {1}",
-								username,
-								password);
+								Quote(username),
+								Quote(password));
 		}
 
 	} // class ConnectedState

@@ -162,25 +162,25 @@ namespace Evvelio.Net.Mail.Imap
         public Envelope Envelope
         {
             get;
-            internal set;
+            set;
         }
 
         public BodyStructure Body
         {
             get;
-            internal set;
+            set;
         }
 
         public Flags Flags
         {
             get;
-            internal set;
+            set;
         }
 
         public AttachmentCollection Attachements
         {
             get;
-            private set;
+            set;
         }
 
         /// <summary>

@@ -221,10 +221,11 @@ namespace Evvelio.Net.Mail.Imap
 			
 				SecureProtocol sp = SecureProtocol.None;
 			
-				if (Host.Security == ServerInfo.SecurityMode.TLS)
+				if (Host.Security == ServerInfo.SecurityMode.Ssl)
 					sp = SecureProtocol.TLS1;
 			
 				SecurityOptions so = new SecurityOptions(sp);
+				so.CommonName = Host.Host;
                 
                 IPAddress add = Tools.GetFirstIPv4Address(h.AddressList);
 
@@ -373,10 +374,6 @@ namespace Evvelio.Net.Mail.Imap
 				
 				if (processor.Parser.Status == CompletionStatus.Continue)
 					processor.UploadFile(fs);
-			}
-			catch (Exception)
-			{
-				
 			}
 			finally
 			{

@@ -195,7 +195,7 @@ namespace Evvelio.Net.Mail.POP
 			// reset the NoopCounter
 			noopCounter = 0;
 			// set up the timer
-			noopTimer = new Timer( new TimerCallback( OnNoopTimerTick ), this, 0, 60000 );
+			noopTimer = new Timer( new TimerCallback( OnNoopTimerTick ), this, 60000, 60000 );
 
 			int lineNumber = 0;
 			bool found_end_marker = false;
@@ -226,6 +226,12 @@ namespace Evvelio.Net.Mail.POP
 
 			}
 			while ( found_end_marker == false || noopCounter > 0 );
+
+			if ( noopTimer != null )
+			{
+				noopTimer.Dispose();
+				noopTimer = null;
+			}
 		}
 
 		/// <summary>
