@@ -24,7 +24,7 @@ Inherits System.Windows.Forms.Form
  Sub New(ByVal name As String)
   AppManager = New AppManager(Me)
 
-  AppManager.AddMenuItem(name, AppManager.MenuSection.System, 1000)
+  AppManager.AddMenuItem(name, AppManager.MenuSection.main, 1000)
 
   ' read app strings from xml
   FormReader = New Pronto.FormReader(Me, False)

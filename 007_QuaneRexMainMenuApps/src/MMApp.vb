@@ -30,7 +30,7 @@ Inherits System.Windows.Forms.Form
     Me.target = target
     AppManager = New AppManager(Me)
 
-    AppManager.AddMenuItem(name, AppManager.MenuSection.System, 1000)
+    AppManager.AddMenuItem(name, AppManager.MenuSection.main, 1000)
 
     ' read app strings from xml
     FormReader = New Pronto.FormReader(Me, False)

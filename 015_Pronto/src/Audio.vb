@@ -373,19 +373,19 @@ Public Class Audio
       Select Case level
         Case 0, 1
           If p Is Nothing Then
-            result = simpleParser.stb(c)
+            result = simpleParser.get_stb(c)
           Else
             result = p.Parse(c.ToString(), ParserControl.Spell, ParserControlData, -1, Nothing, AddressOf clsTextShift.add)
           End If
         Case 2
           If p Is Nothing Then
-            result = simpleParser.ltb(c)
+            result = simpleParser.get_ltb(c)
           Else
             result = p.Parse(c.ToString(), ParserControl.SpellExpanded, ParserControlData, -1, Nothing, AddressOf clsTextShift.add)
           End If
         Case 3
           If p Is Nothing Then
-            result = simpleParser.ltb_text("dots", result)
+            result = simpleParser.get_ltb_text("dots", result)
           Else
             result = Strings.RichtextboxControl.Sp_Brailledots
           End If
@@ -398,7 +398,7 @@ Public Class Audio
       ' Applies only when a parser returned Nothing. An empty string is returned unchanged.
       If result Is Nothing Then
         If p Is Nothing Then
-          result = simpleParser.stb(c)
+          result = simpleParser.get_stb(c)
         Else
           result = p.Parse(c.ToString(), ParserControl.Spell, ParserControlData, -1, Nothing, AddressOf clsTextShift.add)
         End If
@@ -1235,7 +1235,7 @@ Public Class Audio
         txt = text : If txt = vbCrLf Then txt = ""
         speaker = spk
         ' The ticks are negated, so an ascending sort puts the newest message first.
-        time = -DateTime.Now.Ticks
+        time = -System.DateTime.Now.Ticks
       End Sub
       Public Function CompareTo(ByVal obj As Object) As Integer Implements System.IComparable.CompareTo
         Return time.CompareTo(CType(obj, clsLastMessage).time)
@@ -2022,7 +2022,7 @@ Public Class Audio
   Friend Shared Sub SetCodec_BassTreble()
     Limit(AudioSettings.BassBoost, -5, 5)
     Limit(AudioSettings.TrebleBoost, -5, 5)
-    ProntoLib.SoundChip.AdvancedAudio.SoundProcessingMode = ProntoLib.SoundChip.AdvancedAudio.SOUND_PROCESSING_MODE.Advanced_Processing_Mode
+    ProntoLib.SoundChip.AdvancedAudio.SoundProcessingMode = ProntoLib.SoundChip.AdvancedAudio.SOUND_PROCESSING_MODE.TONE_CONTROL_MODE
     ProntoLib.SoundChip.AdvancedAudio.BassEnhancementEnabled = AudioSettings.BassTurboBoost ''TurboBass = 5dB at 160 Hz
     ' Example: -5 gives 0, 0 gives 50 and 5 gives 100.
     ProntoLib.SoundChip.AdvancedAudio.BassEnhancementLevel = CByte((AudioSettings.BassBoost + 5) * 10) ''SmartBass boost, 0-100, 100 is max for Increase of Speaker, limits and avoides distortion

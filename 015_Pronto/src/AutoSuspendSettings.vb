@@ -87,7 +87,7 @@ Partial Friend Class AutoSuspendSettings
             StandardDialogs.MsgBox.ShowMessage(strMsg, StandardDialogs.MsgBox.enMessageType.error)
         Else
             'save the setting
-            With Power.PowerSettings
+            With New Power.PowerSettings
                 .AutoPowerOffEnabled = CB_EnableAutoSuspend.Checked
                 .AutoPowerOffMinutes = Newvalue
                 .AutoPowerOffBeep = CB_BeepBeforeSuspend.Checked

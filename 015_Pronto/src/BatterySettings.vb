@@ -155,7 +155,7 @@ Friend Class BatterySettings
     Friend Shared Sub write_log(Optional ByVal warning As String = "")
         If Power.PowerSettings.WriteLogFile = False Then Exit Sub
 
-        Dim thistime As DateTime = ProntoLib.Clock.LocalTime
+        Dim thistime As System.DateTime = ProntoLib.Clock.LocalTime
         Dim s As String
         s = thistime.ToShortDateString & ";"
         s &= thistime.ToShortTimeString & ";"

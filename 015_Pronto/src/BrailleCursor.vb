@@ -1,4 +1,4 @@
-Imports Braille
+Imports Pronto.Braille
 Imports Pronto.Strings
 Imports Pronto.StandardDialogs
 
@@ -35,7 +35,7 @@ Friend Class BrailleCursor
 
     Private CursorMode As Braille.clsBrlOutDev.enCursorMode
 
-    Friend Overloads Sub Show(ByVal CursorMode As clsBrlOutDev.enCursorMode)
+    Friend Overloads Sub Show(ByVal CursorMode As Braille.clsBrlOutDev.enCursorMode)
         MyBase.Show()
         ' The mode must be set before WriteControls, which picks the settings group from it.
         Me.CursorMode = CursorMode
@@ -59,20 +59,20 @@ Friend Class BrailleCursor
         Select Case CursorMode
             Case clsBrlOutDev.enCursorMode.read
                 ' Convert.ToByte throws if the stored dots value lies outside 0 to 255.
-                TB_Dots.Text = Tables.dots_to_dotstring(Convert.ToByte(BrailleSettings.ReadCursor_Dots))
-                CB_Inverted.Checked = BrailleSettings.ReadCursor_Inverted
-                CB_Blinking.Checked = BrailleSettings.ReadCursor_Blinking
-                TB_Interval.Text = BrailleSettings.ReadCursor_Interval.ToString
+                TB_Dots.Text = Tables.dots_to_dotstring(Convert.ToByte(Braille.BrailleSettings.ReadCursor_Dots))
+                CB_Inverted.Checked = Braille.BrailleSettings.ReadCursor_Inverted
+                CB_Blinking.Checked = Braille.BrailleSettings.ReadCursor_Blinking
+                TB_Interval.Text = Braille.BrailleSettings.ReadCursor_Interval.ToString
             Case clsBrlOutDev.enCursorMode.edit
-                TB_Dots.Text = Tables.dots_to_dotstring(Convert.ToByte(BrailleSettings.EditCursor_Dots))
-                CB_Inverted.Checked = BrailleSettings.EditCursor_Inverted
-                CB_Blinking.Checked = BrailleSettings.EditCursor_Blinking
-                TB_Interval.Text = BrailleSettings.EditCursor_Interval.ToString
+                TB_Dots.Text = Tables.dots_to_dotstring(Convert.ToByte(Braille.BrailleSettings.EditCursor_Dots))
+                CB_Inverted.Checked = Braille.BrailleSettings.EditCursor_Inverted
+                CB_Blinking.Checked = Braille.BrailleSettings.EditCursor_Blinking
+                TB_Interval.Text = Braille.BrailleSettings.EditCursor_Interval.ToString
             Case clsBrlOutDev.enCursorMode.input_grade2
-                TB_Dots.Text = Tables.dots_to_dotstring(Convert.ToByte(BrailleSettings.Grade2Cursor_Dots))
-                CB_Inverted.Checked = BrailleSettings.Grade2Cursor_Inverted
-                CB_Blinking.Checked = BrailleSettings.Grade2Cursor_Blinking
-                TB_Interval.Text = BrailleSettings.Grade2Cursor_Interval.ToString
+                TB_Dots.Text = Tables.dots_to_dotstring(Convert.ToByte(Braille.BrailleSettings.Grade2Cursor_Dots))
+                CB_Inverted.Checked = Braille.BrailleSettings.Grade2Cursor_Inverted
+                CB_Blinking.Checked = Braille.BrailleSettings.Grade2Cursor_Blinking
+                TB_Interval.Text = Braille.BrailleSettings.Grade2Cursor_Interval.ToString
         End Select
         ' The interval field is editable only while blinking is on. The CheckStateChanged handler
         ' keeps this in sync afterwards.
@@ -102,11 +102,11 @@ Friend Class BrailleCursor
                 InvalidNumber = True
                 Select Case CursorMode
                     Case clsBrlOutDev.enCursorMode.read
-                        TB_Interval.Text = BrailleSettings.ReadCursor_Interval.ToString
+                        TB_Interval.Text = Braille.BrailleSettings.ReadCursor_Interval.ToString
                     Case clsBrlOutDev.enCursorMode.edit
-                        TB_Interval.Text = BrailleSettings.EditCursor_Interval.ToString
+                        TB_Interval.Text = Braille.BrailleSettings.EditCursor_Interval.ToString
                     Case clsBrlOutDev.enCursorMode.input_grade2
-                        TB_Interval.Text = BrailleSettings.Grade2Cursor_Interval.ToString
+                        TB_Interval.Text = Braille.BrailleSettings.Grade2Cursor_Interval.ToString
                 End Select
             End Try
             ' The range is inclusive, so 200 and 2000 are accepted. After a failed parse the
@@ -126,40 +126,40 @@ Friend Class BrailleCursor
         ' unchanged.
         Select Case CursorMode
             Case clsBrlOutDev.enCursorMode.read
-                BrailleSettings.ReadCursor_Dots = Dots
+                Braille.BrailleSettings.ReadCursor_Dots = Dots
             Case clsBrlOutDev.enCursorMode.edit
-                BrailleSettings.EditCursor_Dots = Dots
+                Braille.BrailleSettings.EditCursor_Dots = Dots
             Case clsBrlOutDev.enCursorMode.input_grade2
-                BrailleSettings.Grade2Cursor_Dots = Dots
+                Braille.BrailleSettings.Grade2Cursor_Dots = Dots
         End Select
 
         Select Case CursorMode
             Case clsBrlOutDev.enCursorMode.read
-                BrailleSettings.ReadCursor_Inverted = CB_Inverted.Checked
+                Braille.BrailleSettings.ReadCursor_Inverted = CB_Inverted.Checked
             Case clsBrlOutDev.enCursorMode.edit
-                BrailleSettings.EditCursor_Inverted = CB_Inverted.Checked
+                Braille.BrailleSettings.EditCursor_Inverted = CB_Inverted.Checked
             Case clsBrlOutDev.enCursorMode.input_grade2
-                BrailleSettings.Grade2Cursor_Inverted = CB_Inverted.Checked
+                Braille.BrailleSettings.Grade2Cursor_Inverted = CB_Inverted.Checked
         End Select
 
         Select Case CursorMode
             Case clsBrlOutDev.enCursorMode.read
-                BrailleSettings.ReadCursor_Blinking = CB_Blinking.Checked
+                Braille.BrailleSettings.ReadCursor_Blinking = CB_Blinking.Checked
             Case clsBrlOutDev.enCursorMode.edit
-                BrailleSettings.EditCursor_Blinking = CB_Blinking.Checked
+                Braille.BrailleSettings.EditCursor_Blinking = CB_Blinking.Checked
             Case clsBrlOutDev.enCursorMode.input_grade2
-                BrailleSettings.Grade2Cursor_Blinking = CB_Blinking.Checked
+                Braille.BrailleSettings.Grade2Cursor_Blinking = CB_Blinking.Checked
         End Select
         ' Without blinking the interval is never parsed and stays 0, so the stored interval is
         ' kept as it was.
         If CB_Blinking.Checked Then
             Select Case CursorMode
                 Case clsBrlOutDev.enCursorMode.read
-                    BrailleSettings.ReadCursor_Interval = Interval
+                    Braille.BrailleSettings.ReadCursor_Interval = Interval
                 Case clsBrlOutDev.enCursorMode.edit
-                    BrailleSettings.EditCursor_Interval = Interval
+                    Braille.BrailleSettings.EditCursor_Interval = Interval
                 Case clsBrlOutDev.enCursorMode.input_grade2
-                    BrailleSettings.Grade2Cursor_Interval = Interval
+                    Braille.BrailleSettings.Grade2Cursor_Interval = Interval
             End Select
         End If
 

@@ -244,9 +244,9 @@ Partial Class BrailleDisplayMode
             ' returns the channel to which this device is assigned
             If BTdev Is Nothing Then Return ProntoLib.BrailleDisplayMode.Channels.usb
             Dim c As ProntoLib.BrailleDisplayMode.Channels
-            For Each c In New ProntoLib.BrailleDisplayMode.Channels() {ProntoLib.BrailleDisplayMode.Channels.bt1, _
-                ProntoLib.BrailleDisplayMode.Channels.bt2, ProntoLib.BrailleDisplayMode.Channels.bt3, _
-                ProntoLib.BrailleDisplayMode.Channels.bt4}
+            For Each c In New ProntoLib.BrailleDisplayMode.Channels() {ProntoLib.BrailleDisplayMode.Channels.Bluetooth1, _
+                ProntoLib.BrailleDisplayMode.Channels.Bluetooth2, ProntoLib.BrailleDisplayMode.Channels.Bluetooth3, _
+                ProntoLib.BrailleDisplayMode.Channels.Bluetooth4}
                 If ProntoLib.BrailleDisplayMode.GetDeviceName(c) = BTdev.Name Then Return c
             Next
             Return 0

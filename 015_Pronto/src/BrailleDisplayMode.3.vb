@@ -195,11 +195,11 @@ Partial Public Class BrailleDisplayMode
 
             Dim rv As Boolean = False
             Select Case KeyType
-                Case ProntoLib.BrailleDisplayMode.KeyTypes.HID
+                Case ProntoLib.BrailleDisplayMode.KeyTypes.SystemKeys
                     ' prevent to send key-value
-                Case ProntoLib.BrailleDisplayMode.KeyTypes.Braille
+                Case ProntoLib.BrailleDisplayMode.KeyTypes.BrailleKeys
                     BrailleC = BrailleC Or KeyBits
-                Case ProntoLib.BrailleDisplayMode.KeyTypes.Display
+                Case ProntoLib.BrailleDisplayMode.KeyTypes.DisplayKeys
                     DispC = DispC Or KeyBits
                 Case ProntoLib.BrailleDisplayMode.KeyTypes.sensor
                     ' Sensor values replace the previous one instead of being ORed. Zero is
@@ -212,7 +212,7 @@ Partial Public Class BrailleDisplayMode
             If flag_IsMine Then
                 rv = False
             Else
-                ProntoLib.BrailleDisplayMode.SendKeys(KeyType, KeyBits, ProntoLib.BrailleDisplayMode.Channels.all)
+                ProntoLib.BrailleDisplayMode.SendKeys(KeyType, KeyBits, ProntoLib.BrailleDisplayMode.Channels.CurrentFocus)
                 rv = True
             End If
             Return rv
@@ -900,13 +900,13 @@ Partial Public Class BrailleDisplayMode
             Select Case channel
                 Case ProntoLib.BrailleDisplayMode.Channels.usb
                     Return usb
-                Case ProntoLib.BrailleDisplayMode.Channels.bt1
+                Case ProntoLib.BrailleDisplayMode.Channels.Bluetooth1
                     Return bt1
-                Case ProntoLib.BrailleDisplayMode.Channels.bt2
+                Case ProntoLib.BrailleDisplayMode.Channels.Bluetooth2
                     Return bt2
-                Case ProntoLib.BrailleDisplayMode.Channels.bt3
+                Case ProntoLib.BrailleDisplayMode.Channels.Bluetooth3
                     Return bt3
-                Case ProntoLib.BrailleDisplayMode.Channels.bt4
+                Case ProntoLib.BrailleDisplayMode.Channels.Bluetooth4
                     Return bt4
                 Case Else
                     ' Values not listed here give an empty string, which callers replace with

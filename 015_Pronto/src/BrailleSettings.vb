@@ -28,7 +28,7 @@ Friend Class BrailleSettings
     ''' </summary>
     Public Overloads Sub Show()
         'apply current settings
-        With (EditorSettings)
+        With New EditorSettings
             CB_WholeWords.Checked = .BrlShowWholeWords
             CB_ShowFormatting.Checked = .BrlShowFormattingChars
             CB_ShowBrlWhileContReading.Checked = .BrlShowDuringContReading
@@ -72,7 +72,7 @@ Friend Class BrailleSettings
         End If
 
         If valid_value Then
-            With (EditorSettings)
+            With New EditorSettings
                 .BrlShowWholeWords = CB_WholeWords.Checked
                 .BrlShowFormattingChars = CB_ShowFormatting.Checked
                 .BrlShowDuringContReading = CB_ShowBrlWhileContReading.Checked

@@ -55,9 +55,9 @@ Friend Class BrailleTables
         Dim dir As New DirectoryInfo(Strings.Pathes.Braille)
         Dim fi As FileInfo, files As FileInfo()
         If B2U Then
-            files = dir.GetFiles("*.B2U")
+            files = dir.GetFiles("*.b2u")
         Else
-            files = dir.GetFiles("*.U2B")
+            files = dir.GetFiles("*.u2b")
         End If
         LB.Items.Clear()
         For Each fi In files

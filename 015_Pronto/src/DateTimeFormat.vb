@@ -159,23 +159,23 @@ Public Class DateTimeFormat
 
 			Case 1
 				TB_TinyDatePattern.Focus()
-				errStr = LocVars.Strings.DateTime.Msg_InvalidDatePattern
+				errStr = Strings.DateTime.Msg_InvalidDatePattern
 
 			Case 2
 				TB_ShortDatePattern.Focus()
-				errStr = LocVars.Strings.DateTime.Msg_InvalidDatePattern
+				errStr = Strings.DateTime.Msg_InvalidDatePattern
 
 			Case 3
 				TB_LongDatePattern.Focus()
-				errStr = LocVars.Strings.DateTime.Msg_InvalidDatePattern
+				errStr = Strings.DateTime.Msg_InvalidDatePattern
 
 			Case 4
 				TB_ShortTimePattern.Focus()
-				errStr = LocVars.Strings.DateTime.Msg_InvalidTimePattern
+				errStr = Strings.DateTime.Msg_InvalidTimePattern
 
 			Case 5
 				TB_LongTimePattern.Focus()
-				errStr = LocVars.Strings.DateTime.Msg_InvalidTimePattern
+				errStr = Strings.DateTime.Msg_InvalidTimePattern
 		End Select
 
 

@@ -109,7 +109,7 @@ Public Class DefaultBrailleCodes
         For Each bco As BrailleCodeObject In BrailleServices.AllBrailleCodes
             If bco.IsInvariantCulture OrElse
             bco.TwoLetterISOLanguageName = language Then
-                If bco.MeansContextuality(defaultsList.suitabilityType) Then
+                If bco.Suitability(defaultsList.suitabilityType) Then
 
                     Dim listitem As New ContextualBrailleCodeListItem(bco)
                     lb.Items.Add(listitem)

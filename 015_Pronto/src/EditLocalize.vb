@@ -73,7 +73,7 @@ Friend Class EditLocalize
     Dim IsListElements As Boolean = False
 
     If LD.HelpMenu_IsEndpoint Then
-      TB_LinkP18.Text = LD.HelpMenu_GetLink(ProntoLib.DeviceInfo.ProntoDeviceTypes.P18)
+      TB_LinkP18.Text = LD.HelpMenu_GetLink(ProntoLib.DeviceInfo.ProntoDeviceTypes.PRONTO_18)
       TB_LinkQS.Text = LD.HelpMenu_GetLink(ProntoLib.DeviceInfo.ProntoDeviceTypes.DbPlayer)
       IsRemark = False
       IsLink = True

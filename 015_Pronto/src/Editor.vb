@@ -1,7 +1,7 @@
 Imports System.IO
-Imports Audio
-Imports Keyboard
-Imports Strings
+Imports Pronto.Audio
+Imports Pronto.Keyboard
+Imports Pronto.Strings
 Imports Pronto.StandardDialogs
 Imports Pronto.StandardDialogs.MsgBox
 Imports Pronto.BrailleCoding

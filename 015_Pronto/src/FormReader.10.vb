@@ -307,51 +307,51 @@ Partial Public Class FormReader
                 ' The mapping depends on the operation, so the same Error value can give different
                 ' codes. For example, AccessDenied becomes NoDataConn for ChangeDirectory and
                 ' GetData.
-                If args.Operation = Operation.ChangeDirectory Then
+                If args.Operation = Operation.ChangeFolder Then
                     Select Case errType
-                        Case [Error].FileNotFound
+                        Case [Error].PathNotFound
                             FTP_Err = enFTPerror.FolderNotFound
-                        Case [Error].AccessDenied
+                        Case [Error].Forbidden
                             FTP_Err = enFTPerror.NoDataConn
-                        Case [Error].AccessTokenExpired, [Error].NameAlreadyExists, [Error].Unknown
+                        Case [Error].Unauthorized, [Error].AlreadyExists, [Error].InternalError
                             FTP_Err = enFTPerror.LoginFailed
-                        Case [Error].InvalidCredentials
+                        Case [Error].InvalidUsernameOrPassword
                             FTP_Err = enFTPerror.LoginWithParamFailed
                             ' Only this case sets FTP_ErrMsg. FTP_ShowError shows it verbatim for
                             ' LoginWithParamFailed.
                             FTP_ErrMsg = Strings.FilelistboxControl.FTP_ConnectionError & " " & errmsg
-                        Case [Error].Succeeded, [Error].NetworkFailure, [Error].ReadFailure _
-                                , [Error].WriteFailure, [Error].UsageLimitExceeded, [Error].NoSuchFileOrFolder _
-                                , [Error].InvalidArgument, [Error].MalformedData, [Error].FolderNotEmpty _
-                                , [Error].SocketError, [Error].DestinationRestrictedByAdmin, [Error].TooManyRequests
+                        Case [Error].NoError, [Error].HostNotAvailable, [Error].TransferAborted _
+                                , [Error].FileActionNotTaken, [Error].UserOverQuota, [Error].NotFound _
+                                , [Error].FilenameNotAllowed, [Error].BadRequest, [Error].ActionAborted _
+                                , [Error].OpenDataConnectionFailed, [Error].MethodNotAllowed, [Error].ServiceShuttingDown
                             FTP_Err = enFTPerror.FolderNotFound
 
                         Case Else
                             FTP_Err = enFTPerror.FolderNotFound
                     End Select
-                ElseIf args.Operation = Operation.CreateDirectory Then
-                    If errType = [Error].InvalidArgument Then
+                ElseIf args.Operation = Operation.CreateFolder Then
+                    If errType = [Error].FilenameNotAllowed Then
                         FTP_Err = enFTPerror.BadFolderName
 
-                    ElseIf errType = [Error].FolderAlreadyExists Then
+                    ElseIf errType = [Error].AlreadyExists Then
                         FTP_Err = enFTPerror.FolderAlreadyExists
                     Else
                         FTP_Err = enFTPerror.CreateFolderFailed
                     End If
-                ElseIf args.Operation = Operation.GetData Then
-                    If errType = [Error].AccessDenied Then
+                ElseIf args.Operation = Operation.Download Then
+                    If errType = [Error].Forbidden Then
                         FTP_Err = enFTPerror.NoDataConn
                     Else
                         FTP_Err = enFTPerror.DownloadFailed
                     End If
-                ElseIf args.Operation = Operation.PutData Then
+                ElseIf args.Operation = Operation.Upload Then
                     Select Case errType
-                        Case [Error].InsufficientStorage, [Error].UsageLimitExceeded, [Error].WriteFailure
+                        Case [Error].NotEnoughSpace, [Error].UserOverQuota, [Error].FileActionNotTaken
                             FTP_Err = enFTPerror.NotEnoughFreeSpace
                         Case Else
                             FTP_Err = enFTPerror.UploadFailed
                     End Select
-                ElseIf args.Operation = Operation.Copy Then
+                ElseIf args.Operation = Operation.CopyEntry Then
                     FTP_Err = enFTPerror.CopyFileFailed
                 Else
                     FTP_Err = enFTPerror.CopyFilesFailed

@@ -15,7 +15,7 @@ Partial Public Class FormReader
 			' until the job finishes.
 			Static itemname As String = ""
 			Static itemcmd As FTP_cmdData.enCmd = FTP_cmdData.enCmd.none
-			Static LastSpeechoutTime As DateTime = DateTime.Now
+			Static LastSpeechoutTime As System.DateTime = System.DateTime.Now
 
 			' 400 means a question dialog is open. Nothing runs until its callback changes
 			' FTP_Err.
@@ -456,7 +456,7 @@ Partial Public Class FormReader
 		''' Progress is shown only for the four main job kinds. Each folder counts as one unit next
 		''' to the bytes.
 		''' </summary>
-		Private Sub FTP_stack_Poll_DoOutput(ByVal itemcmd As FTP_cmdData.enCmd, ByVal itemname As String, ByRef LastSpeechoutTime As DateTime)
+		Private Sub FTP_stack_Poll_DoOutput(ByVal itemcmd As FTP_cmdData.enCmd, ByVal itemname As String, ByRef LastSpeechoutTime As System.DateTime)
 			Select Case FTP_mainCmd
 				Case FTP_cmdData.enCmd.UploadFile, FTP_cmdData.enCmd.DownloadFile, FTP_cmdData.enCmd.CopyDropboxFile, FTP_cmdData.enCmd.DeleteFile
 					Dim percentage As Long = 0
@@ -500,7 +500,7 @@ Partial Public Class FormReader
 					End Select
 					msg = msg.Replace("_FILE_", itemname).Replace("_FOLDER_", itemname).Replace("_PERCENT_", percentage.ToString)
 
-					Dim currtime As DateTime = DateTime.Now
+					Dim currtime As System.DateTime = System.DateTime.Now
 					Dim spmsg As String = ""
 					' Speech comes at most every 10 s. After a silence longer than 15 s, the clock
 					' is set 8 s back, so the next message is spoken about 2 s later rather than

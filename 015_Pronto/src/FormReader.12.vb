@@ -492,7 +492,7 @@ Partial Public Class FormReader
             Public Function GetSize(Optional ByVal DoBusyBeep As Boolean = True) As Long
                 Dim size As Long
                 If isZipItem Then
-                    size = zi(DoBusyBeep)
+                    size = zi.Size(DoBusyBeep)
                 ElseIf isVirtualItem Then
                     size = vi.Size()
                 ElseIf isFolder Then

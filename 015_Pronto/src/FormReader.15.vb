@@ -154,7 +154,7 @@ Partial Public Class FormReader
                                     ' the dots of every quoted character. Doubling shifts each
                                     ' pattern one bit up.
                                     Bccap = qchar
-                                    bs = bs + 2 * Braille.Tables.char_to_dots_using_B2U(qchar)
+                                    bs = bs + 2 * Pronto.Braille.Tables.char_to_dots_using_B2U(qchar)
                                 ElseIf (qchar >= "0"c) And (qchar <= "9"c) Then ' -------------------------   Dots
                                     ' Digit n sets bit n in both values. Bcapadd holds only the
                                     ' digit dots, so the quoted form written by AddDevStr leaves
@@ -490,14 +490,14 @@ Partial Public Class FormReader
 
             With Keyboard.Commands
                 If ie.IsCommand(.Scoll_Left) Then
-                    BO.JumpWindowLeft(ie.PDkeys.BrlDev)
+                    BO.JumpWindowLeft(ie.get_PDkeys().BrlDev)
                     BO.updateBrl(True)
                     DoClear = False
                 ElseIf ie.IsCommand(.Scoll_Right) Then
                     IsNext = True
                     ' Scrolling right only dismisses when the window cannot move further right.
                     ' Then it advances to the next queued notice and does not clear the queue.
-                    DoClear = Not BO.JumpWindowRight(ie.PDkeys.BrlDev, True)
+                    DoClear = Not BO.JumpWindowRight(ie.get_PDkeys().BrlDev, True)
                     BO.updateBrl(True)
                 ElseIf ie.device_keys = NT_keys.CR_0 Then
                     DoClear = False

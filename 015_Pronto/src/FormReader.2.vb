@@ -252,7 +252,7 @@ Partial Public Class FormReader
         If e.Handled Then Exit Sub
 
         ' Accelerators take only plain keys, without Ctrl or Shift, that carry a character.
-        If e.IsMakeCode AndAlso Not e.Control AndAlso Not e.Shift AndAlso e.Character <> 0 Then
+        If e.IsMakeCode AndAlso Not e.Control AndAlso Not e.Shift AndAlso AscW(e.Character) <> 0 Then
             check_ctrl_shortcuts(CStr(e.Character), e.Handled)
         End If
     End Sub

@@ -8,8 +8,8 @@ Imports System.Resources
 Imports System.Windows.Forms
 Imports Microsoft.WindowsCE.Forms
 Imports Pronto.BrailleCoding
-Imports Audio
-Imports Keyboard
+Imports Pronto.Audio
+Imports Pronto.Keyboard
 
 Partial Public Class FormReader
 
@@ -368,7 +368,7 @@ Partial Public Class FormReader
         LastLocData = ld
     End Sub
 
-    Private Function GetLocData(ByVal mi As MenuItem) As clsLocData
+    Friend Function GetLocData(ByVal mi As MenuItem) As clsLocData
         If LocMenuList Is Nothing Then Return Nothing
         For Each ld As clsLocData In LocMenuList
             If ld.menuitem Is mi Then
@@ -583,9 +583,9 @@ Partial Public Class FormReader
                     ' depending on UseReadingVoiceForLabel.
                     If labelLCID = 0 Then
                         If UseReadingVoiceForLabel Then
-                            labelLCID = ContentLCID()
+                            labelLCID = BrailleServices.ContentLCID()
                         Else
-                            labelLCID = SystemLCID()
+                            labelLCID = BrailleServices.SystemLCID()
                         End If
                     End If
                     Dim labelBrl As New BrailleCultureID(labelLCID, enBrailleCodes.unicode)
@@ -749,7 +749,7 @@ Partial Public Class FormReader
             Dim tmp As String
             Dim BCO As BrailleCodeObject
             If ProntoTextBox Is Nothing Then
-                BCO = FindSpecificDefault(enBraillePurposes.forAnything, enTranslationDirection.dontCare, BrlCuID)
+                BCO = BrailleServices.FindSpecificDefault(enBraillePurposes.forAnything, enTranslationDirection.dontCare, BrlCuID)
             Else
                 BCO = ProntoTextBox.CurrentBrailleCodeObject
             End If

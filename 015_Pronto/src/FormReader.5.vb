@@ -457,7 +457,7 @@ Partial Public Class FormReader
                     LabReadingVoice = ProntoTextBox.UseReadingVoiceForLabel
                     LabLCID = ProntoTextBox.LabelLCID
                 End If
-                MessageToSpeak = PrepareSpeechOut(SST, SK, LabReadingVoice, Accelerator)
+                MessageToSpeak = PrepareSpeechOut(SST, SK, LabReadingVoice, Accelerator, "")
             Else
                 ' After focus, a password field spells the password character instead of the real
                 ' one. Reaching the start or end of the field still speaks its own message.
@@ -579,16 +579,16 @@ Partial Public Class FormReader
             Dim echoUnderCursorSpellText As Boolean
             ' Select Case has no Case Else, so any other echo setting leaves both flags False.
             Select Case Keyboard.settings.KeyboardEcho
-                Case Keyboard.enKeyboardEcho.EchoOff
+                Case clsRichEdit_SR.enKbdEcho.off
                     echoChar = False
                     echoUnderCursorSpellText = False
-                Case Keyboard.enKeyboardEcho.EchoCharsOnly
+                Case clsRichEdit_SR.enKbdEcho.charact
                     echoChar = True
                     echoUnderCursorSpellText = False
-                Case Keyboard.enKeyboardEcho.EchoWordsOnly
+                Case clsRichEdit_SR.enKbdEcho.word
                     echoChar = False
                     echoUnderCursorSpellText = True
-                Case Keyboard.enKeyboardEcho.EchoCharsAndWords
+                Case clsRichEdit_SR.enKbdEcho.w_and_char
                     echoChar = True
                     echoUnderCursorSpellText = True
             End Select
@@ -620,7 +620,7 @@ Partial Public Class FormReader
         Private Sub setUnderCursorSpellText(Optional ByVal level As Integer = 0, Optional ByVal offset As Integer = 0)
             With TB
                 Dim wL As Integer
-                Dim w As String = Strings.get_word(.Text, .SelectionStart + offset, wL)
+                Dim w As String = Strings.get_word(.Text, .SelectionStart + offset, wL, 0)
                 Dim p As Integer = .SelectionStart - wL + offset
                 ' When the position lands on the LF of a CR LF pair, it steps back one character
                 ' to the CR, so a line break is spelled as one unit.

@@ -101,7 +101,7 @@ Partial Public Class FormReader
                     TB.SelectedText = ""
                     modified()
                     SetContentToSpeak(s, ParserControl.Words)
-                    MessageToSpeak = Strings.TextboxControl.Sp_deleted()
+                    MessageToSpeak = Strings.TextboxControl.Sp_deleted
                     BO.bind_vcursor()
                     Return True
                 Catch ex As Exception
@@ -133,7 +133,7 @@ Partial Public Class FormReader
                     TB.SelectedText = ""
                     modified()
                     SetContentToSpeak(s, ParserControl.Words)
-                    MessageToSpeak = Strings.TextboxControl.Sp_deleted()
+                    MessageToSpeak = Strings.TextboxControl.Sp_deleted
                     BO.bind_vcursor()
                     Return True
                 Catch ex As Exception
@@ -164,7 +164,7 @@ Partial Public Class FormReader
                     TB.SelectedText = ""
                     modified()
                     SetContentToSpeak(s, ParserControl.Words)
-                    MessageToSpeak = Strings.TextboxControl.Sp_deleted()
+                    MessageToSpeak = Strings.TextboxControl.Sp_deleted
                     BO.bind_vcursor()
                     Return True
                 Catch ex As Exception
@@ -220,7 +220,7 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart >= TB.Text.Length Then
-                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
             ElseIf TB.SelectionStart >= 0 Then
                 setUnderCursorSpellText(level)
             End If
@@ -239,7 +239,7 @@ Partial Public Class FormReader
                 End If
                 char_act()
             Else
-                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField
             End If
             BO.bind_vcursor()
             BO.LastCmd = Braille.clsBrlOutIfc.enLastCmd.NavigateChar
@@ -258,7 +258,7 @@ Partial Public Class FormReader
                 End If
                 char_act()
             Else
-                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
             End If
             BO.bind_vcursor()
             BO.LastCmd = Braille.clsBrlOutIfc.enLastCmd.NavigateChar
@@ -269,7 +269,7 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart = 0 Then
-                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField
             Else
                 TB.SelectionStart = get_left_wordstart(TB.Text, TB.SelectionStart)
                 word_act()
@@ -281,13 +281,13 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart >= TB.Text.Length Then
-                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
             Else
                 TB.SelectionStart = get_right_wordstart(TB.Text, TB.SelectionStart)
                 ' Moving past the last word reaches the end of the text, which is announced
                 ' instead of a word.
                 If TB.SelectionStart >= TB.Text.Length Then
-                    MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                    MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
                 Else
                     word_act()
                 End If
@@ -322,7 +322,7 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart = 0 Then
-                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField
             Else
                 Dim locLine As Integer = BO.TB_Text.LineNum(TB.SelectionStart)
                 If locLine > 0 Then
@@ -339,7 +339,7 @@ Partial Public Class FormReader
                     line_act()
                     BO.LastCmd = Braille.clsBrlOutIfc.enLastCmd.LineUp
                 Else
-                    MessageToSpeak = Strings.TextboxControl.Sp_BegOfField()
+                    MessageToSpeak = Strings.TextboxControl.Sp_BegOfField
                 End If
             End If
         End Sub
@@ -349,7 +349,7 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart >= TB.Text.Length Then
-                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
             Else
                 Dim locLine As Integer = BO.TB_Text.LineNum(TB.SelectionStart)
 
@@ -357,7 +357,7 @@ Partial Public Class FormReader
                 Dim lineStartNext As Integer = BO.TB_Text.LineStart(locLine + 1)
                 ' A negative line start means there is no next line.
                 If lineStartNext < 0 Then
-                    MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                    MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
                 Else
                     'Get next line length
                     Dim textLen As Integer = BO.TB_Text.LineLength(locLine + 1)
@@ -410,7 +410,7 @@ Partial Public Class FormReader
                         textOfLine = ProntoTextBox.Decontract(textOfLine)
                     End If
                 Else
-                    MessageToSpeak = Strings.RichtextboxControl.Sp_BlankLine()
+                    MessageToSpeak = Strings.RichtextboxControl.Sp_BlankLine
                     textOfLine = ""
                 End If
             End If
@@ -423,7 +423,7 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart = 0 Then
-                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_BegOfField
             Else
                 ' Looking one position back means a cursor already at a line start goes to the
                 ' start of the previous line.
@@ -447,7 +447,7 @@ Partial Public Class FormReader
             If TB.Text.Length = 0 Then
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
             ElseIf TB.SelectionStart = TB.Text.Length Then
-                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
             Else
                 Dim locLine As Integer = BO.TB_Text.LineNum(TB.SelectionStart)
                 Dim locNextStart As Integer = BO.TB_Text.LineStart(locLine + 1)
@@ -455,7 +455,7 @@ Partial Public Class FormReader
                 ' Without a next line, the cursor goes to the end of the text and no line is read.
                 If locNextStart < 0 Then
                     TB.SelectionStart = TB.Text.Length
-                    MessageToSpeak = Strings.TextboxControl.Sp_EndOfField()
+                    MessageToSpeak = Strings.TextboxControl.Sp_EndOfField
                     BO.bind_vcursor()
                     BO.LastCmd = Braille.clsBrlOutIfc.enLastCmd.End
                 Else
@@ -503,7 +503,7 @@ Partial Public Class FormReader
                 MessageToSpeak = Strings.TextboxControl.Sp_emptyField
                 s = ""
             Else
-                FormReader.SpeechOut(Strings.TextboxControl.Sp_EndOfField() & ":")
+                FormReader.SpeechOut(Strings.TextboxControl.Sp_EndOfField & ":")
                 s = getContentInPrint()
             End If
             SetContentToSpeak(s)
@@ -573,7 +573,7 @@ Partial Public Class FormReader
                         ' Conversational style leaves the caret after the pasted text; otherwise
                         ' the pasted text stays selected. Example: a head of 3 and text of 4 give
                         ' caret 7, or a selection from 3 to 7.
-                        If UI_Style = enUI_Style.conversational Then
+                        If Config.UI_Style = Config.enUI_Style.conversational Then
                             .SelectionStart = head.Length + text.Length
                             .SelectionLength = 0
                         Else
@@ -587,7 +587,7 @@ Partial Public Class FormReader
                         head = .Text.Substring(0, .SelectionStart)
                         tail = .Text.Substring(.SelectionStart + .SelectionLength)
                         .Text = head & text & tail
-                        If UI_Style = enUI_Style.conversational Then
+                        If Config.UI_Style = Config.enUI_Style.conversational Then
                             .SelectionStart = head.Length + text.Length
                             .SelectionLength = 0
                         Else
@@ -599,7 +599,7 @@ Partial Public Class FormReader
 
                 ' Only the empty or fully selected case reaches here with BCodeObject still set.
                 If BCodeObject IsNot Nothing AndAlso ProntoTextBox IsNot Nothing Then
-                    ProntoTextBox.SetSelectedBrailleCode(BCodeObject)
+                    ProntoTextBox.SetSelectedBrailleCode(BCodeObject, False)
                 End If
 
                 modified()

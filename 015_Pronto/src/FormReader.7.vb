@@ -421,9 +421,9 @@ Partial Class FormReader
                         cs_send_enter_to_control()
                     End If
                 ElseIf ie.IsCommand(.Scoll_Left) Then
-                    BO.JumpWindowLeft(ie.PDkeys.BrlDev)
+                    BO.JumpWindowLeft(ie.get_PDkeys().BrlDev)
                 ElseIf ie.IsCommand(.Scoll_Right) Then
-                    BO.JumpWindowRight(ie.PDkeys.BrlDev, True)
+                    BO.JumpWindowRight(ie.get_PDkeys().BrlDev, True)
                 Else
                     consumed = False
                 End If
@@ -550,9 +550,9 @@ Partial Class FormReader
                     ck.Checked = False
 
                 ElseIf ie.IsCommand(.Scoll_Left) Then
-                    BO.JumpWindowLeft(ie.PDkeys.BrlDev)
+                    BO.JumpWindowLeft(ie.get_PDkeys().BrlDev)
                 ElseIf ie.IsCommand(.Scoll_Right) Then
-                    BO.JumpWindowRight(ie.PDkeys.BrlDev, True)
+                    BO.JumpWindowRight(ie.get_PDkeys().BrlDev, True)
                 Else
                     consumed = False
                 End If
@@ -724,11 +724,11 @@ Partial Class FormReader
                 ' A scroll that cannot move returns False and falls through to the list commands
                 ' below with press_scroll cleared.
                 If ie.IsCommand(.Scoll_Left) Then
-                    consumed = BO.JumpWindowLeft(ie.PDkeys.BrlDev)
+                    consumed = BO.JumpWindowLeft(ie.get_PDkeys().BrlDev)
                     BO.updateBrl()
                     press_scroll = True
                 ElseIf ie.IsCommand(.Scoll_Right) Then
-                    consumed = BO.JumpWindowRight(ie.PDkeys.BrlDev, True)
+                    consumed = BO.JumpWindowRight(ie.get_PDkeys().BrlDev, True)
                     BO.updateBrl()
                     press_scroll = True
                 Else

@@ -66,9 +66,9 @@ Partial Public Class FormReader
                     Dim I As BrailleCoding.IBrailleString
                     I = DirectCast(.SelectedItem, BrailleCoding.IBrailleString)
                     ' Items that implement IBrailleString supply their own BrailleString,
-                    ' replacing the one whose culture was set above. Value(True) is requested for
-                    ' speech and Value(False) for braille.
-                    BrlString = I.Value(True)
+                    ' replacing the one whose culture was set above. ToBrailleString(True) is requested for
+                    ' speech and ToBrailleString(False) for braille.
+                    BrlString = I.ToBrailleString(True)
                 Else
                     BrlString.content = .Text
                     BrlString.content = BrlString.content.TrimEnd(ChrW(0))
@@ -151,7 +151,7 @@ Partial Public Class FormReader
                 ElseIf TypeOf .SelectedItem Is BrailleCoding.IBrailleString Then
                     Dim I As BrailleCoding.IBrailleString
                     I = DirectCast(.SelectedItem, BrailleCoding.IBrailleString)
-                    BrlString = I.Value(False)
+                    BrlString = I.ToBrailleString(False)
                     ' Plain text items and the empty-list message keep MarkAsUnselected True and
                     ' right_justify True. IBrailleString items set both from IsSystemText and
                     ' RetainCase.
@@ -351,11 +351,11 @@ Partial Public Class FormReader
                 ' is not run afterwards, which would rewrite the display. If the window cannot
                 ' move, consumed becomes False and the key is tried as another command below.
                 If ie.IsCommand(.Scoll_Left) Then
-                    consumed = BO.JumpWindowLeft(ie.PDkeys.BrlDev)
+                    consumed = BO.JumpWindowLeft(ie.get_PDkeys().BrlDev)
                     BO.updateBrl()
                     routing = True
                 ElseIf ie.IsCommand(.Scoll_Right) Then
-                    consumed = BO.JumpWindowRight(ie.PDkeys.BrlDev)
+                    consumed = BO.JumpWindowRight(ie.get_PDkeys().BrlDev)
                     BO.updateBrl()
                     routing = True
                 Else

@@ -47,21 +47,21 @@ Partial Public Class FormReader
 
     Public Event ON_BrailleOut As ON_BrailleOutEventHandler
 
-    Private Event ON_SpeechOut As ON_SpeechOutEventHandler
+    Public Event ON_SpeechOut As ON_SpeechOutEventHandler
 
-    Private Event ON_NeedDescription As ON_NeedDescriptionEventHandler
+    Public Event ON_NeedDescription As ON_NeedDescriptionEventHandler
 
-    Private Event ON_DeviceKey As ON_DeviceKeyEventHandler
+    Public Event ON_DeviceKey As ON_DeviceKeyEventHandler
 
-    Private Event ON_Key As ON_KeyEventHandler
+    Public Event ON_Key As ON_KeyEventHandler
 
-    Private Event ON_EndOfKeyProcessing As ON_EndOfKeyProcessingEventHandler
+    Public Event ON_EndOfKeyProcessing As ON_EndOfKeyProcessingEventHandler
 
-    Private Event ON_MenuOpened As ON_MenuOpenedEventHandler
+    Public Event ON_MenuOpened As ON_MenuOpenedEventHandler
 
-    Private Event ON_MenuClosed As ON_MenuClosedEventHandler
+    Public Event ON_MenuClosed As ON_MenuClosedEventHandler
 
-    Private Event ON_MenuItemChanged As ON_MenuItemChangedEventHandler
+    Public Event ON_MenuItemChanged As ON_MenuItemChangedEventHandler
 
     ' Local objects
     Friend LocMenuList As ArrayList
@@ -126,7 +126,7 @@ Partial Public Class FormReader
 
     Friend Shared Function PrepareBrailleOut(ByVal TemplateItems As List(Of StandardDialogs.SelectAndSortItems.PresentationItem), ByVal Label As String, ByVal UserReadingVoiceForLabel As Boolean, ByVal LabelLCID As Integer, ByVal Content As String, ByVal aux1 As String, ByVal aux2 As String, ByVal aux3 As String, ByVal aux4 As String, ByVal elementindex As Integer, ByVal elementcount As Integer, ByRef TB_Text As String, ByVal BO As Braille.clsBrlOutIfc, Optional ByVal MarkItem As Boolean = False, Optional ByVal RaiseFormreaderEvent As Boolean = True) As String
         Dim accelPos As Integer = -1
-        Dim accel As String = Strings.shortcut_char(Label)
+        Dim accel As String = Strings.get_shortcut_char(Label)
         Dim item As StandardDialogs.SelectAndSortItems.PresentationItem
         Dim markStart As Integer = -1
         Dim markEnd As Integer = -1
@@ -584,10 +584,10 @@ Partial Public Class FormReader
         With Keyboard.Commands
             consumed = True
             If ie.IsCommand(.Scoll_Left) Then
-                consumed = MyMenu_BrlOut.JumpWindowLeft(ie.PDkeys.BrlDev)
+                consumed = MyMenu_BrlOut.JumpWindowLeft(ie.get_PDkeys().BrlDev)
                 MyMenu_BrlOut.updateBrl(False)
             ElseIf ie.IsCommand(.Scoll_Right) Then
-                consumed = MyMenu_BrlOut.JumpWindowRight(ie.PDkeys.BrlDev, True)
+                consumed = MyMenu_BrlOut.JumpWindowRight(ie.get_PDkeys().BrlDev, True)
                 MyMenu_BrlOut.updateBrl(False)
             Else
                 consumed = False

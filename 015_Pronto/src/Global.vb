@@ -820,6 +820,6 @@ Public Class debugsci
   ''' <summary>
   ''' Windows CE kernel debug print from coredll.dll.
   ''' </summary>
-  Private Declare Sub RETAILMSG Lib "coredll.dll" Alias "NKDbgPrintfW" (ByRef str As String)
+  Private Declare Sub RETAILMSG Lib "coredll.dll" Alias "NKDbgPrintfW" (ByVal str As String)
 
 End Class

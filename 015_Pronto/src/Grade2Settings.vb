@@ -41,15 +41,15 @@ End Sub
 ''' </summary>
 Public Shadows Sub Show(ByVal TB As clsRichEdit_SR)
     Me.TB = TB
-    CB_MasterswitchComputerbraille.Checked = BrailleSettings.MasterswitchComputerbraille
+    CB_MasterswitchComputerbraille.Checked = Braille.BrailleSettings.MasterswitchComputerbraille
     CB_TypeInGrade2.Checked = EditorSettings.TypeContracted
     CB_ReadInGrade2.Checked = EditorSettings.ReadContracted
 
     LB_Translator.SuspendLayout()
     LB_Translator.Items.Clear()
-    If AvailableTranslators.Count > 0 Then
+    If clsGrade2Translator.AvailableTranslators.Count > 0 Then
         Dim translator As GradeTwo
-        For Each translator In AvailableTranslators
+        For Each translator In clsGrade2Translator.AvailableTranslators
             LB_Translator.Items.Add(translator)
         Next
     Else
@@ -59,11 +59,11 @@ Public Shadows Sub Show(ByVal TB As clsRichEdit_SR)
     End If
     ' Selecting an item raises SelectedIndexChanged, which sets MyActualTranslator before
     ' UpdateControls runs.
-    If ActualTranslator Is Nothing Then
+    If clsGrade2Translator.ActualTranslator Is Nothing Then
         LB_Translator.SelectedIndex = 0
     Else
         Try
-            LB_Translator.SelectedItem = ActualTranslator
+            LB_Translator.SelectedItem = clsGrade2Translator.ActualTranslator
         Catch ex As Exception
             LB_Translator.SelectedIndex = 0
         End Try
@@ -122,7 +122,7 @@ Private Sub CB_MasterswitchComputerbraille_CheckStateChanged(ByVal sender As Obj
 End Sub
 Private Sub DoSaveClick()
 
-    ActualTranslator = MyActualTranslator
+    clsGrade2Translator.ActualTranslator = MyActualTranslator
     EditorSettings.TypeContracted = CB_TypeInGrade2.Checked
     EditorSettings.ReadContracted = CB_ReadInGrade2.Checked
     If MyActualTranslator Is Nothing Then
@@ -132,9 +132,9 @@ Private Sub DoSaveClick()
     End If
     EditorSettings.save()
     ' User data is saved and the menu refreshed only when the master switch actually changed.
-    If CB_MasterswitchComputerbraille.Checked <> BrailleSettings.MasterswitchComputerbraille Then
-        BrailleSettings.MasterswitchComputerbraille = CB_MasterswitchComputerbraille.Checked
-        SaveUserData()
+    If CB_MasterswitchComputerbraille.Checked <> Braille.BrailleSettings.MasterswitchComputerbraille Then
+        Braille.BrailleSettings.MasterswitchComputerbraille = CB_MasterswitchComputerbraille.Checked
+        Braille.SaveUserData()
         ProntoMenu.updateVisibility()
     End If
     Editor.SuppressEditorMessage = True

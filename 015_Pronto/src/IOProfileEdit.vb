@@ -141,7 +141,7 @@ Friend Class IOProfileEdit
             BrailleTables.FillListbox(LB_OutputTable, False, .BrailleTableU2B)
             LB_KeyboardLayout.Items.Clear()
             Dim KL As KeyboardLayout
-            For Each KL In Keyboard.Layouts
+            For Each KL In ProntoLib.Keyboard.Layouts
                 LB_KeyboardLayout.Items.Add(KL)
                 ' The match ignores case. If several layouts match, the last one stays selected.
                 ' If none matches, nothing is selected and ReadControls keeps the profile's stored

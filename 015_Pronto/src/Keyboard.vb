@@ -155,7 +155,7 @@ Public Class Keyboard
     End Sub
 
     Friend Shared Sub pronto_keys_OnBrailleKeys(ByVal Keys As Integer, ByVal TimeStamp As Long)
-        If BrailleDisplayMode.keys.OnKeys(BrailleDisplayMode.KeyTypes.Braille, Keys, TimeStamp) Then
+        If BrailleDisplayMode.keys.OnKeys(ProntoLib.BrailleDisplayMode.KeyTypes.BrailleKeys, Keys, TimeStamp) Then
             'Key is consumed
         Else
             If settings.OneHandMode Then
@@ -236,7 +236,7 @@ Public Class Keyboard
     End Sub
 
     Private Shared Sub pronto_keys_OnDisplayKeys(ByVal Keys As Integer, ByVal TimeStamp As Long)
-        If BrailleDisplayMode.keys.OnKeys(BrailleDisplayMode.KeyTypes.Display, Keys, TimeStamp) Then
+        If BrailleDisplayMode.keys.OnKeys(ProntoLib.BrailleDisplayMode.KeyTypes.DisplayKeys, Keys, TimeStamp) Then
             'Key is consumed
         Else
             ' Display keys are shifted into bits 8–13 of BrailleKeys. The mask below clears only
@@ -254,7 +254,7 @@ Public Class Keyboard
 
     Friend Shared Sub pronto_keys_OnJoystick(ByVal Dir As Integer, ByVal TimeStamp As Long)
         Dir = Dir And &H1F
-        If BrailleDisplayMode.keys.OnKeys(BrailleDisplayMode.KeyTypes.Joystick, Dir, TimeStamp) Then
+        If BrailleDisplayMode.keys.OnKeys(ProntoLib.BrailleDisplayMode.KeyTypes.Joystick, Dir, TimeStamp) Then
             'Key is consumed
         Else
             Direction = Dir
@@ -339,7 +339,7 @@ Public Class Keyboard
     End Sub
 
     Private Shared Sub pronto_keys_OnSensor(ByVal Sensor As Short, ByVal TimeStamp As Long)
-        If BrailleDisplayMode.keys.OnKeys(BrailleDisplayMode.KeyTypes.Sensor, CInt(Sensor), TimeStamp) Then
+        If BrailleDisplayMode.keys.OnKeys(ProntoLib.BrailleDisplayMode.KeyTypes.Sensor, CInt(Sensor), TimeStamp) Then
             'Key is consumed
         Else
             SensorValue = Sensor

@@ -168,7 +168,7 @@ Partial Public Class AppManager
             frmInputLicenseKey.Show(Vendor, Product, MaxLicenseType, CallbackFn)
         End Sub
 
-        Private Shared Function GetKey(ByVal CompanyName As String, ByVal ProductName As String, ByVal LicenseType As Int32) As Byte()
+        Friend Shared Function GetKey(ByVal CompanyName As String, ByVal ProductName As String, ByVal LicenseType As Int32) As Byte()
             Dim Key(23) As Byte
             Dim i As Integer
             Dim KEY_HASHCODE As Integer

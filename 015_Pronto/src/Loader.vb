@@ -334,7 +334,7 @@ Public Class Loader
     ''' </summary>
     Private Shared Function GetVersionOfAssembly(ByVal filename As String) As String
         Try
-            Dim ass As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(filename)
+            Dim ass As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(filename)
             Return GetVersionOfAssembly(ass)
         Catch ex As Exception
         End Try
@@ -376,16 +376,16 @@ Public Class Loader
     End Sub
 
     ''' <summary>
-    ''' The plug-in must hold a type named from Pathes.remove_ext of the module name plus ".Loader",
+    ''' The plug-in ProntoAppXxx.dll must hold the type Xxx.Loader (Xxx is its root namespace),
     ''' with a public method "load". That method is invoked without arguments on a new instance. A
     ''' missing type or any plug-in error is swallowed, so that file is skipped.
     ''' </summary>
     Private Shared Sub CallLoader(ByVal fullName As String)
         Try
-            Dim ass As System.Reflection.Assembly = Reflection.Assembly.LoadFrom(fullName)
+            Dim ass As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(fullName)
 
             Dim mod1 As System.Reflection.Module = ass.GetModules()(0)
-            Dim loaderType As Type = mod1.GetType(Pathes.remove_ext(mod1.Name) + ".Loader")
+            Dim loaderType As Type = mod1.GetType(Pathes.remove_ext(mod1.Name).Substring("ProntoApp".Length) + ".Loader")
             Dim objcreate As Object
             Dim mi As System.Reflection.MethodInfo
             mi = loaderType.GetMethod("load")

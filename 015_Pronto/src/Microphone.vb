@@ -1,5 +1,5 @@
 Imports Pronto.StandardDialogs
-Imports Keyboard.Commands
+Imports Pronto.Keyboard.Commands
 Imports ProntoLib
 Imports Pronto.Audio.SpeakerSystem
 
@@ -135,13 +135,13 @@ Public Class Microphone
         ' Non-numeric text leaves the Tag value (the last applied setting) as the starting point.
         TB_Read(TB, ParamValue)
         Dim Rest As Integer = ParamValue Mod stp
-        If ie.IsCommand(SpkSettingDown) Then
+        If ie.IsCommand(Keyboard.Commands.SpkSettingDown) Then
             If Rest > 0 Then
                 ParamValue -= Rest
             Else
                 ParamValue -= stp
             End If
-        ElseIf ie.IsCommand(SpkSettingUp) Then
+        ElseIf ie.IsCommand(Keyboard.Commands.SpkSettingUp) Then
             ParamValue -= Rest
             ParamValue += stp
         Else
@@ -152,7 +152,7 @@ Public Class Microphone
         If ParamValue > max Then ParamValue = max
         TB.Text = ParamValue.ToString
         TB.SelectAll()
-        speak(TB.Text, Nothing, False)
+        Audio.SpeakerSystem.speak(TB.Text, Nothing, False)
         FormReader.GotInfo()
         Return True
     End Function

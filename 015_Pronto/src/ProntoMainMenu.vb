@@ -686,7 +686,7 @@ Partial Friend Class ProntoMainMenu
                 HelpMenu_HideUnusedSubitems(mi, c)
                 found = (c > 0)
             Else
-                loc = FormReader.LocData(mi)
+                loc = FormReader.GetLocData(mi)
                 If Not loc Is Nothing Then
                     found = (loc.HelpMenu_GetLink <> "")
                 End If
@@ -705,7 +705,7 @@ Partial Friend Class ProntoMainMenu
         Dim hfile As String
         Dim loc As FormReader.clsLocData
         Dim exit_app As Boolean = False
-        loc = FormReader.LocData(CType(sender, MenuItem))
+        loc = FormReader.GetLocData(CType(sender, MenuItem))
         If Not loc Is Nothing Then
             hfile = loc.HelpMenu_GetLink()
             If File.Exists(hfile) Then

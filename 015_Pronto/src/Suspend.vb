@@ -153,7 +153,7 @@ Friend Class Suspend
 
         debugsci.write("Suspend")
         ' Blocks until the device wakes up; everything after this call runs on resume.
-        ProntoLib.Power.Suspend(ProntoLib.Power.RESUME_FLAGS.NONE)
+        ProntoLib.Power.Suspend(ProntoLib.Power.RESUME_FLAGS.RF_SYSTEM_KEYS)
         debugsci.write("wokeup")
 
         ' TickCount is in milliseconds and wraps to negative after about 24.9 days, so compare

@@ -32,7 +32,7 @@ Friend Class VisualLCD
         Dim OldVal As Boolean = False
         If Not OldVal Then
             Visual_Display.init()
-            If Me.CB_Enabled.Checked And Visual_Display.Status <> Visual_Display.enStatus.active Then
+            If Me.CB_Enabled.Checked And Visual_Display.Status <> 1 Then
                 OldVal = True
                 Me.CB_Enabled.Checked = False
                 OldVal = False

@@ -453,7 +453,7 @@ Friend Class clsAudioManager
             End If
         Next
 
-        With Pronto.busy
+        With New Pronto.busy
 
             If BK_task_running > 0 Then
                 .AudioBackground = Pronto.enBusyStatus.busy

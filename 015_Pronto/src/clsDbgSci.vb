@@ -1,11 +1,11 @@
 Friend Class clsDbgSci
-    Private sci As New ProntoLib.SerialPort
+    Private sci As New ProntoLib2.SerialPort
     Private SciUsed As Boolean = False ' Sci aktiv?
 
     Public Sub New()
         If SciUsed = True Then
             Try
-                sci.Open(1, ProntoLib.SerialPort.BaudRates.bd38400, 8, ProntoLib.SerialPort.StopBits.One, ProntoLib.SerialPort.Parities.NO_E, 0, 512, 1024, "COM")
+                sci.Open(1, ProntoLib2.SerialPort.BaudRates.CBR_38400, 8, ProntoLib2.SerialPort.StopBits.ONESTOPBIT, ProntoLib2.SerialPort.Parities.NOPARITY, 0, 512, 1024, "COM")
                 write("DebugSci activated!")
             Catch ex As Exception
                 ' A failed open makes every later write return without sending.

@@ -254,7 +254,7 @@ Class clsEditorFileType
         End Get
     End Property
     Public Shared Function typeFromFilename(ByVal fn As String) As enEditorFileType
-        Dim ext = Strings.Pathes.ext(fn)
+        Dim ext = Strings.Pathes.get_ext(fn)
         ' Accepts the extension with or without its leading dot.
         If Not String.IsNullOrEmpty(ext) AndAlso ext(0) = "."c Then
             ext = ext.Substring(1)

@@ -9,8 +9,8 @@ Class clsFParam
     Public closeAfterSaveAs As Boolean
     Public TempFileName As String = ""
     Public Read_Only As Boolean
-    Public CreationDate As DateTime
-    Public LastWriteTime As DateTime
+    Public CreationDate As System.DateTime
+    Public LastWriteTime As System.DateTime
     Public Cookie As Object
     Public ForbidChanges As Boolean = False
 

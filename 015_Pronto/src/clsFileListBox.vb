@@ -168,8 +168,8 @@ Partial Public Class FormReader
                     ' Any cancel click makes the running transfer abort at its next progress
                     ' report.
                     If FTP_CancelledByUser > 0 Then lv.Cancel = True
-                    If lv.Operation = Evvelio.Net.Storage.Operation.DownloadFile_Data _
-                        Or lv.Operation = Evvelio.Net.Storage.Operation.UploadFile_Data Then
+                    If lv.Operation = Evvelio.Net.Storage.Operation.Download _
+                        Or lv.Operation = Evvelio.Net.Storage.Operation.Upload Then
                         FTP_transferredBytesInProgress = lv.Bytes
                     End If
                 End If
@@ -200,15 +200,15 @@ Partial Public Class FormReader
             ElseIf status = 0 Then
 
                 'success
-                If args.Operation = Evvelio.Net.Storage.Operation.DownloadFile_Data _
-                    Or args.Operation = Evvelio.Net.Storage.Operation.UploadFile_Data _
-                    Or args.Operation = Evvelio.Net.Storage.Operation.UploadFile_Send Then
+                If args.Operation = Evvelio.Net.Storage.Operation.Download _
+                    Or args.Operation = Evvelio.Net.Storage.Operation.Upload _
+                    Or args.Operation = Evvelio.Net.Storage.Operation.Upload Then
                     FTP_transferredFiles += 1
                     ' Bytes are only added to the total once a file completes. A cancelled or
                     ' failed transfer leaves the total unchanged.
                     FTP_transferredBytes += FTP_transferredBytesInProgress
                     FTP_transferredBytesInProgress = 0
-                ElseIf args.Operation = Evvelio.Net.Storage.Operation.Delete Then
+                ElseIf args.Operation = Evvelio.Net.Storage.Operation.DeleteEntry Then
                     ' Deletes are only counted when the run was started as a delete. The pending
                     ' byte count is still reset either way.
                     If FTP_mainCmd = FTP_cmdData.enCmd.DeleteFile _
@@ -228,7 +228,7 @@ Partial Public Class FormReader
 
                 ElseIf args.Operation = Evvelio.Net.Storage.Operation.CreateFolder Then
                     FTP_transferredFolders += 1
-                ElseIf args.Operation = Evvelio.Net.Storage.Operation.GetLink AndAlso TypeOf args Is OperationUrlEventArgs Then
+                ElseIf args.Operation = Evvelio.Net.Storage.Operation.Share AndAlso TypeOf args Is OperationUrlEventArgs Then
                     Dim eargs = DirectCast(args, OperationUrlEventArgs)
                     FTP_LinkURI = eargs.Url
                     FTP_LinkExpires = eargs.ExpiryDate

@@ -121,7 +121,7 @@ Friend Class clsRichEdIPC
         Else
             ' The server sends back the window handle as an Integer, which is wrapped as an
             ' IntPtr. Later calls pass it back with ToInt32.
-            Dim w As Integer = IPC.SendTextMsg(ARMsg.msgCREATERICH, "", 0, left, top, width, height, 0)
+            Dim w As Integer = IPC.SendTextMsg(enMsgID.CreateRichWindow, "", 0, left, top, width, height, 0)
             Dim p As IntPtr = New IntPtr(w)
             Return p
         End If
@@ -130,14 +130,14 @@ Friend Class clsRichEdIPC
         If SameProcess Then
             Return _destroyRichWindow(hREdit)
         Else
-            Return IPC.SendMsg(ARMsg.msgDESTROYRICH, hREdit.ToInt32, 0)
+            Return IPC.SendMsg(enMsgID.DestroyRichWindow, hREdit.ToInt32, 0)
         End If
     End Function
     Function Setsel(ByVal hREdit As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer) As Integer
         If SameProcess Then
             Return _setsel(hREdit, p1, p2)
         Else
-            Return IPC.SendTextMsg(ARMsg.msgSETSEL, "", hREdit.ToInt32, p1, p2, 0, 0, 0)
+            Return IPC.SendTextMsg(enMsgID.SetSel, "", hREdit.ToInt32, p1, p2, 0, 0, 0)
         End If
     End Function
     Function Getsel(ByVal hREdit As IntPtr, ByRef p1 As Integer, ByRef p2 As Integer) As Integer
@@ -147,7 +147,7 @@ Friend Class clsRichEdIPC
             Dim result As Integer = 0
             ' The reply does not carry both ends, so they are read from the fields that IPC_GotMsg
             ' sets for msgGETSEL.
-            result = IPC.SendMsg(ARMsg.msgGETSEL, hREdit.ToInt32, 0)
+            result = IPC.SendMsg(enMsgID.GetSel, hREdit.ToInt32, 0)
             p1 = GetSel_P1
             p2 = GetSel_P2
             Return result
@@ -157,42 +157,42 @@ Friend Class clsRichEdIPC
         If SameProcess Then
             Return _get_text_length(hREdit)
         Else
-            Return IPC.SendMsg(ARMsg.msgGETTEXTLENGTH, hREdit.ToInt32, 0)
+            Return IPC.SendMsg(enMsgID.GetTextLength, hREdit.ToInt32, 0)
         End If
     End Function
     Function clear_sel_text(ByVal hREdit As IntPtr) As Integer
         If SameProcess Then
             Return _clear_sel_text(hREdit)
         Else
-            Return IPC.SendMsg(ARMsg.msgCLEARSELTEXT, hREdit.ToInt32, 0)
+            Return IPC.SendMsg(enMsgID.ClearSelText, hREdit.ToInt32, 0)
         End If
     End Function
     Function cut_sel_text(ByVal hREdit As IntPtr) As Integer
         If SameProcess Then
             Return _cut_sel_text(hREdit)
         Else
-            Return IPC.SendMsg(ARMsg.msgCUTSELTEXT, hREdit.ToInt32, 0)
+            Return IPC.SendMsg(enMsgID.CutSelText, hREdit.ToInt32, 0)
         End If
     End Function
     Function copy_sel_text(ByVal hREdit As IntPtr) As Integer
         If SameProcess Then
             Return _copy_sel_text(hREdit)
         Else
-            Return IPC.SendMsg(ARMsg.msgCOPYSELTEXT, hREdit.ToInt32, 0)
+            Return IPC.SendMsg(enMsgID.CopySelText, hREdit.ToInt32, 0)
         End If
     End Function
     Function paste(ByVal hREdit As IntPtr) As Integer
         If SameProcess Then
             Return _paste(hREdit)
         Else
-            Return IPC.SendMsg(ARMsg.msgPASTE, hREdit.ToInt32, 0)
+            Return IPC.SendMsg(enMsgID.Paste, hREdit.ToInt32, 0)
         End If
     End Function
     Sub replace_sel_text(ByVal hREdit As IntPtr, ByVal text As String)
         If SameProcess Then
             _replace_sel_text(hREdit, text)
         Else
-            IPC.SendTextMsg(ARMsg.msgREPLACESELTEXT, text, hREdit.ToInt32, 0, 0, 0, 0, 0)
+            IPC.SendTextMsg(enMsgID.ReplaceSelText, text, hREdit.ToInt32, 0, 0, 0, 0, 0)
         End If
     End Sub
     Function find(ByVal hREdit As IntPtr, ByVal text As String, ByVal first As Integer, ByVal last As Integer, ByVal backwards As Boolean, ByVal case_sensitive As Boolean, ByVal whole_words As Boolean) As Integer
@@ -207,7 +207,7 @@ Friend Class clsRichEdIPC
             If backwards Then _backwards = 1
 			If case_sensitive Then _case_sensitive = 1
 			If whole_words Then _whole_words = 1
-			Return IPC.SendTextMsg(ARMsg.msgFIND, text, hREdit.ToInt32, first, last, _backwards, _case_sensitive, _whole_words)
+			Return IPC.SendTextMsg(enMsgID.Find, text, hREdit.ToInt32, first, last, _backwards, _case_sensitive, _whole_words)
 		End If
     End Function
     Function save_file(ByVal hREdit As IntPtr, ByVal fname As String, ByVal RTF As Boolean, ByVal selection As Boolean) As Integer
@@ -218,7 +218,7 @@ Friend Class clsRichEdIPC
             Dim _selection As Integer = 0
             If RTF Then _rtf = 1
             If selection Then _selection = 1
-            Return IPC.SendTextMsg(ARMsg.msgSAVEFILE, fname, hREdit.ToInt32, _rtf, _selection, 0, 0, 0)
+            Return IPC.SendTextMsg(enMsgID.SaveFile, fname, hREdit.ToInt32, _rtf, _selection, 0, 0, 0)
         End If
     End Function
     Function save_file_ex(ByVal hREdit As IntPtr, ByVal fname As String, ByVal rtf_params As Integer, ByVal selection As Boolean) As Integer
@@ -227,7 +227,7 @@ Friend Class clsRichEdIPC
         Else
             Dim _selection As Integer = 0
             If selection Then _selection = 1
-            Return IPC.SendTextMsg(ARMsg.msgSAVEFILEEX, fname, hREdit.ToInt32, rtf_params, _selection, 0, 0, 0)
+            Return IPC.SendTextMsg(enMsgID.SaveFileEx, fname, hREdit.ToInt32, rtf_params, _selection, 0, 0, 0)
         End If
     End Function
 
@@ -240,7 +240,7 @@ Friend Class clsRichEdIPC
             Dim _insert As Integer = 0
             If RTF Then _rtf = 1
             If insert Then _insert = 1
-            result = IPC.SendTextMsg(ARMsg.msgREADFILE, fname, hREdit.ToInt32, _rtf, _insert, 0, 0, 0)
+            result = IPC.SendTextMsg(enMsgID.ReadFile, fname, hREdit.ToInt32, _rtf, _insert, 0, 0, 0)
             Return result
         End If
     End Function
@@ -250,14 +250,14 @@ Friend Class clsRichEdIPC
         Else
             Dim _insert As Integer = 0
             If insert Then _insert = 1
-            Return IPC.SendTextMsg(ARMsg.msgREADFILEEX, fname, hREdit.ToInt32, rtf_params, _insert, 0, 0, 0)
+            Return IPC.SendTextMsg(enMsgID.ReadFileEx, fname, hREdit.ToInt32, rtf_params, _insert, 0, 0, 0)
         End If
     End Function
     Function set_limit_text(ByVal hREdit As IntPtr, ByVal limit As Integer) As Integer
         If SameProcess Then
             Return _set_limit_text(hREdit, limit)
         Else
-            Return IPC.SendMsg(ARMsg.msgSETLIMITTEXT, hREdit.ToInt32, limit)
+            Return IPC.SendMsg(enMsgID.SetLimitText, hREdit.ToInt32, limit)
         End If
     End Function
     Function find_word_start(ByVal hREdit As IntPtr, ByVal pos As Integer, ByVal left As Boolean, ByVal stop_at_changes As Boolean) As Integer
@@ -268,7 +268,7 @@ Friend Class clsRichEdIPC
             Dim _stop_at_changes As Integer = 0
             If left Then _left = 1
             If stop_at_changes Then _stop_at_changes = 1
-            Return IPC.SendTextMsg(ARMsg.msgFINDWORDSTART, "", hREdit.ToInt32, pos, _left, _stop_at_changes, 0, 0)
+            Return IPC.SendTextMsg(enMsgID.FindWordStart, "", hREdit.ToInt32, pos, _left, _stop_at_changes, 0, 0)
         End If
     End Function
     Function find_sentence_start(ByVal hREdit As IntPtr, ByVal pos As Integer, ByVal left As Boolean, ByVal IsSentenceEndFunction As Pronto.BrailleCoding.BrailleCodeObject.fnIsSentenceEnd) As Integer
@@ -285,7 +285,7 @@ Friend Class clsRichEdIPC
             If left Then _left = 1
             ' The server calls back with msgFINDSENTENCESTART text messages. IPC_GotTextMsg
             ' answers each one through IsSentenceEnd.
-            Return IPC.SendTextMsg(ARMsg.msgFINDSENTENCESTART, "", hREdit.ToInt32, pos, _left, _IsSentenceEnd, 0, 0)
+            Return IPC.SendTextMsg(enMsgID.FindSentenceStart, "", hREdit.ToInt32, pos, _left, _IsSentenceEnd, 0, 0)
         End If
     End Function
 
@@ -349,7 +349,7 @@ Friend Class clsRichEdIPC
             ' The field is cleared first, so a request that gets no msgGETSELTEXT reply returns ""
             ' instead of earlier text.
             GetSelText_String = ""
-            IPC.SendMsg(ARMsg.msgGETSELTEXT, hREdit.ToInt32, length)
+            IPC.SendMsg(enMsgID.GetSelText, hREdit.ToInt32, length)
             Return GetSelText_String
         End If
     End Function
@@ -358,21 +358,21 @@ Friend Class clsRichEdIPC
             ' The result of init is not used.
             Dim initialized As Boolean = _init()
         Else
-            IPC.SendMsg(ARMsg.msgINIT, 0, 0)
+            IPC.SendMsg(enMsgID.Init, 0, 0)
         End If
     End Sub
     Sub terminate()
         If SameProcess Then
             _terminate()
         Else
-            IPC.SendMsg(ARMsg.msgTERMINATE, 0, 0)
+            IPC.SendMsg(enMsgID.Terminate, 0, 0)
         End If
     End Sub
     Function get_instance_cnt() As Integer
         If SameProcess Then
             Return _get_instance_cnt()
         Else
-            Return IPC.SendMsg(ARMsg.msgGETINSTANCECNT, 0, 0)
+            Return IPC.SendMsg(enMsgID.GetInstanceCount, 0, 0)
         End If
     End Function
 
@@ -381,21 +381,21 @@ Friend Class clsRichEdIPC
         If SameProcess Then
             Return _linelength(hREdit, Pos)
         Else
-            Return IPC.SendMsg(ARMsg.msgLINELENGHT, hREdit.ToInt32, Pos)
+            Return IPC.SendMsg(enMsgID.LineLength, hREdit.ToInt32, Pos)
         End If
     End Function
     Function firstcharinline(ByVal hREdit As IntPtr, ByVal line As Integer) As Integer
         If SameProcess Then
             Return _firstcharinline(hREdit, line)
         Else
-            Return IPC.SendMsg(ARMsg.msgFIRSTCHARINLINE, hREdit.ToInt32, line)
+            Return IPC.SendMsg(enMsgID.FirstCharInLine, hREdit.ToInt32, line)
         End If
     End Function
     Function linefromchar(ByVal hREdit As IntPtr, ByVal pos As Integer) As Integer
         If SameProcess Then
             Return _linefromchar(hREdit, pos)
         Else
-            Return IPC.SendMsg(ARMsg.msgLINEFROMCHAR, hREdit.ToInt32, pos)
+            Return IPC.SendMsg(enMsgID.LineFromChar, hREdit.ToInt32, pos)
         End If
     End Function
 
@@ -404,7 +404,7 @@ Friend Class clsRichEdIPC
 			' Free RAM is only reported by the server; in-process this returns 0.
 			Return 0
         Else
-            Return IPC.SendMsg(ARMsg.msgGETFREERAM, 0, 0)
+            Return IPC.SendMsg(enMsgID.GetFreeRamKB, 0, 0)
         End If
     End Function
 
@@ -416,7 +416,7 @@ Friend Class clsRichEdIPC
         Else
             ' The font name goes in the text part of the message, and the enums are sent as their
             ' Integer values.
-            Return IPC.SendTextMsg(ARMsg.msgSETCFMT, Font, hREdit.ToInt32, CInt(Effects), CInt(Mask), Size, Offset, CInt(area))
+            Return IPC.SendTextMsg(enMsgID.SetCharFormat, Font, hREdit.ToInt32, CInt(Effects), CInt(Mask), Size, Offset, CInt(area))
         End If
     End Function
 
@@ -426,18 +426,18 @@ Friend Class clsRichEdIPC
     Private Sub IPC_GotMsg(ByVal MsgID As Short, ByRef msg As Message) Handles IPC.GotMsg
         Select Case MsgID
             ' For msgGETSEL, WParam and LParam carry the selection start and end read by Getsel.
-            Case ARMsg.msgGETSEL
+            Case enMsgID.GetSel
                 GetSel_P1 = msg.WParam.ToInt32
                 GetSel_P2 = msg.LParam.ToInt32
         End Select
     End Sub
     Private Sub IPC_GotTextMsg(ByVal MsgID As Short, ByVal Text As String, ByVal Value1 As Integer, ByVal Value2 As Integer, ByVal Value3 As Integer, ByVal Value4 As Integer, ByVal Value5 As Integer, ByVal Value6 As Integer, ByRef result As Integer) Handles IPC.GotTextMsg
         Select Case MsgID
-            Case ARMsg.msgGETSELTEXT
+            Case enMsgID.GetSelText
                 ' The text arrives here before SendMsg in get_sel_text returns, which then hands
                 ' it back.
                 GetSelText_String = Text
-            Case ARMsg.msgFINDSENTENCESTART
+            Case enMsgID.FindSentenceStart
                 ' The result is written back through the ByRef parameter as the reply to the
                 ' server.
                 If IsSentenceEnd Is Nothing Then result = 0 Else result = IsSentenceEnd.Invoke(Text)

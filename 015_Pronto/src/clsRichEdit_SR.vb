@@ -427,7 +427,7 @@ Friend Class clsRichEdit_SR
     ''' and MarkPx act only on True.
     ''' </summary>
     Private Function JumpPx(ByVal ie As Keyboard.clsDeviceKeys, Optional ByVal quiet As Boolean = False) As Boolean
-        Dim pd As Keyboard.clsDeviceKeys.clsPDkeys = ie.PDkeys
+        Dim pd As Keyboard.clsDeviceKeys.clsPDkeys = ie.get_PDkeys()
         Dim pxResult As Integer = CInt(pd.Plist(0))
         Dim p_txt As Integer
         Dim txt As String = GetTextAroundCursor(cursor, p_txt)
@@ -654,7 +654,7 @@ Friend Class clsRichEdit_SR
     ''' BrlTranslator. The cursor then moves behind the pasted text.
     ''' </summary>
     Public Sub paste()
-        Audio.BusyBeep_Start()
+        Audio.BusyBeep_Start(Threading.ThreadPriority.Highest)
         RichTextBox.SetSel(cursor, cursor)
         Dim savelen As Integer = RichTextBox.TextLength
         Dim pasting_result As RichEdError = RichTextBox.paste_at_sel(BrlTranslator)
@@ -682,7 +682,7 @@ Friend Class clsRichEdit_SR
     ''' </summary>
     Public Sub replace(ByVal start As Integer, ByVal old_length As Integer, ByVal new_txt As String)
         If ReadOnlyFlag Then Exit Sub
-        Audio.BusyBeep_Start()
+        Audio.BusyBeep_Start(Threading.ThreadPriority.Highest)
         RichTextBox.SetSel(start, start + old_length)
         Select Case RichTextBox.Replace_Sel_Text(new_txt)
             Case RichEdError.ok
@@ -698,7 +698,7 @@ Friend Class clsRichEdit_SR
     ''' moves the cursor only on a hit.
     ''' </summary>
     Public Function find(ByVal s_data As clsDlgSearchData) As Integer
-        Audio.BusyBeep_Start()
+        Audio.BusyBeep_Start(Threading.ThreadPriority.Highest)
         Dim result, start, behind As Integer
         If s_data.back Then
             start = 0
@@ -731,7 +731,7 @@ Friend Class clsRichEdit_SR
         Dim tempfilename As String = fname
         If filetype = enEditorFileType.BRF Then tempfilename &= "u"
 
-        Audio.BusyBeep_Start()
+        Audio.BusyBeep_Start(Threading.ThreadPriority.Highest)
         Dim result As Integer = RichTextBox.Save_File(tempfilename, filetype, selection_only, parstring, SaveToTempFile)
 
         If result = 0 AndAlso filetype = enEditorFileType.BRF Then
@@ -749,7 +749,7 @@ Friend Class clsRichEdit_SR
     ''' column of the cursor. The out arguments are set only when saving succeeded.
     ''' </summary>
     Public Function BRFqueryCursor(ByVal brfSettings As BrailleCoding.BRFparameters, ByRef pageNum As Integer, ByRef lineNum As Integer, ByRef column As Integer) As Boolean
-        Audio.BusyBeep_Start()
+        Audio.BusyBeep_Start(Threading.ThreadPriority.Highest)
         Dim crsr As BrailleCoding.brfCursorDetails = New BrailleCoding.brfCursorDetails(cursor)
 
         Dim ft As clsEditorFileType = New clsEditorFileType(Pronto.enEditorFileType.BRF)
@@ -789,7 +789,7 @@ Friend Class clsRichEdit_SR
         Dim rlt As Integer = 0
 
         cursor = 0
-        Audio.BusyBeep_Start()
+        Audio.BusyBeep_Start(Threading.ThreadPriority.Highest)
 
         Dim ReaderFileName As String = fname
 
@@ -1039,7 +1039,7 @@ Friend Class clsRichEdit_SR
         End If
 
         ' "main" if-elseif structure
-        If COR_IsReading AndAlso ie_data.device_keys <> NT_keys.None AndAlso (ie_data.device_keys And Not (NT_keys.B0 Or NT_keys.B1 Or NT_keys.B2 Or NT_keys.B3 Or NT_keys.B4 Or NT_keys.B5 Or NT_keys.B6 Or NT_keys.B7)) = 0 Then
+        If COR_IsReading AndAlso ie_data.device_keys <> NT_keys.None AndAlso (ie_data.device_keys And Not NT_keys.fingers) = 0 Then
             ' While reading, a chord made only of dot keys B0 to B7 does not type. It moves
             ' reading to the cursor and keeps the position saved when reading began.
             COR_start(cursor, False)
@@ -1214,10 +1214,10 @@ Friend Class clsRichEdit_SR
             line_first_pos()                      '********************************* zeilenanfang
 
         ElseIf (cmd = Keyboard.Commands.Scoll_Left) Then
-            JumpWindowLeft(ie_data.PDkeys.BrlDev)
+            JumpWindowLeft(ie_data.get_PDkeys().BrlDev)
 
         ElseIf (cmd = Keyboard.Commands.Scoll_Right) Then
-            JumpWindowRight(ie_data.PDkeys.BrlDev)
+            JumpWindowRight(ie_data.get_PDkeys().BrlDev)
 
         ElseIf (Bio_cmd = "B94568") OrElse (cmd = "D23") OrElse (qu_keydata = Keys.End) Then
             line_last_pos()                       '********************************* zeilenende
@@ -1457,7 +1457,7 @@ Friend Class clsRichEdit_SR
 
     Private Sub word_right()
         If ReadContracted Then CursorVisible = False ' disable cursor
-        cursor = RichTextBox.Find_Word_Start(cursor, False)
+        cursor = RichTextBox.Find_Word_Start(cursor, False, False)
         If B0_pressed Then
             If cursor = length Then
                 Audio.SpeakerSystem.speak(Strings.RichtextboxControl.Sp_EndOfFile)
@@ -1471,7 +1471,7 @@ Friend Class clsRichEdit_SR
     Private Sub word_left()
         If ReadContracted Then CursorVisible = False ' disable cursor
         Dim old_pos As Integer = cursor
-        cursor = RichTextBox.Find_Word_Start(cursor, True)
+        cursor = RichTextBox.Find_Word_Start(cursor, True, False)
         If B0_pressed Then
             If cursor = old_pos Then
                 Audio.SpeakerSystem.speak(Strings.RichtextboxControl.Sp_BegOfFile)
@@ -1804,8 +1804,8 @@ Friend Class clsRichEdit_SR
     ''' </summary>
     Private Sub mark_word()
         Dim start1, behind1 As Integer
-        behind1 = RichTextBox.Find_Word_Start(cursor, False) - 1
-        start1 = RichTextBox.Find_Word_Start(behind1, True)
+        behind1 = RichTextBox.Find_Word_Start(cursor, False, False) - 1
+        start1 = RichTextBox.Find_Word_Start(behind1, True, False)
         While behind1 > 0 AndAlso RichTextBox.is_word_sep(behind1 - 1)
             behind1 -= 1
         End While
@@ -1942,7 +1942,7 @@ Friend Class clsRichEdit_SR
         prev_len = markers.length
         prev_cur = cursor
         If ReadContracted Then CursorVisible = False ' disable cursor
-        next_pos = RichTextBox.Find_Word_Start(cursor, False)
+        next_pos = RichTextBox.Find_Word_Start(cursor, False, False)
         If next_pos > cursor Then
             cursor = next_pos
             markers.Qwert_MoveOrSet(prev_cur, cursor, prev_len, ChangeCleared)
@@ -1959,7 +1959,7 @@ Friend Class clsRichEdit_SR
         prev_cur = cursor
         prev_len = markers.length
         If ReadContracted Then CursorVisible = False ' disable cursor
-        next_pos = RichTextBox.Find_Word_Start(cursor, True)
+        next_pos = RichTextBox.Find_Word_Start(cursor, True, False)
         If next_pos < cursor Then
             cursor = next_pos
             markers.Qwert_MoveOrSet(prev_cur, cursor, prev_len, ChangeCleared)

@@ -115,7 +115,7 @@ Friend Class clsXMLCfgFile
     ''' <remarks></remarks>
     Public Function OpenConfigInfo(ByVal FileName As String) As Integer
         ' file name may be absolute or relative to folder of binary
-        If FileName.StartsWith("\") Then
+        If FileName.StartsWith("\") OrElse FileName.StartsWith(IO.Path.DirectorySeparatorChar) Then
             ConfigFileName = FileName
         Else
             ConfigFileName = IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)

@@ -7,7 +7,7 @@ using System.Globalization;
 
 using Pronto;
 using Pronto.BrailleCoding;
-using Pronto.BrailleCoding.BrailleServices;
+using static Pronto.BrailleCoding.BrailleServices;
 
 namespace ProntoGrade2_ENG
 {
@@ -48,13 +48,13 @@ namespace ProntoGrade2_ENG
 		char[] capitalSign = { '⠠' };
 
 		#region + DLL Functions and constants
-		[DllImport("liblouis.DLL")]
+		[DllImport("liblouis.DLL", CharSet = CharSet.Unicode)]
 		static extern int translateString(Int32 language, Int32 brailleType, [In] string inbuf, [Out] StringBuilder outbuf, Int32 outlen);
-		[DllImport("liblouis.DLL")]
+		[DllImport("liblouis.DLL", CharSet = CharSet.Unicode)]
 		static extern int backTranslateString(Int32 language, Int32 brailleType, [In] string inbuf, [Out] StringBuilder outbuf, Int32 outlen);
-		[DllImport("liblouis.DLL")]
+		[DllImport("liblouis.DLL", CharSet = CharSet.Unicode)]
 		static extern int forwardTranslate(Int32 language, Int32 brailleType, [In] string inbuf, [Out] StringBuilder outbuf, Int32 outlen, [In] byte[] typeform, [Out] Int32[] outputPos, [Out] Int32[] inputPos, ref Int32 cursorPos, Int32 mode);
-		[DllImport("liblouis.DLL")]
+		[DllImport("liblouis.DLL", CharSet = CharSet.Unicode)]
 		static extern int backTranslate(Int32 language, Int32 brailleType,[In] string inbuf, [Out] StringBuilder outbuf, Int32 outlen, [Out] byte[] typeform, [Out] Int32[] outputPos, [Out] Int32[] inputPos, ref Int32 cursorPos, Int32 mode);
 
 		private const string allowedAtStartOfNumber = "⠁⠃⠉⠙⠑⠋⠛⠓⠊⠚⠨";
@@ -95,7 +95,7 @@ namespace ProntoGrade2_ENG
 				//  Add in English contracted braille. Test that this dll runs. 
 				try
 				{
-					BrailleCultureID ID1033c2 = new BrailleCultureID("en-US", enBrailleCodes._English_g2, "");
+					BrailleCultureID ID1033c2 = new BrailleCultureID("en-US", enBrailleCodes.grade2, "");
 					// Contracted English must turn "The" into the capital sign plus the "the"
 					// contraction.
 					if (Contract("The", ID1033c2) == "⠠⠮")
@@ -132,7 +132,7 @@ namespace ProntoGrade2_ENG
 				try
 				{
 					// Add in grade1
-					BrailleCultureID ID1033c1 = new BrailleCultureID("en-US", enBrailleCodes._English_g1, "");
+					BrailleCultureID ID1033c1 = new BrailleCultureID("en-US", enBrailleCodes.grade1, "");
 					// Uncontracted English must turn "1" into the number sign plus ⠁.
 					if (Contract("1", ID1033c1) == "⠼⠁")
 					{
@@ -164,7 +164,7 @@ namespace ProntoGrade2_ENG
 				try
 				{
 					// Add in Spanish 
-					BrailleCultureID ID34c1 = new BrailleCultureID("es", enBrailleCodes._English_g1, "en-US");
+					BrailleCultureID ID34c1 = new BrailleCultureID("es", enBrailleCodes.grade1, "en-US");
 					// The Spanish entry reuses the uncontracted English tables with US English as
 					// the secondary language.
 					if (Contract("1", ID34c1) == "⠼⠁")
@@ -208,7 +208,7 @@ namespace ProntoGrade2_ENG
 			if (nameOutLength < 40) nameOutLength = 40;
 
 			int language = 0, brailleType = 0;
-			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes._English_g2), ref language, ref brailleType);
+			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes.grade2), ref language, ref brailleType);
 			StringBuilder nameOutBuf = new StringBuilder(nameOutLength);
 			translateString(language, brailleType, text, nameOutBuf, nameOutLength);
 			return nameOutBuf.ToString();
@@ -217,7 +217,7 @@ namespace ProntoGrade2_ENG
 		string oldContractUSg2(string text)
 		{
 			string uni = ContractUSg2(text);
-			return UnicodeBrailleToAscii(uni, new BrailleCultureID(1033, enBrailleCodes._English_g2), false, false);
+			return UnicodeBrailleToAscii(uni, new BrailleCultureID(1033, enBrailleCodes.grade2), false, false);
 		}
 
 		string DecontractUSg2(string text)
@@ -229,7 +229,7 @@ namespace ProntoGrade2_ENG
 			if (nameOutLength < 40) nameOutLength = 40;
 			StringBuilder nameOutBuf = new StringBuilder(nameOutLength);
 			int language = 0, brailleType = 0;
-			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes._English_g2), ref language, ref brailleType);
+			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes.grade2), ref language, ref brailleType);
 			backTranslateString(language, brailleType, text, nameOutBuf, nameOutLength);
 			return nameOutBuf.ToString();
 		}
@@ -242,7 +242,7 @@ namespace ProntoGrade2_ENG
 			if (nameOutLength < 40) nameOutLength = 40;
 
 			int language = 0, brailleType = 0;
-			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes._English_g1), ref language, ref brailleType);
+			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes.grade1), ref language, ref brailleType);
 			StringBuilder nameOutBuf = new StringBuilder(nameOutLength);
 			translateString(language, brailleType, text, nameOutBuf, nameOutLength);
 			return nameOutBuf.ToString();
@@ -251,7 +251,7 @@ namespace ProntoGrade2_ENG
 		string oldContractUSg1(string text)
 		{
 			string uni = ContractUSg1(text);
-			return UnicodeBrailleToAscii(uni, new BrailleCultureID(1033, enBrailleCodes._English_g2), false, false);
+			return UnicodeBrailleToAscii(uni, new BrailleCultureID(1033, enBrailleCodes.grade2), false, false);
 		}
 
 		string DecontractUSg1(string text)
@@ -261,7 +261,7 @@ namespace ProntoGrade2_ENG
 			if (nameOutLength < 40) nameOutLength = 40;
 			StringBuilder nameOutBuf = new StringBuilder(nameOutLength);
 			int language = 0, brailleType = 0;
-			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes._English_g1), ref language, ref brailleType);
+			brailleCultureToParameters(new BrailleCultureID(1033, enBrailleCodes.grade1), ref language, ref brailleType);
 			backTranslateString(language, brailleType, text, nameOutBuf, nameOutLength);
 			return nameOutBuf.ToString();
 		}
@@ -280,10 +280,10 @@ namespace ProntoGrade2_ENG
 			language = brlID.LCID & 0xFFFF | (brlID.SecondaryLanguage & 0xFFFF) << 16;
 			switch (brlID.Code)
 			{
-				case enBrailleCodes._English_g1:
+				case enBrailleCodes.grade1:
 					brailleType = 1;
 					break;
-				case enBrailleCodes._English_g2:
+				case enBrailleCodes.grade2:
 					brailleType = 2;
 					break;
 				default:
@@ -608,8 +608,8 @@ namespace ProntoGrade2_ENG
 			// Only 6-dot cells U+2800–U+283F are spelled. Other characters and other codes return
 			// null.
 			if ((c < 0x2800) || (c > 0x283F)) return null;
-			if (ID.Code != enBrailleCodes._English_g1 &&
-				ID.Code != enBrailleCodes._English_g2) return null;
+			if (ID.Code != enBrailleCodes.grade1 &&
+				ID.Code != enBrailleCodes.grade2) return null;
 
 			// Use the number spelling only when the cell is part of a number
 			// (commas, periods, colons and semicolons are spelled as part of a number)
@@ -627,7 +627,7 @@ namespace ProntoGrade2_ENG
 					{
 						// The number sign counts at once when it is at the start of the word or
 						// the code is uncontracted.
-						if (index == 0 || ID.Code == Pronto.BrailleCoding.enBrailleCodes._English_g1)
+						if (index == 0 || ID.Code == Pronto.BrailleCoding.enBrailleCodes.grade1)
 						{
 							findNumber = true;
 							break;
@@ -676,7 +676,7 @@ namespace ProntoGrade2_ENG
 				BrailleSpellings which;
 				if ((ci.TwoLetterISOLanguageName == "es" && ci2.Name == "en-US"))
 					which = spanishSpellingsUSA;
-				else if (ID.Code == Pronto.BrailleCoding.enBrailleCodes._English_g1)
+				else if (ID.Code == Pronto.BrailleCoding.enBrailleCodes.grade1)
 					which = grade1BrailleSpellings;
 				else
 					which = grade2BrailleSpellings;
@@ -684,7 +684,7 @@ namespace ProntoGrade2_ENG
 			}
 			// The result is tagged as Unicode braille in the primary language, not as contracted
 			// text.
-			Pronto.BrailleCoding.BrailleString result = new Pronto.BrailleCoding.BrailleString(s, new Pronto.BrailleCoding.BrailleCultureID(ci.TwoLetterISOLanguageName, Pronto.BrailleCoding.enBrailleCodes._Unicode, ""));
+			Pronto.BrailleCoding.BrailleString result = new Pronto.BrailleCoding.BrailleString(s, new Pronto.BrailleCoding.BrailleCultureID(ci.TwoLetterISOLanguageName, Pronto.BrailleCoding.enBrailleCodes.unicode, ""));
 			return result;
 		}
 
@@ -771,13 +771,13 @@ namespace ProntoGrade2_ENG
 		}
 
 		/// <summary>
-		/// Decides whether print text can go through forward translation. Navigation-only use
+		/// Decides whether print text can go through forward translation. Reading use
 		/// always passes.
 		/// </summary>
 		private bool IsSuitableForPrintToBraille(string str, Pronto.BrailleCoding.BrailleCultureID brailleCulture, Pronto.BrailleCoding.enBraillePurposes purpose)
 		{
 			char c = '\u0000';
-			if (purpose == Pronto.BrailleCoding.enBraillePurposes.NavigationOnly)
+			if (purpose == Pronto.BrailleCoding.enBraillePurposes.forReading)
 				return true;
 			for (int i = 0; i < str.Length; i++)
 			{
@@ -899,7 +899,7 @@ namespace ProntoGrade2_ENG
 		}
 
 		/// <summary>
-		/// In context 0, adds one capital sign for dot5 or two for dot56, unless the content
+		/// In context 0, adds one capital sign for Initial or two for All, unless the content
 		/// already starts with one. Content must not be empty.
 		/// </summary>
 		private bool CorrectAutocapitalString(Pronto.BrailleCoding.BrailleString BrlStr, Pronto.BrailleCoding.enCapitalizationOption capOption)
@@ -909,9 +909,9 @@ namespace ProntoGrade2_ENG
 			{
 				if ((BrlStr.content[0] != csign))
 				{
-					if (capOption == enCapitalizationOption.dot5 || capOption == enCapitalizationOption.dot56)
+					if (capOption == enCapitalizationOption.Initial || capOption == enCapitalizationOption.All)
 					{
-						if (capOption == enCapitalizationOption.dot56) 
+						if (capOption == enCapitalizationOption.All) 
 							BrlStr.content = csign + BrlStr.content;
 						BrlStr.content = csign + BrlStr.content;
 					}

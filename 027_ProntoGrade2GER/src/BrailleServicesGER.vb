@@ -13,7 +13,7 @@ Friend Class BrailleServicesGER
         buildConvTables()
         ' &H407 and 1031 are both the German (Germany) locale ID.
         spellingsList = New BrailleServices.BrailleSpellings("Kurzschrift.btb", &H407, "")
-        Dim CuID As New BrailleCultureID(1031, enBrailleCodes.Computer)
+        Dim CuID As New BrailleCultureID(1031, enBrailleCodes.grade2)
         MyBrlTranslators = New List(Of BrailleCodeObject)
         MyBrlTranslators.Add( _
             BrailleCodeObject.Create( _
@@ -22,7 +22,7 @@ Friend Class BrailleServicesGER
                 "<BrailleCodeName Language=""1031"">Kurzschrift</BrailleCodeName>" & _
                 "<CultureName Language=""1031"">Deutsch</CultureName>" & _
                 "<CultureName Language=""1033"">German</CultureName>" & _
-                "<ComputerBraillePrefix>&#2820;&#2828;</ComputerBraillePrefix>" & _
+                "<ComputerBraillePrefix>&#x2820;&#x2828;</ComputerBraillePrefix>" & _
                 "<ComputerBraillePostfix/>" & _
                 "<Width>6-dot</Width>" & _
                 "<Favourite>" & _
@@ -112,7 +112,7 @@ Friend Class BrailleServicesGER
         Next It
 
         EuroBrlToUnicodeBrl = _
-            Pronto.Braille.Tables.UnicodeStringToBrailleUnicodeString(Ubuilder.ToString, "Europa.u2b", "Europa.b2u", False).ToCharArray
+            Pronto.Braille.Tables.UnicodeStringToBrailleUnicodeString(Ubuilder.ToString, "europa.u2b", "europa.b2u", False).ToCharArray
 
         ' The reverse table holds only the 64 six-dot cells. Cells that no ASCII character
         ' produces stay Chr(0).
@@ -192,7 +192,7 @@ Friend Class BrailleServicesGER
         ' Only six-dot cells U+2800..U+283F can be spelled.
         If wheel < AscW("⠀"c) OrElse wheel > AscW("⠿"c) Then Return Nothing
 
-        If ID.Code <> enBrailleCodes.Computer Then Return Nothing ' feature restricted to computer braille at the moment
+        If ID.Code <> enBrailleCodes.grade2 Then Return Nothing ' feature restricted to computer braille at the moment
         Return New BrailleString(spellingsList.findSpelling(wheel), ID.PrintVersion())
     End Function
 
@@ -209,7 +209,7 @@ Friend Class BrailleServicesGER
     Private Shared Function CorrectNumericString(ByVal BrlStr As BrailleString) As Boolean
         Dim bid As BrailleCultureID = BrlStr.BrlCuID
         Dim numberSign As Char = getNumberSign(bid)
-        If bid.Context = enContext.Standard AndAlso numberSign <> Nothing Then
+        If bid.Context = enContext.braille AndAlso numberSign <> Nothing Then
 
             ' content must be non-empty. The sign is added only when the first cell is listed in
             ' allowedAtStartOfNumber; True means content was changed.
@@ -223,13 +223,13 @@ Friend Class BrailleServicesGER
     Private Shared Function CorrectAutocapitalString(ByVal BrlStr As BrailleString, ByVal capOption As enCapitalizationOption) As Boolean
         Dim bid As BrailleCultureID = BrlStr.BrlCuID
         Dim capSign As Char = getCapitalSign(bid)
-        If bid.Context = enContext.Standard _
+        If bid.Context = enContext.braille _
         AndAlso capSign <> Nothing _
         AndAlso BrlStr.content.Chars(0) <> capSign Then
 
-            If capOption = enCapitalizationOption.FirstCapital OrElse capOption = enCapitalizationOption.AllCapitals Then
-                ' AllCapitals gets the capital sign twice, FirstCapital once.
-                If capOption = enCapitalizationOption.AllCapitals Then
+            If capOption = enCapitalizationOption.Initial OrElse capOption = enCapitalizationOption.All Then
+                ' All gets the capital sign twice, Initial once.
+                If capOption = enCapitalizationOption.All Then
                     BrlStr.content = capSign & BrlStr.content
                 End If
                 BrlStr.content = capSign & BrlStr.content

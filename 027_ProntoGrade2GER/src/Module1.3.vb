@@ -7,7 +7,6 @@ Partial Module Module1
     ''' nonzero result counts as found.
     ''' </summary>
     Private Const b As String = "lnrs"
-    Private al, af, aa, a, ab, ad, aj, an, ase, ar, asi, av, az, sign As String
     Private Sub zweis()
         ' The "ss" pair must lie wholly before the last character of a.
         If y + x + 1 < Len(a) Then

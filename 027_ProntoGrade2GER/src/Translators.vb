@@ -42,6 +42,8 @@ Public Class Translators
 
     Private Shared Function Decontract(ByVal text As String) As String
         Dim strVert As String = ""
+        ' An empty text stays empty (the added word alone would come back as "und").
+        If text.Trim() = "" Then Return text
         ' On ajoute un mot parce que sinon le dernier mot n'est pas décontracté
         Dim tempText As String = text & " u"
         KurzschriftD.DecontractText(tempText, strVert)

@@ -42,8 +42,8 @@ Friend Class DeviceEvent
             de.hdr = Runtime.InteropServices.Marshal.PtrToStructure( _
                                   evPtr, GetType(NativeStructures.EVENT_HEADER))
             ' The payload starts right after the header. If the header marshals to 8 bytes and
-            ' evPtr is 4096, data is read from 4104.
-            Dim evDataPtr As New IntPtr(evPtr.ToInt32 + _
+            ' evPtr is 4096, data is read from 4104. ToInt64, so 64-bit addresses do not overflow.
+            Dim evDataPtr As New IntPtr(evPtr.ToInt64 + _
                Runtime.InteropServices.Marshal.SizeOf(GetType(NativeStructures.EVENT_HEADER)))
             ' An id not listed leaves Data as Nothing, while Id and TimeStamp still come from
             ' the header.

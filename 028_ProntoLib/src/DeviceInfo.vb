@@ -30,6 +30,13 @@ Public Class DeviceInfo
         PRONTO_BS
         POCKET_PC
         PRONTO_18NT
+        VPN
+        ProntoBSS3
+        ProntoClassic
+        Pronto3G__zagros_
+        MobileBraille_
+        MK2000
+        DbPlayer
     End Enum
 
     Public Enum ControllerType

@@ -17,6 +17,7 @@ Public Class DeviceNotificationMask
         S2 = 2
         S3 = 4
         S4 = 8
+        AllSKeys = S1 Or S2 Or S3 Or S4
     End Enum
 
     <Flags()> _
@@ -30,6 +31,7 @@ Public Class DeviceNotificationMask
         CompassData = 32
         StatusChanged = 64
         RuntimeError = 128
+        All = Keyboard Or BrailleKeys Or SystemKeys Or Joystick Or AmbientData Or CompassData Or StatusChanged Or RuntimeError
     End Enum
 
     Public Shared Property WakeUpOptions() As WakeUpEvents

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports ProntoLib.NativeStructures
 
-Public Class DriverAPI
+Partial Public Class DriverAPI
 
 #Region "Members"
     ''' <summary>

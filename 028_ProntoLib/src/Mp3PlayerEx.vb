@@ -76,7 +76,7 @@ Public Class Mp3PlayerEx
 #End Region
 
 #Region "Constants"
-    Private Const sXaSrvPath As String = "\pronto\xasrv.exe"
+    Private Const sXaSrvPath As String = "\Pronto\xasrv.exe"
     Private Const EQ_BANDS As Integer = 10
     Private Const UM_PAUSE As Integer = WM_APP + 1    ' Pause
     Private Const UM_RESUME As Integer = WM_APP + 2   ' Resume

@@ -3,7 +3,7 @@
 ''' must match what the drivers and the operating system use, so changing a number changes the
 ''' meaning on the other side.
 ''' </summary>
-Public Class NativeConstants
+Partial Public Class NativeConstants
     ' EventId enums not yet present in PRONTO until an identical definition is added there.
     Public Enum DRV_EVENT_ID As Integer
         ''' <summary>

@@ -4,6 +4,7 @@ Imports System.XML
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports Microsoft.WindowsCE.Forms
+Imports Message = Microsoft.WindowsCE.Forms.Message
 Imports Microsoft.VisualBasic
 Public Class Speaker
     Inherits MessageWindow

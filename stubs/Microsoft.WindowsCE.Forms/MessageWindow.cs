@@ -1,8 +1,11 @@
 // Stand-in for Microsoft.WindowsCE.Forms (.NET Compact Framework): MessageWindow and Message.
 // A MessageWindow gets a handle from a process-wide table; SendMessage/PostMessage deliver a Message
 // to the window's WndProc on the thread that created it (its synchronization context), or to a
-// Windows Forms control's WndProc when the handle belongs to a control.
+// Windows Forms control's WndProc when the handle belongs to a control. Handles of neither kind
+// belong to the native coredll stand-in (libcoredll.so, e.g. its speech server window): messages to
+// them are handed to it, and it hands messages for these windows back through the bridge it is given.
 using System;
+using System.Runtime.InteropServices;
 using System.Collections.Generic;
 using System.Reflection;
 using System.Threading;
@@ -34,13 +37,79 @@ namespace Microsoft.WindowsCE.Forms
         static long nextHandle = 0x7E000000;
 
         readonly SynchronizationContext context;
+        readonly Thread owner = Thread.CurrentThread;
+
+        delegate IntPtr FindCallback(IntPtr caption);
+        delegate int IsWindowCallback(IntPtr hwnd);
+        delegate IntPtr DeliverCallback(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, int post);
+        [DllImport("coredll")] static extern void coredll_set_bridge(FindCallback find, IsWindowCallback isWindow, DeliverCallback deliver);
+        [DllImport("coredll")] static extern IntPtr coredll_deliver(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, int post, out int handled);
+        static readonly FindCallback findCallback = c => FindWindow(Marshal.PtrToStringAnsi(c));
+        static readonly IsWindowCallback isWindowCallback = h => Lookup(h) != null || System.Windows.Forms.Control.FromHandle(h) != null ? 1 : 0;
+        static readonly DeliverCallback deliverCallback = (h, msg, w, l, post) =>
+        {
+            Message m = Message.Create(h, msg, w, l);
+            if (post != 0) { Deliver(ref m, false, false); return IntPtr.Zero; }
+            Deliver(ref m, true, false);
+            return m.Result;
+        };
+        delegate IntPtr ForegroundCallback();
+        delegate int TextCallback(IntPtr hwnd, IntPtr buffer, int length);
+        [DllImport("coredll")] static extern void coredll_set_bridge2(ForegroundCallback foreground, TextCallback text);
+        static readonly ForegroundCallback foregroundCallback = () =>
+        {
+            System.Windows.Forms.Form f = System.Windows.Forms.Form.ActiveForm;
+            return f != null ? f.Handle : IntPtr.Zero;
+        };
+        static readonly TextCallback textCallback = (h, buffer, length) =>
+        {
+            MessageWindow w = Lookup(h);
+            System.Windows.Forms.Control c = w == null ? System.Windows.Forms.Control.FromHandle(h) : null;
+            string text = w != null ? w.Text : c != null ? c.Text : null;
+            if (text == null || length <= 0) return 0;
+            byte[] b = System.Text.Encoding.UTF8.GetBytes(text);
+            int n = Math.Min(b.Length, length - 1);
+            Marshal.Copy(b, 0, buffer, n);
+            Marshal.WriteByte(buffer, n, 0);
+            return n;
+        };
+        static bool nativeBridge;
+
+        static MessageWindow()
+        {
+            try
+            {
+                coredll_set_bridge(findCallback, isWindowCallback, deliverCallback);
+                coredll_set_bridge2(foregroundCallback, textCallback);
+                nativeBridge = true;
+            }
+            catch (DllNotFoundException) { }
+            catch (EntryPointNotFoundException) { }
+        }
         IntPtr hwnd;
+
+        [ThreadStatic] static SynchronizationContext threadContext;
 
         public MessageWindow()
         {
-            context = SynchronizationContext.Current;
+            context = SynchronizationContext.Current ?? ThreadContext();
             hwnd = new IntPtr(Interlocked.Increment(ref nextHandle));
             lock (windows) windows[hwnd] = this;
+        }
+
+        /// <summary>
+        /// Like a window, a message window belongs to the thread that made it: messages posted to it are
+        /// handled when that thread runs its message loop. Where no Windows Forms context can be made
+        /// (no display), they are handled on the thread pool.
+        /// </summary>
+        static SynchronizationContext ThreadContext()
+        {
+            if (threadContext == null)
+            {
+                try { threadContext = new System.Windows.Forms.WindowsFormsSynchronizationContext(); }
+                catch (Exception) { return null; }
+            }
+            return threadContext;
         }
 
         public IntPtr Hwnd { get { return hwnd; } }
@@ -66,7 +135,8 @@ namespace Microsoft.WindowsCE.Forms
         void Deliver(ref Message m, bool wait)
         {
             if (hwnd == IntPtr.Zero) return;
-            if (context == null || context == SynchronizationContext.Current)
+            // A window whose thread has ended has no message loop left: its messages go to the pool.
+            if (context == null || context == SynchronizationContext.Current || !owner.IsAlive)
             {
                 if (wait) { WndProc(ref m); return; }
                 Message copy = m;
@@ -99,18 +169,19 @@ namespace Microsoft.WindowsCE.Forms
             return true;
         }
 
-        public static void SendMessage(ref Message m)
-        {
-            MessageWindow w = Lookup(m.HWnd);
-            if (w != null) w.Deliver(ref m, true);
-            else DeliverToControl(ref m, true);
-        }
+        public static void SendMessage(ref Message m) { Deliver(ref m, true, true); }
 
-        public static void PostMessage(ref Message m)
+        public static void PostMessage(ref Message m) { Deliver(ref m, false, true); }
+
+        static void Deliver(ref Message m, bool wait, bool toNative)
         {
             MessageWindow w = Lookup(m.HWnd);
-            if (w != null) w.Deliver(ref m, false);
-            else DeliverToControl(ref m, false);
+            if (w != null) w.Deliver(ref m, wait);
+            else if (!DeliverToControl(ref m, wait) && toNative && nativeBridge)
+            {
+                int handled;
+                m.Result = coredll_deliver(m.HWnd, m.Msg, m.WParam, m.LParam, wait ? 0 : 1, out handled);
+            }
         }
 
         public void Dispose()

@@ -702,7 +702,7 @@ Public Class BrailleCodeObject
     Public Shared Operator <>(ByVal t1 As BrailleCodeObject, ByVal t2 As BrailleCodeObject) As Boolean
         Return Not (t1 = t2)
     End Operator
-    Private ReadOnly Property Content(ByVal forSpeech As Boolean) As BrailleString Implements IBrailleString.Item
+    Private ReadOnly Property Content(ByVal forSpeech As Boolean) As BrailleString Implements IBrailleString.ToBrailleString
         Get
             Return _TranslatorName.clone
         End Get

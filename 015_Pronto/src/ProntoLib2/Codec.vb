@@ -17,7 +17,7 @@ Public Class Codec
 		Set(ByVal value As Boolean)
 			_Speaker = value
 			' Mute is the inverse of Speaker, so setting Speaker to False silences audio.
-			Pronto.ProntoLib.Audio.Mute = Not _Speaker
+			ProntoLib.Audio.Mute = Not _Speaker
 		End Set
 	End Property
 	Public Sub Dispose()

@@ -5,7 +5,7 @@ Imports VB = Microsoft.VisualBasic
 
 Namespace ProntoLib2
 Public Class Mp3playerEx
-    Inherits Pronto.ProntoLib.Mp3PlayerEx
+    Inherits ProntoLib.Mp3PlayerEx
 
     ''' <summary>
     ''' technology is passed unchanged to the base player constructor.

@@ -16,31 +16,31 @@ Public Class PowerManagement
     ''' </summary>
     Public Shared ReadOnly Property BatteryVoltage() As Double
         Get
-            Return Pronto.ProntoLib.Battery.CurrentState.Voltage / 1000.0
+            Return ProntoLib.Battery.CurrentState.Voltage / 1000.0
         End Get
     End Property
 
     Public Shared ReadOnly Property BatteryCharge() As Integer
         Get
-            Return Pronto.ProntoLib.Battery.CurrentState.Charge
+            Return ProntoLib.Battery.CurrentState.Charge
         End Get
     End Property
 
     Public Shared ReadOnly Property BatteryCapacity() As Integer
         Get
-            Return Pronto.ProntoLib.Battery.CurrentState.Capacity
+            Return ProntoLib.Battery.CurrentState.Capacity
         End Get
     End Property
 
     Public Shared ReadOnly Property Current() As Integer
         Get
-            Return Pronto.ProntoLib.Battery.CurrentState.Current
+            Return ProntoLib.Battery.CurrentState.Current
         End Get
     End Property
 
     Public Shared ReadOnly Property ACPower() As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.CurrentState.ACConnected
+            Return ProntoLib.Battery.CurrentState.ACConnected
         End Get
     End Property
 
@@ -50,7 +50,7 @@ Public Class PowerManagement
     ''' </summary>
     Public Shared ReadOnly Property ChargerState() As ChargerStates
         Get
-            If Pronto.ProntoLib.Battery.CurrentState.Charging Then
+            If ProntoLib.Battery.CurrentState.Charging Then
                 Return ChargerStates.Charge
             Else
                 Return ChargerStates.Done
@@ -60,8 +60,8 @@ Public Class PowerManagement
 
     Public Shared ReadOnly Property ChargePercent() As Integer
         Get
-            Dim charge As Integer = Pronto.ProntoLib.Battery.CurrentState.Charge
-            Dim capacity As Integer = Pronto.ProntoLib.Battery.CurrentState.Capacity
+            Dim charge As Integer = ProntoLib.Battery.CurrentState.Charge
+            Dim capacity As Integer = ProntoLib.Battery.CurrentState.Capacity
 
             ' A zero or negative capacity would divide by zero, so full charge is reported
             ' instead.
@@ -90,24 +90,24 @@ Public Class PowerManagement
     ''' </summary>
     Public Shared ReadOnly Property ChargeDone() As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.BatteryFull
+            Return ProntoLib.Battery.Calibration.BatteryFull
         End Get
     End Property
 
     Public Shared ReadOnly Property BattIsEmpty() As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.CurrentState.BatteryEmpty
+            Return ProntoLib.Battery.CurrentState.BatteryEmpty
         End Get
     End Property
 
     Public Shared Property BattEmptyVoltage() As Double
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.EmptyVoltageLevel / 1000.0
+            Return ProntoLib.Battery.Calibration.EmptyVoltageLevel / 1000.0
         End Get
         Set(ByVal value As Double)
             ' CInt rounds to whole thousandths, for example 3.2004 is stored as 3200 and read back
             ' as 3.2.
-            Pronto.ProntoLib.Battery.Calibration.EmptyVoltageLevel = CInt(value * 1000)
+            ProntoLib.Battery.Calibration.EmptyVoltageLevel = CInt(value * 1000)
         End Set
     End Property
     ''' <summary>
@@ -115,16 +115,16 @@ Public Class PowerManagement
     ''' </summary>
     Public Shared Property ResumeVoltage() As Double
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.SuspendVoltageLevel / 1000.0
+            Return ProntoLib.Battery.Calibration.SuspendVoltageLevel / 1000.0
         End Get
         Set(ByVal value As Double)
-            Pronto.ProntoLib.Battery.Calibration.SuspendVoltageLevel = CInt(value * 1000)
+            ProntoLib.Battery.Calibration.SuspendVoltageLevel = CInt(value * 1000)
         End Set
     End Property
 
     Public Shared ReadOnly Property ADC_IsCalibrated() As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.VoltageReferenceCalibrated
+            Return ProntoLib.Battery.Calibration.VoltageReferenceCalibrated
         End Get
     End Property
 
@@ -133,13 +133,13 @@ Public Class PowerManagement
     ''' </summary>
     Public Shared ReadOnly Property BQ_IsCalibrated() As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.CalibrationProcessComplete
+            Return ProntoLib.Battery.Calibration.CalibrationProcessComplete
         End Get
     End Property
 
     Public Shared ReadOnly Property BQ_OffsetCalibrationIsRunning() As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.CalibrationProcessRunning
+            Return ProntoLib.Battery.Calibration.CalibrationProcessRunning
         End Get
     End Property
 
@@ -149,14 +149,14 @@ Public Class PowerManagement
     ''' </summary>
     Public Shared Sub BQ_StartCalibration()
         Try
-            Pronto.ProntoLib.Battery.Calibration.StartCalibrationProcess()
+            ProntoLib.Battery.Calibration.StartCalibrationProcess()
         Catch ex As Exception
         End Try
     End Sub
 
     Friend Shared Sub BQ_StopCalibration()
         Try
-            Pronto.ProntoLib.Battery.Calibration.StopCalibrationProcess()
+            ProntoLib.Battery.Calibration.StopCalibrationProcess()
         Catch ex As Exception
         End Try
     End Sub
@@ -167,39 +167,39 @@ Public Class PowerManagement
     ''' </summary>
     Friend Shared Sub Accu_StartLearningProcess()
         Try
-            Pronto.ProntoLib.Battery.Calibration.StartLearningProcess()
+            ProntoLib.Battery.Calibration.StartLearningProcess()
         Catch ex As Exception
         End Try
     End Sub
 
     Friend Shared Sub Accu_StopLearningProcess()
         Try
-            Pronto.ProntoLib.Battery.Calibration.StopLearningProcess()
+            ProntoLib.Battery.Calibration.StopLearningProcess()
         Catch ex As Exception
         End Try
     End Sub
 
     Friend Shared ReadOnly Property Accu_LearningInProgress As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.LearningProcessRunning
+            Return ProntoLib.Battery.Calibration.LearningProcessRunning
         End Get
     End Property
 
     Friend Shared ReadOnly Property Accu_LearningComplete As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.LearningProcessComplete
+            Return ProntoLib.Battery.Calibration.LearningProcessComplete
         End Get
     End Property
 
     Friend Shared ReadOnly Property Accu_DischargingInProgress As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.DischargeProcessRunnning
+            Return ProntoLib.Battery.Calibration.DischargeProcessRunnning
         End Get
     End Property
 
     Friend Shared ReadOnly Property Accu_DischargingComplete As Boolean
         Get
-            Return Pronto.ProntoLib.Battery.Calibration.DischargeProcessComplete
+            Return ProntoLib.Battery.Calibration.DischargeProcessComplete
         End Get
     End Property
 End Class

@@ -24,15 +24,15 @@ Public  Class ProntoInputEx
     Friend Shared Sub SetSKeyWakeupMask(ByVal KeyboardLock As Boolean)
 
         ' Wake-up events are set to All on both branches, before the key choice.
-        Pronto.ProntoLib.DeviceNotificationMask.WakeUpOptions = ProntoLib.DeviceNotificationMask.WakeUpEvents.All
+        ProntoLib.DeviceNotificationMask.WakeUpOptions = ProntoLib.DeviceNotificationMask.WakeUpEvents.All
         ' A locked keyboard narrows the wake keys to S3, so S1, S2 and S4 no longer wake the
         ' device.
         If KeyboardLock Then 'Wakeup with S3 only
             debugsci.write("SetSKeyMask(S3 only)")
-            Pronto.ProntoLib.DeviceNotificationMask.EnabledDeviceKeys = ProntoLib.DeviceNotificationMask.DeviceKeys.S3
+            ProntoLib.DeviceNotificationMask.EnabledDeviceKeys = ProntoLib.DeviceNotificationMask.DeviceKeys.S3
         Else 'Wakeup with S1-S4
             debugsci.write("SetSKeyMask(S1-S4)")
-            Pronto.ProntoLib.DeviceNotificationMask.EnabledDeviceKeys = ProntoLib.DeviceNotificationMask.DeviceKeys.AllSKeys
+            ProntoLib.DeviceNotificationMask.EnabledDeviceKeys = ProntoLib.DeviceNotificationMask.DeviceKeys.AllSKeys
         End If
     End Sub
 

@@ -10,10 +10,10 @@ Public Class Utilities
 	''' </summary>
 	Public Shared Property MasterVolume() As Integer
 		Get
-			Return Pronto.ProntoLib.Audio.MasterVolume
+			Return ProntoLib.Audio.MasterVolume
 		End Get
 		Set(ByVal Value As Integer)
-			Pronto.ProntoLib.Audio.MasterVolume = Value
+			ProntoLib.Audio.MasterVolume = Value
 		End Set
 	End Property
 End Class

@@ -346,7 +346,7 @@ Namespace SpeechParser
 
                 ' Text between i and the word, normally whitespace, is spoken before the
                 ' dictionary entry.
-                If handled = False AndAlso spelling = False AndAlso parserControlData.dictionaryOn() Then
+                If handled = False AndAlso spelling = False AndAlso parserControlData.dictionaryOn Then
                     Dim s As String
                     s = Dictionary.lookup(matchWholeWord.Value)
                     If s <> "" Then
@@ -387,7 +387,7 @@ Namespace SpeechParser
                                 ' reparse. Skipping it keeps the reparse from matching the same
                                 ' span and recursing without end.
                                 If regData Is thisReg = False Then
-                                    If regData.VerbosityRestriction <> enVerbosity.None AndAlso regData.VerbosityRestriction <> parserControlData.verbosity() Then Continue For
+                                    If regData.VerbosityRestriction <> enVerbosity.None AndAlso regData.VerbosityRestriction <> parserControlData.verbosity Then Continue For
                                     ' Verbosity-exception expressions are not used while spelling.
                                     If regData.verbosityException <> enVerbosity.None AndAlso spelling Then Continue For
                                     Dim extent As Integer
@@ -470,7 +470,7 @@ Namespace SpeechParser
                                 Dim numParsers As List(Of ParseEx)
                                 ' Spelling and the digits option use the NumberAsDigits
                                 ' expressions.
-                                If spelling OrElse parserControlData.numbersOption() = enNumbersOption.digits Then
+                                If spelling OrElse parserControlData.numbersOption = enNumbersOption.digits Then
                                     numParsers = digitsMatches
                                 Else
                                     numParsers = numberMatches
@@ -517,8 +517,8 @@ Namespace SpeechParser
                                     Dim lookup As String = ""
                                     ' Only a number that is not the whole word is looked up, since
                                     ' the whole word was already tried.
-                                    If spelling = False AndAlso noNumber.Value <> matchWholeWord.Value AndAlso parserControlData.numbersOption() = enNumbersOption.words AndAlso _
-                                        parserControlData.dictionaryOn() = True Then
+                                    If spelling = False AndAlso noNumber.Value <> matchWholeWord.Value AndAlso parserControlData.numbersOption = enNumbersOption.words AndAlso _
+                                        parserControlData.dictionaryOn = True Then
                                         lookup = Dictionary.lookup(noNumber.Value)
                                     End If
                                     If lookup <> "" Then
@@ -637,7 +637,7 @@ Namespace SpeechParser
                     ' Spell name.
                     If parserControlData.verbosity = enVerbosity.SpellNoCase Then c = Char.ToLower(c)
                     Dim spellVal As String = ""
-                    If parserControlData.verbosity() = enVerbosity.SpellExpanded Then
+                    If parserControlData.verbosity = enVerbosity.SpellExpanded Then
                         spellVal = Table.GetName(c, enVerbosity.SpellExpanded)
                     End If
                     If spellVal = "" Then
@@ -648,7 +648,7 @@ Namespace SpeechParser
                 Return True
             End If
 
-            If lookup AndAlso parserControlData.dictionaryOn() Then
+            If lookup AndAlso parserControlData.dictionaryOn Then
                 Dim s As String = Dictionary.lookup(m.Value)
                 If s <> "" Then
                     op.output(s, enOutputType.DictionaryEntry)

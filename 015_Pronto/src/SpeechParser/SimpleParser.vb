@@ -183,7 +183,7 @@ Public Class SimpleParser
         ' Braille spelling is used only with a braille culture in braille context, and not for dot
         ' spelling.
         If verbosity <> enVerbosity.SpellDots AndAlso Not brlCuID Is Nothing AndAlso brlCuID.Context = BrailleCoding.enContext.braille Then
-            Spell = DirectCast(BrailleCoding.BrailleServices.SpellBraille(text, brlCuID, index, 0), String)
+            Spell = BrailleCoding.BrailleServices.SpellBraille(text, brlCuID, index, 0).content
             If Spell Is Nothing Then
                 ' When no braille spelling is found, this falls back to the dot pattern of the
                 ' original character.

@@ -187,7 +187,7 @@ Partial Public Class MsgBox
 
         Me.Focus()
         TbMessage.Focus()
-        Me.Show()
+        MyBase.Show()
         ' Queued callbacks run only after the new content is set and shown, so they see the new
         ' box as the current one.
         DoOldCallbacks()
@@ -314,7 +314,7 @@ Partial Public Class MsgBox
             If ie.IsCommand(Keyboard.Commands.Scoll_Right) AndAlso ie.IsCommand(Keyboard.Commands.MsgBox_Exit) Then
                 If c.C Is TbMessage Then
                     Dim tb As clsTextBoxControl = CType(FormReader.ActiveControl, clsTextBoxControl)
-                    If Not tb.CanScrollRight(ie.PDkeys.BrlDev) Then
+                    If Not tb.CanScrollRight(ie.get_PDkeys().BrlDev) Then
                         Consumed = True
                         DoExit(System.Windows.Forms.DialogResult.OK)
                         Exit Sub
@@ -477,18 +477,18 @@ Partial Public Class MsgBox
     Public Shared Sub ShowMessage(ByVal BrlMessage As String, ByVal SpeechMessage As String, ByVal MessageType As enMessageType, ByVal SpeechParserControl As ParserControl)
         ' hint_speechonly only speaks, and only if presentation is not off.
         If MessageType = enMessageType.hint_speechonly Then
-            If MessageSettings.settings.Presentation <> MessageSettings.enPresentation.off Then
+            If MessageSettings.settings.Presentation <> MessageSettings.Message_Settings.enPresentation.suppress Then
                 Audio.SpeakerSystem.speak(SpeechMessage, SpeechParserControl, -1, Nothing, Nothing, False, False)
             End If
         ElseIf MessageType = enMessageType.hint Then
             Select Case MessageSettings.settings.Presentation
-                Case MessageSettings.enPresentation.off
+                Case MessageSettings.Message_Settings.enPresentation.suppress
 
-                Case MessageSettings.enPresentation.speech
+                Case MessageSettings.Message_Settings.enPresentation.Speech
                     Audio.SpeakerSystem.speak(SpeechMessage, SpeechParserControl, -1, Nothing, Nothing, False, False)
-                Case MessageSettings.enPresentation.volatile_messages
+                Case MessageSettings.Message_Settings.enPresentation.BrailleAndSpeech
                     ShowVolatile(BrlMessage, SpeechMessage, SpeechParserControl, MessageSettings.settings.CurrentTimeout)
-                Case MessageSettings.enPresentation.nonvolatile
+                Case MessageSettings.Message_Settings.enPresentation.BrailleOnly
                     ' Braille only. Passing "" rather than Nothing matters, because init would
                     ' speak the braille text for Nothing.
                     ShowVolatile(BrlMessage, "", Nothing, MessageSettings.settings.CurrentTimeout)

@@ -16,7 +16,7 @@ Public Class SelectAndSortItems
         MyNew(XML_Filename)
     End Sub
 
-    Private WithEvents FormReader As Pronto.COMMON.FormReader
+    Private WithEvents FormReader As Pronto.FormReader
 
     Public Delegate Sub FnCallback(ByVal result As System.Windows.Forms.DialogResult, ByVal CurrentItems As String)
 
@@ -88,7 +88,7 @@ Public Class SelectAndSortItems
         If XML_Filename = "" Then
             XML_Filename = "MainMenu.xml"
         End If
-        FormReader = New Pronto.COMMON.FormReader(Me, False)
+        FormReader = New Pronto.FormReader(Me, False)
         With FormReader
             .LocalizeControls(XML_Filename, Nothing)
             .SetDefaultButton(BT_OK)

@@ -185,7 +185,7 @@ Partial Public Class StatusBox
         End If
         Me.Focus()
         TbMessage.Focus()
-        Me.Show()
+        MyBase.Show()
 
         Status = enStatus.wait_before_starting_DoWork
         If d.wait_time > 0 Then

@@ -62,7 +62,7 @@ Namespace Tools
             ' next to it. Without decontraction only the braille format is added and the clipboard
             ' is not emptied.
             If brlTranslator.CanDecontract Then
-                PrintString = DirectCast(brlTranslator.Decontract(brlString), String)
+                PrintString = brlTranslator.Decontract(brlString).content
                 bStatus = SetData(ClipboardFormats.CF_UNICODETEXT, PrintString)
             End If
             ' establish braille cell string:
@@ -175,7 +175,7 @@ Namespace Tools
             If brailleFormat = 0 OrElse IsClipboardFormatAvailable(brailleFormat) = 0 Then
                 Dim t As String = GetData(ClipboardFormats.CF_UNICODETEXT)
                 If Not brlTranslator Is Nothing AndAlso brlTranslator.Context = enContext.braille Then
-                    t = DirectCast(brlTranslator.Contract(t, False), System.String)
+                    t = brlTranslator.Contract(t, False).content
                 End If
                 Return t
             Else

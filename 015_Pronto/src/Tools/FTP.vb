@@ -87,7 +87,7 @@ Public Class FTP
     End Sub
 
     Private Shared Sub UpdateDropboxKeyData()
-        For Each data In DropBoxKeyData
+        For Each data As clsDBK_data In DropBoxKeyData
             data.status = clsDBK_data.enStat.unchecked
         Next
 
@@ -98,7 +98,7 @@ Public Class FTP
             Dim content As String = reader.ReadToEnd()
             reader.Close()
             Dim found As Boolean = False
-            For Each data In DropBoxKeyData
+            For Each data As clsDBK_data In DropBoxKeyData
                 If data.XmlPath = file.FullName Then
                     found = True
                     If data.content = content Then
@@ -120,7 +120,7 @@ Public Class FTP
         Next
 
         Dim tmp As List(Of clsDBK_data) = New List(Of clsDBK_data)
-        For Each data In DropBoxKeyData
+        For Each data As clsDBK_data In DropBoxKeyData
             If data.status <> clsDBK_data.enStat.unchecked Then
                 tmp.Add(data)
             End If
@@ -150,7 +150,7 @@ Public Class FTP
         Next
 
 
-        For Each data In DropBoxKeyData
+        For Each data As clsDBK_data In DropBoxKeyData
             If data.status = clsDBK_data.enStat.different Then
                 Dim acc As FTP_Account = data.CreateAccount()
                 If acc IsNot Nothing Then
@@ -266,6 +266,10 @@ Public Class FTP
     End Class
 
     Public Class FTP_Account
+        ''' <summary>A command that cannot start because its source is gone (codes as the callers' "invalid name" 1).</summary>
+        Public Enum enStatus
+            SrcNotFound = 1
+        End Enum
         Friend Dropbox_AppKey As String = "YOUR_DROPBOX_APP_KEY"
         Friend Dropbox_AppSecret As String = "YOUR_DROPBOX_APP_SECRET"
         Friend Dropbox_KeyfilePath As String = ""
@@ -312,7 +316,7 @@ Public Class FTP
                 End If
             End If
             Select Case client.State
-                Case StorageProviderState.Disconnected
+                Case StorageProviderState.Idle
                     Audio.BusyBeep_Start(Threading.ThreadPriority.Highest, "Progress.wav", False)
                     Try
                         Log_FTP("client.Connect()")
@@ -357,7 +361,7 @@ Public Class FTP
                             JumpToRoot = 102
                         End If
                     End Try
-                Case StorageProviderState.Connecting
+                Case StorageProviderState.OperationPending
                     JumpToRoot = 11
             End Select
         End Function
@@ -373,13 +377,13 @@ Public Class FTP
                 Return False
             End If
             Select Case client.State
-                Case StorageProviderState.Disconnected
+                Case StorageProviderState.Idle
                     err = 10
                     Return False
                 Case StorageProviderState.Connected
                     err = 0
                     Return True
-                Case StorageProviderState.Connecting
+                Case StorageProviderState.OperationPending
                     err = 11
                     Return False
             End Select
@@ -408,8 +412,8 @@ Public Class FTP
             If TypeOf args Is OperationErrorEventArgs Then
                 Dim heargs As OperationErrorEventArgs = CType(args, OperationErrorEventArgs)
                 txt += " " + heargs.Message
-                If heargs.Operation = Operation.DownloadFile Then
-                    If heargs.Error = [Error].UnhandledError Then
+                If heargs.Operation = Operation.Download Then
+                    If heargs.Error = [Error].InternalError Then
                         If fncb IsNot Nothing Then
                             If fncb.Invoke(4, args, Me) = False Then
                                 If DownloadEntry_Retry() Then
@@ -420,8 +424,8 @@ Public Class FTP
                     End If
                 End If
 
-                If heargs.Operation = Operation.UploadFile Then
-                    If heargs.Error = [Error].UnhandledError Then
+                If heargs.Operation = Operation.Upload Then
+                    If heargs.Error = [Error].InternalError Then
                         If fncb IsNot Nothing Then
                             If fncb.Invoke(4, args, Me) = False Then
                                 If Upload_Retry() Then

@@ -390,7 +390,7 @@ Public Class Zip
         ''' Joins the two 32-bit halves into one 64-bit FILETIME before conversion to local time.
         ''' </summary>
         Public Shared Function GetDateTime(ByVal FileTime As FileTime) As Date
-            Dim dt As Date = DateTime.FromFileTime(CType((FileTime.HighTime), Long) << 32 Or (FileTime.LowTime))
+            Dim dt As Date = System.DateTime.FromFileTime(CType((FileTime.HighTime), Long) << 32 Or (FileTime.LowTime))
             Return dt
         End Function
         Public Shared Function GetName(ByVal Entry As Entry) As String
@@ -753,7 +753,7 @@ Public Class Zip
         Dim si As StateData = CType(state, StateData)
 
         Dim filecount As Integer
-        FileCount(si.Source, filecount)
+        Me.FileCount(si.Source, filecount)
 
         Thread.CurrentThread.Priority = ThreadPriority.BelowNormal
 

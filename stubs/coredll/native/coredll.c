@@ -1,0 +1,591 @@
+/* Stand-in for Windows CE's coredll.dll: the calls the program declares itself with Lib "coredll"
+ * (named events, windows and window messages, CreateProcess, the time zone).
+ * - Events are kept here (named ones are shared by name).
+ * - Windows: this library's own windows (the speech server below); messages for any other window
+ *   handle go to the managed window table of the Microsoft.WindowsCE.Forms stand-in (MessageWindow),
+ *   which registers itself with coredll_set_bridge.
+ * - CreateProcess of a "...\TTSServer.exe" starts the speech server stand-in in this process: it
+ *   speaks the client protocol of ProntoLib.Speaker (window caption = its command line, start-up
+ *   result in the event named after the client window, WM_SETTEXT = text to speak, UM_CLIENT_COMMAND
+ *   = parameters) and writes what it would say to the device log ($PRONTO_DEVICE_LOG, default
+ *   /Temp/device.log) as "SPEECH <text>". Other programs are not started (CreateProcess fails).
+ * - The audio player server xasrv.exe (ProntoLib.Mp3PlayerEx): the player starts it with Process.Start
+ *   and then looks for its window, FindWindow("Dialog", "<client window> <technology>"). Here that
+ *   window is opened in this process when it is first looked for: WM_SETTEXT plays a file (logged as
+ *   "SOUND <file>"; nothing is heard, it lasts as long as the file: WAV from its header, other files
+ *   at 128 kbit/s), pause/resume/stop/seek/volume/balance as the player sends them, state changes,
+ *   time code and file information go back to the player window.
+ * Built by build.sh (every stubs/NAME/native folder) and by ProntoDevice.csproj: gcc -shared -fPIC -o libcoredll.so coredll.c */
+#include <errno.h>
+#include <fcntl.h>
+#include <pthread.h>
+#include <stdint.h>
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+#include <strings.h>
+#include <sys/time.h>
+#include <time.h>
+#include <unistd.h>
+
+#define WAIT_OBJECT_0 0
+#define WAIT_TIMEOUT 258
+#define WAIT_FAILED 0xFFFFFFFFu
+#define EVENT_PULSE 1
+#define EVENT_RESET 2
+#define EVENT_SET 3
+
+static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
+static pthread_cond_t changed = PTHREAD_COND_INITIALIZER;
+
+/* ---------- device log ---------- */
+static void log_line(const char *kind, const char *text)
+{
+    const char *path = getenv("PRONTO_DEVICE_LOG");
+    if (!path || !*path) path = "/Temp/device.log";
+    struct timeval tv; gettimeofday(&tv, NULL);
+    struct tm tm; localtime_r(&tv.tv_sec, &tm);
+    size_t n = strlen(text) + strlen(kind) + 32;
+    char *line = malloc(n);
+    if (!line) return;
+    int len = snprintf(line, n, "%02d:%02d:%02d.%03d %s %s\n", tm.tm_hour, tm.tm_min, tm.tm_sec, (int)(tv.tv_usec / 1000), kind, text);
+    for (int i = 0; i < len - 1; i++) if (line[i] == '\n' || line[i] == '\r') line[i] = ' ';
+    int fd = open(path, O_WRONLY | O_APPEND | O_CREAT, 0644);
+    if (fd >= 0) { if (write(fd, line, len) < 0) { } close(fd); }
+    free(line);
+}
+
+/* ---------- events ---------- */
+int CloseHandle(void *h);
+typedef struct event { char *name; int manual, state, data, refs; int mutex, count; pthread_t owner; } event_t;
+typedef struct ehandle { intptr_t h; event_t *ev; struct ehandle *next; } ehandle_t;
+static ehandle_t *ehandles;
+static intptr_t next_handle = 0x60000000;
+
+static event_t *find_named(const char *name)
+{
+    for (ehandle_t *e = ehandles; e; e = e->next)
+        if (e->ev->name && name && strcmp(e->ev->name, name) == 0) return e->ev;
+    return NULL;
+}
+
+static void *add_handle(event_t *ev)
+{
+    ehandle_t *e = calloc(1, sizeof *e);
+    e->h = ++next_handle; e->ev = ev; e->next = ehandles; ehandles = e;
+    ev->refs++;
+    return (void *)e->h;
+}
+
+static event_t *get_event(void *h)
+{
+    for (ehandle_t *e = ehandles; e; e = e->next) if (e->h == (intptr_t)h) return e->ev;
+    return NULL;
+}
+
+void *CreateEventA(void *attr, int manual, int initial, const char *name)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = (name && *name) ? find_named(name) : NULL;
+    if (!ev) {
+        ev = calloc(1, sizeof *ev);
+        ev->manual = manual; ev->state = initial; ev->name = (name && *name) ? strdup(name) : NULL;
+    }
+    void *h = add_handle(ev);
+    pthread_mutex_unlock(&lock);
+    return h;
+}
+void *CreateEvent(void *attr, int manual, int initial, const char *name) { return CreateEventA(attr, manual, initial, name); }
+
+void *OpenEventA(unsigned access, int inherit, const char *name)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = name ? find_named(name) : NULL;
+    void *h = ev ? add_handle(ev) : NULL;
+    pthread_mutex_unlock(&lock);
+    return h;
+}
+void *OpenEvent(unsigned access, int inherit, const char *name) { return OpenEventA(access, inherit, name); }
+
+int EventModify(void *h, int func)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = get_event(h);
+    if (ev) {
+        if (func == EVENT_RESET) ev->state = 0;
+        else { ev->state = 1; pthread_cond_broadcast(&changed); } /* a pulse wakes a waiter like a set */
+    }
+    pthread_mutex_unlock(&lock);
+    return ev != NULL;
+}
+int SetEvent(void *h) { return EventModify(h, EVENT_SET); }
+int ResetEvent(void *h) { return EventModify(h, EVENT_RESET); }
+
+int SetEventData(void *h, int data)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = get_event(h);
+    if (ev) ev->data = data;
+    pthread_mutex_unlock(&lock);
+    return ev != NULL;
+}
+
+int GetEventData(void *h)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = get_event(h);
+    int d = ev ? ev->data : 0;
+    pthread_mutex_unlock(&lock);
+    return d;
+}
+
+unsigned WaitForSingleObject(void *h, int ms)
+{
+    struct timespec until;
+    clock_gettime(CLOCK_REALTIME, &until);
+    if (ms >= 0) {
+        until.tv_sec += ms / 1000; until.tv_nsec += (long)(ms % 1000) * 1000000L;
+        if (until.tv_nsec >= 1000000000L) { until.tv_sec++; until.tv_nsec -= 1000000000L; }
+    }
+    pthread_mutex_lock(&lock);
+    event_t *ev = get_event(h);
+    unsigned r = WAIT_FAILED;
+    while (ev) {
+        if (ev->mutex) {
+            if (ev->count == 0 || pthread_equal(ev->owner, pthread_self())) { ev->owner = pthread_self(); ev->count++; r = WAIT_OBJECT_0; break; }
+        } else if (ev->state) { if (!ev->manual) ev->state = 0; r = WAIT_OBJECT_0; break; }
+        if (ms < 0) pthread_cond_wait(&changed, &lock);
+        else if (pthread_cond_timedwait(&changed, &lock, &until) == ETIMEDOUT) { r = WAIT_TIMEOUT; break; }
+        ev = get_event(h);
+    }
+    pthread_mutex_unlock(&lock);
+    return r;
+}
+
+/* Mutexes are waited for with WaitForSingleObject like events; the owning thread may take one again. */
+void *CreateMutexW(void *attr, int initialOwner, const char *name)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = (name && *name) ? find_named(name) : NULL;
+    if (!ev) {
+        ev = calloc(1, sizeof *ev);
+        ev->mutex = 1; ev->name = (name && *name) ? strdup(name) : NULL;
+        if (initialOwner) { ev->owner = pthread_self(); ev->count = 1; }
+    }
+    void *h = add_handle(ev);
+    pthread_mutex_unlock(&lock);
+    return h;
+}
+void *CreateMutex(void *attr, int initialOwner, const char *name) { return CreateMutexW(attr, initialOwner, name); }
+
+int ReleaseMutex(void *h)
+{
+    pthread_mutex_lock(&lock);
+    event_t *ev = get_event(h);
+    int ok = ev && ev->mutex && ev->count > 0 && pthread_equal(ev->owner, pthread_self());
+    if (ok && --ev->count == 0) pthread_cond_broadcast(&changed);
+    pthread_mutex_unlock(&lock);
+    return ok;
+}
+
+/* ---------- debug output, local memory, memory status ---------- */
+void NKDbgPrintfW(const char *text) { if (text) { fputs(text, stderr); fflush(stderr); } }
+
+typedef struct { size_t size; } lhdr_t;
+void *LocalAlloc(int flags, int bytes)
+{
+    lhdr_t *p = calloc(1, sizeof(lhdr_t) + (bytes > 0 ? bytes : 0));
+    if (!p) return NULL;
+    p->size = bytes > 0 ? bytes : 0;
+    return p + 1;
+}
+void *LocalFree(void *mem) { if (mem) free((lhdr_t *)mem - 1); return NULL; }
+int LocalSize(void *mem) { return mem ? (int)((lhdr_t *)mem - 1)->size : 0; }
+
+typedef struct { unsigned length, load, totalPhys, availPhys, totalPage, availPage, totalVirtual, availVirtual; } memstat_t;
+void GlobalMemoryStatus(memstat_t *m)
+{
+    long pages = sysconf(_SC_PHYS_PAGES), avail = sysconf(_SC_AVPHYS_PAGES), page = sysconf(_SC_PAGESIZE);
+    unsigned long long total = (unsigned long long)pages * page, free_ = (unsigned long long)avail * page;
+    if (total > 0xFFFFFFFFull) { free_ = free_ * 0xFFFFFFFFull / total; total = 0xFFFFFFFFull; }
+    m->length = sizeof *m;
+    m->totalPhys = (unsigned)total; m->availPhys = (unsigned)free_;
+    m->load = total ? (unsigned)(100 - free_ * 100 / total) : 0;
+    m->totalPage = m->availPage = 0;
+    m->totalVirtual = 0x7FFFFFFF; m->availVirtual = 0x7FFFFFFF;
+}
+
+/* The device follows the time zone rule itself; nothing to switch here. */
+void SetDaylightTime(int dst) { }
+
+/* ---------- windows ---------- */
+struct window;
+typedef intptr_t (*wndproc_t)(struct window *, int, intptr_t, intptr_t);
+typedef struct window { intptr_t hwnd; char *cls, *caption; wndproc_t proc; intptr_t client; int params[8]; struct window *next;
+                         int state, position, duration, generation; } window_t;
+static window_t *windows;
+static intptr_t next_hwnd = 0x7D000000;
+
+typedef intptr_t (*find_cb_t)(const char *caption);
+typedef int (*iswindow_cb_t)(intptr_t hwnd);
+typedef intptr_t (*deliver_cb_t)(intptr_t hwnd, int msg, intptr_t w, intptr_t l, int post);
+typedef intptr_t (*foreground_cb_t)(void);
+typedef int (*text_cb_t)(intptr_t hwnd, char *buf, int len);
+static foreground_cb_t bridge_foreground;
+static text_cb_t bridge_text;
+static find_cb_t bridge_find;
+static iswindow_cb_t bridge_iswindow;
+static deliver_cb_t bridge_deliver;
+
+/* Called by the managed MessageWindow stand-in so messages reach its windows. */
+void coredll_set_bridge(find_cb_t find, iswindow_cb_t iswindow, deliver_cb_t deliver)
+{
+    bridge_find = find; bridge_iswindow = iswindow; bridge_deliver = deliver;
+}
+
+/* Called by the managed stand-in too: the focused window and a window's text. */
+void coredll_set_bridge2(foreground_cb_t foreground, text_cb_t text) { bridge_foreground = foreground; bridge_text = text; }
+
+static window_t *get_window(intptr_t h)
+{
+    for (window_t *w = windows; w; w = w->next) if (w->hwnd == h) return w;
+    return NULL;
+}
+
+static intptr_t xasrv_open(const char *caption);
+
+void *FindWindow(const char *cls, const char *caption)
+{
+    pthread_mutex_lock(&lock);
+    intptr_t found = 0;
+    for (window_t *w = windows; w && !found; w = w->next)
+        if ((!cls || !*cls || strcmp(cls, w->cls) == 0) && caption && strcmp(caption, w->caption) == 0) found = w->hwnd;
+    pthread_mutex_unlock(&lock);
+    if (!found && cls && strcmp(cls, "Dialog") == 0) found = xasrv_open(caption);
+    if (!found && bridge_find && caption) found = bridge_find(caption);
+    return (void *)found;
+}
+void *FindWindowA(const char *cls, const char *caption) { return FindWindow(cls, caption); }
+
+int IsWindow(void *h)
+{
+    pthread_mutex_lock(&lock);
+    int yes = get_window((intptr_t)h) != NULL;
+    pthread_mutex_unlock(&lock);
+    if (!yes && bridge_iswindow) yes = bridge_iswindow((intptr_t)h);
+    return yes;
+}
+
+/* Delivers a message: to a window of this library, else through the bridge. handled != NULL marks a
+ * call from the managed side, which is told whether a window here took it and is not called back. */
+intptr_t coredll_deliver(intptr_t h, int msg, intptr_t w, intptr_t l, int post, int *handled)
+{
+    pthread_mutex_lock(&lock);
+    window_t *win = get_window(h);
+    pthread_mutex_unlock(&lock);
+    if (handled) *handled = win != NULL;
+    if (win) return win->proc(win, msg, w, l);
+    if (bridge_deliver && !handled) return bridge_deliver(h, msg, w, l, post);
+    return 0;
+}
+
+int PostMessage(void *h, int msg, int w, int l) { coredll_deliver((intptr_t)h, msg, w, l, 1, NULL); return 1; }
+int PostMessageA(void *h, int msg, int w, int l) { return PostMessage(h, msg, w, l); }
+intptr_t SendMessage(void *h, int msg, int w, intptr_t l) { return coredll_deliver((intptr_t)h, msg, w, l, 0, NULL); }
+intptr_t SendMessageA(void *h, int msg, int w, intptr_t l) { return SendMessage(h, msg, w, l); }
+int SendMessageTimeout(void *h, int msg, int w, intptr_t l, int flags, int timeout, int *result)
+{
+    intptr_t r = coredll_deliver((intptr_t)h, msg, w, l, 0, NULL);
+    if (result) *result = (int)r;
+    return 1;
+}
+
+void *GetForegroundWindow(void) { return bridge_foreground ? (void *)bridge_foreground() : NULL; }
+void *GetCapture(void) { return NULL; }
+
+int GetWindowText(void *h, char *buf, int len)
+{
+    if (!buf || len <= 0) return 0;
+    buf[0] = 0;
+    pthread_mutex_lock(&lock);
+    window_t *w = get_window((intptr_t)h);
+    if (w) { strncpy(buf, w->caption, len - 1); buf[len - 1] = 0; }
+    pthread_mutex_unlock(&lock);
+    if (!w && bridge_text) bridge_text((intptr_t)h, buf, len);
+    return (int)strlen(buf);
+}
+
+int GetWindowTextLength(void *h)
+{
+    char buf[1024];
+    return GetWindowText(h, buf, sizeof buf);
+}
+
+/* Only this library's windows (the speech server) are enumerated. */
+typedef int (*enumwnd_t)(intptr_t hwnd, int lparam);
+int EnumWindows(enumwnd_t fn, int lparam)
+{
+    intptr_t list[64]; int n = 0;
+    pthread_mutex_lock(&lock);
+    for (window_t *w = windows; w && n < 64; w = w->next) list[n++] = w->hwnd;
+    pthread_mutex_unlock(&lock);
+    for (int i = 0; i < n; i++) if (!fn(list[i], lparam)) break;
+    return 1;
+}
+
+/* Registered messages: one number from 0xC000 up per name. */
+int RegisterWindowMessage(const char *name)
+{
+    static char *names[256]; static int count;
+    if (!name) return 0;
+    pthread_mutex_lock(&lock);
+    int i;
+    for (i = 0; i < count; i++) if (strcmp(names[i], name) == 0) break;
+    if (i == count && count < 256) names[count++] = strdup(name);
+    pthread_mutex_unlock(&lock);
+    return i < 256 ? 0xC000 + i : 0;
+}
+int RegisterWindowMessageW(const char *name) { return RegisterWindowMessage(name); }
+
+/* ---------- audio player server stand-in (xasrv.exe) ---------- */
+#define WM_SETTEXT 0x0C
+#define WM_CLOSE 0x10
+#define XA_TIMECODE 0x8015
+#define XA_STATE 0x8016
+#define XA_VOLUME 0x8018
+#define XA_BALANCE 0x8019
+#define WM_COPYDATA 0x4A
+#define WM_QUIT 0x12
+#define UM_PAUSE 0x8001
+#define UM_RESUME 0x8002
+#define UM_STOP 0x8003
+#define UM_SEEK 0x8004
+#define UM_SET_VOL 0x8005
+#define UM_GET_VOL 0x8006
+#define UM_SET_BAL 0x8007
+#define UM_GET_BAL 0x8008
+enum { PLAYING = 0, PAUSED = 1, STOPPED = 2 };
+
+static void xa_post(window_t *w, int msg, intptr_t wp, intptr_t lp) { if (bridge_deliver) bridge_deliver(w->client, msg, wp, lp, 1); }
+
+/* Duration in seconds and the stream's format: WAV from its header, anything else at 128 kbit/s. */
+static int media_info(const char *file, int *bitrate, int *channels, int *frequency)
+{
+    char path[1024]; size_t i;
+    for (i = 0; file[i] && i < sizeof path - 1; i++) path[i] = file[i] == '\\' ? '/' : file[i];
+    path[i] = 0;
+    *bitrate = 128000; *channels = 2; *frequency = 44100;
+    FILE *f = fopen(path, "rb");
+    if (!f) return -1;
+    fseek(f, 0, SEEK_END); long size = ftell(f); fseek(f, 0, SEEK_SET);
+    unsigned char h[44]; int secs = (int)(size * 8 / 128000);
+    if (fread(h, 1, 44, f) == 44 && memcmp(h, "RIFF", 4) == 0 && memcmp(h + 8, "WAVE", 4) == 0) {
+        int rate = h[24] | h[25] << 8 | h[26] << 16 | h[27] << 24, byterate = h[28] | h[29] << 8 | h[30] << 16 | h[31] << 24;
+        *channels = h[22] | h[23] << 8; *frequency = rate; *bitrate = byterate * 8;
+        secs = byterate > 0 ? (int)((size - 44) / byterate) : 0;
+    }
+    fclose(f);
+    return secs;
+}
+
+typedef struct { window_t *w; int generation; } playback_t;
+
+/* Plays in real time: a time code each second, "stopped" at the end. */
+static void *xa_play(void *arg)
+{
+    playback_t *pb = arg; window_t *w = pb->w;
+    for (;;) {
+        usleep(100000);
+        pthread_mutex_lock(&lock);
+        if (w->generation != pb->generation || w->state == STOPPED) { pthread_mutex_unlock(&lock); break; }
+        int tick = 0, end = 0;
+        if (w->state == PLAYING) {
+            w->params[7] += 100;
+            if (w->params[7] >= 1000) { w->params[7] -= 1000; w->position++; tick = 1; }
+            if (w->position >= w->duration) { w->state = STOPPED; end = 1; }
+        }
+        int pos = w->position;
+        pthread_mutex_unlock(&lock);
+        if (tick) xa_post(w, XA_TIMECODE, pos, pos * 1000);
+        if (end) { xa_post(w, XA_STATE, STOPPED, 0); break; }
+    }
+    free(pb);
+    return NULL;
+}
+
+static void xa_set_state(window_t *w, int state)
+{
+    pthread_mutex_lock(&lock);
+    int changed = w->state != state;
+    w->state = state;
+    pthread_mutex_unlock(&lock);
+    if (changed) xa_post(w, XA_STATE, state, 0);
+}
+
+static intptr_t xasrv_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
+{
+    switch (msg) {
+    case WM_SETTEXT: {
+        const char *file = lp ? (const char *)lp : "";
+        int bitrate, channels, frequency, secs = media_info(file, &bitrate, &channels, &frequency);
+        log_line("SOUND", file);
+        if (secs < 0) { xa_post(w, 0x801A, 0 /* CannotStartPlayback */, 0); return 0; }
+        pthread_mutex_lock(&lock);
+        w->generation++; w->position = 0; w->params[7] = 0; w->duration = secs; w->state = STOPPED;
+        playback_t *pb = malloc(sizeof *pb); pb->w = w; pb->generation = w->generation;
+        pthread_mutex_unlock(&lock);
+        int info[4] = { secs, bitrate, channels, frequency };
+        struct { int dwData, cbData; void *lpData; } cds = { 0, (int)sizeof info, info };
+        if (bridge_deliver) bridge_deliver(w->client, WM_COPYDATA, (intptr_t)w->hwnd, (intptr_t)&cds, 0);
+        xa_set_state(w, PLAYING);
+        pthread_t t; pthread_create(&t, NULL, xa_play, pb); pthread_detach(t);
+        return 1;
+    }
+    case UM_PAUSE: if (w->state == PLAYING) xa_set_state(w, PAUSED); return 0;
+    case UM_RESUME: if (w->state == PAUSED) xa_set_state(w, PLAYING); return 0;
+    case UM_STOP: xa_set_state(w, STOPPED); return 0;
+    case UM_SEEK:
+        pthread_mutex_lock(&lock);
+        w->position = wp < 0 ? 0 : wp > w->duration ? w->duration : (int)wp;
+        pthread_mutex_unlock(&lock);
+        return 0;
+    case UM_SET_VOL: w->params[0] = (int)wp; xa_post(w, XA_VOLUME, wp, 0); return 0;
+    case UM_GET_VOL: return w->params[0];
+    case UM_SET_BAL: w->params[1] = (int)wp; xa_post(w, XA_BALANCE, wp, 0); return 0;
+    case UM_GET_BAL: return w->params[1];
+    case WM_QUIT:
+    case WM_CLOSE:
+        pthread_mutex_lock(&lock);
+        w->generation++; w->state = STOPPED;
+        for (window_t **p = &windows; *p; p = &(*p)->next)
+            if (*p == w) { *p = w->next; break; }
+        pthread_mutex_unlock(&lock);
+        /* the window's memory is kept: a playback thread may still look at it */
+        return 0;
+    }
+    return 0; /* equalizer and rate settings: nothing to hear */
+}
+
+/* The caption the player looks for is "<client window> <technology 0|1>". */
+static intptr_t xasrv_open(const char *caption)
+{
+    char *end;
+    if (!caption) return 0;
+    long long client = strtoll(caption, &end, 10);
+    if (end == caption || (strcmp(end, " 0") != 0 && strcmp(end, " 1") != 0)) return 0;
+    if (!bridge_iswindow || !bridge_iswindow((intptr_t)client)) return 0;
+    window_t *w = calloc(1, sizeof *w);
+    w->cls = strdup("Dialog");
+    w->caption = strdup(caption);
+    w->proc = xasrv_proc;
+    w->client = (intptr_t)client;
+    w->state = STOPPED; w->params[0] = 100; w->params[1] = 50;
+    pthread_mutex_lock(&lock);
+    w->hwnd = ++next_hwnd;
+    w->next = windows; windows = w;
+    pthread_mutex_unlock(&lock);
+    return w->hwnd;
+}
+
+/* ---------- speech server stand-in (TTSServer.exe) ---------- */
+#define UM_CLIENT_COMMAND 0x8001
+#define UM_SPEECH_START 0x401
+#define UM_SPEECH_END 0x403
+#define SSC_SHUT_UP 10
+#define SSC_FIRST 101
+
+static void to_client(window_t *w, int msg)
+{
+    if (bridge_deliver) bridge_deliver(w->client, msg, 0, 0, 1);
+}
+
+static intptr_t tts_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
+{
+    switch (msg) {
+    case WM_SETTEXT:
+        log_line("SPEECH", lp ? (const char *)lp : "");
+        to_client(w, UM_SPEECH_START);
+        to_client(w, UM_SPEECH_END);
+        return 1;
+    case UM_CLIENT_COMMAND:
+        if (wp >= SSC_FIRST && wp < SSC_FIRST + 14) {           /* GET / SET pairs: volume .. roughness */
+            int i = (int)(wp - SSC_FIRST) / 2;
+            if ((wp - SSC_FIRST) % 2) { w->params[i] = (int)lp; return 0; }
+            return w->params[i];
+        }
+        if (wp >= SSC_FIRST + 14 && wp <= SSC_FIRST + 20)       /* HAS: volume, rate and pitch */
+            return wp <= SSC_FIRST + 16;
+        return 0;                                               /* SHUT_UP: speech has already ended */
+    case WM_CLOSE:
+        pthread_mutex_lock(&lock);
+        for (window_t **p = &windows; *p; p = &(*p)->next)
+            if (*p == w) { *p = w->next; break; }
+        pthread_mutex_unlock(&lock);
+        free(w->cls); free(w->caption); free(w);
+        return 0;
+    }
+    return 0;
+}
+
+typedef struct { void *process, *thread; int pid, tid; } process_information_t;
+
+int CreateProcess(const char *image, const char *cmdline, int psa, int tsa, int inherit, int flags, int env, int dir, int *startinfo, process_information_t *pi)
+{
+    const char *base = image ? image : "";
+    for (const char *p = base; *p; p++) if (*p == '\\' || *p == '/') base = p + 1;
+    if (strcasecmp(base, "TTSServer.exe") != 0 || !cmdline || cmdline[0] != '"') return 0;
+
+    window_t *w = calloc(1, sizeof *w);
+    w->cls = strdup("Dialog");
+    w->caption = strdup(cmdline);
+    w->proc = tts_proc;
+    w->client = strtoll(cmdline + 1, NULL, 10);
+    w->params[0] = 100; w->params[1] = 50; w->params[2] = 50;
+    pthread_mutex_lock(&lock);
+    w->hwnd = ++next_hwnd;
+    w->next = windows; windows = w;
+    pthread_mutex_unlock(&lock);
+
+    char name[32];
+    snprintf(name, sizeof name, "%lld", (long long)w->client);
+    void *ev = OpenEventA(0, 0, name);
+    if (ev) { SetEventData(ev, 1 /* TTSError.NoError */); SetEvent(ev); CloseHandle(ev); }
+    log_line("INFO", "speech server started");
+    if (pi) { pi->process = (void *)(intptr_t)0x61000001; pi->thread = (void *)(intptr_t)0x61000002; pi->pid = getpid(); pi->tid = 0; }
+    return 1;
+}
+
+int CloseHandle(void *h)
+{
+    pthread_mutex_lock(&lock);
+    int ok = 0;
+    for (ehandle_t **p = &ehandles; *p; p = &(*p)->next)
+        if ((*p)->h == (intptr_t)h) {
+            ehandle_t *e = *p; *p = e->next;
+            if (--e->ev->refs == 0) { free(e->ev->name); free(e->ev); }
+            free(e); ok = 1; break;
+        }
+    pthread_mutex_unlock(&lock);
+    return ok || ((intptr_t)h & ~0xF) == 0x61000000;
+}
+
+/* ---------- time zone ---------- */
+static unsigned char tzi[172];
+static int tzi_set;
+
+int SetTimeZoneInformation(const unsigned char *info)
+{
+    if (!info) return 0;
+    pthread_mutex_lock(&lock); memcpy(tzi, info, sizeof tzi); tzi_set = 1; pthread_mutex_unlock(&lock);
+    return 1;
+}
+
+/* Not a coredll call: lets the managed stand-in read the zone the program set. */
+int GetStoredTimeZoneInformation(unsigned char *info)
+{
+    pthread_mutex_lock(&lock);
+    int r = tzi_set;
+    if (r && info) memcpy(info, tzi, sizeof tzi);
+    pthread_mutex_unlock(&lock);
+    return r;
+}
