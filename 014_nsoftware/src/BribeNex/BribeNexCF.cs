@@ -122,11 +122,11 @@ namespace nsoftware.BribeNex
 			// null initstr is passed on as an empty string, so the call never gets null.
 			if (config_initstr != null)
 			{
-				ipw61c8.y(13, typeof(Udpport), config_initstr);
+				ipw61c8.checkLicense(13, typeof(Udpport), config_initstr);
 			}
 			else
 			{
-				ipw61c8.y(13, typeof(Udpport), "");
+				ipw61c8.checkLicense(13, typeof(Udpport), "");
 			} // if (config_initstr != null)
 		}
 

@@ -11,7 +11,7 @@ namespace nsoftware.BribeNex {
     public BribeNexHttpException() { }
     public BribeNexHttpException(string msg) : base(msg) { }
     public BribeNexHttpException(string msg, System.Exception e) : base(msg, e) { }
-		internal BribeNexHttpException(nsoftware.core.CoreException e) : base(e) { }
+		internal BribeNexHttpException(nsoftware.core.ipw61bn e) : base(e) { }
 
   }
 

@@ -189,9 +189,9 @@ namespace nsoftware.BribeNex{
             
             if(path!=null){
                 // A null init string is passed on as empty.
-                ipw61c8.y(58, typeof(Dns), path);
+                ipw61c8.checkLicense(58, typeof(Dns), path);
             } else {
-                ipw61c8.y(58, typeof(Dns), "");
+                ipw61c8.checkLicense(58, typeof(Dns), "");
             }
         }
         private static readonly object licenseManagerLock = new object();

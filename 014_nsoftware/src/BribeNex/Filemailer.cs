@@ -66,9 +66,9 @@ public class Filemailer : Component, ipw61b1 {
 		}
 		// A null init string is passed on as empty text, so the call below never receives null.
 		if (rtstr != null)
-			ipw61c8.y(41, typeof(Filemailer), rtstr);
+			ipw61c8.checkLicense(41, typeof(Filemailer), rtstr);
 		else
-			ipw61c8.y(41, typeof(Filemailer), "");
+			ipw61c8.checkLicense(41, typeof(Filemailer), "");
 	}
 
 	private void MyDispose() {

@@ -61,9 +61,9 @@ public class Ftp : Component, ipw61u {
   // A null init string is passed on as an empty string, so ipw61c8.y never receives null from this
   // constructor.
   if (str != null) {
-  ipw61c8.y(17, typeof(Ftp), str);
+  ipw61c8.checkLicense(17, typeof(Ftp), str);
   } else {
-  ipw61c8.y(17, typeof(Ftp), "");
+  ipw61c8.checkLicense(17, typeof(Ftp), "");
   }
   }
 

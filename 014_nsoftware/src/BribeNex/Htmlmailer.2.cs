@@ -4,6 +4,8 @@ namespace nsoftware.BribeNex {
   using System.Collections;
   using nsoftware.core;
   using nsoftware.core.j2cs;
+  using J2csString = nsoftware.core.j2cs.ipw61s;
+  using CoreException = nsoftware.core.ipw61bn;
 
 	#region Htmlmailer Class
   /// <summary>The Htmlmailer Component provides a quick way to send mail messages and HTML documents to mail servers via SMTP.</summary>
@@ -33,14 +35,14 @@ namespace nsoftware.BribeNex {
 			public string this[int index] {
 				get {
 					try {
-						return J2csString.ToManaged(obj.GetAttachment(index));
+						return J2csString.getString(obj.GetAttachment(index));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
 				}
 				set {
 					try {
-						obj.SetAttachment(index, J2csString.FromManaged(value));
+						obj.SetAttachment(index, J2csString.make(value));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
@@ -65,14 +67,14 @@ namespace nsoftware.BribeNex {
 			public string this[int index] {
 				get {
 					try {
-						return J2csString.ToManaged(obj.GetImageId(index));
+						return J2csString.getString(obj.GetImageId(index));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
 				}
 				set {
 					try {
-						obj.SetImageId(index, J2csString.FromManaged(value));
+						obj.SetImageId(index, J2csString.make(value));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
@@ -96,14 +98,14 @@ namespace nsoftware.BribeNex {
 			public string this[int index] {
 				get {
 					try {
-						return J2csString.ToManaged(obj.GetImage(index));
+						return J2csString.getString(obj.GetImage(index));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
 				}
 				set {
 					try {
-						obj.SetImage(index, J2csString.FromManaged(value));
+						obj.SetImage(index, J2csString.make(value));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
@@ -127,14 +129,14 @@ namespace nsoftware.BribeNex {
 			public string this[int index] {
 				get {
 					try {
-						return J2csString.ToManaged(obj.GetImageType(index));
+						return J2csString.getString(obj.GetImageType(index));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
 				}
 				set {
 					try {
-						obj.SetImageType(index, J2csString.FromManaged(value));
+						obj.SetImageType(index, J2csString.make(value));
 					} catch(CoreException e) {
 						throw new BribeNexHtmlmailerException(e);
 					}
@@ -154,7 +156,7 @@ namespace nsoftware.BribeNex {
 		/// </summary>
 		public string Config(string configurationString) {
 			try {
-				return J2csString.ToManaged(obj.Config(J2csString.FromManaged(configurationString)));
+				return J2csString.getString(obj.Config(J2csString.make(configurationString)));
 			} catch(CoreException e) {
 				throw new BribeNexHtmlmailerException(e);
 			}
@@ -163,7 +165,7 @@ namespace nsoftware.BribeNex {
 		/// <summary>Adds a file as an attachment to the message.</summary>
 		public void AddAttachment(string fileName) {
 			try {
-				obj.AddAttachment(J2csString.FromManaged(fileName));
+				obj.AddAttachment(J2csString.make(fileName));
 			} catch(CoreException e) {
 				throw new BribeNexHtmlmailerException(e);
 			}
@@ -208,7 +210,7 @@ namespace nsoftware.BribeNex {
 		/// <summary>Processes the queued messages in the specified directory.</summary>
 		public void ProcessQueue(string queueDir) {
 			try {
-				obj.ProcessQueue(J2csString.FromManaged(queueDir));
+				obj.ProcessQueue(J2csString.make(queueDir));
 			} catch(CoreException e) {
 				throw new BribeNexHtmlmailerException(e);
 			}
@@ -217,7 +219,7 @@ namespace nsoftware.BribeNex {
 		/// <summary>Queues a message for later delivery.</summary>
 		public string Queue(string queueDir) {
 			try {
-				return J2csString.ToManaged(obj.Queue(J2csString.FromManaged(queueDir)));
+				return J2csString.getString(obj.Queue(J2csString.make(queueDir)));
 			} catch(CoreException e) {
 				throw new BribeNexHtmlmailerException(e);
 			}
@@ -329,36 +331,36 @@ namespace nsoftware.BribeNex {
 				// properties, for example ParseHTML true and Timeout 60. Change both together so
 				// designer serialization stays consistent.
 				obj.SetAuthMechanism(0);
-				obj.SetBCc(J2csString.FromManaged(""));
-				obj.SetCc(J2csString.FromManaged(""));
-				obj.SetDeliveryNotificationTo(J2csString.FromManaged(""));
-				obj.SetFirewallHost(J2csString.FromManaged(""));
-				obj.SetFirewallPassword(J2csString.FromManaged(""));
+				obj.SetBCc(J2csString.make(""));
+				obj.SetCc(J2csString.make(""));
+				obj.SetDeliveryNotificationTo(J2csString.make(""));
+				obj.SetFirewallHost(J2csString.make(""));
+				obj.SetFirewallPassword(J2csString.make(""));
 				obj.SetFirewallPort(0);
 				obj.SetFirewallType(0);
-				obj.SetFirewallUser(J2csString.FromManaged(""));
-				obj.SetFrom(J2csString.FromManaged(""));
-				obj.SetHTMLFile(J2csString.FromManaged(""));
+				obj.SetFirewallUser(J2csString.make(""));
+				obj.SetFrom(J2csString.make(""));
+				obj.SetHTMLFile(J2csString.make(""));
 				obj.SetImageCount(0);
 				obj.SetImportance(0);
-				obj.SetMailServer(J2csString.FromManaged(""));
-				obj.SetMessageHTML(J2csString.FromManaged(""));
-				obj.SetMessageText(J2csString.FromManaged(""));
+				obj.SetMailServer(J2csString.make(""));
+				obj.SetMessageHTML(J2csString.make(""));
+				obj.SetMessageText(J2csString.make(""));
 				obj.SetParseHTML(true);
 				obj.SetPriority(0);
-				obj.SetReadReceiptTo(J2csString.FromManaged(""));
-				obj.SetReplyTo(J2csString.FromManaged(""));
-				obj.SetSendTo(J2csString.FromManaged(""));
+				obj.SetReadReceiptTo(J2csString.make(""));
+				obj.SetReplyTo(J2csString.make(""));
+				obj.SetSendTo(J2csString.make(""));
 				obj.SetSensitivity(0);
-				obj.SetSubject(J2csString.FromManaged(""));
+				obj.SetSubject(J2csString.make(""));
 				obj.SetTimeout(60);
 			} catch(CoreException e) {  }
 			// A null init string is registered as an empty string, so registration always receives
 			// a non-null value.
 			if (mInitstr != null)
-			LicenseRegistry.Register(42, typeof(Htmlmailer), mInitstr);
+			ipw61c8.checkLicense(42, typeof(Htmlmailer), mInitstr);
 			else
-			LicenseRegistry.Register(42, typeof(Htmlmailer), "");
+			ipw61c8.checkLicense(42, typeof(Htmlmailer), "");
     }
 
 		/// <summary>Disposes of the underlying native object.</summary>
@@ -421,9 +423,9 @@ namespace nsoftware.BribeNex {
 		void IHtmlmailerEvents.FireConnectionStatus(J2csString connectionEvent, int statusCode, J2csString description) {
 			if (OnConnectionStatus != null) {
 				HtmlmailerConnectionStatusEventArgs e = new HtmlmailerConnectionStatusEventArgs();
-				e._ConnectionEvent = J2csString.ToManaged(connectionEvent);
+				e._ConnectionEvent = J2csString.getString(connectionEvent);
 				e._StatusCode = statusCode;
-				e._Description = J2csString.ToManaged(description);
+				e._Description = J2csString.getString(description);
 
 				
 				// A handler exception is wrapped in a CoreException and rethrown into the core
@@ -469,7 +471,7 @@ namespace nsoftware.BribeNex {
 			if (OnError != null) {
 				HtmlmailerErrorEventArgs e = new HtmlmailerErrorEventArgs();
 				e._ErrorCode = errorCode;
-				e._Description = J2csString.ToManaged(description);
+				e._Description = J2csString.getString(description);
 
 				
 				try {
@@ -491,7 +493,7 @@ namespace nsoftware.BribeNex {
 			if (OnPITrail != null) {
 				HtmlmailerPITrailEventArgs e = new HtmlmailerPITrailEventArgs();
 				e._Direction = direction;
-				e._Message = J2csString.ToManaged(message);
+				e._Message = J2csString.getString(message);
 
 				
 				try {
@@ -600,12 +602,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string BCc {
 			get {
-				string val = J2csString.ToManaged(obj.GetBCc());
+				string val = J2csString.getString(obj.GetBCc());
 				return val;
 			}
 			set {
 				try {
-					obj.SetBCc(J2csString.FromManaged(value));
+					obj.SetBCc(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -616,12 +618,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string Cc {
 			get {
-				string val = J2csString.ToManaged(obj.GetCc());
+				string val = J2csString.getString(obj.GetCc());
 				return val;
 			}
 			set {
 				try {
-					obj.SetCc(J2csString.FromManaged(value));
+					obj.SetCc(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -635,7 +637,7 @@ namespace nsoftware.BribeNex {
 			// property.
 			set {
 				try {
-					obj.SetCommand(J2csString.FromManaged(value));
+					obj.SetCommand(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -664,12 +666,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string DeliveryNotificationTo {
 			get {
-				string val = J2csString.ToManaged(obj.GetDeliveryNotificationTo());
+				string val = J2csString.getString(obj.GetDeliveryNotificationTo());
 				return val;
 			}
 			set {
 				try {
-					obj.SetDeliveryNotificationTo(J2csString.FromManaged(value));
+					obj.SetDeliveryNotificationTo(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -680,12 +682,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string FirewallHost {
 			get {
-				string val = J2csString.ToManaged(obj.GetFirewallHost());
+				string val = J2csString.getString(obj.GetFirewallHost());
 				return val;
 			}
 			set {
 				try {
-					obj.SetFirewallHost(J2csString.FromManaged(value));
+					obj.SetFirewallHost(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -696,12 +698,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string FirewallPassword {
 			get {
-				string val = J2csString.ToManaged(obj.GetFirewallPassword());
+				string val = J2csString.getString(obj.GetFirewallPassword());
 				return val;
 			}
 			set {
 				try {
-					obj.SetFirewallPassword(J2csString.FromManaged(value));
+					obj.SetFirewallPassword(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -744,12 +746,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string FirewallUser {
 			get {
-				string val = J2csString.ToManaged(obj.GetFirewallUser());
+				string val = J2csString.getString(obj.GetFirewallUser());
 				return val;
 			}
 			set {
 				try {
-					obj.SetFirewallUser(J2csString.FromManaged(value));
+					obj.SetFirewallUser(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -760,12 +762,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string From {
 			get {
-				string val = J2csString.ToManaged(obj.GetFrom());
+				string val = J2csString.getString(obj.GetFrom());
 				return val;
 			}
 			set {
 				try {
-					obj.SetFrom(J2csString.FromManaged(value));
+					obj.SetFrom(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -776,12 +778,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string HTMLFile {
 			get {
-				string val = J2csString.ToManaged(obj.GetHTMLFile());
+				string val = J2csString.getString(obj.GetHTMLFile());
 				return val;
 			}
 			set {
 				try {
-					obj.SetHTMLFile(J2csString.FromManaged(value));
+					obj.SetHTMLFile(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -871,7 +873,7 @@ namespace nsoftware.BribeNex {
 		public string LastReply {
 			// Read-only; its value comes from the core.
 			get {
-				string val = J2csString.ToManaged(obj.GetLastReply());
+				string val = J2csString.getString(obj.GetLastReply());
 				return val;
 			}
 		}
@@ -880,12 +882,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string LocalHost {
 			get {
-				string val = J2csString.ToManaged(obj.GetLocalHost());
+				string val = J2csString.getString(obj.GetLocalHost());
 				return val;
 			}
 			set {
 				try {
-					obj.SetLocalHost(J2csString.FromManaged(value));
+					obj.SetLocalHost(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -912,12 +914,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string MailServer {
 			get {
-				string val = J2csString.ToManaged(obj.GetMailServer());
+				string val = J2csString.getString(obj.GetMailServer());
 				return val;
 			}
 			set {
 				try {
-					obj.SetMailServer(J2csString.FromManaged(value));
+					obj.SetMailServer(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -928,12 +930,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string MessageDate {
 			get {
-				string val = J2csString.ToManaged(obj.GetMessageDate());
+				string val = J2csString.getString(obj.GetMessageDate());
 				return val;
 			}
 			set {
 				try {
-					obj.SetMessageDate(J2csString.FromManaged(value));
+					obj.SetMessageDate(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -944,12 +946,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string MessageHTML {
 			get {
-				string val = J2csString.ToManaged(obj.GetMessageHTML());
+				string val = J2csString.getString(obj.GetMessageHTML());
 				return val;
 			}
 			set {
 				try {
-					obj.SetMessageHTML(J2csString.FromManaged(value));
+					obj.SetMessageHTML(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -960,12 +962,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string MessageId {
 			get {
-				string val = J2csString.ToManaged(obj.GetMessageId());
+				string val = J2csString.getString(obj.GetMessageId());
 				return val;
 			}
 			set {
 				try {
-					obj.SetMessageId(J2csString.FromManaged(value));
+					obj.SetMessageId(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -976,12 +978,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string MessageText {
 			get {
-				string val = J2csString.ToManaged(obj.GetMessageText());
+				string val = J2csString.getString(obj.GetMessageText());
 				return val;
 			}
 			set {
 				try {
-					obj.SetMessageText(J2csString.FromManaged(value));
+					obj.SetMessageText(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -992,12 +994,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string OtherHeaders {
 			get {
-				string val = J2csString.ToManaged(obj.GetOtherHeaders());
+				string val = J2csString.getString(obj.GetOtherHeaders());
 				return val;
 			}
 			set {
 				try {
-					obj.SetOtherHeaders(J2csString.FromManaged(value));
+					obj.SetOtherHeaders(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -1024,12 +1026,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string Password {
 			get {
-				string val = J2csString.ToManaged(obj.GetPassword());
+				string val = J2csString.getString(obj.GetPassword());
 				return val;
 			}
 			set {
 				try {
-					obj.SetPassword(J2csString.FromManaged(value));
+					obj.SetPassword(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -1056,12 +1058,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string ReadReceiptTo {
 			get {
-				string val = J2csString.ToManaged(obj.GetReadReceiptTo());
+				string val = J2csString.getString(obj.GetReadReceiptTo());
 				return val;
 			}
 			set {
 				try {
-					obj.SetReadReceiptTo(J2csString.FromManaged(value));
+					obj.SetReadReceiptTo(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -1072,12 +1074,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string ReplyTo {
 			get {
-				string val = J2csString.ToManaged(obj.GetReplyTo());
+				string val = J2csString.getString(obj.GetReplyTo());
 				return val;
 			}
 			set {
 				try {
-					obj.SetReplyTo(J2csString.FromManaged(value));
+					obj.SetReplyTo(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -1088,12 +1090,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string SendTo {
 			get {
-				string val = J2csString.ToManaged(obj.GetSendTo());
+				string val = J2csString.getString(obj.GetSendTo());
 				return val;
 			}
 			set {
 				try {
-					obj.SetSendTo(J2csString.FromManaged(value));
+					obj.SetSendTo(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -1120,12 +1122,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string Subject {
 			get {
-				string val = J2csString.ToManaged(obj.GetSubject());
+				string val = J2csString.getString(obj.GetSubject());
 				return val;
 			}
 			set {
 				try {
-					obj.SetSubject(J2csString.FromManaged(value));
+					obj.SetSubject(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}
@@ -1152,12 +1154,12 @@ namespace nsoftware.BribeNex {
 		[DefaultValue("")]
 		public string User {
 			get {
-				string val = J2csString.ToManaged(obj.GetUser());
+				string val = J2csString.getString(obj.GetUser());
 				return val;
 			}
 			set {
 				try {
-					obj.SetUser(J2csString.FromManaged(value));
+					obj.SetUser(J2csString.make(value));
 				} catch(CoreException e) {
 					throw new BribeNexHtmlmailerException(e);
 				}

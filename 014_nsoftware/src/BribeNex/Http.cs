@@ -162,9 +162,9 @@ namespace nsoftware.BribeNex {
 			// A null initstr is passed on as an empty string, so ipw61c8.y never receives null
 			// from here.
 			if (arg != null)
-				ipw61c8.y((int) 18, typeof(Http), arg);
+				ipw61c8.checkLicense((int) 18, typeof(Http), arg);
 			else
-				ipw61c8.y((int) 18, typeof(Http), "");
+				ipw61c8.checkLicense((int) 18, typeof(Http), "");
 		}
 
 		private void MyDispose() {

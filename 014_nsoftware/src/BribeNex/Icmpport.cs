@@ -226,9 +226,9 @@ namespace nsoftware.BribeNex {
             // The registration runs after the try block and outside it, so it is attempted even if
             // the initial settings failed, and exceptions it raises reach the caller.
             if (gOemKey != null) {
-                nsoftware.core.ipw61c8.y(16, typeof(Icmpport), gOemKey);
+                nsoftware.core.ipw61c8.checkLicense(16, typeof(Icmpport), gOemKey);
             } else {
-                nsoftware.core.ipw61c8.y(16, typeof(Icmpport), "");
+                nsoftware.core.ipw61c8.checkLicense(16, typeof(Icmpport), "");
             }
         
         }

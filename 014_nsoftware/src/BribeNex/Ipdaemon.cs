@@ -664,8 +664,8 @@ namespace nsoftware.BribeNex {
 
 			// A null initstr is passed as an empty string, so ipw61c8.y always receives a non-null
 			// value together with the fixed id 12.
-			if(initString != null) nsoftware.core.ipw61c8.y(12, typeof(Ipdaemon), initString);
-			else nsoftware.core.ipw61c8.y(12, typeof(Ipdaemon), "");
+			if(initString != null) nsoftware.core.ipw61c8.checkLicense(12, typeof(Ipdaemon), initString);
+			else nsoftware.core.ipw61c8.checkLicense(12, typeof(Ipdaemon), "");
 		}
 
 		/// <include file='EPLDocs.xml' path='docs/members[@name="Ipdaemon.Config"]/*' />

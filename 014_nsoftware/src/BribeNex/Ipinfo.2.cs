@@ -80,8 +80,8 @@ namespace nsoftware.BribeNex {
 			
 			// This runs after the try block, even when construction threw ipw61bn and obj may be
 			// null.
-			if(unlicensedMessage != null) ipw61c8.y(15, typeof(Ipinfo), unlicensedMessage);
-			else ipw61c8.y(15, typeof(Ipinfo), "");
+			if(unlicensedMessage != null) ipw61c8.checkLicense(15, typeof(Ipinfo), unlicensedMessage);
+			else ipw61c8.checkLicense(15, typeof(Ipinfo), "");
 		}
 		/// <summary>
 		/// This assumes obj was created; if the constructor failed before assigning it, this call

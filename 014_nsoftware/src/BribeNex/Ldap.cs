@@ -118,9 +118,9 @@ namespace nsoftware.BribeNex {
 			// A null initstr is passed on as an empty string, so the call below never receives
 			// null.
 			if (useInitstr != null) {
-				nsoftware.core.ipw61c8.y(33, typeof(Ldap), useInitstr);
+				nsoftware.core.ipw61c8.checkLicense(33, typeof(Ldap), useInitstr);
 			} else {
-				nsoftware.core.ipw61c8.y(33, typeof(Ldap), "");
+				nsoftware.core.ipw61c8.checkLicense(33, typeof(Ldap), "");
 			}
 		}
 

@@ -147,11 +147,11 @@ namespace nsoftware.BribeNex
             {
                 // The number 26 is tied to this component type and must stay paired with
                 // typeof(Mcast).
-                ipw61c8.y(26, typeof(Mcast), x);
+                ipw61c8.checkLicense(26, typeof(Mcast), x);
             }
             else
             {
-                ipw61c8.y(26, typeof(Mcast), "");
+                ipw61c8.checkLicense(26, typeof(Mcast), "");
             }
         }
 

@@ -4,6 +4,7 @@ using System.Runtime.CompilerServices;
 
 using nsoftware.core;
 using nsoftware.core.j2cs;
+using ipw61i = nsoftware.core.ipw61i;
 
 namespace nsoftware.BribeNex
 {
@@ -469,11 +470,11 @@ namespace nsoftware.BribeNex
             {
                 // The number 28 is tied to this component type and must stay paired with
                 // typeof(Mime).
-                ipw61c8.y(28, typeof(Mime), x);
+                ipw61c8.checkLicense(28, typeof(Mime), x);
             }
             else
             {
-                ipw61c8.y(28, typeof(Mime), "");
+                ipw61c8.checkLicense(28, typeof(Mime), "");
             }
         }
 

@@ -117,10 +117,10 @@ namespace nsoftware.BribeNex {
             // A null init string is passed on as an empty string, so the call below always gets a
             // non-null value.
             if (tempstr != null) {
-                ipw61c8.y(29, typeof(Mx), tempstr);
+                ipw61c8.checkLicense(29, typeof(Mx), tempstr);
             }
             else {
-                ipw61c8.y(29, typeof(Mx), "");
+                ipw61c8.checkLicense(29, typeof(Mx), "");
             }
         }
 

@@ -153,10 +153,10 @@ namespace nsoftware.BribeNex {
             }
             // A null init string is passed on as an empty string.
             if (tempstr != null) {
-                ipw61c8.y(43, typeof(Netclock), tempstr);
+                ipw61c8.checkLicense(43, typeof(Netclock), tempstr);
             }
             else {
-                ipw61c8.y(43, typeof(Netclock), "");
+                ipw61c8.checkLicense(43, typeof(Netclock), "");
             }
         }
 

@@ -158,10 +158,10 @@ namespace nsoftware.BribeNex {
             }
             // A null init string is passed on as an empty string.
             if (tempstr != null) {
-                ipw61c8.y(14, typeof(Netcode), tempstr);
+                ipw61c8.checkLicense(14, typeof(Netcode), tempstr);
             }
             else {
-                ipw61c8.y(14, typeof(Netcode), "");
+                ipw61c8.checkLicense(14, typeof(Netcode), "");
             }
         }
 

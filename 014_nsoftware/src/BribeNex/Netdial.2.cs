@@ -107,9 +107,9 @@ namespace nsoftware.BribeNex {
       }
       // A null initstr is passed on as the empty string, so the call below never receives null.
       if (_key != null) {
-        ipw61c8.y(27, typeof(Netdial), _key);
+        ipw61c8.checkLicense(27, typeof(Netdial), _key);
       } else {
-        ipw61c8.y(27, typeof(Netdial), "");
+        ipw61c8.checkLicense(27, typeof(Netdial), "");
       }
     }
 

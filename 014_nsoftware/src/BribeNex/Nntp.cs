@@ -111,9 +111,9 @@ namespace nsoftware.BribeNex {
          
          // A null init string is passed on as "", so the call below never receives null.
          if (ini != null)
-            ipw61c8.y(25, typeof(Nntp), ini);
+            ipw61c8.checkLicense(25, typeof(Nntp), ini);
          else
-            ipw61c8.y(25, typeof(Nntp), "");
+            ipw61c8.checkLicense(25, typeof(Nntp), "");
       }
       
       private static readonly object licenseManagerLock = new object();

@@ -170,10 +170,10 @@ namespace nsoftware.BribeNex {
 
 		// Registration runs even when initialization failed.
 		if (mainLicense != null) {
-			ipw61c8.y(24, typeof(Pop), mainLicense);
+			ipw61c8.checkLicense(24, typeof(Pop), mainLicense);
 		}
 		else {
-			ipw61c8.y(24, typeof(Pop), "");
+			ipw61c8.checkLicense(24, typeof(Pop), "");
 		}
 
 		}

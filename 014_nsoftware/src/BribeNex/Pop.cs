@@ -89,9 +89,9 @@ namespace nsoftware.BribeNex {
             // A null init string is passed on as an empty string, so y always receives a non-null
             // value.
             if (_ipwInitString != null) {
-                nsoftware.core.ipw61c8.y(44, typeof(Ping), _ipwInitString);
+                nsoftware.core.ipw61c8.checkLicense(44, typeof(Ping), _ipwInitString);
             } else {
-                nsoftware.core.ipw61c8.y(44, typeof(Ping), "");
+                nsoftware.core.ipw61c8.checkLicense(44, typeof(Ping), "");
             }
         }
 

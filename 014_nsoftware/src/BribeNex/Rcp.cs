@@ -100,9 +100,9 @@ return retVal; }    }
       // A null init string is passed on as an empty string, so the call below always receives a
       // non-null value.
       if (initstr != null) {
-        ipw61c8.y(45, typeof(Rcp), initstr);
+        ipw61c8.checkLicense(45, typeof(Rcp), initstr);
       } else {
-        ipw61c8.y(45, typeof(Rcp), "");
+        ipw61c8.checkLicense(45, typeof(Rcp), "");
       }
     }
 

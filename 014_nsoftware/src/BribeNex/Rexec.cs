@@ -132,9 +132,9 @@ namespace nsoftware.BribeNex {
 			// This runs whether or not seeding above failed. A null key is passed on as an empty
 			// string, so ipw61c8.y never gets null from here.
 			if (initstr != null)
-				nsoftware.core.ipw61c8.y(22, typeof(Rexec), istr);
+				nsoftware.core.ipw61c8.checkLicense(22, typeof(Rexec), istr);
 			else
-				nsoftware.core.ipw61c8.y(22, typeof(Rexec), "");
+				nsoftware.core.ipw61c8.checkLicense(22, typeof(Rexec), "");
 		}
 
 		private void MyDispose()

@@ -98,9 +98,9 @@ namespace nsoftware.BribeNex {
             // A null initstr is passed on as an empty string, so the call below never receives
             // null.
             if (origType != null) {
-                ipw61c8.y(21, typeof(Rshell), origType);
+                ipw61c8.checkLicense(21, typeof(Rshell), origType);
             } else {
-                ipw61c8.y(21, typeof(Rshell), "");
+                ipw61c8.checkLicense(21, typeof(Rshell), "");
             }
         }
 

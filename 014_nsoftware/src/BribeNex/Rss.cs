@@ -146,9 +146,9 @@ namespace nsoftware.BribeNex {
 			// A null init string is passed on as an empty string, so the call below always
 			// receives a non-null value.
 			if (strInitString != null) {
-				nsoftware.core.ipw61c8.y(59, typeof(Rss), strInitString);
+				nsoftware.core.ipw61c8.checkLicense(59, typeof(Rss), strInitString);
 			} else {
-				nsoftware.core.ipw61c8.y(59, typeof(Rss), "");
+				nsoftware.core.ipw61c8.checkLicense(59, typeof(Rss), "");
 			}
 		}
 

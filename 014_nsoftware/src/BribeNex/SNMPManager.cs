@@ -985,10 +985,10 @@ public class Snmpmgr : Component, ipw61y  {
     // A null init string is passed on as an empty string, so the call that follows always receives
     // a non-null string.
     if (t_initstr != null ) {
-      ipw61c8.y(64,typeof(Snmpmgr),t_initstr);
+      ipw61c8.checkLicense(64,typeof(Snmpmgr),t_initstr);
     }
     else {
-      ipw61c8.y(64,typeof(Snmpmgr),"");
+      ipw61c8.checkLicense(64,typeof(Snmpmgr),"");
     }
   }
 

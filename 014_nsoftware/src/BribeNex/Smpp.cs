@@ -96,9 +96,9 @@ namespace nsoftware.BribeNex {
 
 			// A null init string is passed on as an empty string.
 			if (s != null) {
-                ipw61c8.y(71,typeof(Smpp),s); //licdata here
+                ipw61c8.checkLicense(71,typeof(Smpp),s); //licdata here
 			} else {
-                ipw61c8.y(71,typeof(Smpp),""); //licdata here
+                ipw61c8.checkLicense(71,typeof(Smpp),""); //licdata here
 			}
 		}
 

@@ -117,9 +117,9 @@ namespace nsoftware.BribeNex {
       // A null init string is passed on as an empty string, so the call below always receives a
       // non-null value.
       if (initTemp != null)
-        ipw61c8.y(23,typeof(Smtp),initTemp);
+        ipw61c8.checkLicense(23,typeof(Smtp),initTemp);
       else
-        ipw61c8.y(23,typeof(Smtp),""); 
+        ipw61c8.checkLicense(23,typeof(Smtp),""); 
     }
 
     /// <summary>

@@ -125,9 +125,9 @@ namespace nsoftware.BribeNex
 
             // set oemkey as the initstr overrides
             if (oemkey != null)
-                ipw61c8.y(65, typeof(Snmpagent), oemkey);
+                ipw61c8.checkLicense(65, typeof(Snmpagent), oemkey);
             else
-                ipw61c8.y(65, typeof(Snmpagent), "");
+                ipw61c8.checkLicense(65, typeof(Snmpagent), "");
 
 		}
 

@@ -185,9 +185,9 @@ public class Snpp : System.ComponentModel.Component, nsoftware.core.ipw61ab {
 		}
 		// A null initstr is passed on as an empty string, so the license call never receives null.
 		if (runtimeLicense != null) {
-			nsoftware.core.ipw61c8.y(32, typeof(Snpp), runtimeLicense);
+			nsoftware.core.ipw61c8.checkLicense(32, typeof(Snpp), runtimeLicense);
 		} else {
-			nsoftware.core.ipw61c8.y(32, typeof(Snpp), "");
+			nsoftware.core.ipw61c8.checkLicense(32, typeof(Snpp), "");
 		}
 	}
 

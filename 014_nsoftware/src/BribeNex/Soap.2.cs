@@ -146,9 +146,9 @@ namespace nsoftware.BribeNex {
 			// construction carries on. A null initialization string is passed as an empty string,
 			// so ipw61c8.y never receives null.
 			if (LicInfo != null) {
-				ipw61c8.y(55, typeof(Soap), LicInfo);
+				ipw61c8.checkLicense(55, typeof(Soap), LicInfo);
 			} else {
-				ipw61c8.y(55, typeof(Soap), "");
+				ipw61c8.checkLicense(55, typeof(Soap), "");
 			}
 		}
 

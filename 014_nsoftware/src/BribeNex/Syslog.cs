@@ -96,8 +96,8 @@ namespace nsoftware.BribeNex{
       }catch(core.ipw61bn){}
       
       // Runs even if core setup above failed, since that failure is swallowed.
-      if(ist != null) core.ipw61c8.y(62, typeof(Syslog), ist);
-      else core.ipw61c8.y(62, typeof(Syslog), "");
+      if(ist != null) core.ipw61c8.checkLicense(62, typeof(Syslog), ist);
+      else core.ipw61c8.checkLicense(62, typeof(Syslog), "");
       
     }
 

@@ -128,10 +128,10 @@ public class Telnet :  System.ComponentModel.Component
 		}
 		// A null init string is passed on as an empty string.
 		if(strInitString!=null) {
-		ipw61c8.y(19, typeof(Telnet), strInitString);
+		ipw61c8.checkLicense(19, typeof(Telnet), strInitString);
 		}
 		else {
-		ipw61c8.y(19, typeof(Telnet), "");
+		ipw61c8.checkLicense(19, typeof(Telnet), "");
 		}
 	}
 

@@ -87,10 +87,10 @@ internal nsoftware.core.ipw61bc obj = null;
 		// A null init string is passed on as an empty string; the call is the same apart from that
 		// argument.
 		if (j2cs_is != null) {
-			nsoftware.core.ipw61c8.y(46, typeof(Tftp), j2cs_is);
+			nsoftware.core.ipw61c8.checkLicense(46, typeof(Tftp), j2cs_is);
 		}
 		else {
-			nsoftware.core.ipw61c8.y(46, typeof(Tftp), "");
+			nsoftware.core.ipw61c8.checkLicense(46, typeof(Tftp), "");
 		}
 	}
 

@@ -72,10 +72,10 @@ internal nsoftware.core.ipw61c6 obj = null;
 		catch (nsoftware.core.ipw61bn e) {
 		}
 		if (j2cs_is != null) {
-			nsoftware.core.ipw61c8.y(48, typeof(Traceroute), j2cs_is);
+			nsoftware.core.ipw61c8.checkLicense(48, typeof(Traceroute), j2cs_is);
 		}
 		else {
-			nsoftware.core.ipw61c8.y(48, typeof(Traceroute), "");
+			nsoftware.core.ipw61c8.checkLicense(48, typeof(Traceroute), "");
 		}
 	}
 

@@ -327,9 +327,9 @@ namespace nsoftware.BribeNex
       // built; a null init string is passed as an empty string, so the call always receives a
       // non-null value.
       if (__initstr != null) {
-        nsoftware.core.ipw61c8.y((int)61, typeof(Webdav), __initstr);
+        nsoftware.core.ipw61c8.checkLicense((int)61, typeof(Webdav), __initstr);
       } else {
-        nsoftware.core.ipw61c8.y((int)61, typeof(Webdav), "");
+        nsoftware.core.ipw61c8.checkLicense((int)61, typeof(Webdav), "");
       }
     }
     /// <summary>

@@ -93,10 +93,10 @@ public Webform(IContainer container, string initstr) {
       // A null init string is passed on as an empty string, so ipw61c8.y never receives null from
       // here.
       if (strInitStr != null) {
-        ipw61c8.y(49, typeof(Webform), strInitStr);
+        ipw61c8.checkLicense(49, typeof(Webform), strInitStr);
       }
       else {
-        ipw61c8.y(49, typeof(Webform), "");
+        ipw61c8.checkLicense(49, typeof(Webform), "");
       }
     }
 

@@ -11,7 +11,7 @@ public class BribeNexWebuploadException : BribeNexException {
     public BribeNexWebuploadException(string msg, Exception e) : base(msg, e) {}
 
     //internal
-    internal BribeNexWebuploadException(nsoftware.core.CoreException e) : base(e) {}
+    internal BribeNexWebuploadException(nsoftware.core.ipw61bn e) : base(e) {}
 }
 
 /// <summary>Provides data for the Connected event.</summary>

@@ -110,9 +110,9 @@ namespace nsoftware.BribeNex {
       // A null initstr is replaced by an empty string, so ipw61c8.y always receives a non-null
       // value.
       if (info != null) {
-        ipw61c8.y(53, typeof(Whois), info);
+        ipw61c8.checkLicense(53, typeof(Whois), info);
       }  else {
-        ipw61c8.y(53, typeof(Whois), "");
+        ipw61c8.checkLicense(53, typeof(Whois), "");
       }
     }
     /// <summary>

@@ -107,9 +107,9 @@ public Xmlp(System.ComponentModel.IContainer container, String initstr) {
   // A null init string is passed on as an empty string, so the call always receives a non-null
   // value.
   if (initstr != null) {
-    nsoftware.core.ipw61c8.y(54, typeof(Xmlp), initstr);
+    nsoftware.core.ipw61c8.checkLicense(54, typeof(Xmlp), initstr);
   } else {
-    nsoftware.core.ipw61c8.y(54, typeof(Xmlp), "");
+    nsoftware.core.ipw61c8.checkLicense(54, typeof(Xmlp), "");
   }
 
 }//Constructor

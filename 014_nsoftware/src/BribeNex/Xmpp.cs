@@ -90,9 +90,9 @@ public Xmpp(System.ComponentModel.IContainer container, String initstr) {
   // Both branches pass the same 70 and typeof(Xmpp). They differ only in substituting an empty
   // string for a null key.
   if (internalKey != null) {
-    nsoftware.core.ipw61c8.y(70, typeof(Xmpp), internalKey);
+    nsoftware.core.ipw61c8.checkLicense(70, typeof(Xmpp), internalKey);
   } else {
-    nsoftware.core.ipw61c8.y(70, typeof(Xmpp), "");
+    nsoftware.core.ipw61c8.checkLicense(70, typeof(Xmpp), "");
   }
 }
 

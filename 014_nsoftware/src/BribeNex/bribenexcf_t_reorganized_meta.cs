@@ -18,7 +18,7 @@ public class BribeNexWebformException : BribeNexException {
 	/// <summary>
 	/// Lets the component wrap its internal core error without exposing that type to callers.
 	/// </summary>
-	internal BribeNexWebformException(nsoftware.core.CoreError err) : base(err) { }
+	internal BribeNexWebformException(nsoftware.core.ipw61bn err) : base(err) { }
 }
 
 #endregion

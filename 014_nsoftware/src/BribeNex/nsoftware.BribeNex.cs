@@ -103,9 +103,9 @@ namespace nsoftware.BribeNex {
       } catch (ipw61bn) {}
       // A null init string is passed on as an empty string.
       if (rfc != null)
-        ipw61c8.y(31, typeof(Imap), rfc);
+        ipw61c8.checkLicense(31, typeof(Imap), rfc);
       else
-        ipw61c8.y(31, typeof(Imap), "");
+        ipw61c8.checkLicense(31, typeof(Imap), "");
     }
 
     private void MyDispose() {

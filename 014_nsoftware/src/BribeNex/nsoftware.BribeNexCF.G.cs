@@ -79,9 +79,9 @@ public class Ipport : System.ComponentModel.Component, nsoftware.core.ipw61du {
 		} catch (nsoftware.core.ipw61bn e) {}
 
 		if (_initstr != null) {
-			nsoftware.core.ipw61c8.y(11, typeof(Ipport), _initstr);
+			nsoftware.core.ipw61c8.checkLicense(11, typeof(Ipport), _initstr);
 		} else {
-			nsoftware.core.ipw61c8.y(11, typeof(Ipport), "");
+			nsoftware.core.ipw61c8.checkLicense(11, typeof(Ipport), "");
 		}
 	}
 

@@ -20,6 +20,16 @@ namespace nsoftware.core
 		private byte[] buffer;
 		internal System.IO.IOException error = null;
 
+		/// <summary>Reads input up to each occurrence of boundary (see SetBoundary).</summary>
+		internal BoundaryInputStream(nsoftware.core.j2cs.ipw61q input, byte[] boundary)
+		{
+			this.inner = input;
+			this.bufferSize = 20000;
+			this.buffer = new byte[this.bufferSize];
+			this.moreInput = true;
+			this.SetBoundary(boundary);
+		}
+
 		private void FindBoundary()
 		{
 			this.scanLimit = this.end - this.boundary.Length + 1;
@@ -106,7 +116,7 @@ namespace nsoftware.core
 					{
 						this.Refill();
 						this.FindBoundary();
-						result = base.u();
+						result = this.u();
 					}
 					else
 					{
@@ -155,14 +165,14 @@ namespace nsoftware.core
 						{
 							this.Grow(length + this.boundary.Length);
 							this.FindBoundary();
-							result = base.v(target, offset, length);
+							result = this.v(target, offset, length);
 						}
 						else
 							if ((this.position + length) > this.scanLimit)
 							{
 								this.Refill();
 								this.FindBoundary();
-								result = base.v(target, offset, length);
+								result = this.v(target, offset, length);
 							}
 							else
 							{

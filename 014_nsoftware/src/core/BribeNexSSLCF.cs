@@ -21,15 +21,15 @@ namespace nsoftware.core
 		{
 			try
 			{
-				base.a.Connect(remoteEndPoint);
+				base.m_pListenSocket.Connect(remoteEndPoint);
 			}
 			catch ( Exception ex )
 			{
-				asyncResult.a = ex;
+				asyncResult.exc = ex;
 			}
 
 			asyncResult.c = true;
-			base.b.Invoke(asyncResult);
+			base.m_pListenCallback.Invoke(asyncResult);
 		}
 
 
@@ -51,15 +51,15 @@ namespace nsoftware.core
 		{
 			try
 			{
-				asyncResult.a = base.a.Send( buffer, offset, count, socketFlags );
+				asyncResult.num = base.m_pListenSocket.Send( buffer, offset, count, socketFlags );
 			}
 			catch ( Exception ex )
 			{
-				asyncResult.b = ex;
+				asyncResult.exc = ex;
 			}
 
 			asyncResult.c = true;
-			base.b.Invoke( asyncResult );
+			base.m_pListenCallback.Invoke( asyncResult );
 		}
 
 
@@ -84,15 +84,15 @@ namespace nsoftware.core
 		{
 			try
 			{
-				asyncResult.a = base.a.Receive( buffer, offset, count, socketFlags );
+				asyncResult.num = base.m_pListenSocket.Receive( buffer, offset, count, socketFlags );
 			}
 			catch ( Exception ex )
 			{
-				asyncResult.b = ex;
+				asyncResult.exc = ex;
 			}
 
 			asyncResult.c = true;
-			base.b.Invoke( asyncResult );
+			base.m_pListenCallback.Invoke( asyncResult );
 		}
 
 

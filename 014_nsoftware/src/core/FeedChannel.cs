@@ -32,7 +32,7 @@ namespace nsoftware.core
 
         public override ipw61s ToXml(int version, bool includeExtensions, int valueFormat)
         {
-            ipw61r builder = new ipw61r();
+            j2cs.ipw61r builder = new j2cs.ipw61r();
             int index;
             ipw61s message;
             for (index = 1; index < this.Fields.Length; index++)

@@ -87,7 +87,7 @@ namespace nsoftware.core
 
         public ipw61s ToXml(int valueFormat)
         {
-            ipw61r builder = new ipw61r(ipw61s.c(ipw61s.l(ipw61s.e("<"), this.Name)));
+            j2cs.ipw61r builder = new j2cs.ipw61r(ipw61s.c(ipw61s.l(ipw61s.e("<"), this.Name)));
             builder.i(ipw61s.c(this.GetAttributesXml()));
             builder.i(ipw61s.c(this.Value.s() > 0 ? ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.e(">"), (valueFormat == 0 ? EscapeXml(this.Value) : this.Value)), ipw61s.e("</")), this.Name), ipw61s.e(">")) : ipw61s.e("/>")));
             ipw61s result = builder.g();
@@ -96,7 +96,7 @@ namespace nsoftware.core
 
         public ipw61s GetAttributesXml()
         {
-            ipw61r builder = new ipw61r("");
+            j2cs.ipw61r builder = new j2cs.ipw61r("");
             int index;
             for (index = 0; index < this.AttributeNames.g(); index++)
             {
@@ -109,7 +109,7 @@ namespace nsoftware.core
 
         private static ipw61s EscapeXml(ipw61s text)
         {
-            ipw61r builder = new ipw61r(text.s());
+            j2cs.ipw61r builder = new j2cs.ipw61r(text.s());
             int index;
             char ch;
             for (index = 0; index < text.s(); index++)

@@ -21,7 +21,7 @@ namespace nsoftware.core
         public override ipw61s ToXml(int version, bool includeExtensions, int valueFormat)
         {
             ipw61s missingImage;
-            ipw61r builder;
+            j2cs.ipw61r builder;
             int index;
             ipw61s message;
             int extensionIndex;
@@ -40,7 +40,7 @@ namespace nsoftware.core
             }
             else
             {
-                builder = new ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <image"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
+                builder = new j2cs.ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <image"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
                 for (index = 1; index < this.Fields.Length; index++)
                 {
                     if (this.Fields[index].HasContent() && this.Fields[index].IsSupported(version))

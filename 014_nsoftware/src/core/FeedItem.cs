@@ -28,7 +28,7 @@ namespace nsoftware.core
         internal FeedItem(ipw61s content, ipw61o attributeNames, ipw61o attributeValues)
             : this()
         {
-            ipw61r builder = new ipw61r("<item");
+            j2cs.ipw61r builder = new j2cs.ipw61r("<item");
             for (int index = 0; index < attributeNames.g(); index++)
             {
                 ipw61s name = (ipw61s)attributeNames.d(index);
@@ -56,7 +56,7 @@ namespace nsoftware.core
                 throw new FeedException(234, missingTitle);
             }
 
-            ipw61r builder = new ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <item"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
+            j2cs.ipw61r builder = new j2cs.ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <item"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
             int index;
             ipw61s message;
             for (index = 1; index < this.Fields.Length; index++)

@@ -19,7 +19,7 @@ namespace nsoftware.core
 
         public override ipw61s ToXml(int version, bool includeExtensions, int valueFormat)
         {
-            ipw61r builder;
+            j2cs.ipw61r builder;
             int index;
             ipw61s message;
             int extensionIndex;
@@ -30,7 +30,7 @@ namespace nsoftware.core
             }
             else
             {
-                builder = new ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <textInput"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
+                builder = new j2cs.ipw61r(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("    <textInput"), this.Fields[0].GetAttributesXml()), ipw61s.e(">\r\n"))));
                 for (index = 1; index < this.Fields.Length; index++)
                 {
                     if (this.Fields[index].HasContent() && this.Fields[index].IsSupported(version))

@@ -54,7 +54,7 @@ namespace nsoftware.core {
                     return ipw61s.e(data.d(endName + 1 + EOL.s(), endValue));
                 }
                 else if (ch == '\"') {
-                    ipw61r buf = new ipw61r();
+                    j2cs.ipw61r buf = new j2cs.ipw61r();
                     // parseQuoted returns the index of the closing quote; adding 2 steps past it
                     // and the space after it.
                     pos = ImapResponseReader.parseQuoted(data, pos, buf) + 2;
@@ -135,7 +135,7 @@ namespace nsoftware.core {
         /// Copies an escaped quoted string into buffer without its escapes, stopping at the
         /// unescaped closing quote or the end of text.
         /// </summary>
-        internal static int parseQuoted(ipw61s text, int index, ipw61r buffer) {
+        internal static int parseQuoted(ipw61s text, int index, j2cs.ipw61r buffer) {
             char ch;
             for (; index < text.s(); index++) {
                 ch = text.p(index);
@@ -164,7 +164,7 @@ namespace nsoftware.core {
         }
 
         internal static ipw61s quote(ipw61s value) {
-            ipw61r buf = new ipw61r();
+            j2cs.ipw61r buf = new j2cs.ipw61r();
             for (int i = 0; i < value.s(); i++) {
                 char ch =value.p(i);
                 if (ch == '\\' || ch == '\"') {

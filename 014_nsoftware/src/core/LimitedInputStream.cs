@@ -12,6 +12,21 @@ namespace nsoftware.core
 		private long remaining;
 		private IOException error = null;
 
+		/// <summary>Reads length bytes of input after skipping offset bytes (length -1: to the end).</summary>
+		internal LimitedInputStream(nsoftware.core.j2cs.ipw61q input, long offset, long length)
+		{
+			this.inner = input;
+			try
+			{
+				while (offset > 0 && input.u() != -1) offset--;
+			}
+			catch (IOException ex)
+			{
+				this.error = ex;
+			}
+			this.remaining = length;
+		}
+
 		public override int v(byte[] buffer, int offset, int length)
 		{
 			if ((offset + length) > buffer.Length)
@@ -22,7 +37,7 @@ namespace nsoftware.core
 			int value;
 			for (; count < length; count++)
 			{
-				value = base.u();
+				value = this.u();
 				if (value == -1)
 				{
 					break;

@@ -18,6 +18,21 @@ namespace nsoftware.core
 		private Object syncRoot;
 		private nsoftware.core.ipw61i owner;
 
+		/// <summary>
+		/// Passes input through and reports progress to owner, from startPercent to endPercent over
+		/// totalLength bytes, at most once per percent.
+		/// </summary>
+		internal ProgressInputStream(nsoftware.core.j2cs.ipw61q input, long totalLength, int startPercent, int endPercent, nsoftware.core.ipw61i owner, Object syncRoot)
+		{
+			this.inner = input;
+			this.totalLength = totalLength > 0 ? totalLength : 1;
+			this.startPercent = startPercent;
+			this.endPercent = endPercent;
+			this.owner = owner;
+			this.syncRoot = syncRoot;
+			this.reportInterval = this.totalLength / 100;
+		}
+
 		private void ReportProgress(int count)
 		{
 			this.bytesRead += (long)count;

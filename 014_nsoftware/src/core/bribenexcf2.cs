@@ -127,7 +127,7 @@ namespace nsoftware.core {
 namespace nsoftware.core {
 
   internal class Hmac {
-    internal static byte[] Compute(ipw61e hash, byte[] key, byte[] data) {
+    internal static byte[] Compute(HashFunction hash, byte[] key, byte[] data) {
       byte[] innerPad = new byte[64];
       for (int i = 0; i < 64; i++) {
         innerPad[i] = (byte)(key[i] ^ 54);
@@ -141,18 +141,18 @@ namespace nsoftware.core {
       byte[] innerInput = new byte[64 + data.Length];
       nsoftware.core.j2cs.ipw61v.b(innerPad, 0, innerInput, 0, 64);
       nsoftware.core.j2cs.ipw61v.b(data, 0, innerInput, 64, data.Length);
-      byte[] innerDigest = hash.k(innerInput);
+      byte[] innerDigest = hash.ComputeHash(innerInput);
       byte[] outerInput = new byte[64 + innerDigest.Length];
       nsoftware.core.j2cs.ipw61v.b(outerPad, 0, outerInput, 0, 64);
       nsoftware.core.j2cs.ipw61v.b(innerDigest, 0, outerInput, 64, innerDigest.Length);
-      byte[] result = hash.k(outerInput);
+      byte[] result = hash.ComputeHash(outerInput);
       return result;
     }
 
-    internal static byte[] PadKey(ipw61e hash, byte[] key) {
+    internal static byte[] PadKey(HashFunction hash, byte[] key) {
       byte[] padded = new byte[64];
       if (key.Length > 64) {
-        byte[] digest = hash.k(key);
+        byte[] digest = hash.ComputeHash(key);
         nsoftware.core.j2cs.ipw61v.b(digest, 0, padded, 0, digest.Length);
       } else {
         nsoftware.core.j2cs.ipw61v.b(key, 0, padded, 0, key.Length);
@@ -168,7 +168,7 @@ namespace nsoftware.core {
   internal class HmacMd5 : Hmac {
     internal HmacMd5(byte[] key) {
       try {
-        this.hash = ipw61e.a("MD5");
+        this.hash = HashFunction.Create("MD5");
       } catch (Exception ex) {
         throw new ipw61bn(ex);
       }
@@ -178,7 +178,7 @@ namespace nsoftware.core {
 
     internal byte[] key;
 
-    internal ipw61e hash;
+    internal HashFunction hash;
 
     public byte[] Sign(byte[] data) {
       byte[] result = Hmac.Compute(this.hash, this.key, data);

@@ -34,7 +34,7 @@ namespace nsoftware.core
 		
 
 		
-		public virtual System.IAsyncResult BeginConnect(System.Net.EndPoint remoteEP, System.AsyncCallback callback, System.Object state)
+		public virtual System.IAsyncResult bl(System.Net.EndPoint remoteEP, System.AsyncCallback callback, System.Object state)
 		{
 			if (_simulateasync)
 			{
@@ -58,7 +58,7 @@ namespace nsoftware.core
 		}
 		
 
-		public virtual System.IAsyncResult BeginReceive(byte[] buffer, int offset, int size, System.Net.Sockets.SocketFlags socketFlags, System.AsyncCallback callback, System.Object state)
+		public virtual System.IAsyncResult bn(byte[] buffer, int offset, int size, System.Net.Sockets.SocketFlags socketFlags, System.AsyncCallback callback, System.Object state)
 		{
 			if (_simulateasync)
 			{
@@ -84,7 +84,7 @@ namespace nsoftware.core
 		}
 		
 
-		public virtual System.IAsyncResult BeginSend(byte[] buffer, int offset, int size, System.Net.Sockets.SocketFlags socketFlags, System.AsyncCallback callback, System.Object state)
+		public virtual System.IAsyncResult bq(byte[] buffer, int offset, int size, System.Net.Sockets.SocketFlags socketFlags, System.AsyncCallback callback, System.Object state)
 		{
 			if (_simulateasync)
 			{
@@ -109,18 +109,18 @@ namespace nsoftware.core
 			}
 		}
 		
-		public virtual void Bind(System.Net.EndPoint localEP)
+		public virtual void bk(System.Net.EndPoint localEP)
 		{
 			m_sock.Bind(localEP);
 		}
 		
-		public virtual bool Blocking()
+		public virtual bool bu()
 		{
 			bool retval = m_sock.Blocking;
 			return retval;
 		}
 		
-		public virtual void Blocking(bool value)
+		public virtual void bv(bool value)
 		{
 			// Turning blocking off only works in async mode; on the thread-based path the socket
 			// stays blocking.
@@ -135,52 +135,52 @@ namespace nsoftware.core
 		/// <summary>
 		/// Closes on another thread so the caller is not held up by a blocked socket call.
 		/// </summary>
-		public virtual void CloseAsync()
+		public virtual void bt()
 		{
 			(new System.Threading.Thread(new System.Threading.ThreadStart(Close))).Start();
 		}
 		
-		public virtual bool Connected()
+		public virtual bool bw()
 		{
 			bool retval = m_sock.Connected;
 			return retval;
 		}
 		
-		public virtual System.Object GetSocketOption(System.Net.Sockets.SocketOptionLevel optionLevel, System.Net.Sockets.SocketOptionName optionName)
+		public virtual System.Object bx(System.Net.Sockets.SocketOptionLevel optionLevel, System.Net.Sockets.SocketOptionName optionName)
 		{
 			System.Object retval = m_sock.GetSocketOption(optionLevel, optionName);
 			return retval;
 		}
 		
-		public virtual System.Net.EndPoint LocalEndPoint()
+		public virtual System.Net.EndPoint by()
 		{
 			System.Net.EndPoint retval = m_sock.LocalEndPoint;
 			return retval;
 		}
 		
-		public virtual bool Poll(int microSeconds, System.Net.Sockets.SelectMode mode)
+		public virtual bool bz(int microSeconds, System.Net.Sockets.SelectMode mode)
 		{
 			bool retval = m_sock.Poll(microSeconds, mode);
 			return retval;
 		}
 		
-		public virtual int Send(byte[] buffer, int offset, int size, System.Net.Sockets.SocketFlags socketFlags)
+		public virtual int bp(byte[] buffer, int offset, int size, System.Net.Sockets.SocketFlags socketFlags)
 		{
 			int retval = m_sock.Send(buffer, offset, size, socketFlags);
 			return retval;
 		}
 		
-		public virtual void SetSocketOption(System.Net.Sockets.SocketOptionLevel optionLevel, System.Net.Sockets.SocketOptionName optionName, int optionValue)
+		public virtual void b0(System.Net.Sockets.SocketOptionLevel optionLevel, System.Net.Sockets.SocketOptionName optionName, int optionValue)
 		{
 			m_sock.SetSocketOption(optionLevel, optionName, optionValue);
 		}
 		
-		public virtual void SetSocketOption(System.Net.Sockets.SocketOptionLevel optionLevel, System.Net.Sockets.SocketOptionName optionName, System.Object optionValue)
+		public virtual void b1(System.Net.Sockets.SocketOptionLevel optionLevel, System.Net.Sockets.SocketOptionName optionName, System.Object optionValue)
 		{
 			m_sock.SetSocketOption(optionLevel, optionName, optionValue);
 		}
 		
-		public virtual void EndConnect(System.IAsyncResult asyncResult)
+		public virtual void bm(System.IAsyncResult asyncResult)
 		{
 			if (_simulateasync)
 			{
@@ -196,7 +196,7 @@ namespace nsoftware.core
 			}
 		}
 		
-		public virtual int EndReceive(System.IAsyncResult asyncResult)
+		public virtual int bo(System.IAsyncResult asyncResult)
 		{
 			int retval;
 			if (_simulateasync)
@@ -215,7 +215,7 @@ namespace nsoftware.core
 			return retval;
 		}
 		
-		public virtual void EndSend(System.IAsyncResult asyncResult)
+		public virtual void br(System.IAsyncResult asyncResult)
 		{
 			if (_simulateasync)
 			{
@@ -230,7 +230,7 @@ namespace nsoftware.core
 			}
 		}
 		
-		public virtual void Shutdown(System.Net.Sockets.SocketShutdown how)
+		public virtual void bs(System.Net.Sockets.SocketShutdown how)
 		{
 			m_sock.Shutdown(how);
 		}

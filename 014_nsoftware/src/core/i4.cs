@@ -38,7 +38,7 @@ namespace nsoftware.core
 
 		private int topLines;
 		private int bytesReceived;
-		private ipw61r headers;
+		private j2cs.ipw61r headers;
 		private ipw61j message;
 		private bool atLineStart;
 		private bool sessionFlag;
@@ -185,7 +185,7 @@ namespace nsoftware.core
 			}
 			else
 			{
-				headers = new ipw61r();
+				headers = new j2cs.ipw61r();
 				message = new ipw61j();
 			}
 		}

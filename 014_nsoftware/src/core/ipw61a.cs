@@ -80,7 +80,7 @@ namespace nsoftware.core {
 
     internal class ipw61cp : ipw61d4 {
         private ipw61eh handler;
-        internal ipw61r buffer;
+        internal j2cs.ipw61r buffer;
         private int depth = 0;
         /// <summary>
         /// Namespace the root element must carry to be taken as a stream.
@@ -90,7 +90,7 @@ namespace nsoftware.core {
             : base(null, context) {
             this.handler = handler;
             if (handler != null) {
-                this.buffer = new ipw61r();
+                this.buffer = new j2cs.ipw61r();
             }
         }
         /// <summary>

@@ -3,8 +3,8 @@ using nsoftware.core.j2cs;
 
 namespace nsoftware.core {
 internal class ipw61a2 : ipw61ch {
-  private ipw61r plainText;
-  private ipw61r htmlText;
+  private j2cs.ipw61r plainText;
+  private j2cs.ipw61r htmlText;
   private ipw61d4 parser;
   private ipw61dl owner;
 
@@ -14,8 +14,8 @@ internal class ipw61a2 : ipw61ch {
 
       owner = (ipw61dl) ctl;
     }
-    plainText = new ipw61r();
-    htmlText = new ipw61r();
+    plainText = new j2cs.ipw61r();
+    htmlText = new j2cs.ipw61r();
     parser = new ipw61cs(null, formInstance, this);
   }
   public override void p() {
@@ -109,7 +109,7 @@ internal class ipw61a2 : ipw61ch {
             messageheader.h5(0, plainText == null ? ipw61bp.b : ((ipw61bp)this).q.z(plainText.g()));
           }
           if ((numFiles > 1)) {
-            ipw61r disposition = new ipw61r();
+            j2cs.ipw61r disposition = new j2cs.ipw61r();
             int filecounter = 0;
             for(int i = filecounter = 1; i <= ej(); i++) {
               ipw61s input = cz(i);
@@ -369,7 +369,7 @@ internal class ipw61a2 : ipw61ch {
   }
   public void ab(ipw61s filesrc) {
     htmlFileName = ipw61b2.x(filesrc);
-    ipw61r result = new ipw61r();
+    j2cs.ipw61r result = new j2cs.ipw61r();
     if (filesrc.s() > 0) {
       ipw61l stream = null;
       try {
@@ -396,7 +396,7 @@ internal class ipw61a2 : ipw61ch {
     LoadHtml(result.g());
   }
   private ipw61s MakeCid(ipw61s value) {
-    ipw61r buf = new ipw61r();
+    j2cs.ipw61r buf = new j2cs.ipw61r();
     int charbuf;
     char c;
     for(charbuf = 0; charbuf < value.s(); charbuf++) {
@@ -586,7 +586,7 @@ internal class ipw61a2 : ipw61ch {
     }
     this.htmlText.i(ipw61s.c(text));
   }
-  internal void ke(ipw61s entity, ipw61r buffer) {
+  internal void ke(ipw61s entity, j2cs.ipw61r buffer) {
     if (entity.i("lt")) {
       buffer.h(0, '\u0001');
     }

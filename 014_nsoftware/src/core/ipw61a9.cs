@@ -32,7 +32,7 @@ namespace nsoftware.core
         private ipw61j responseBuffer;
         private byte[] statusLine;
         private bool firewallListener;
-        private ipw61g eventDispatcher;
+        private PendingEvent eventDispatcher;
         private bool synchronizeEvents;
         private bool fireStatusFromMainThread;
         internal nsoftware.core.j2cs.ipw61s af;
@@ -81,8 +81,8 @@ namespace nsoftware.core
             if (owner is ipw61du)
                 this.eventSink = (ipw61du)owner;
 
-            this.eventDispatcher = new ipw61g(this);
-            this.r = new ipw61cy(this, socket, context);
+            this.eventDispatcher = new PendingEvent(this);
+            this.r = new ForwardingConnection(this, socket, context);
         }
 
         protected internal override nsoftware.core.j2cs.ipw61s c9(ipw61en option)
@@ -233,7 +233,7 @@ namespace nsoftware.core
         {
             base.f8();
             if (base.f == null)
-                this.eventDispatcher.d();
+                this.eventDispatcher.callDirect();
         }
 
         internal override void x(int value)
@@ -249,7 +249,7 @@ namespace nsoftware.core
                 if (Thread.CurrentThread == base.f)
                 {
                     this.r.el();
-                    this.eventDispatcher.d();
+                    this.eventDispatcher.callDirect();
                     if (base.a != null)
                         throw base.a;
                 }
@@ -1735,7 +1735,7 @@ namespace nsoftware.core
             nsoftware.core.j2cs.ipw61g.b(base.s);
             // The wait ends when the dispatcher reports the queued event as handled or an error is
             // pending, polling every 100 ms.
-            while (base.a == null && !this.eventDispatcher.c())
+            while (base.a == null && !this.eventDispatcher.ready())
                 nsoftware.core.j2cs.ipw61g.a(base.s, 100);
         }
 
@@ -1770,7 +1770,7 @@ namespace nsoftware.core
             // caller then blocks until the event is delivered.
             if (this.fireStatusFromMainThread && base.f != null && Thread.CurrentThread != base.f)
             {
-                this.eventDispatcher.e(status, error);
+                this.eventDispatcher.setEvent(status, error);
                 this.gn();
             }
             else if (error == null)
@@ -1790,7 +1790,7 @@ namespace nsoftware.core
             // thread.
             if (base.f != null && Thread.CurrentThread != base.f)
             {
-                this.eventDispatcher.a(error);
+                this.eventDispatcher.setEvent(error);
                 this.gn();
             }
             else
@@ -1813,7 +1813,7 @@ namespace nsoftware.core
         {
             if (base.f != null && Thread.CurrentThread != base.f)
             {
-                this.eventDispatcher.b(error);
+                this.eventDispatcher.setExceptionEvent(error);
                 this.gn();
             }
             else

@@ -8,7 +8,7 @@ namespace nsoftware.core {
         private ipw61s registrar = nsoftware.core.j2cs.ipw61s.e("");
         private ipw61s lastDomain = nsoftware.core.j2cs.ipw61s.e("");
         private ipw61s defaultServer = nsoftware.core.j2cs.ipw61s.e("whois.internic.net");
-        private ipw61r response = new nsoftware.core.j2cs.ipw61r();
+        private j2cs.ipw61r response = new nsoftware.core.j2cs.ipw61r();
         public ipw61ah(Object A_0, Object A_1) : base(A_0, A_1) {
             if (A_0 is ipw61d5) {
                 f = (ipw61d5)A_0;

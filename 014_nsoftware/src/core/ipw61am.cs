@@ -167,7 +167,7 @@ internal class ipw61am : ipw61bw {
     }
     public byte[] bh(ipw61s method) {
         this.requestMethod = method;
-        ipw61r request = new ipw61r((ipw61s.c(ipw61s.l(method, ipw61s.e(" ")))));
+        j2cs.ipw61r request = new j2cs.ipw61r((ipw61s.c(ipw61s.l(method, ipw61s.e(" ")))));
         bool defaultPort = this.urlPort == 80;
         if (this.proxyServer.s() > 0) {
             request.i((ipw61s.c(ipw61s.l(ipw61s.l(this.urlScheme, ipw61s.e("://")), this.urlServer))));
@@ -907,7 +907,7 @@ internal class ipw61am : ipw61bw {
         if (this.urlPath.s() == 0) {
             this.urlPath = ipw61s.e("/");
         }
-        ipw61r builder = new ipw61r();
+        j2cs.ipw61r builder = new j2cs.ipw61r();
         if (this.urlHasScheme) {
             builder.i((ipw61s.c(this.urlScheme)))
               .i("://");
@@ -1042,7 +1042,7 @@ internal class ipw61am : ipw61bw {
         this.proxyAuthorization = this.proxyUser.s() == 0 && this.proxyPassword.s() == 0 ? ipw61bp.d : ipw61s.l(ipw61s.e("Basic "), ipw61b2.at(1, ipw61s.l(ipw61s.l(this.proxyUser, ipw61bp.h), this.proxyPassword)));
     }
     private ipw61s BuildDigestAuthorization() {
-        ipw61r header = new ipw61r((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("Digest username=\""), this.f0()), ipw61s.e("\"")))));
+        j2cs.ipw61r header = new j2cs.ipw61r((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("Digest username=\""), this.f0()), ipw61s.e("\"")))));
         header.i((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(", realm=\""), this.digestRealm), ipw61s.e("\"")))));
         if (this.digestQop.s() > 0) {
             header.i((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(", qop=\""), this.digestQop), ipw61s.e("\"")))));

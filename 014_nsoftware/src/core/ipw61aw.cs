@@ -444,7 +444,7 @@ internal class ipw61aw : ipw61am {
     }
     ipw61s envPrefix = namespacePrefixes.g() == 0 ? defaultEnvelopePrefix : (ipw61s)namespacePrefixes.b(0);
     ipw61s envUri = namespaceUris.g() == 0 ? defaultEnvelopeUri : (ipw61s)namespaceUris.b(0);
-    ipw61r sb = new ipw61r();
+    j2cs.ipw61r sb = new j2cs.ipw61r();
     sb.i("<?xml version=\"1.0\" encoding=\"utf-8\"?>");
     sb.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.e("<"), envPrefix), ipw61s.e(":Envelope xmlns:")), envPrefix), ipw61s.e("=\"")), envUri), ipw61s.e("\""))));
     if (encodingStyle.s() > 0) {
@@ -511,7 +511,7 @@ internal class ipw61aw : ipw61am {
     for (int count = xml.ej(), index = 1; index <= count; index++) {
       xml.x(ipw61s.e("/Envelope/Body/[1]/[" + index + "]"));
       int attrCount = xml.et();
-      ipw61r attributes = new ipw61r();
+      j2cs.ipw61r attributes = new j2cs.ipw61r();
       for (int attrIndex = 0; attrIndex < attrCount; attrIndex++) {
         if (attrIndex != 0) {
           attributes.a(' ');

@@ -62,7 +62,7 @@ namespace nsoftware.core
 			return returnValue;
 		}
 
-		private void DepthHeader(ipw61r headers)
+		private void DepthHeader(j2cs.ipw61r headers)
 		{
 			switch (aay)
 			{
@@ -214,7 +214,7 @@ namespace nsoftware.core
 
 		ipw61s formatAttributes()
 		{
-			ipw61r outvalues = new ipw61r();
+			j2cs.ipw61r outvalues = new j2cs.ipw61r();
 			try
 			{
 				int locknum;
@@ -422,7 +422,7 @@ namespace nsoftware.core
 
 		public void q(ipw61s parameter)
 		{
-			ipw61r postheaders = GetLockHeaders();
+			j2cs.ipw61r postheaders = GetLockHeaders();
 			DepthHeader(postheaders);
 			if ((_timeout.s() > 0))
 				postheaders.i("Timeout: ").i(ipw61s.c(_timeout)).i(ipw61s.c(ipw61bp.g));
@@ -509,7 +509,7 @@ namespace nsoftware.core
 		
 		public void y(ipw61s parameter)
 		{
-			ipw61r postheaders = GetLockHeaders();
+			j2cs.ipw61r postheaders = GetLockHeaders();
 			if ((_locktoken.s() > 0))
 				postheaders.i("Lock-Token: <").i(ipw61s.c(_locktoken)).i(ipw61s.c(ipw61s.l(ipw61s.e(">"), ipw61bp.g)));
 			
@@ -646,9 +646,9 @@ namespace nsoftware.core
 			@as = false;
 		}
 
-		ipw61r GetLockHeaders()
+		j2cs.ipw61r GetLockHeaders()
 		{
-			ipw61r returnValue = new ipw61r(ipw61s.c(_extraHeaders));
+			j2cs.ipw61r returnValue = new j2cs.ipw61r(ipw61s.c(_extraHeaders));
 			if ((fw().s() > 0))
 				returnValue.i(ipw61s.c(ipw61s.l(ipw61s.e("Cache-Control: no-cache"), ipw61bp.g)));
 			
@@ -657,7 +657,7 @@ namespace nsoftware.core
 
 		void CopyOrMove(ipw61s which, ipw61s source, ipw61s destination)
 		{
-			ipw61r postheaders = GetLockHeaders();
+			j2cs.ipw61r postheaders = GetLockHeaders();
 			postheaders.i("Destination: ").i(ipw61s.c(destination)).i(ipw61s.c(ipw61bp.g));
 			DepthHeader(postheaders);
 			if ((_overwrite))
@@ -687,7 +687,7 @@ namespace nsoftware.core
 
 		ipw61s createLockRequestBody()
 		{
-			ipw61r lockbody = new ipw61r();
+			j2cs.ipw61r lockbody = new j2cs.ipw61r();
 			lockbody.i(ipw61s.c(_request_prefix)).i(ipw61s.c(_lockinfo_start));
 			if ((_scope.s() > 0))
 			{
@@ -716,7 +716,7 @@ namespace nsoftware.core
 
 		ipw61s createRequestBody()
 		{
-			ipw61r returnValue = new ipw61r();
+			j2cs.ipw61r returnValue = new j2cs.ipw61r();
 			returnValue.i(ipw61s.c(_request_prefix)).i(ipw61s.c(_propfind_start));
 			if ((_resourcenames.g() == 0))
 			{
@@ -761,7 +761,7 @@ namespace nsoftware.core
 
 		ipw61s createPPatchBody()
 		{
-			ipw61r returnValue = new ipw61r();
+			j2cs.ipw61r returnValue = new j2cs.ipw61r();
 			returnValue.i(ipw61s.c(_request_prefix)).i(ipw61s.c(_update_start)).i(ipw61s.c(ipw61s.l(formatAttributes(), ipw61s.e(">"))));
 			int x;
 			int operation;
@@ -783,7 +783,7 @@ namespace nsoftware.core
 		
 		void doPFind(ipw61s parameter, ipw61s method, ipw61s body)
 		{
-			ipw61r pfheaders = GetLockHeaders();
+			j2cs.ipw61r pfheaders = GetLockHeaders();
 			DepthHeader(pfheaders);
 			base.af(pfheaders.g());
 			a1(ipw61s.e("text/xml; charset=\"utf-8\""));

@@ -115,7 +115,7 @@ namespace nsoftware.core
         /// </summary>
         internal void dx(string host, string macAddress)
         {
-            ipw61r socket = new ipw61r(null, this.s);
+            j2cs.ipw61r socket = new j2cs.ipw61r(null, this.s);
             // 102 = 6 + 16 * 6, which assumes the parsed address is exactly 6 bytes; a longer
             // address would overrun the buffer during the copy.
             byte[] packet = new byte[102];

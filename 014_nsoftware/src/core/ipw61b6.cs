@@ -25,6 +25,12 @@ namespace nsoftware.core
         private ipw61o threadStack = new ipw61o();
         private bool useMasterThread = true;
 
+        // The subclasses use these short names for the fields above.
+        protected internal new ipw61bn a { get { return pendingError; } set { pendingError = value; } }
+        protected internal new int c { get { return timeout; } set { timeout = value; } }
+        protected internal new long e { get { return timeoutStart; } set { timeoutStart = value; } }
+        protected internal new Thread f { get { return masterThread; } set { masterThread = value; } }
+
         /// <summary>
         /// Turns the GUI pump on by default. A failure to set it is swallowed so that construction
         /// itself never fails.

@@ -1140,8 +1140,8 @@ namespace nsoftware.core
 		{
 			try
 			{
-				ipw61e digest = ipw61e.a(j2cs.ipw61s.c(algorithm));
-				h.l(digest.l(g.adf));
+				HashFunction digest = HashFunction.Create(j2cs.ipw61s.c(algorithm));
+				h.l(digest.ComputeHash(g.stream));
 			}
 			catch (Exception ex)
 			{

@@ -165,7 +165,7 @@ internal class ipw61c9 : ipw61bw
       if (!argument_.b()) {
         retVal=ipw61bp.d;
       }else {
-        ipw61r builder_=new ipw61r();
+        j2cs.ipw61r builder_=new j2cs.ipw61r();
         for (refIndex=0; refIndex < ab.g(); refIndex++ ) 
         {
           builder_.j(ab.d(refIndex)).i(" ");
@@ -845,7 +845,7 @@ internal class ipw61c9 : ipw61bw
   public ipw61s k4(
     ipw61o oids_,ipw61o ctrls_) {
 
-    ipw61r sb_=new ipw61r();
+    j2cs.ipw61r sb_=new j2cs.ipw61r();
     ipw61c3 cb_=new ipw61c3(null,base.s);
     cb_.cy(8);
 

@@ -59,7 +59,7 @@ namespace nsoftware.core
 
 		private ipw61s BuildQuery()
 		{
-			ipw61r tmpstr = new ipw61r();
+			j2cs.ipw61r tmpstr = new j2cs.ipw61r();
 			for (int ctr = 0; ctr < paramNames.g(); ctr++)
 			{
 				tmpstr.i(nsoftware.core.j2cs.ipw61i.a(ipw61s.c(cu(ctr + 1))));

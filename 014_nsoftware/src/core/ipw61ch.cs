@@ -273,14 +273,14 @@ namespace nsoftware.core{
       return result;
     }
     public ipw61s ew(){
-      ipw61r headers;
+      j2cs.ipw61r headers;
       int index;
       ipw61s result;
       if(otherHeaders.k(ipw61s.c(ipw61bp.g))){
         result=ipw61s.e(otherHeaders.o(2));
       }
       else {
-        headers=new ipw61r();
+        headers=new j2cs.ipw61r();
         if(to.s() > 0){
           headers.i(ipw61s.c(ipw61s.l(base.q.ar(ipw61s.l(ipw61s.e("To: "),to),maxHeaderLength),ipw61bp.g)));
         }

@@ -72,7 +72,7 @@ namespace nsoftware.core {
     }
 
     internal Object ef() {
-      Object result = socket != null ? socket.b : null;
+      Object result = socket != null ? socket.m_sock : null;
       return result;
     }
 

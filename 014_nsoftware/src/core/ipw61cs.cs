@@ -33,7 +33,7 @@ namespace nsoftware.core {
 		/// <summary>
 		/// Text and bytes are handed over together, unchanged.
 		/// </summary>
-		public override void DataIn(ipw61s text, ipw61r bytes) {
+		public override void DataIn(ipw61s text, j2cs.ipw61r bytes) {
 			target.ke(text, bytes);
 		}
 

@@ -10,12 +10,12 @@ namespace nsoftware.core {
 		protected internal ipw61bn  c;
 		private char  lastChar;
 		private char  prevChar;
-		private ipw61r  textBuffer;
-		private ipw61r  entityBuffer;
-		private ipw61r  tokenBuffer;
-		private ipw61r  entityValue;
+		private j2cs.ipw61r  textBuffer;
+		private j2cs.ipw61r  entityBuffer;
+		private j2cs.ipw61r  tokenBuffer;
+		private j2cs.ipw61r  entityValue;
 		private bool  namespaceAware = false;
-		private ipw61r  inputBuffer;
+		private j2cs.ipw61r  inputBuffer;
 		private bool  buildTree = false;
 		private ipw61s  extraNameChars = ipw61s.e("");
 		private ipw61s  extraWhitespaceChars = ipw61s.e("");
@@ -96,10 +96,10 @@ namespace nsoftware.core {
 			prevChar = ' ';
 			position = 0;
 			inScript = false;
-			this.textBuffer = new ipw61r();
-			this.entityBuffer = new ipw61r();
-			this.tokenBuffer = new ipw61r();
-			this.entityValue = new ipw61r();
+			this.textBuffer = new j2cs.ipw61r();
+			this.entityBuffer = new j2cs.ipw61r();
+			this.tokenBuffer = new j2cs.ipw61r();
+			this.entityValue = new j2cs.ipw61r();
 			this.elementName = ipw61s.e("");
 			this.attributeName = ipw61s.e("");
 			this.p = new ipw61o();
@@ -114,7 +114,7 @@ namespace nsoftware.core {
 			this.y = null;
 			this.z = null;
 			if (this.inputBuffer != null) {
-				this.inputBuffer = new ipw61r();
+				this.inputBuffer = new j2cs.ipw61r();
 			}
 		}
 
@@ -170,7 +170,7 @@ namespace nsoftware.core {
 		}
 
 		public void ck(bool value) {
-			this.inputBuffer = value ? new ipw61r() : null;
+			this.inputBuffer = value ? new j2cs.ipw61r() : null;
 		}
 
 		public int et() {
@@ -398,7 +398,7 @@ namespace nsoftware.core {
 			if (this.y == null) {
 				return false;
 			}
-			ipw61a j = new ipw61a(path, ipw61s.e("/"));
+			j2cs.ipw61a j = new j2cs.ipw61a(path, ipw61s.e("/"));
 			bool flag = path.k("/") || (this.z == null);
 			ipw61e1 l = this.z;
 			if (flag) {
@@ -421,7 +421,7 @@ namespace nsoftware.core {
 			if (this.y == null) {
 				throw new ipw61ee(210);
 			}
-			ipw61a j = new ipw61a(path, ipw61s.e("/"));
+			j2cs.ipw61a j = new j2cs.ipw61a(path, ipw61s.e("/"));
 			bool flag = path.k("/") || (this.z == null);
 			ipw61e1 l = this.z;
 			if (flag) {
@@ -503,7 +503,7 @@ namespace nsoftware.core {
 			return r;
 		}
 
-		private bool isValidName(ipw61r name) {
+		private bool isValidName(j2cs.ipw61r name) {
 			return true;
 		}
 
@@ -566,7 +566,7 @@ namespace nsoftware.core {
 							this.y.p.i(ipw61s.c(s));
 						}
 					}
-					this.textBuffer = new ipw61r(this.textBuffer.g().o(i));
+					this.textBuffer = new j2cs.ipw61r(this.textBuffer.g().o(i));
 				}
 				return;
 			}
@@ -639,8 +639,8 @@ namespace nsoftware.core {
 				this.b5(prefix, uri);
 			}
 			else {
-				ipw61r prefixBuffer = new ipw61r();
-				ipw61r namespaceBuffer = new ipw61r();
+				j2cs.ipw61r prefixBuffer = new j2cs.ipw61r();
+				j2cs.ipw61r namespaceBuffer = new j2cs.ipw61r();
 				try {
 					this.resolveAttributeName(this.attributeName, prefixBuffer, namespaceBuffer);
 				}
@@ -661,8 +661,8 @@ namespace nsoftware.core {
 		}
 
 		private void startElement(bool isEmpty) {
-			ipw61r localName = new ipw61r();
-			ipw61r namespaceUri = new ipw61r();
+			j2cs.ipw61r localName = new j2cs.ipw61r();
+			j2cs.ipw61r namespaceUri = new j2cs.ipw61r();
 			if (this.namespaceAware) {
 				this.resolveElementName(this.elementName, localName, namespaceUri);
 			}
@@ -689,8 +689,8 @@ namespace nsoftware.core {
 		private void endElement(bool isEmpty) {
 			this.flushText(0);
 			ipw61s s0 = this.tokenBuffer.g();
-			ipw61r localName = new ipw61r();
-			ipw61r namespaceUri = new ipw61r();
+			j2cs.ipw61r localName = new j2cs.ipw61r();
+			j2cs.ipw61r namespaceUri = new j2cs.ipw61r();
 			if (this.namespaceAware) {
 				this.resolveElementName(s0, localName, namespaceUri);
 			}
@@ -754,7 +754,7 @@ namespace nsoftware.core {
 			this.textBuffer.d(0);
 		}
 
-		private void resolveElementName(ipw61s name, ipw61r localName, ipw61r namespaceUri) {
+		private void resolveElementName(ipw61s name, j2cs.ipw61r localName, j2cs.ipw61r namespaceUri) {
 			int i = name.x(':');
 			localName.i(name.o(i + 1));
 			int index = this.p.o((i > 0) ? name.d(0, i) : "");
@@ -770,7 +770,7 @@ namespace nsoftware.core {
 			namespaceUri.i(ipw61s.c((ipw61s)(this.rr.b(index))));
 		}
 
-		private int resolveAttributeName(ipw61s name, ipw61r prefix, ipw61r namespaceUri) {
+		private int resolveAttributeName(ipw61s name, j2cs.ipw61r prefix, j2cs.ipw61r namespaceUri) {
 			int i = name.x(':');
 			if (i == -1) {
 				return -1;
@@ -1308,7 +1308,7 @@ namespace nsoftware.core {
 			}
 		}
 
-		public virtual void ai(ipw61s name, ipw61r value) {
+		public virtual void ai(ipw61s name, j2cs.ipw61r value) {
 			if (this.handler != null) {
 				ipw61s[] values = new ipw61s[] {value.g()};
 				this.handler.cf(name, values);

@@ -149,7 +149,7 @@ namespace nsoftware.core
             f();
             if (index + length > data.Length)
             {
-                throw new ipw61s(447);
+                throw new BerException(447);
             }
             byte[] value = new byte[length];
             j2cs.ipw61v.b(data, index, value, 0, length);
@@ -201,7 +201,7 @@ namespace nsoftware.core
             // longer value does not fit in 32 bits.
             if (length > 5 || length == 5 && first != 0)
             {
-                throw new ipw61s(446);
+                throw new BerException(446);
             }
             // Starting from -1 for a negative first byte sign-extends short values: FF gives -1,
             // and 00 80 gives 128.
@@ -221,7 +221,7 @@ namespace nsoftware.core
             int first = r();
             if (length > 5 || length == 5 && first != 0)
             {
-                throw new ipw61s(446);
+                throw new BerException(446);
             }
             int value = (first & 128) != 0 ? -1 : 0;
             for (int i = 0; i < length; i++)
@@ -242,7 +242,7 @@ namespace nsoftware.core
             // value.
             if (length > 9 || length == 9 && first != 0)
             {
-                throw new ipw61s(446);
+                throw new BerException(446);
             }
             ulong value = (first & 128) != 0 ? ulong.MaxValue : 0UL;
             for (int i = 0; i < length; i++)
@@ -278,7 +278,7 @@ namespace nsoftware.core
         {
             if (!o())
             {
-                throw new ipw61s(446);
+                throw new BerException(446);
             }
             if (parentIndefinite)
             {
@@ -301,7 +301,7 @@ namespace nsoftware.core
             {
                 if (index + length > data.Length)
                 {
-                    throw new ipw61s(447);
+                    throw new BerException(447);
                 }
                 result = new byte[length];
                 j2cs.ipw61v.b(data, index, result, 0, length);
@@ -311,7 +311,7 @@ namespace nsoftware.core
             {
                 if ((tag | 32) == 0)
                 {
-                    throw new ipw61s(446);
+                    throw new BerException(446);
                 }
                 // Steps back over the two header bytes so that v reopens this element as a
                 // constructed one. Its segments are then read one by one and joined.
@@ -334,7 +334,7 @@ namespace nsoftware.core
             byte[] octets = aq(position);
             if (octets.Length != 4)
             {
-                throw new ipw61s(446);
+                throw new BerException(446);
             }
             return j2cs.ipw61s.e((octets[0] & 255) + "." + (octets[1] & 255) + "." + (octets[2] & 255) + "." + (octets[3] & 255));
         }
@@ -356,7 +356,7 @@ namespace nsoftware.core
             f();
             if (length == 0)
             {
-                throw new ipw61s(446);
+                throw new BerException(446);
             }
             int remaining = length;
             int current;
@@ -370,14 +370,14 @@ namespace nsoftware.core
                     // the value is rejected.
                     if ((value & 0xFE000000L) != 0L)
                     {
-                        throw new ipw61s(446);
+                        throw new BerException(446);
                     }
                     value = (value << 7) + (current & 127);
                     remaining--;
                 } while ((current & 128) != 0);
                 if (count == 255)
                 {
-                    throw new ipw61s(446, j2cs.ipw61s.e("MaxObjID value (" + 255 + ") has been reached."));
+                    throw new BerException(446, j2cs.ipw61s.e("MaxObjID value (" + 255 + ") has been reached."));
                 }
                 parts[count++] = value;
             }
@@ -409,7 +409,7 @@ namespace nsoftware.core
             // Tag number 31 signals a multi-byte tag, which is not supported.
             if ((tag & 31) == 31)
             {
-                throw new ipw61s(305);
+                throw new BerException(305);
             }
             g();
         }
@@ -434,7 +434,7 @@ namespace nsoftware.core
                     // At most four length bytes. Example: 82 01 2C gives length 300.
                     if (first > 4)
                     {
-                        throw new ipw61s(446);
+                        throw new BerException(446);
                     }
                     length = 0;
                     for (int i = 0; i < first; i++)
@@ -456,7 +456,7 @@ namespace nsoftware.core
             {
                 return data[index] & 255;
             }
-            throw new ipw61s(447);
+            throw new BerException(447);
         }
 
         // Returns the next byte and moves on.
@@ -466,7 +466,7 @@ namespace nsoftware.core
             {
                 return data[index++] & 255;
             }
-            throw new ipw61s(447);
+            throw new BerException(447);
         }
 
         // Moves to the element at the given position.
@@ -698,7 +698,7 @@ namespace nsoftware.core
         {
             if (value == null)
             {
-                throw new ipw61s(445);
+                throw new BerException(445);
             }
             try
             {
@@ -719,7 +719,7 @@ namespace nsoftware.core
             }
             catch (j2cs.ipw61b)
             {
-                throw new ipw61s(445);
+                throw new BerException(445);
             }
         }
 

@@ -7,7 +7,7 @@ using System.Text;
 using System.Threading;
 using nsoftware.core.j2cs;
 
-internal class ipw61df:nsoftware.core.ipw61ej {
+internal partial class ipw61df:DesCipher {
 private static bool[] a;
 private static byte[] mj;
 private static uint[] mk;
@@ -294,7 +294,7 @@ return result;
 }
 internal abstract class ipw61el {
 protected internal ipw61dm[] mv;
-protected internal nsoftware.core.ipw61e[] mw;
+protected internal HashFunction[] mw;
 private byte[] ms;
 private byte[] mt;
 private byte[] b = mr;
@@ -306,14 +306,14 @@ internal ipw61el() {
 this.mv = new ipw61dm[]{null, 
 new ipw61dm(), 
 new ipw61dm()};
-this.mw = new nsoftware.core.ipw61e[3];
+this.mw = new HashFunction[3];
 try {
-this.mw[1] = nsoftware.core.ipw61e.a("MD5");
+this.mw[1] = HashFunction.Create("MD5");
 }
 catch (Exception e) {
 }
 try {
-this.mw[2] = nsoftware.core.ipw61e.a("SHA1");
+this.mw[2] = HashFunction.Create("SHA1");
 }
 catch (Exception e) {
 }
@@ -325,7 +325,7 @@ this.ms = clientRandom;
 this.mt = serverRandom;
 return this;
 }
-private static byte[] a( nsoftware.core.ipw61e d,  byte[] first) {
+private static byte[] a( HashFunction d,  byte[] first) {
 if (d == null) {
 throw new ipw61bn(nsoftware.core.j2cs.ipw61s.e("Could not find the hash algorithm."));
 }
@@ -335,14 +335,14 @@ for (copied = first.Length; copied * 2 <= 4096; copied *= 2) {
 stream.e(stream.aa(), 0, stream.x());
 }
 byte[] that = stream.ab();
-byte[] result = d.l(new nsoftware.core.ipw61ck(that));
+byte[] result = d.ComputeHash(new System.IO.MemoryStream(that));
 return result;
 }
-private static byte[] l( nsoftware.core.ipw61e d,  byte[] crandom,  byte[] srandom) {
+private static byte[] l( HashFunction d,  byte[] crandom,  byte[] srandom) {
 byte[] first = new nsoftware.core.ipw61j().v(crandom).v(srandom).v(crandom).ab();
-byte[] result = d.k(first);
+byte[] result = d.ComputeHash(first);
 if (result.Length > 64) {
-result = d.k(result);
+result = d.ComputeHash(result);
 }
 if (result.Length < 64) {
 first = result;
@@ -424,14 +424,14 @@ return data;
 internal abstract byte[] aa( byte[] input,  byte[] seed,  byte[] key);
 }
 internal class ipw61bi:ipw61el {
-private ipw61ej a;
+private DesCipher a;
 internal ipw61bi() {
 this.a = new ipw61df();
-this.a.a(CipherMode.CBC);
-this.a.g(PaddingMode.None);
+this.a.SetMode(CipherMode.CBC);
+this.a.SetPadding(PaddingMode.None);
 }
 internal override byte[] y( byte[] masterSecret) {
-byte[] data = nsoftware.core.ipw61as.b(this.mw[this.mu], this.d(), masterSecret);
+byte[] data = Hmac.Compute(this.mw[this.mu], this.d(), masterSecret);
 return data;
 }
 internal override byte[] z( byte[] source,  byte[] result,  byte[] key) {
@@ -450,7 +450,7 @@ byte[] ivec = new byte[8];
 for (int i = 0; i < 8; i++) {
 ivec[i] = (byte)(key[8 + i] ^ seed[i]);
 }
-ipw61b4 t = enc ? this.a.cn(ks, ivec) : this.a.cm(ks, ivec);
+ipw61b4 t = enc ? this.a.CreateEncryptor(ks, ivec) : this.a.CreateDecryptor(ks, ivec);
 int blocksize = t.d();
 int j = (arg.Length - 1) % blocksize + 1;
 int m = (arg.Length - 1) / blocksize;

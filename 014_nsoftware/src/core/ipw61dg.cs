@@ -1209,7 +1209,7 @@ namespace nsoftware.core
       // the discovery reply must arrive before the second request can be built.
       if (action == 9 && yy.Length > 0 && ys.Length == 0)
       {
-        if (base.c == 0)
+        if (((ipw61b6)this).c == 0)
         {
           throw new ipw61an(312, nsoftware.core.j2cs.ipw61s.e("Timeout must be positive for the requested operation."));
         }

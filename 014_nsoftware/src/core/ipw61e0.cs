@@ -98,14 +98,14 @@ internal class ipw61e0 : ipw61dy {
     }
   }
   protected override void c3() {
-    nf = new System.Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Icmp);
+    udpSocket = new System.Net.Sockets.Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Icmp);
   }
   protected override void c4() {
-    if(nj == null) {
-      if(ni == null) {
+    if(remoteEndPoint == null) {
+      if(remoteAddress == null) {
         throw new ipw61cr(102);
       }
-      nj = new IPEndPoint(ni, e9());
+      remoteEndPoint = new IPEndPoint(remoteAddress, e9());
     }
   }
 
@@ -147,7 +147,7 @@ internal class ipw61e0 : ipw61dy {
         SendEcho(data, offset, length);
         return;
       }
-      if(nf == null) {
+      if(udpSocket == null) {
         throw new ipw61ds(109);
       }
       if(length > ff()) {
@@ -195,13 +195,13 @@ internal class ipw61e0 : ipw61dy {
     options.Flags = 0;
     options.OptionsSize = 0;
     options.OptionsData = IntPtr.Zero;
-    if(!base.d) {
+    if(!absoluteTimeout) {
       az();
     }
     int replySize = eg();
     IntPtr replyBuffer = CSystem.AllocHLocal(replySize);
     try {
-      int replyCount = CICMPDLL.IcmpSendEcho(icmpHandle, (uint)ni.Address, data, (short)data.Length, ref options, replyBuffer, replySize, ab() * 1000);
+      int replyCount = CICMPDLL.IcmpSendEcho(icmpHandle, (uint)remoteAddress.Address, data, (short)data.Length, ref options, replyBuffer, replySize, ab() * 1000);
       int error;
       if (replyCount == 0) {
         error = CSystem.GetLastError();

@@ -24,7 +24,7 @@ namespace nsoftware.core {
         internal int s;
         internal int t;
         internal Hashtable o;
-        internal ipw61r p;
+        internal j2cs.ipw61r p;
         internal ipw61e1(ipw61e1 A_0, ipw61s A_1, ipw61s A_2, ipw61s A_3,
             ipw61o A_4, ipw61o A_5, ipw61o A_6, int A_7, int A_8) {
             abb = A_0;
@@ -46,7 +46,7 @@ namespace nsoftware.core {
 
             s = A_8;
             o = new Hashtable();
-            p = new ipw61r();
+            p = new j2cs.ipw61r();
         }
 
         public int d() {

@@ -19,18 +19,18 @@ namespace nsoftware.core
 		private ipw61o attrNames = new ipw61o();
 		private ipw61o attrValues = new ipw61o();
 		/* buffers for the text being parsed */
-		private ipw61r currentText;
-		private ipw61r propertyXml;
-		private ipw61r responseXml;
+		private j2cs.ipw61r currentText;
+		private j2cs.ipw61r propertyXml;
+		private j2cs.ipw61r responseXml;
 		/* query response string buffers */
-		private ipw61r hrefText = new ipw61r();
-		private ipw61r statusText = new ipw61r();
-		private ipw61r descriptionText = new ipw61r();
-		private ipw61r displayNameText = new ipw61r();
-		private ipw61r languageText = new ipw61r();
-		private ipw61r lengthText = new ipw61r();
-		private ipw61r typeText = new ipw61r();
-		private ipw61r modifiedText = new ipw61r();
+		private j2cs.ipw61r hrefText = new j2cs.ipw61r();
+		private j2cs.ipw61r statusText = new j2cs.ipw61r();
+		private j2cs.ipw61r descriptionText = new j2cs.ipw61r();
+		private j2cs.ipw61r displayNameText = new j2cs.ipw61r();
+		private j2cs.ipw61r languageText = new j2cs.ipw61r();
+		private j2cs.ipw61r lengthText = new j2cs.ipw61r();
+		private j2cs.ipw61r typeText = new j2cs.ipw61r();
+		private j2cs.ipw61r modifiedText = new j2cs.ipw61r();
 
 		/*
 		 *	Main
@@ -65,7 +65,7 @@ namespace nsoftware.core
 		 */
 		private ipw61s BuildAttributes()
 		{
-			ipw61r tmpstr = new ipw61r();
+			j2cs.ipw61r tmpstr = new j2cs.ipw61r();
 			for (int ctr = 0; ctr < attrNames.g(); ctr++)
 			{
 				try
@@ -122,8 +122,8 @@ namespace nsoftware.core
 							catch(ipw61bn e3)
 							{
 							}
-							responseXml = new ipw61r();
-							hrefText = new ipw61r();
+							responseXml = new j2cs.ipw61r();
+							hrefText = new j2cs.ipw61r();
 							responseXml.i("<" + ipw61s.c(qualifiedName) + ipw61s.c(BuildAttributes()) + ">");
 						}
 						else depth++;
@@ -137,7 +137,7 @@ namespace nsoftware.core
 						{
 							state = 3;
 							firstPropIndex = webdav.ef() + 1;
-							statusText = new ipw61r();
+							statusText = new j2cs.ipw61r();
 							break;
 						}
 						depth++;
@@ -167,28 +167,28 @@ namespace nsoftware.core
 							{
 								if (tmp.g("DAV:displayname"))
 								{
-									currentText = new ipw61r();
+									currentText = new j2cs.ipw61r();
 								}
 								else if (tmp.g("DAV:getcontentlanguage"))
 								{
-									currentText = new ipw61r();
+									currentText = new j2cs.ipw61r();
 								}
 								else if (tmp.g("DAV:getcontentlength"))
 								{
-									currentText = new ipw61r();
+									currentText = new j2cs.ipw61r();
 								}
 								else if (tmp.g("DAV:getcontenttype"))
 								{
-									currentText = new ipw61r();
+									currentText = new j2cs.ipw61r();
 								}
 								else if (tmp.g("DAV:getlastmodified"))
 								{
-									currentText = new ipw61r();
+									currentText = new j2cs.ipw61r();
 								}
 							}
 							else
 							{
-								propertyXml = new ipw61r();
+								propertyXml = new j2cs.ipw61r();
 								propertyXml.i("<" + ipw61s.c(qualifiedName) + ipw61s.c(BuildAttributes()) + (empty ? "/>" : ">"));
 							}
 						}
@@ -240,13 +240,13 @@ namespace nsoftware.core
 							{
 							}
 						}
-						displayNameText = new ipw61r();
-						languageText = new ipw61r();
-						lengthText = new ipw61r();
-						typeText = new ipw61r();
-						modifiedText = new ipw61r();
+						displayNameText = new j2cs.ipw61r();
+						languageText = new j2cs.ipw61r();
+						lengthText = new j2cs.ipw61r();
+						typeText = new j2cs.ipw61r();
+						modifiedText = new j2cs.ipw61r();
 						firstPropIndex = -1;
-						statusText = new ipw61r();
+						statusText = new j2cs.ipw61r();
 						break;
 					case 4:
 						/* Parse our properties here. */

@@ -42,14 +42,14 @@ namespace nsoftware.core {
 		private ipw61s[] registrationNames = new ipw61s[0];
 		private ipw61s[] registrationValues = new ipw61s[0];
 		private ipw61ba[] buddies = new ipw61ba[0];
-		private ipw61r messageOtherData = new ipw61r();
+		private j2cs.ipw61r messageOtherData = new j2cs.ipw61r();
 		private ipw61s messageThread = ipw61bp.d;
 		private ipw61s messageSubject = ipw61bp.d;
 		private ipw61s messageText = ipw61bp.d;
 		private ipw61s messageHtml = ipw61bp.d;
 		private bool parseHtml = false;
-		private ipw61r plainTextBuffer;
-		private ipw61r htmlBuffer;
+		private j2cs.ipw61r plainTextBuffer;
+		private j2cs.ipw61r htmlBuffer;
 		private static ipw61s[] messageTypes;
 		private bool inPreformatted = false;
 		private int messageType = 0;
@@ -150,7 +150,7 @@ namespace nsoftware.core {
 		}
 		
 		public ipw61s ff() {
-			ipw61s user = jid.aco;
+			ipw61s user = jid.user;
 			return user;
 		}
 		
@@ -167,8 +167,8 @@ namespace nsoftware.core {
 			
 			if (userDomain.s() > 0) {
 				domain = userDomain;
-			} else if (jid.c.s() > 0) {
-				domain = jid.c;
+			} else if (jid.domain.s() > 0) {
+				domain = jid.domain;
 			} else {
 				domain = ez();
 			}
@@ -185,8 +185,8 @@ namespace nsoftware.core {
 			
 			if (serverDomain.s() > 0) {
 				domain = serverDomain;
-			} else if (jid.c.s() > 0) {
-				domain = jid.c;
+			} else if (jid.domain.s() > 0) {
+				domain = jid.domain;
 			} else {
 				domain = e4();
 			}
@@ -224,7 +224,7 @@ namespace nsoftware.core {
 		}
 		
 		public ipw61s er() {
-			ipw61s resource = jid.d;
+			ipw61s resource = jid.resource;
 			return resource;
 		}
 		
@@ -237,18 +237,18 @@ namespace nsoftware.core {
 		}
 		
 		public ipw61s af(ipw61s user) {
-			ipw61s fullJid = new ipw61by(user, eq()).acn;
+			ipw61s fullJid = new ipw61by(user, eq()).jid;
 			return fullJid;
 		}
 		
 		public ipw61s fj() {
-			ipw61s fullJid = jid.acn;
+			ipw61s fullJid = jid.jid;
 			return fullJid;
 		}
 		
 		public void jt(ipw61s user, ipw61s domain, ipw61s resource) {
-			jid.b();
-			jid.a(user, domain, resource);
+			jid.clear();
+			jid.parse(user, domain, resource);
 		}
 		
 		public int fh() {
@@ -388,8 +388,8 @@ namespace nsoftware.core {
 		
 		public void ao(ipw61s value) {
 			if (parseHtml) {
-				htmlBuffer = new ipw61r();
-				plainTextBuffer = new ipw61r();
+				htmlBuffer = new j2cs.ipw61r();
+				plainTextBuffer = new j2cs.ipw61r();
 				htmlParser.u(value);
 				messageHtml = htmlBuffer.g();
 				messageText = plainTextBuffer.g();
@@ -418,30 +418,30 @@ namespace nsoftware.core {
 		
 		public ipw61s c2(int index) {
 			checkBuddyIndex(index);
-			ipw61s buddyJid = buddies[--index].a;
+			ipw61s buddyJid = buddies[--index].id;
 			return buddyJid;
 		}
 		
 		public ipw61s c3(int index) {
 			checkBuddyIndex(index);
-			ipw61s groups = buddies[--index].d;
+			ipw61s groups = buddies[--index].group;
 			return groups;
 		}
 		
 		public void h8(int index, ipw61s groups) {
 			checkBuddyIndex(index);
-			ju(buddies[index - 1].a, buddies[index - 1].b, groups);
+			ju(buddies[index - 1].id, buddies[index - 1].name, groups);
 		}
 		
 		public ipw61s c7(int index) {
 			checkBuddyIndex(index);
-			ipw61s name = buddies[--index].b;
+			ipw61s name = buddies[--index].name;
 			return name;
 		}
 		
 		public int cw(int index) {
 			checkBuddyIndex(index);
-			int subscription = buddies[--index].c;
+			int subscription = buddies[--index].subscription;
 			return subscription;
 		}
 		
@@ -509,7 +509,7 @@ namespace nsoftware.core {
 		}
 		
 		public void hp(ipw61s user, ipw61s pass) {
-			jid.c = ipw61s.e("");
+			jid.domain = ipw61s.e("");
 			ah(user);
 			@as(pass);
 			az();
@@ -703,7 +703,7 @@ namespace nsoftware.core {
 				e6();
 				i1(server, es());
 				fg();
-				ipw61r fields = new ipw61r();
+				j2cs.ipw61r fields = new j2cs.ipw61r();
 				
 				for (int index = 1; index <= eo(); ++index) {
 					ipw61s name = cx(index);
@@ -741,7 +741,7 @@ namespace nsoftware.core {
 			sendRequest(query);
 			stanza.x(ipw61s.e("/iq/query/"));
 			int count = stanza.ej();
-			ipw61r request = new ipw61r();
+			j2cs.ipw61r request = new j2cs.ipw61r();
 			request.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("<iq type='set' id='"), nextId()), ipw61s.e("'>"))));
 			request.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("<query xmlns='"), nsAuth), ipw61s.e("'>"))));
 			bool digestSupported = stanza.q(ipw61s.e("digest"));
@@ -873,10 +873,10 @@ namespace nsoftware.core {
 		}
 		
 		private void sendRosterItem(ipw61s user, ipw61s name, ipw61s groups) {
-			ipw61r groupElements = new ipw61r();
+			j2cs.ipw61r groupElements = new j2cs.ipw61r();
 			
 			if (groups.s() > 0) {
-				ipw61a tokens = new ipw61a(groups, ipw61s.e(","));
+				j2cs.ipw61a tokens = new j2cs.ipw61a(groups, ipw61s.e(","));
 				
 				while (tokens.g()) {
 					groupElements.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e("<group>"), xmlEncode(tokens.e())), ipw61s.e("</group>"))));
@@ -900,7 +900,7 @@ namespace nsoftware.core {
 			}
 			
 			if (buddy != null && index < buddies.Length) {
-				ipw61a tokens = new ipw61a(buddy.d, ipw61s.e(","));
+				j2cs.ipw61a tokens = new j2cs.ipw61a(buddy.group, ipw61s.e(","));
 				ipw61s group;
 				
 				while (tokens.g()) {
@@ -932,8 +932,8 @@ namespace nsoftware.core {
 			}
 			
 			if (groups.s() > 0) {
-				ipw61r remaining = new ipw61r();
-				ipw61a tokens = new ipw61a(buddy.d, ipw61s.e(","));
+				j2cs.ipw61r remaining = new j2cs.ipw61r();
+				j2cs.ipw61a tokens = new j2cs.ipw61a(buddy.group, ipw61s.e(","));
 				ipw61s group;
 				
 				while (tokens.g()) {
@@ -1379,14 +1379,14 @@ namespace nsoftware.core {
 				throw new ipw61ez(606);
 			}
 			
-			buddy.a = stanza.t(ipw61s.e("jid"));
-			buddy.b = stanza.t(ipw61s.e("name"));
-			buddy.e = stanza.t(ipw61s.e("ask"));
+			buddy.id = stanza.t(ipw61s.e("jid"));
+			buddy.name = stanza.t(ipw61s.e("name"));
+			buddy.realName = stanza.t(ipw61s.e("ask"));
 			ipw61s subscription = stanza.t(ipw61s.e("subscription"));
 			
 			for (int index = 0; index < ace.Length; ++index) {
 				if (subscription.i(ipw61s.c(ace[index]))) {
-					buddy.c = index;
+					buddy.subscription = index;
 				}
 			}
 			
@@ -1399,7 +1399,7 @@ namespace nsoftware.core {
 					throw new ipw61ez(606);
 				}
 				
-				buddy.d = ipw61s.l(buddy.d, ipw61s.l(ipw61s.e((group > 1) ? "," : ""), stanza.en()));
+				buddy.group = ipw61s.l(buddy.group, ipw61s.l(ipw61s.e((group > 1) ? "," : ""), stanza.en()));
 				stanza.x(ipw61s.e(".."));
 			}
 			
@@ -1417,7 +1417,7 @@ namespace nsoftware.core {
 				}
 			}
 			
-			if (buddy.c != 4) {
+			if (buddy.subscription != 4) {
 				if (index == buddies.Length) {
 					ipw61ba[] grown = new ipw61ba[index + 1];
 					ipw61v.b(buddies, 0, grown, 0, index);
@@ -1442,8 +1442,8 @@ namespace nsoftware.core {
 		}
 		
 		private ipw61s serializeElement(ipw61s path) {
-			ipw61r attributes = new ipw61r();
-			ipw61r children = new ipw61r();
+			j2cs.ipw61r attributes = new j2cs.ipw61r();
+			j2cs.ipw61r children = new j2cs.ipw61r();
 			stanza.x(path);
 			ipw61s name = stanza.e4();
 			ipw61s text = stanza.en();
@@ -1622,7 +1622,7 @@ namespace nsoftware.core {
 			if (eventSink != null) {
 				try {
 					ipw61by sender = new ipw61by(from);
-					eventSink.bd(sender.aco, sender.c, sender.d, body, html);
+					eventSink.bd(sender.user, sender.domain, sender.resource, body, html);
 				} catch (Exception) {}
 			}
 		}
@@ -1655,7 +1655,7 @@ namespace nsoftware.core {
 			if (eventSink != null) {
 				try {
 					ipw61by sender = new ipw61by(from);
-					eventSink.bd(sender.aco, sender.c, sender.d, availability, statusText);
+					eventSink.bd(sender.user, sender.domain, sender.resource, availability, statusText);
 				} catch (Exception) {}
 			}
 		}
@@ -1664,13 +1664,13 @@ namespace nsoftware.core {
 			if (eventSink != null) {
 				try {
 					ipw61by sender = new ipw61by(from);
-					eventSink.bd(sender.aco, sender.c, accept);
+					eventSink.bd(sender.user, sender.domain, accept);
 				} catch (Exception) {}
 			}
 		}
 		
 		private ipw61s xmlEncode(ipw61s text) {
-			ipw61r encoded = new ipw61r();
+			j2cs.ipw61r encoded = new j2cs.ipw61r();
 			char current;
 			
 			for (int index = 0; index < text.s(); ++index) {
@@ -1715,13 +1715,13 @@ namespace nsoftware.core {
 			return result;
 		}
 		
-		private static void appendString(ipw61r buffer, ipw61s text) {
+		private static void appendString(j2cs.ipw61r buffer, ipw61s text) {
 			if (buffer != null) {
 				buffer.i(ipw61s.c(text));
 			}
 		}
 		
-		private static void appendChar(ipw61r buffer, char value) {
+		private static void appendChar(j2cs.ipw61r buffer, char value) {
 			if (buffer != null) {
 				buffer.a(value);
 			}

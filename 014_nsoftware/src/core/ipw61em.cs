@@ -882,8 +882,8 @@ namespace nsoftware.core
                 t(ipw61s.e("IP*Works! Version 6.0 RSS Component"));
             }
 
-            var xml = new ipw61r("<?xml version=\"1.0\"?>\r\n");
-            ipw61r namespaces = new ipw61r();
+            var xml = new j2cs.ipw61r("<?xml version=\"1.0\"?>\r\n");
+            j2cs.ipw61r namespaces = new j2cs.ipw61r();
             for (int index = 0; index <= eh(); index++)
             {
                 ipw61s uri = cx(index);

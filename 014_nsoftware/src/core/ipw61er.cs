@@ -41,7 +41,7 @@ namespace nsoftware.core
 
         private ipw61s rawCommand;
 
-        private ipw61r articleHeaders;
+        private j2cs.ipw61r articleHeaders;
 
         private ipw61j articleText;
 
@@ -339,7 +339,7 @@ namespace nsoftware.core
             throw new ipw61b5(186);
             ipw61s groups = (newsgroups.s() > 0 ? newsgroups : currentGroup);
             r(ipw61s.e("POST"));
-            ipw61r headers = new ipw61r();
+            j2cs.ipw61r headers = new j2cs.ipw61r();
             headers.i(ipw61s.c(ipw61s.l(base.q.ar(ipw61s.l(ipw61s.e("From: "), from), maxHeaderLength), ipw61bp.g)));
             headers.i(ipw61s.c(ipw61s.l(base.q.ar(ipw61s.l(ipw61s.e("Subject: "), subject), maxHeaderLength), ipw61bp.g)));
             headers.i(ipw61s.c(ipw61s.l(base.q.@as(ipw61s.l(ipw61s.e("Newsgroups: "), groups), maxHeaderLength), ipw61bp.g)));
@@ -433,7 +433,7 @@ namespace nsoftware.core
             // is delivered through events alone.
             if (base.e != 0L)
             {
-                articleHeaders = new ipw61r();
+                articleHeaders = new j2cs.ipw61r();
                 articleText = new ipw61j();
             }
         }

@@ -420,8 +420,8 @@ namespace nsoftware.core {
                         break;
                     }
                 }
-                // ipw61d limits reading to this part's byte range of the source.
-                this.codec.g = new ipw61d(input, this.partOffsets[index], this.partLengths[index]);
+                // LimitedInputStream limits reading to this part's byte range of the source.
+                this.codec.g = new LimitedInputStream(input, this.partOffsets[index], this.partLengths[index]);
                 nsoftware.core.j2cs.ipw61t tempFile = null;
                 if (toFile) {
                     try {
@@ -930,16 +930,16 @@ namespace nsoftware.core {
         /// otherwise from the first line block read.
         /// </summary>
         internal void h4(nsoftware.core.j2cs.ipw61q input, long length) {
-            ipw61k progressInput = new ipw61k(input, length, 0, 100, this, base.s);
-            ipw61a8 reader = new ipw61a8(progressInput, ipw61bp.l);
+            ProgressInputStream progressInput = new ProgressInputStream(input, length, 0, 100, this, base.s);
+            BoundaryInputStream reader = new BoundaryInputStream(progressInput, ipw61bp.l);
             if (this.headerText.s() == 0) {
-                this.headerText = nsoftware.core.j2cs.ipw61s.l(reader.n(base.q), ipw61bp.g);
+                this.headerText = nsoftware.core.j2cs.ipw61s.l(reader.ReadToEnd(base.q), ipw61bp.g);
             }
             this.partFields[this.maxParts][0] = this.headerText;
             this.c7(this.maxParts);
-            // Body offsets are byte positions in the source, read from reader.g() after the
+            // Body offsets are byte positions in the source, read from reader.GetBytesConsumed() after the
             // headers, so DecodePart can later seek back into the same source.
-            this.partOffsets[this.maxParts] = reader.g();
+            this.partOffsets[this.maxParts] = reader.GetBytesConsumed();
             // Without a boundary the whole body is one part: part 0 gets the message headers and
             // the full body range, and partCount becomes 1.
             if (this.boundary.s() == 0) {
@@ -953,17 +953,17 @@ namespace nsoftware.core {
             else {
                 // Skips the preamble up to the first delimiter. The preamble length is stored as
                 // the body of the message slot, minus the delimiter ("--" plus boundary).
-                reader.k(ipw61b2.s(nsoftware.core.j2cs.ipw61s.l(nsoftware.core.j2cs.ipw61s.e("--"), this.boundary)));
-                reader.n(base.q);
-                this.partLengths[this.maxParts] = reader.g() - this.partOffsets[this.maxParts] - (this.boundary.s() + 2);
+                reader.SetBoundary(ipw61b2.s(nsoftware.core.j2cs.ipw61s.l(nsoftware.core.j2cs.ipw61s.e("--"), this.boundary)));
+                reader.ReadToEnd(base.q);
+                this.partLengths[this.maxParts] = reader.GetBytesConsumed() - this.partOffsets[this.maxParts] - (this.boundary.s() + 2);
                 nsoftware.core.j2cs.ipw61s delimiter = nsoftware.core.j2cs.ipw61s.l(nsoftware.core.j2cs.ipw61s.e("--"), this.boundary);
                 // + 2 removes the line break before the delimiter from the part length. For a
                 // boundary "b" the delimiter "--b" makes 5 bytes to remove.
                 int delimiterLength = delimiter.s() + 2;
                 // At most maxParts parts are read; later parts in the source are ignored.
                 for (this.partCount = 0; this.partCount < this.maxParts; this.partCount++) {
-                    reader.k(ipw61bp.l);
-                    nsoftware.core.j2cs.ipw61s line = reader.n(base.q);
+                    reader.SetBoundary(ipw61bp.l);
+                    nsoftware.core.j2cs.ipw61s line = reader.ReadToEnd(base.q);
                     // The remainder of the delimiter line is "--" for the closing delimiter, which
                     // ends the message.
                     if (line.k("--")) {
@@ -976,13 +976,13 @@ namespace nsoftware.core {
                         ? nsoftware.core.j2cs.ipw61s.l(nsoftware.core.j2cs.ipw61s.e(line.o(2)), ipw61bp.g)
                         : ipw61bp.d;
                     this.c7(this.partCount);
-                    this.partOffsets[this.partCount] = reader.g();
-                    reader.k(ipw61b2.s(delimiter));
+                    this.partOffsets[this.partCount] = reader.GetBytesConsumed();
+                    reader.SetBoundary(ipw61b2.s(delimiter));
                     // Reaching the end without another delimiter gives error 282.
-                    if (!reader.f()) {
+                    if (!reader.SkipToBoundary()) {
                         throw new ipw61db(282);
                     }
-                    this.partLengths[this.partCount] = reader.g() - this.partOffsets[this.partCount] - delimiterLength;
+                    this.partLengths[this.partCount] = reader.GetBytesConsumed() - this.partOffsets[this.partCount] - delimiterLength;
                 }
             }
         }
@@ -1126,7 +1126,7 @@ namespace nsoftware.core {
                 }
                 int size = this.c6(index);
                 int share = (int)(size * 100L / this.totalSize);
-                this.codec.g = new ipw61k(input, size, this.progressPos, this.progressPos + share, this, (base.s));
+                this.codec.g = new ProgressInputStream(input, size, this.progressPos, this.progressPos + share, this, (base.s));
                 this.progressPos += share;
                 try {
                     switch (this.dg(index)) {

@@ -1,13 +1,14 @@
 namespace nsoftware.core
 {
-    // Error raised while encoding or decoding tag-length-value data.
-    internal class ipw61s : ipw61bn
+    // Error raised while encoding or decoding tag-length-value data. (Named apart from the string
+    // class j2cs.ipw61s, whose short name the core files use.)
+    internal class BerException : ipw61bn
     {
-        internal ipw61s(int code, j2cs.ipw61s message) : base(code, message)
+        internal BerException(int code, j2cs.ipw61s message) : base(code, message)
         {
         }
 
-        internal ipw61s(int code) : base(code, (j2cs.ipw61s)null)
+        internal BerException(int code) : base(code, (j2cs.ipw61s)null)
         {
         }
 

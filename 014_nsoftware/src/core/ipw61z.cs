@@ -591,7 +591,7 @@ internal class ipw61z : ipw61bw {
     base.bj();
     if (!base.f.f("}")) 
       return;
-    ipw61r response = new ipw61r(ipw61s.c(base.f));
+    j2cs.ipw61r response = new j2cs.ipw61r(ipw61s.c(base.f));
     while(base.f.f("}")) {
       response.i(ipw61s.c(ipw61bp.g));
       int literalLength = ipw61z.w(ipw61s.e(base.f.d(base.f.w('{') + 1,base.f.s() - 1)));
@@ -675,7 +675,7 @@ internal class ipw61z : ipw61bw {
 
   private ipw61s FormatAddress(ipw61s address) {
     ipw61dd tokens = new ipw61dd(address,true);
-    ipw61r text = new ipw61r();
+    j2cs.ipw61r text = new j2cs.ipw61r();
     ipw61s personalName = tokens.d();
     if (!personalName.i("NIL")) {
       text.i(ipw61s.c(ipw61s.l((this.q).ab(personalName),ipw61s.e(" "))));
@@ -692,10 +692,10 @@ internal class ipw61z : ipw61bw {
     }
     ipw61dd tokens;
     ipw61s address;
-    ipw61r text;
+    j2cs.ipw61r text;
     tokens = new ipw61dd(addresses,true);
     address = tokens.b(false);
-    text = new ipw61r(ipw61s.c(this.FormatAddress(address)));
+    text = new j2cs.ipw61r(ipw61s.c(this.FormatAddress(address)));
     while((address = tokens.b(false)).s() > 0) {
       text.i(", ").i(ipw61s.c((this.FormatAddress(address))));
     }
@@ -768,7 +768,7 @@ internal class ipw61z : ipw61bw {
     ipw61dd tokens = new ipw61dd(structure,true);
     ipw61s part = tokens.b(false);
     if (part.k(ipw61s.c(ipw61z.e))) {
-      ipw61r subtypeText = new ipw61r();
+      j2cs.ipw61r subtypeText = new j2cs.ipw61r();
       ipw61dd.f(tokens.c(),0,subtypeText);
       ipw61s subtype = subtypeText.g();
       this.contentType = ipw61s.l(ipw61s.e("multipart/"),subtype);
@@ -982,9 +982,9 @@ internal class ipw61z : ipw61bw {
   }
 
   private void SendCommand(ipw61s command,ipw61s argument1,ipw61s argument2,ipw61s literal) {
-    ipw61r line;
+    j2cs.ipw61r line;
     ipw61s tag;
-    line = new ipw61r();
+    line = new j2cs.ipw61r();
     tag = ipw61b2.n(this.tagCounter = this.tagCounter + 1);
     line.i(ipw61s.c(tag)).a(' ');
     line.i(ipw61s.c(command));

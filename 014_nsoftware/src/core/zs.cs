@@ -185,7 +185,7 @@ class ipw61a {
 		try {
 			v.t();
 		}
-		catch(ipw61s error) {
+		catch(BerException error) {
 			// Code 447 here means the packet did not fit, so the buffer size is reported.
 			if(error.ol == 447) { // buffer too small
 				throw new ipw61an(317, j2cs.ipw61s.e("Buffer size (" + s.fm() + ") might be too small."));

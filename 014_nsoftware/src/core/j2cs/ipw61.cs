@@ -6,6 +6,8 @@ namespace nsoftware.core.j2cs
 
     #region Utility Classes
     internal class ipw61v {
+        // Called as b elsewhere in the library.
+        internal static void b(Array src, int src_position, Array dst, int dst_position, int length) { arraycopy(src, src_position, dst, dst_position, length); }
         internal static void arraycopy(Array src, int src_position, Array dst, int dst_position, int length) {
             Array.Copy(src,src_position,dst,dst_position,length);
         }
@@ -13,7 +15,7 @@ namespace nsoftware.core.j2cs
         /// Milliseconds since 1970-01-01 UTC; 621355968000000000 is the tick count of that epoch.
         /// For example, DateTime ticks of 621355968010000000 give 1000.
         /// </summary>
-        internal static long getTimeMillis() {
+        internal static long a() {
             return ((DateTime.UtcNow.Ticks - 621355968000000000) / TimeSpan.TicksPerMillisecond);
         }
     }
@@ -49,7 +51,7 @@ namespace nsoftware.core.j2cs
         /// enter calls. A nested enter takes the monitor again, bumps this thread's count, then
         /// releases the extra hold, so exactly one hold remains.
         /// </summary>
-        internal static void enter(object syncRoot) {
+        internal static void d(object syncRoot) {
             System.Threading.Monitor.Enter(syncRoot);
             Hashtable myThreadTable = getThreadTable(syncRoot);
             int threadCount = (int)myThreadTable[System.Threading.Thread.CurrentThread];
@@ -61,7 +63,7 @@ namespace nsoftware.core.j2cs
         /// zero. Each exit must pair with an earlier enter on the same thread; otherwise the count
         /// goes negative and the monitor is never released.
         /// </summary>
-        internal static void exit(object syncRoot) {
+        internal static void c(object syncRoot) {
             Hashtable myThreadTable = getThreadTable(syncRoot);
             int threadCount = (int)myThreadTable[System.Threading.Thread.CurrentThread];
             myThreadTable[System.Threading.Thread.CurrentThread] = --threadCount;
@@ -83,12 +85,12 @@ namespace nsoftware.core.j2cs
         /// whatever timeout is passed. Waiters therefore poll, and notifyAll below only yields the
         /// thread.
         /// </summary>
-        internal static void wait(object syncRoot, int timeout) {
+        internal static void a(object syncRoot, int timeout) {
             monitorexit(syncRoot);
             System.Threading.Thread.Sleep(20);
             monitorenter(syncRoot);
         }
-        internal static void notifyAll(object syncRoot) {
+        internal static void b(object syncRoot) {
             System.Threading.Thread.Sleep(0);
         }
     }
@@ -120,6 +122,26 @@ namespace nsoftware.core.j2cs
             // A null operand is rendered as the text "null", so the result is never null.
             return (new ipw61s((null == first ? "null" : first.str) + (null == second ? "null" : second.str)));
         }
+        // The rest of the library calls make, getString and plus by these short names.
+        internal static ipw61s e(string str) { return make(str); }
+        internal static string c(ipw61s value) { return getString(value); }
+        internal static ipw61s l(ipw61s first, ipw61s second) { return plus(first, second); }
+        internal int s() { return length(); }
+        internal char p(int index) { return charAt(index); }
+        internal string o(int index) { return substring(index); }
+        internal string d(int start, int end) { return substring(start, end); }
+        internal string t() { return toLowerCase(); }
+        internal ipw61s r() { return trim(); }
+        internal int j(string value) { return indexOf(value); }
+        internal int n(string value, int start) { return indexOf(value, start); }
+        internal int x(char chr) { return indexOf(chr); }
+        internal int b(char chr, int index) { return indexOf(chr, index); }
+        internal int w(char chr) { return lastIndexOf(chr); }
+        internal bool k(string prefix) { return startsWith(prefix); }
+        internal bool f(string suffix) { return endsWith(suffix); }
+        internal bool g(string value) { return equals(value); }
+        internal bool i(string value) { return equalsIgnoreCase(value); }
+        internal byte[] u() { return getBytes(); }
         internal char charAt(int index) {
             return str[index];
         }
@@ -236,14 +258,14 @@ namespace nsoftware.core.j2cs
             else
                 return System.IO.Path.Combine(dir,name);
         }
-        internal ipw61s getName()
+        internal ipw61s f()
         {
             if (null == file)
                 return ipw61s.make("");
             else
                 return ipw61s.make(file.Name);
         }
-        public string getAbsolutePath()
+        public string h()
         {
             return file.FullName;
         }
@@ -269,7 +291,7 @@ namespace nsoftware.core.j2cs
         }
 
         [System.Runtime.CompilerServices.SpecialName]
-        internal long length()
+        internal long l()
         {
             try
             {
@@ -285,7 +307,7 @@ namespace nsoftware.core.j2cs
             ipw61t result = new ipw61t(System.IO.Path.GetTempPath() + (DateTime.Now.Ticks % 100003L) + ".tmp");
             return result;
         }
-        internal static ipw61t createTempFile(string dir)
+        internal static ipw61t c(string dir)
         {
             ipw61t result = new ipw61t(dir + (DateTime.Now.Ticks % 100003L) + ".tmp");
             return result;
@@ -299,12 +321,12 @@ namespace nsoftware.core.j2cs
         {
             try
             {
-                file.MoveTo(ipw61s.getString(target.getCanonicalPath()));
+                file.MoveTo(ipw61s.getString(target.j()));
             }
             catch (Exception) { return false; }
             return true;
         }
-        internal ipw61s getCanonicalPath()
+        internal ipw61s j()
         {
             if (file == null) throw notFoundException;
             return ipw61s.make(file.FullName);
@@ -365,7 +387,7 @@ namespace nsoftware.core.j2cs
         public object Clone() {
             return new ipw61o((ArrayList)vect.Clone());
         }
-        internal int size() {
+        internal int g() {
             return vect.Count;
         }
         internal void removeAllElements() {
@@ -374,19 +396,19 @@ namespace nsoftware.core.j2cs
         /// <summary>
         /// Truncates, or pads with null entries, to exactly size elements.
         /// </summary>
-        internal void setSize(int size) {
+        internal void c(int size) {
             if (size < vect.Count) {
                 vect.RemoveRange(size, vect.Count - size);
             }
-            while (size > vect.Count) addElement(null);
+            while (size > vect.Count) q(null);
         }
         internal void insertElementAt(object obj, int index) {
             vect.Insert(index, obj);
         }
-        internal void addElement(object obj) {
+        internal void q(object obj) {
             vect.Add(obj);
         }
-        internal void add(object obj) {
+        internal void m(object obj) {
             vect.Add(obj);
         }
         internal void setElementAt(object obj, int index) {
@@ -395,7 +417,7 @@ namespace nsoftware.core.j2cs
         internal void set(int index, object obj) {
             vect[index] = obj;
         }
-        internal int indexOf(object obj) {
+        internal int n(object obj) {
             // Strings are wrapped so they compare equal to stored ipw61s items. ipw61s.Equals
             // unwraps its argument to compare the text.
             if (obj is string) return vect.IndexOf(new ipw61s((string)obj));
@@ -408,14 +430,14 @@ namespace nsoftware.core.j2cs
         internal bool contains(object obj) {
             return vect.Contains(obj);
         }
-        internal object lastElement() {
+        internal object h() {
             if (vect.Count == 0) throw new Exception();
             return vect[vect.Count-1];
         }
-        internal bool isEmpty() {
+        internal bool f() {
             return vect.Count == 0;
         }
-        internal int lastIndexOf(object value) {
+        internal int o(object value) {
             for (int i = vect.Count - 1; i >= 0; i--) {
                 if (value is string) {
                     if (new ipw61s((string)value).Equals(vect[i])) return i;
@@ -423,13 +445,13 @@ namespace nsoftware.core.j2cs
             }
             return -1;
         }
-        internal object elementAt(int index) {
+        internal object b(int index) {
             return vect[index];
         }
         internal object get(int index) {
             return vect[index];
         }
-        internal void removeElementAt(int index) {
+        internal void a(int index) {
             vect.RemoveAt(index);
         }
         public override string ToString() {
@@ -459,7 +481,7 @@ namespace nsoftware.core.j2cs
             position = 0;
             elements = null;
         }
-        public virtual Object nextElement() {
+        public virtual Object a4() {
             // Only position equal to Count falls through to the indexer, which then throws
             // ArgumentOutOfRangeException instead of ipw61d.
             if ((elements == null) || (position > elements.Count))
@@ -467,7 +489,7 @@ namespace nsoftware.core.j2cs
             else
                 return elements[position++];
         }
-        public virtual bool hasMoreElements() {
+        public virtual bool a5() {
             if ((elements != null) && (position < elements.Count))
                 return true;
             else

@@ -148,14 +148,14 @@ namespace nsoftware.core.j2cs{
         /// Caches the start of the next token so a following nextToken need not skip delimiters
         /// again; calling it never moves the current position.
         /// </summary>
-        internal bool hasMoreTokens() {
+        internal bool g() {
             iposNextToken = skipLeadingDelimiters(iposFirstToken);
       
             bool   bResult = iposNextToken < iposEndOfString;
             return bResult;
         }
     
-        internal ipw61s nextToken() {
+        internal ipw61s e() {
             //  If hasMoreTokens has been called immediately prior to this call
             //  and the delimiters have not changed since, we already know the
             //  starting point of the next token, so start traversal from there.
@@ -181,22 +181,22 @@ namespace nsoftware.core.j2cs{
         /// <summary>
         /// The new delimiters stay in force for every later call, not just this one.
         /// </summary>
-        internal ipw61s nextToken(ipw61s _delim) {
+        internal ipw61s e(ipw61s _delim) {
             sTheDelimiters         = _delim;
             calculatedNextMoreTokensPosition = true;
             computeHighestDelimiter();
-            ipw61s       str = nextToken();
+            ipw61s       str = e();
 
             return str;
         }
     
         public override bool a5() {
-            bool bResult = hasMoreTokens();
+            bool bResult = g();
             return bResult;
         }
         
         public override object a4() {
-            object sResult = nextToken();
+            object sResult = e();
             return sResult;
         }
         

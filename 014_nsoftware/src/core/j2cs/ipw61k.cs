@@ -49,7 +49,7 @@ namespace nsoftware.core.j2cs{
 		/// Reads one line ending in "\n", "\r" or "\r\n"; the terminator is dropped.
 		/// </summary>
 		public virtual string c() {
-			ipw61j b = new ipw61j();
+			nsoftware.core.ipw61j b = new nsoftware.core.ipw61j();
 			int i = -1;
 			while ((i = file.ReadByte()) != -1) {
 				if (i == '\r') {
