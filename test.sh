@@ -5,4 +5,4 @@ cd "$(dirname "$0")"
 ./build.sh
 ./install.sh
 export MONO_IOMAP=all
-xvfb-run -a dotnet test NoteTaker.slnx -nologo --no-build "$@"
+./with-display.sh dotnet test NoteTaker.slnx -nologo --no-build "$@"

@@ -82,6 +82,10 @@ namespace Microsoft.WindowsCE.Forms
                 coredll_set_bridge(findCallback, isWindowCallback, deliverCallback);
                 coredll_set_bridge2(foregroundCallback, textCallback);
                 nativeBridge = true;
+                // Native threads (a playing audio server) must not call back while the runtime shuts down.
+                EventHandler detach = (sender, e) => { coredll_set_bridge(null, null, null); coredll_set_bridge2(null, null); };
+                AppDomain.CurrentDomain.ProcessExit += detach;
+                AppDomain.CurrentDomain.DomainUnload += detach;
             }
             catch (DllNotFoundException) { }
             catch (EntryPointNotFoundException) { }
@@ -93,7 +97,7 @@ namespace Microsoft.WindowsCE.Forms
         public MessageWindow()
         {
             context = SynchronizationContext.Current ?? ThreadContext();
-            hwnd = new IntPtr(Interlocked.Increment(ref nextHandle));
+            hwnd = CrossProcess.Claim(() => new IntPtr(Interlocked.Increment(ref nextHandle)));
             lock (windows) windows[hwnd] = this;
         }
 
@@ -173,11 +177,11 @@ namespace Microsoft.WindowsCE.Forms
 
         public static void PostMessage(ref Message m) { Deliver(ref m, false, true); }
 
-        static void Deliver(ref Message m, bool wait, bool toNative)
+        internal static void Deliver(ref Message m, bool wait, bool toNative)
         {
             MessageWindow w = Lookup(m.HWnd);
             if (w != null) w.Deliver(ref m, wait);
-            else if (!DeliverToControl(ref m, wait) && toNative && nativeBridge)
+            else if (!DeliverToControl(ref m, wait) && !(toNative && CrossProcess.Deliver(ref m, wait)) && toNative && nativeBridge)
             {
                 int handled;
                 m.Result = coredll_deliver(m.HWnd, m.Msg, m.WParam, m.LParam, wait ? 0 : 1, out handled);
@@ -187,6 +191,7 @@ namespace Microsoft.WindowsCE.Forms
         public void Dispose()
         {
             lock (windows) windows.Remove(hwnd);
+            CrossProcess.Release(hwnd);
             hwnd = IntPtr.Zero;
             GC.SuppressFinalize(this);
         }
@@ -194,6 +199,7 @@ namespace Microsoft.WindowsCE.Forms
         ~MessageWindow()
         {
             lock (windows) windows.Remove(hwnd);
+            CrossProcess.Release(hwnd);
         }
     }
 }

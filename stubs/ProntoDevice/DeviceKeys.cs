@@ -27,7 +27,6 @@ namespace ProntoDevice
             public bool IsEmpty { get { return Braille == 0 && Display == 0 && Routing == 0 && System == 0 && Joystick == 0; } }
         }
 
-        internal static int KeyboardMode = 1;
         static int braille, display, routing, system, joystick;
         static readonly object sync = new object();
         static Thread reader;

@@ -43,8 +43,6 @@ namespace ProntoDevice
             foreach (var q in list) q.Write(msg);
         }
 
-        public static bool HasReaders { get { lock (readers) return readers.Count > 0; } }
-
         static byte[] Read(IntPtr p, int n)
         {
             var b = new byte[Math.Max(n, 0)];
@@ -136,6 +134,10 @@ namespace ProntoDevice
                         return Out(outBuf, outSize, Register(Ioctl.setBrailleCalibrationData, new byte[] { 6, 0, 0, 0, 100, 200 }));
                     case Ioctl.getKbdMode:
                         return Out(outBuf, outSize, Register(Ioctl.setKbdMode, BitConverter.GetBytes(1)));
+                    case Ioctl.getBrailleUserDotPressure:
+                    case Ioctl.getBrailleProductionDotPressure:
+                        // Until set: half way between the calibrated limits (100 and 200).
+                        return Out(outBuf, outSize, Register(code == Ioctl.getBrailleUserDotPressure ? Ioctl.setBrailleUserDotPressure : Ioctl.setBrailleProductionDotPressure, BitConverter.GetBytes(150)));
                 }
                 // The remaining controls are settings: a set stores the bytes, its get returns them (zeros before any set).
                 string name = NameOf(code);
@@ -143,7 +145,6 @@ namespace ProntoDevice
                 if (name.StartsWith("set") || name.StartsWith("brailleDisplay"))
                 {
                     registers[code] = input;
-                    if (code == Ioctl.setKbdMode) DeviceKeys.KeyboardMode = input.Length >= 4 ? BitConverter.ToInt32(input, 0) : 0;
                     return true;
                 }
                 if (name.StartsWith("get"))

@@ -185,9 +185,9 @@ Partial Public Class MsgBox
             StartTimeOut(timeout)
         End If
 
+        MyBase.Show()
         Me.Focus()
         TbMessage.Focus()
-        MyBase.Show()
         ' Queued callbacks run only after the new content is set and shown, so they see the new
         ' box as the current one.
         DoOldCallbacks()

@@ -26,6 +26,7 @@
 #include <strings.h>
 #include <sys/time.h>
 #include <time.h>
+#include <sys/mman.h>
 #include <unistd.h>
 
 #define WAIT_OBJECT_0 0
@@ -191,15 +192,19 @@ int ReleaseMutex(void *h)
 /* ---------- debug output, local memory, memory status ---------- */
 void NKDbgPrintfW(const char *text) { if (text) { fputs(text, stderr); fflush(stderr); } }
 
-typedef struct { size_t size; } lhdr_t;
+/* Local memory comes from the low 2 GB of the address space, as handles did on Windows CE: the
+ * program keeps some of them in 32-bit integers (e.g. SetClipboardData(format, hMem As Integer)). */
+typedef struct { size_t size, mapped; } lhdr_t;
 void *LocalAlloc(int flags, int bytes)
 {
-    lhdr_t *p = calloc(1, sizeof(lhdr_t) + (bytes > 0 ? bytes : 0));
-    if (!p) return NULL;
-    p->size = bytes > 0 ? bytes : 0;
+    size_t n = sizeof(lhdr_t) + (bytes > 0 ? (size_t)bytes : 0);
+    void *m = mmap(NULL, n, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
+    if (m == MAP_FAILED) return NULL;                 /* mmap memory is zeroed: LMEM_ZEROINIT holds */
+    lhdr_t *p = m;
+    p->size = bytes > 0 ? (size_t)bytes : 0; p->mapped = n;
     return p + 1;
 }
-void *LocalFree(void *mem) { if (mem) free((lhdr_t *)mem - 1); return NULL; }
+void *LocalFree(void *mem) { if (mem) { lhdr_t *p = (lhdr_t *)mem - 1; munmap(p, p->mapped); } return NULL; }
 int LocalSize(void *mem) { return mem ? (int)((lhdr_t *)mem - 1)->size : 0; }
 
 typedef struct { unsigned length, load, totalPhys, availPhys, totalPage, availPage, totalVirtual, availVirtual; } memstat_t;
@@ -285,7 +290,8 @@ intptr_t coredll_deliver(intptr_t h, int msg, intptr_t w, intptr_t l, int post, 
     pthread_mutex_unlock(&lock);
     if (handled) *handled = win != NULL;
     if (win) return win->proc(win, msg, w, l);
-    if (bridge_deliver && !handled) return bridge_deliver(h, msg, w, l, post);
+    deliver_cb_t d = bridge_deliver;
+    if (d && !handled) return d(h, msg, w, l, post);
     return 0;
 }
 
@@ -347,6 +353,84 @@ int RegisterWindowMessage(const char *name)
 }
 int RegisterWindowMessageW(const char *name) { return RegisterWindowMessage(name); }
 
+/* ---------- clipboard (this process's; formats share the registered-name numbers, as on Windows) ---------- */
+#define CLIP_MAX 32
+static struct { int format; void *mem; } clip[CLIP_MAX];
+static int clip_count, clip_owner;
+
+int RegisterClipboardFormat(const char *name) { return RegisterWindowMessage(name); }
+int RegisterClipboardFormatW(const char *name) { return RegisterWindowMessage(name); }
+int OpenClipboard(void *hwnd) { pthread_mutex_lock(&lock); clip_owner = (int)(intptr_t)hwnd; pthread_mutex_unlock(&lock); return 1; }
+int CloseClipboard(void) { return 1; }
+int GetClipboardOwner(void) { return clip_owner; }
+
+int EmptyClipboard(void)
+{
+    pthread_mutex_lock(&lock);
+    for (int i = 0; i < clip_count; i++) LocalFree(clip[i].mem);
+    clip_count = 0;
+    pthread_mutex_unlock(&lock);
+    return 1;
+}
+
+static int clip_find(int format) { for (int i = 0; i < clip_count; i++) if (clip[i].format == format) return i; return -1; }
+
+/* The clipboard takes over the LocalAlloc block; a block for a format already there replaces it. */
+void *SetClipboardData(int format, intptr_t mem)
+{
+    void *m = (void *)(uintptr_t)(uint32_t)mem;
+    pthread_mutex_lock(&lock);
+    int i = clip_find(format);
+    if (i < 0 && clip_count < CLIP_MAX) { i = clip_count++; clip[i].mem = NULL; }
+    if (i >= 0) {
+        if (clip[i].mem && clip[i].mem != m) LocalFree(clip[i].mem);
+        clip[i].format = format; clip[i].mem = m;
+    }
+    pthread_mutex_unlock(&lock);
+    return i >= 0 ? m : NULL;
+}
+
+void *GetClipboardData(int format)
+{
+    pthread_mutex_lock(&lock);
+    int i = clip_find(format);
+    void *m = i >= 0 ? clip[i].mem : NULL;
+    pthread_mutex_unlock(&lock);
+    return m;
+}
+
+/* A copy the caller frees with LocalFree. */
+int GetClipboardDataAlloc(int format)
+{
+    pthread_mutex_lock(&lock);
+    int i = clip_find(format);
+    void *copy = NULL;
+    if (i >= 0) { int n = LocalSize(clip[i].mem); copy = LocalAlloc(0, n); if (copy) memcpy(copy, clip[i].mem, n); }
+    pthread_mutex_unlock(&lock);
+    return (int)(intptr_t)copy;
+}
+
+int IsClipboardFormatAvailable(int format)
+{
+    pthread_mutex_lock(&lock);
+    int r = clip_find(format) >= 0;
+    pthread_mutex_unlock(&lock);
+    return r;
+}
+
+int CountClipboardFormats(void) { return clip_count; }
+
+/* 0 gives the first format, a format the one after it, the last one 0. */
+int EnumClipboardFormats(int format)
+{
+    pthread_mutex_lock(&lock);
+    int next = 0;
+    if (format == 0) next = clip_count ? clip[0].format : 0;
+    else { int i = clip_find(format); if (i >= 0 && i + 1 < clip_count) next = clip[i + 1].format; }
+    pthread_mutex_unlock(&lock);
+    return next;
+}
+
 /* ---------- audio player server stand-in (xasrv.exe) ---------- */
 #define WM_SETTEXT 0x0C
 #define WM_CLOSE 0x10
@@ -366,7 +450,7 @@ int RegisterWindowMessageW(const char *name) { return RegisterWindowMessage(name
 #define UM_GET_BAL 0x8008
 enum { PLAYING = 0, PAUSED = 1, STOPPED = 2 };
 
-static void xa_post(window_t *w, int msg, intptr_t wp, intptr_t lp) { if (bridge_deliver) bridge_deliver(w->client, msg, wp, lp, 1); }
+static void xa_post(window_t *w, int msg, intptr_t wp, intptr_t lp) { deliver_cb_t d = bridge_deliver; if (d) d(w->client, msg, wp, lp, 1); }
 
 /* Duration in seconds and the stream's format: WAV from its header, anything else at 128 kbit/s. */
 static int media_info(const char *file, int *bitrate, int *channels, int *frequency)
@@ -390,7 +474,7 @@ static int media_info(const char *file, int *bitrate, int *channels, int *freque
 
 typedef struct { window_t *w; int generation; } playback_t;
 
-/* Plays in real time: a time code each second, "stopped" at the end. */
+/* Plays in real time: a time code (position, length in seconds) each second, "stopped" at the end. */
 static void *xa_play(void *arg)
 {
     playback_t *pb = arg; window_t *w = pb->w;
@@ -404,9 +488,9 @@ static void *xa_play(void *arg)
             if (w->params[7] >= 1000) { w->params[7] -= 1000; w->position++; tick = 1; }
             if (w->position >= w->duration) { w->state = STOPPED; end = 1; }
         }
-        int pos = w->position;
+        int pos = w->position, total = w->duration;
         pthread_mutex_unlock(&lock);
-        if (tick) xa_post(w, XA_TIMECODE, pos, pos * 1000);
+        if (tick) xa_post(w, XA_TIMECODE, pos, total);
         if (end) { xa_post(w, XA_STATE, STOPPED, 0); break; }
     }
     free(pb);
@@ -436,8 +520,10 @@ static intptr_t xasrv_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
         pthread_mutex_unlock(&lock);
         int info[4] = { secs, bitrate, channels, frequency };
         struct { int dwData, cbData; void *lpData; } cds = { 0, (int)sizeof info, info };
-        if (bridge_deliver) bridge_deliver(w->client, WM_COPYDATA, (intptr_t)w->hwnd, (intptr_t)&cds, 0);
+        deliver_cb_t d = bridge_deliver;
+        if (d) d(w->client, WM_COPYDATA, (intptr_t)w->hwnd, (intptr_t)&cds, 0);
         xa_set_state(w, PLAYING);
+        xa_post(w, XA_TIMECODE, 0, secs);
         pthread_t t; pthread_create(&t, NULL, xa_play, pb); pthread_detach(t);
         return 1;
     }
@@ -496,7 +582,8 @@ static intptr_t xasrv_open(const char *caption)
 
 static void to_client(window_t *w, int msg)
 {
-    if (bridge_deliver) bridge_deliver(w->client, msg, 0, 0, 1);
+    deliver_cb_t d = bridge_deliver;
+    if (d) d(w->client, msg, 0, 0, 1);
 }
 
 static intptr_t tts_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
