@@ -168,7 +168,7 @@ Public Class Calendar
         MI_CalTestFirst.Enabled = False
 
         AppManager = New Pronto.AppManager(Me)
-        AppManager.AddMenuItem("Calendar k+B9B7B8", Pronto.AppManager.MenuSection.AppSpecific, 1000)
+        AppManager.AddMenuItem("Calendar k+B9B7B8", Pronto.AppManager.MenuSection.main, 1000)
 
         FormReader = New Pronto.FormReader(Me, False)
         With FormReader
@@ -479,7 +479,7 @@ Public Class Calendar
         ElseIf shownOcc.app.IsRecurring Or shownOcc.app.IsException Then
             frmDeleteElOrSer.Show(AddressOf DlgDeleteElementOrSeries_Done, shownOcc)
         Else
-            Pronto.StandardDialogs.MsgBox.Show(strings.DeleteApp, Pronto.StandardDialogs.MsgBox.enButtons.yes_no, Pronto.StandardDialogs.MsgBox.enDefaultBt.second, AddressOf AskDel_done)
+            Pronto.StandardDialogs.MsgBox.Show(strings.DeleteApp, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, AddressOf AskDel_done)
         End If
 
     End Sub
@@ -496,7 +496,7 @@ Public Class Calendar
         If C_nextApp(False, Nothing, MyFilter) Then
             show_act_appointment()
         Else
-            Audio.beep(Audio.enBeep.BEEP_ERROR, False)
+            Audio.beep(Audio.enBeep.err, False)
         End If
         speak("ShownData")
     End Sub
@@ -505,7 +505,7 @@ Public Class Calendar
         If C_nextApp(True, Nothing, MyFilter) Then
             show_act_appointment()
         Else
-            Audio.beep(Audio.enBeep.BEEP_ERROR, False)
+            Audio.beep(Audio.enBeep.err, False)
         End If
         speak("ShownData")
     End Sub
@@ -630,7 +630,7 @@ Public Class Calendar
 
         Select Case result
             Case enCalEditResult.changed_existing
-                AlarmReminder.del(OrigOcc.app.ID)
+                If OrigOcc IsNot Nothing Then AlarmReminder.del(OrigOcc.app.ID)
                 If OrigOcc Is Nothing Then
                     Debugger.Break()
                 ElseIf EditException Then

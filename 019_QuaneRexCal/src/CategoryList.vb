@@ -39,7 +39,7 @@ Public Class CategoryList
         MyCallback = Callback
         SelCat = CategoryMngm.GetCategoryList(Categories)
         SelCat.Sort()
-        CategoryMngm.Fill_LB(LB_MyCategories, sett.GetCategoryList, "")
+        CategoryMngm.Fill_LB(LB_MyCategories, Calendar.sett.GetCategoryList, "")
         CategoryMngm.Fill_LB(LB_SelectedCategories, SelCat, "")
         EnableButtons()
         LB_MyCategories.Focus()
@@ -62,7 +62,7 @@ Public Class CategoryList
     End Sub
 
     Private Sub BT_EditList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_EditList.Click
-        frmCategoryMngm.Show(AddressOf EditList_Done)
+        Calendar.frmCategoryMngm.Show(AddressOf EditList_Done)
     End Sub
 
     Private Sub BT_Remove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Remove.Click
@@ -99,13 +99,13 @@ Public Class CategoryList
     Private Sub EditList_Done(ByVal result As DialogResult)
         Select Case result
             Case DialogResult.OK
-                SpeakerSystem.speak(strings.CategoriesSaved, Nothing, False)
+                SpeakerSystem.speak(Calendar.strings.CategoriesSaved, Nothing, False)
                 ' Only the personal list is refilled. SelCat is left as is, so categories already
                 ' chosen stay selected.
-                CategoryMngm.Fill_LB(LB_MyCategories, sett.GetCategoryList, "")
+                CategoryMngm.Fill_LB(LB_MyCategories, Calendar.sett.GetCategoryList, "")
                 EnableButtons()
             Case Else
-                SpeakerSystem.speak(strings.Canceled, Nothing, False)
+                SpeakerSystem.speak(Calendar.strings.Canceled, Nothing, False)
         End Select
         LB_MyCategories.Focus()
     End Sub

@@ -227,9 +227,9 @@ Public Class CategoryMngm
     End Function
     Private Shared Function GetUsedCategories() As ArrayList
         Dim res As New ArrayList
-        Dim app As Calendar.cAppointment
+        Dim app As Cal.App
         Dim cat As String
-        For Each app In Calendar.Apps
+        For Each app In Cal.Apps
             Dim cats As String = app.Categories
             If cats <> "" Then
                 For Each cat In GetCategoryList(cats)

@@ -105,7 +105,7 @@ Public Class CleanUp
             TB_Date.Focus()
             StandardDialogs.MsgBox.Show(Calendar.strings.err_InvalidDate, _
                 StandardDialogs.MsgBox.enButtons.OK, _
-                StandardDialogs.MsgBox.enDefaultBt.bt2, _
+                StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                 Nothing)
             Exit Sub
         End If
@@ -137,7 +137,7 @@ Public Class CleanUp
 
         StandardDialogs.MsgBox.Show(msg, _
             StandardDialogs.MsgBox.enButtons.YesNo, _
-            StandardDialogs.MsgBox.enDefaultBt.bt2, _
+            StandardDialogs.MsgBox.enDefaultBt.BtNo, _
             AddressOf MsgBoxDone)
     End Sub
     Private Sub BtCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Cancel.Click
@@ -146,7 +146,7 @@ Public Class CleanUp
 
     Private Sub MsgBoxDone(ByVal result As DialogResult)
         Select Case result
-            Case DialogResult.OK
+            Case DialogResult.Yes
                 AppCnt = Cal.DeleteApps(AppsToBeDeleted)
                 SerCnt = Cal.DeleteApps(RAppsToBeDeleted)
                 Cal.JumpAfterDelete()

@@ -73,7 +73,7 @@ Public Class EditAppointment
             .LocalizeStrings(str, "Calendar.xml")
         End With
 
-        TB_ReminderTime.ParserControlData.specificType = Pronto.SpeechParser.enSpecificType.timespan
+        TB_ReminderTime.ParserControlData.specificType = Pronto.SpeechParser.enSpecificType.DurationDHM
 
         ' The items are rebuilt after localization so the list shows the localized texts.
         LB_BusyStatus.Items.Clear()
@@ -486,7 +486,7 @@ Public Class EditAppointment
                 txt_MB = str.err_StartDateDoesntMatchPattern
         End Select
 
-        Pronto.StandardDialogs.MsgBox.Show(txt_MB, , , AddressOf MB_done)
+        Pronto.StandardDialogs.MsgBox.Show(txt_MB, Pronto.StandardDialogs.MsgBox.enButtons.OK, , AddressOf MB_done)
     End Sub
     ''' <summary>
     ''' Reading works on a clone, so invalid input leaves app_edit unchanged. app_edit is replaced
@@ -684,12 +684,12 @@ Public Class EditAppointment
         Me.BringToFront()
     End Sub
     ''' <summary>
-    ''' Any result other than OK keeps the dialog open, and app_edit already holds the validated
+    ''' Any result other than Yes keeps the dialog open, and app_edit already holds the validated
     ''' values.
     ''' </summary>
     Private Sub MB2_done(ByVal result As System.Windows.Forms.DialogResult)
         Select Case result
-            Case Windows.Forms.DialogResult.OK
+            Case Windows.Forms.DialogResult.Yes
                 RaiseEvent Done(enCalEditResult.changed_existing, app_edit, OrigOcc, EditException, True)
             Case Else
                 Me.BringToFront()

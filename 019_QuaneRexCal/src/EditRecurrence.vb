@@ -188,7 +188,7 @@ Public Class EditRecurrence
             Me.Fill_EndDateFields()
         Else
             TB_Interval.Text = rp.Interval.ToString
-            Audio.beep(Audio.enBeep.error, False)
+            Audio.beep(Audio.enBeep.err, False)
             TB_Interval.Focus()
         End If
 
@@ -202,7 +202,7 @@ Public Class EditRecurrence
             Me.Fill_EndDateFields()
         Else
             TB_MonthOfYear.Text = rp.MonthOfYear.ToString
-            Audio.beep(Audio.enBeep.error, False)
+            Audio.beep(Audio.enBeep.err, False)
             TB_MonthOfYear.Focus()
         End If
     End Sub
@@ -215,7 +215,7 @@ Public Class EditRecurrence
             Me.Fill_EndDateFields()
         Else
             TB_DayOfMonth.Text = rp.DayOfMonth.ToString
-            Audio.beep(Audio.enBeep.error, False)
+            Audio.beep(Audio.enBeep.err, False)
             TB_DayOfMonth.Focus()
         End If
     End Sub
@@ -556,11 +556,11 @@ Public Class EditRecurrence
         If type = 5 Then
             ' This is the only Yes/No prompt, with Yes as the default button.
             StandardDialogs.MsgBox.Show(s, StandardDialogs.MsgBox.enButtons.YesNo, _
-                                        StandardDialogs.MsgBox.enDefaultBt.first, _
+                                        StandardDialogs.MsgBox.enDefaultBt.BtYes, _
                                         New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MB_done))
         Else
             StandardDialogs.MsgBox.Show(s, StandardDialogs.MsgBox.enButtons.OK, _
-                                        StandardDialogs.MsgBox.enDefaultBt.second, _
+                                        StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                                         New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MB_done))
         End If
     End Sub

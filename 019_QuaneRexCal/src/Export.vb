@@ -124,14 +124,14 @@ Public Class Export
             Case 1
                 Call fillcontrols()
                 TB_Date1.Focus()
-                Call MsgBox.Show(Calendar.strings.err_InvalidDate, MsgBox.enButtons.bt_OK, MsgBox.enDefaultBt.bt2, Nothing)
+                Call MsgBox.Show(Calendar.strings.err_InvalidDate, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
             ' 3 means the end date is not after the start date, so the focus goes to the second
             ' box.
             Case 2, 3
                 Call fillcontrols()
                 TB_Date2.Focus()
-                Call MsgBox.Show(Calendar.strings.err_InvalidDate, MsgBox.enButtons.bt_OK, MsgBox.enDefaultBt.bt2, Nothing)
+                Call MsgBox.Show(Calendar.strings.err_InvalidDate, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
         End Select
         ' For every selection except filtered, ShowAll is forced on so hidden appointments are
@@ -163,7 +163,7 @@ Public Class Export
         MyFilter.ShowAll = bShowAll
         Call Pronto.Audio.BusyBeep_Stop(False)
         If ExportedApps.Count = 0 AndAlso ExportedRApps.Count = 0 Then
-            Call MsgBox.Show(Calendar.strings.err_NoAppointmentsToExport, MsgBox.enButtons.bt_OK, MsgBox.enDefaultBt.bt2, AddressOf MsgBoxErr_Done)
+            Call MsgBox.Show(Calendar.strings.err_NoAppointmentsToExport, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, AddressOf MsgBoxErr_Done)
             Exit Sub
         End If
         Dim s As String
@@ -177,7 +177,7 @@ Public Class Export
         s = s.Replace("_SER_", ExportedRApps.Count.ToString)
         s = s.Replace("_FILE_", IO.Path.GetFileNameWithoutExtension(sett.Filename))
         ' Writing starts only after the user confirms. MsgBoxDone carries on.
-        Call MsgBox.Show(s, MsgBox.enButtons.bt_YesNo, MsgBox.enDefaultBt.bt2, AddressOf MsgBoxDone)
+        Call MsgBox.Show(s, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo, AddressOf MsgBoxDone)
     End Sub
     Private Sub BT_Browse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Browse.Click
         SaveAs.Directory = IO.Path.GetDirectoryName(TB_Filename.Text)
@@ -195,7 +195,7 @@ Public Class Export
     Private Sub MsgBoxDone(ByVal result As DialogResult)
         Dim bRes As Boolean = False
         Select Case result
-            Case DialogResult.OK
+            Case DialogResult.Yes
                 If Me.IsSaveCalendarAs = True Then
                     Call StatusBox.Show(Calendar.strings.Msg_Saving, Calendar.strings.Msg_Saving, AddressOf DoWork, Nothing, AddressOf IsWorkDone, AddressOf StatusBox_Callback, 1500, 0, 500)
                 Else
@@ -266,7 +266,7 @@ Public Class Export
             Else
                 s = Calendar.strings.err_ExportToFile_FILE_failed.Replace("_FILE_", sett.Filename)
             End If
-            Call MsgBox.Show(s, MsgBox.enButtons.bt_OK, MsgBox.enDefaultBt.bt2, AddressOf MsgBoxErr_Done)
+            Call MsgBox.Show(s, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, AddressOf MsgBoxErr_Done)
         End If
         ' The lists are emptied after every attempt, whether it succeeded or failed.
         ExportedApps.Clear()
@@ -279,7 +279,7 @@ Public Class Export
     Private Sub SaveAs_done(ByVal result As StandardDialogs.SaveAsDlg.enButton, ByVal fullname As String) Handles SaveAs.done
         Dim s As String
         If Me.IsSaveCalendarAs = True Then
-            If result = StandardDialogs.SaveAsDlg.enButton.bt_OK Then
+            If result = StandardDialogs.SaveAsDlg.enButton.BtSave Then
                 'complete calendar
                 ExportedApps.Clear()
                 ExportedRApps.Clear()
@@ -307,14 +307,14 @@ Public Class Export
                     s = s.Replace("_APP_", ExportedApps.Count.ToString)
                     s = s.Replace("_SER_", ExportedRApps.Count.ToString)
                     s = s.Replace("_FILE_", IO.Path.GetFileNameWithoutExtension(sett.Filename))
-                    Call MsgBox.Show(s, MsgBox.enButtons.bt_YesNo, MsgBox.enDefaultBt.bt2, AddressOf MsgBoxDone)
+                    Call MsgBox.Show(s, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo, AddressOf MsgBoxDone)
                 Else
                     Call StatusBox.Show(Calendar.strings.Msg_Saving, Calendar.strings.Msg_Saving, AddressOf DoWork, Nothing, AddressOf IsWorkDone, AddressOf StatusBox_Callback, 1500, 0, 500)
                 End If
             End If
         Else
             Select Case result
-                Case StandardDialogs.SaveAsDlg.enButton.bt_OK
+                Case StandardDialogs.SaveAsDlg.enButton.BtSave
                     Dim ext As String = IO.Path.GetExtension(fullname).ToLower
                     If ext <> ".xml" And ext <> ".ics" And ext <> ".bin" Then
                         fullname = IO.Path.ChangeExtension(fullname, ".ics")
@@ -334,8 +334,8 @@ Public Class Export
             ' selection stays.
             LB_Selection.SelectedIndex = sett.SelectionType
         Catch ex As Exception : End Try
-        TB_Date1.Text = Date2Str(sett.Date1)
-        TB_Date2.Text = Date2Str(sett.Date2)
+        TB_Date1.Text = Pronto.DateTime.Date2Str(sett.Date1)
+        TB_Date2.Text = Pronto.DateTime.Date2Str(sett.Date2)
         TB_Filename.Text = sett.Filename
     End Sub
     Private Function Readcontrols() As Integer
@@ -349,14 +349,14 @@ Public Class Export
         If sett.SelectionType = 1 Or sett.SelectionType = 2 Then
 
 
-            d = Str2Date(TB_Date1.Text, ok)
+            d = Pronto.DateTime.Str2Date(TB_Date1.Text, ok)
             If ok = True Then
                 sett.Date1 = d
             Else
                 Result = 1
             End If
 
-            d = Str2Date(TB_Date2.Text, ok)
+            d = Pronto.DateTime.Str2Date(TB_Date2.Text, ok)
             If ok = True Then
                 sett.Date2 = d
             Else

@@ -68,26 +68,26 @@ Public Class Import
         readcontrols()
         Pronto.FormReader.WriteUserData(sett, "Calendar.xml")
 
-        Pronto.Audio.BusyBeep_Start(, , False)
+        Pronto.Audio.BusyBeep_Start(Threading.ThreadPriority.Highest, , False)
         ' Any code other than 1, 2 or 3 falls through to the confirmation step. The busy beep must
         ' be stopped before each error box so it does not keep running behind it.
-        Dim ErrCode As Integer = ReadFromFile(sett.Filename, ImportedTimeZones, ImportedApps, ImportedRApps)
+        Dim ErrCode As Integer = ImportExport.ReadFromFile(sett.Filename, ImportedTimeZones, ImportedApps, ImportedRApps)
         Select Case ErrCode
             Case 0
             Case 1
                 TB_File.Focus()
                 Pronto.Audio.BusyBeep_Stop(False)
-                MsgBox.Show(Calendar.strings.err_FileNotFound)
+                MsgBox.Show(Calendar.strings.err_FileNotFound, MsgBox.enButtons.OK)
                 Exit Sub
             Case 2
                 TB_File.Focus()
                 Pronto.Audio.BusyBeep_Stop(False)
-                MsgBox.Show(Calendar.strings.err_XMLError)
+                MsgBox.Show(Calendar.strings.err_XMLError, MsgBox.enButtons.OK)
                 Exit Sub
             Case 3
                 TB_File.Focus()
                 Pronto.Audio.BusyBeep_Stop(False)
-                MsgBox.Show(Calendar.strings.err_SyntaxError)
+                MsgBox.Show(Calendar.strings.err_SyntaxError, MsgBox.enButtons.OK)
                 Exit Sub
         End Select
 
@@ -114,9 +114,9 @@ Public Class Import
                  .Replace("_ISER_", ImportedRApps.Count.ToString)
 
         Pronto.Audio.BusyBeep_Stop(False)
-        ' The second button is the default. Only an OK result imports; any other result discards
+        ' The second button is the default. Only a Yes result imports; any other result discards
         ' the parsed lists.
-        MsgBox.Show(txt, MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.DefaultButton2, AddressOf MsgBoxDone)
+        MsgBox.Show(txt, MsgBox.enButtons.YesNoCancel, MsgBox.enDefaultBt.BtNo, AddressOf MsgBoxDone)
     End Sub
 
     Private Sub BT_Browse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Browse.Click
@@ -133,7 +133,7 @@ Public Class Import
 
     Private Sub MsgBoxDone(ByVal result As DialogResult)
         Select Case result
-            Case DialogResult.OK
+            Case DialogResult.Yes
                 DoImport(Nothing)
                 ' The counts are valid here only because DoImport has already run.
                 RaiseEvent done(System.Windows.Forms.DialogResult.OK, ImportedAppsCnt, ImportedRappsCnt)
@@ -142,6 +142,7 @@ Public Class Import
                 ImportedRApps.Clear()
                 RaiseEvent done(System.Windows.Forms.DialogResult.Cancel, 0, 0)
         End Select
+        Hide()
 
     End Sub
 
@@ -168,7 +169,7 @@ Public Class Import
 
     Private Sub OpenFile_done(ByVal result As OpenFileDlg.enButton, ByVal fullname As String) Handles OpenFile.done
         Select Case result
-            Case OpenFileDlg.enButton.OK
+            Case OpenFileDlg.enButton.BtOpen
                 TB_File.Text = fullname
             Case Else
                 SpeakerSystem.speak(Calendar.strings.Canceled)

@@ -22,7 +22,7 @@ Public Class ImportExport
 
     ''' <summary>
     ''' Result codes: 0 success, 1 file missing, 2 unreadable calendar XML, 3 .ics or .bin read
-    ''' failure.
+    ''' failure or an unknown extension.
     ''' </summary>
     Public Shared Function ReadFromFile(fullname As String, ByRef TimeZones As List(Of Cal.myTimeZone), ByRef Apps As List(Of Cal.App), ByRef RApps As List(Of Cal.App)) As Integer
         If fullname.ToLower.EndsWith(".xml") Then
@@ -32,6 +32,7 @@ Public Class ImportExport
         ElseIf fullname.ToLower.EndsWith(".bin") Then
             Return bin.read(fullname, TimeZones, Apps, RApps)
         End If
+        Return 3
     End Function
 
     Private Class clsXML
@@ -1142,6 +1143,43 @@ Public Class ImportExport
                     p = p + 1
                 Loop
                 Return True
+            End Function
+
+            ''' <summary>
+            ''' Reads a DURATION value such as -PT15M, P1D or P1DT2H; other text gives type
+            ''' invalid and a zero timespan.
+            ''' </summary>
+            Friend Shared Function read(value As String) As iDuration
+                Dim ret As New iDuration()
+                ret.type = enType.invalid
+                Dim s As String = value.Trim.ToUpper
+                Dim p As Integer = 0
+                Dim n As Integer
+                Dim ts As System.TimeSpan = System.TimeSpan.Zero
+                Dim neg As Boolean = s.StartsWith("-")
+                If s.StartsWith("-") OrElse s.StartsWith("+") Then p = 1
+                If p >= s.Length OrElse s(p) <> "P"c Then Return ret
+                p = p + 1
+                Do While p < s.Length
+                    If s(p) = "T"c Then
+                        p = p + 1
+                        Continue Do
+                    End If
+                    If Not readInt(s, p, n) OrElse p >= s.Length Then Return ret
+                    Select Case s(p)
+                        Case "W"c : ts = ts.Add(System.TimeSpan.FromDays(7 * n))
+                        Case "D"c : ts = ts.Add(System.TimeSpan.FromDays(n))
+                        Case "H"c : ts = ts.Add(System.TimeSpan.FromHours(n))
+                        Case "M"c : ts = ts.Add(System.TimeSpan.FromMinutes(n))
+                        Case "S"c : ts = ts.Add(System.TimeSpan.FromSeconds(n))
+                        Case Else : Return ret
+                    End Select
+                    p = p + 1
+                Loop
+                If neg Then ts = ts.Negate()
+                ret.timespan = ts
+                ret.type = enType.dateTime
+                Return ret
             End Function
         End Class
 

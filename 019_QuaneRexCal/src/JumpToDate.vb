@@ -53,10 +53,10 @@ Public Class JumpToDate
         If success Then
             RaiseEvent done(DialogResult.OK, tmpDate)
         Else
-            Pronto.Audio.beep(Pronto.Audio.enBeep.error_, True)
+            Pronto.Audio.beep(Pronto.Audio.enBeep.err, True)
             TB_Date.Focus()
             Pronto.StandardDialogs.MsgBox.ShowMessage( _
-                    Calendar.strings.err_InvalidDateForJump, Pronto.StandardDialogs.MsgBox.enMessageType.errCancel)
+                    Calendar.strings.err_InvalidDateForJump, Pronto.StandardDialogs.MsgBox.enMessageType.[error])
         End If
     End Sub
 

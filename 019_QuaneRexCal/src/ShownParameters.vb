@@ -100,7 +100,7 @@ Public Class ShownParameters
             ItemName(enCalOutType.IsContinuation) = Item_IsContinuation
             ItemName(enCalOutType.IsException) = Item_IsException
             ItemName(enCalOutType.AlarmSet) = Item_AlarmSet
-            ItemName(enCalOutType.Body) = ""
+            ItemName(enCalOutType.NumOfDay) = ""
             ItemName(enCalOutType.HasNote) = Item_HasNote
             ItemName(enCalOutType.HasCategory) = Item_HasCategory
             ItemName(enCalOutType.IsPrivate) = Item_IsPrivate

@@ -15,6 +15,10 @@ Public Class StartFixture
     Private ReadOnly ui As Thread
 
     Public Sub New()
+        ' RunPronto writes start-up errors to errorlog.txt in the working directory; only what this
+        ' start adds counts.
+        Dim errorlog As String = IO.Path.GetFullPath("errorlog.txt")
+        Dim logged As Long = If(IO.File.Exists(errorlog), New IO.FileInfo(errorlog).Length, 0)
         ui = New Thread(AddressOf Pronto.Loader.RunPronto)
         ui.IsBackground = True
         ui.Start()
@@ -28,7 +32,12 @@ Public Class StartFixture
             End If
             Thread.Sleep(200)
         Loop
-        If Pronto.Globals.err_file IsNot Nothing Then StartErrors = Pronto.Globals.err_file.Messages
+        If IO.File.Exists(errorlog) Then
+            Using f As New IO.FileStream(errorlog, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+                f.Seek(logged, IO.SeekOrigin.Begin)
+                StartErrors = New IO.StreamReader(f).ReadToEnd()
+            End Using
+        End If
     End Sub
 
     Private Sub CollectTexts(ByVal parent As MenuItem)
@@ -42,6 +51,12 @@ Public Class StartFixture
         If Shown Then m.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
         ui.Join(10000)
     End Sub
+End Class
+
+''' <summary>One running program (Loader.RunPronto) shared by the tests that need it.</summary>
+<CollectionDefinition("Pronto started")>
+Public Class ProntoStartedCollection
+    Implements ICollectionFixture(Of StartFixture)
 End Class
 
 <Collection("Pronto started")>

@@ -676,3 +676,8 @@ int GetStoredTimeZoneInformation(unsigned char *info)
     pthread_mutex_unlock(&lock);
     return r;
 }
+
+/* The thread's last error (GetLastError/SetLastError), as 014_nsoftware's CSystem and the ICMP stand-in use it. */
+static __thread uint32_t last_error;
+uint32_t GetLastError(void) { return last_error; }
+void SetLastError(uint32_t code) { last_error = code; }
