@@ -586,6 +586,11 @@ Partial Public Class frmLineCalculator
 		Me.InfoTextBox.Size = New System.Drawing.Size(200, 23)
 		Me.InfoTextBox.TabIndex = 0
 		'
+		'LineCalculatorTimer
+		'
+		Me.LineCalculatorTimer.Interval = 100
+		Me.LineCalculatorTimer.Enabled = True
+		'
 		'frmLineCalculator
 		'
 		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Inherit
@@ -608,7 +613,7 @@ Partial Public Class frmLineCalculator
 		AddHandler Me.Deactivate, AddressOf OnMyDeactivate
 
         m_AppManager = New Pronto.AppManager(Me)
-        m_AppManager.AddMenuItem("calculator c+B9B7B8", Pronto.AppManager.MenuSection.MainToolsWindows, 1000)
+        m_AppManager.AddMenuItem("calculator c+B9B7B8", Pronto.AppManager.MenuSection.main, 1000)
         m_FormReader = New Pronto.FormReader(Me, False)
 
 		Try
@@ -688,7 +693,7 @@ Partial Public Class frmLineCalculator
 
 	End Sub
 
-	Private Sub WriteLineCalculatorSettings(ByVal structLineCalculatorSettingsPara As clsLineCalculator.SETTING_LINECALCULATOR_STRUCT)
+	Private Sub WriteLineCalculatorSettings(ByVal structLineCalculatorSettingsPara As clsLineCalculator.SETTING_LINECALCULATOR_STRUCT) Handles objfrmLineCalculatorSettings.Event_Setting_ValueChanged
 		Try
 			Call objclsLineCalculator.WriteLineCalculatorSettings(structLineCalculatorSettingsPara)
 		Catch ex As Exception

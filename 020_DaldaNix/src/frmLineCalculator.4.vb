@@ -220,7 +220,7 @@ Partial Public Class frmLineCalculator
 
 #Region " ShowMe "
 
-    Private Sub ShowMe()
+    Private Sub ShowMe() Handles m_AppManager.On_MenuItemClick
 
         ' Show is called only when the form is hidden, but BringToFront runs every time, so an
         ' already open window is brought to the front as well.
@@ -235,7 +235,7 @@ Partial Public Class frmLineCalculator
 #End Region
 
 #Region " On Calculate "
-    Private Sub OnCalculate()
+    Private Sub OnCalculate() Handles MI_execute_calculation.Click
         Dim intRetVal As Integer
         Dim strResult As String
         Dim strTemp As String
@@ -343,7 +343,7 @@ Partial Public Class frmLineCalculator
 
 #Region " CleanCalculationLine "
 
-    Private Sub OnClearCalculationLine()
+    Private Sub OnClearCalculationLine() Handles MI_clear_calculation_line.Click
         Try
             SetCalculationLineToStatusInit()
             LineCalculatorTextBox.Focus()
@@ -360,7 +360,7 @@ Partial Public Class frmLineCalculator
 
 #Region " CharasterBackward "
 
-    Private Sub OnClearCharacterBackward()
+    Private Sub OnClearCharacterBackward() Handles MI_clear_character_backward.Click
         Dim intSelectionStart As Integer
         Dim strCalculationLine As String
         Dim strTemp As String
@@ -412,7 +412,7 @@ Partial Public Class frmLineCalculator
 
 #Region " SpeakCalculatorLineVerbalized "
 
-    Private Sub OnSpeakCalulatorLineVerbalized()
+    Private Sub OnSpeakCalulatorLineVerbalized() Handles MI_speakcalculationlineverbalized.Click
         Dim strTemp As String
 
         Try
@@ -435,7 +435,7 @@ Partial Public Class frmLineCalculator
 
 #Region " Clear History List "
 
-    Private Sub OnClearListWithCalculationAndResult()
+    Private Sub OnClearListWithCalculationAndResult() Handles MI_calculator_line_list_clear.Click
         Dim strTemp As String
 
         Try
@@ -454,7 +454,7 @@ Partial Public Class frmLineCalculator
 
 #Region " Get List With Calculation And Result Previous/Next "
 
-    Private Sub OnGetListWithCalculationAndResultLast()
+    Private Sub OnGetListWithCalculationAndResultLast() Handles MI_calculator_line_list_last.Click
         Dim strSpeachString As String
 
         Try
@@ -481,7 +481,7 @@ Partial Public Class frmLineCalculator
 
     End Sub
 
-    Private Sub OnGetListWithCalculationAndResultNextSpeak()
+    Private Sub OnGetListWithCalculationAndResultNextSpeak() Handles MI_calculator_line_list_next.Click
         OnGetListWithCalculationAndResultNext(True)
     End Sub
 
@@ -542,7 +542,7 @@ Partial Public Class frmLineCalculator
 
     End Sub
 
-    Private Sub OnGetListWithCalculationAndResultPreviousSpeak()
+    Private Sub OnGetListWithCalculationAndResultPreviousSpeak() Handles MI_calculator_line_list_previous.Click
         OnGetListWithCalculationAndResultPrevious(True)
     End Sub
 
@@ -599,7 +599,7 @@ Partial Public Class frmLineCalculator
 
 #Region " Memory List "
 
-    Private Sub OnSetMemoryListLast()
+    Private Sub OnSetMemoryListLast() Handles MI_memory_add.Click
 
         Try
             ' The whole current line is stored, including any "= result" part.
@@ -615,7 +615,7 @@ Partial Public Class frmLineCalculator
 
     End Sub
 
-    Private Sub SCOnGetMemoryListLast()
+    Private Sub SCOnGetMemoryListLast() Handles MI_memory_list_last.Click
         OnGetMemoryListLast(True)
     End Sub
 
@@ -650,7 +650,7 @@ Partial Public Class frmLineCalculator
 
     End Sub
 
-    Private Sub SCOnGetMemoryListLastAndInsert()
+    Private Sub SCOnGetMemoryListLastAndInsert() Handles MI_memory_last_insert.Click
         ' This inserts at the stored caret position field, not at the text box's current
         ' SelectionStart.
         OnGetMemoryListLastAndInsert(intCursorPositionLineCalculatorTextBox)
@@ -673,7 +673,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub OnSpeakMemoryListLast()
+    Private Sub OnSpeakMemoryListLast() Handles MI_speak_memory_list_last.Click
         Dim strMemoryListLast As String
 
         Try
@@ -688,7 +688,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub OnClearMemoryList()
+    Private Sub OnClearMemoryList() Handles MI_memory_list_clear.Click
         Dim strTemp As String
 
         Try
@@ -704,7 +704,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub OnGetMemoryListLastAndClear()
+    Private Sub OnGetMemoryListLastAndClear() Handles MI_memory_last_and_clear.Click
         Dim strSpeachMessageLastMemoryEntry As String
         Dim strSpeachString As String
 
@@ -737,7 +737,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub OnGetMemoryListNextSpeak()
+    Private Sub OnGetMemoryListNextSpeak() Handles MI_memory_list_next.Click
         OnGetMemoryListNext(True)
     End Sub
 
@@ -774,7 +774,7 @@ Partial Public Class frmLineCalculator
 
     End Sub
 
-    Private Sub OnGetMemoryListPreviousSpeak()
+    Private Sub OnGetMemoryListPreviousSpeak() Handles MI_memory_list_previous.Click
         OnGetMemoryListPrevious(True)
     End Sub
 

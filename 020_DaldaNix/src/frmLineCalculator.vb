@@ -39,19 +39,19 @@ Partial Public Class frmLineCalculator
     ''' Renaming any constant changes which section is looked up, so it must stay equal to the name
     ''' used in the file.
     ''' </summary>
-    Private Const C_SETTINGFILE_LINECALCULATOR As String = "APPLINECALCULATOR_SETTING.XML"
+    Friend Const C_SETTINGFILE_LINECALCULATOR As String = "APPLINECALCULATOR_SETTING.XML"
     Private Const C_SECTION_APP_LINECALCULATOR As String = "APP_LINECALCULATOR"
     Private Const C_SECTION_FORM_LINECALCULATOR_COMPONENT As String = "FORM_LINECALCULATOR_COMPONENT"
     Private Const C_SECTION_FORM_LINECALCULATOR_MENU As String = "FORM_LINECALCULATOR_MENU"
     Private Const C_SECTION_FORM_LINECALCULATOR_SHORTCUT As String = "FORM_LINECALCULATOR_SHORTCUT"
-    Private Const C_SECTION_LINECALCULATOR_ERROR_MESSAGES As String = "LINECALCULATOR_ERROR_MESSAGES"
-    Private Const C_SECTION_LINECALCULATOR_SPEECHMESSAGES As String = "LINECALCULATOR_SPEECH_MESSAGES"
+    Friend Const C_SECTION_LINECALCULATOR_ERROR_MESSAGES As String = "LINECALCULATOR_ERROR_MESSAGES"
+    Friend Const C_SECTION_LINECALCULATOR_SPEECHMESSAGES As String = "LINECALCULATOR_SPEECH_MESSAGES"
     ''' <summary>
     ''' The operations list and its spoken forms are kept in two separate sections. Both sections
     ''' must be kept in step when an operation is added or renamed.
     ''' </summary>
-    Private Const C_SECTION_LINECALCULATOR_OPERATIONS As String = "LINECALCULATOR_OPERATIONS"
-    Private Const C_SECTION_LINECALCULATOR_OPERATION_SPEAKING As String = "LINECALCULATOR_OPERATIONS_SPEAKING"
+    Friend Const C_SECTION_LINECALCULATOR_OPERATIONS As String = "LINECALCULATOR_OPERATIONS"
+    Friend Const C_SECTION_LINECALCULATOR_OPERATION_SPEAKING As String = "LINECALCULATOR_OPERATIONS_SPEAKING"
     ''' <summary>
     ''' The settings form reads its components and menu from its own sections of the same file.
     ''' </summary>
@@ -79,7 +79,7 @@ Partial Public Class frmLineCalculator
     ''' Section name for the values changed from the settings form. It is kept apart from the
     ''' component and menu sections.
     ''' </summary>
-    Private Const C_SECTION_LINECALCULATORSETTINGS_SETTINGS As String = "SETTINGS"
+    Friend Const C_SECTION_LINECALCULATORSETTINGS_SETTINGS As String = "SETTINGS"
 #End Region 'Settings Files related
 
 #Region " TIMER FOR POLLING AURAL FEEDBACK "
