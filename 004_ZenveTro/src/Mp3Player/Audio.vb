@@ -126,11 +126,11 @@ Namespace Mp3Player
                 If nValue > nMaxVolIndex Then
                     bValueChanged = False
                     nCrtVolIndex = nMaxVolIndex
-                    Pronto.Audio.beep(Pronto.Audio.enBeep.MenuOutOfBounds, False)
+                    Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
                 ElseIf nValue < 0 Then
                     bValueChanged = False
                     nCrtVolIndex = 0
-                    Pronto.Audio.beep(Pronto.Audio.enBeep.MenuOutOfBounds, False)
+                    Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
                 Else
                     nCrtVolIndex = nValue
                 End If
@@ -159,11 +159,11 @@ Namespace Mp3Player
                 If nValue > nMaxBalIndex Then
                     bValueChanged = False
                     nCrtBalIndex = nMaxBalIndex
-                    Pronto.Audio.beep(Pronto.Audio.enBeep.MenuOutOfBounds, False)
+                    Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
                 ElseIf nValue < 0 Then
                     bValueChanged = False
                     nCrtBalIndex = 0
-                    Pronto.Audio.beep(Pronto.Audio.enBeep.MenuOutOfBounds, False)
+                    Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
                 Else
                     nCrtBalIndex = nValue
                 End If

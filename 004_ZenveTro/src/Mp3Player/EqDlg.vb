@@ -103,7 +103,7 @@ Namespace Mp3Player
         End Sub
 
         Private Sub cbEnableEq_CheckStateChanged(ByVal sender As Object, _
-                              ByVal e As System.EventArgs) Handles cbEnableEq.CheckStateChanged
+                              ByVal e As System.EventArgs) Handles cbEnableEq.CheckedChanged
             oEq.Enabled = cbEnableEq.Checked
             RaiseEvent OnEqStatusChange(oEq.Enabled)
         End Sub

@@ -67,13 +67,13 @@ Partial Public Class Mp3App
         oFR = New FormReader(Me, False)
         state = PlayerState.Initialized
 
-        oMng.AddMenuItem("Media Player", AppManager.MenuSection.Windows, 1000)
+        oMng.AddMenuItem("Media Player", AppManager.MenuSection.main, 1000)
 
         oFR.LocalizeControls("MediaPlayer.xml", Me.sMainSection)
         oFR.LocalizeStrings(oSet.Strings, "MediaPlayer.xml", "Strings")
 
         Try
-            oPlayer = New Pronto.Audio.MP3Player(Pronto.Audio.MP3Player.MP3Technology.WMP9Sdk, CType(0, Pronto.Audio.enPriority))
+            oPlayer = New Pronto.Audio.MP3Player(Pronto.Audio.MP3Player.MP3Technology.DIRECTSHOW, CType(0, Pronto.Audio.enPriority))
         Catch Ex As Exception
             state = PlayerState.Unintialized
         End Try
@@ -255,7 +255,7 @@ Partial Public Class Mp3App
         Else
             MsgBox.Show(oSet.Strings.msg_server_not_initialized, _
                         oSet.Strings.msg_server_not_initialized, _
-                        MsgBox.enButtons.Ok_, _
+                        MsgBox.enButtons.OK, _
                         CType(0, MsgBox.enDefaultBt), _
                         Nothing)
         End If
@@ -285,10 +285,10 @@ Partial Public Class Mp3App
                 If MarkedFiles.Count > 1 Then
                     Dim o As IEnumerator = MarkedFiles.GetEnumerator
                     Do While o.MoveNext()
-                        oPlsDlg.Playlist.AddSong(New MediaFile(CStr(o.Current).ToLower, Nothing), True)
+                        oPlsDlg.Playlist.AddSong(New MediaFile(CStr(o.Current), Nothing), True)
                     Loop
                 Else
-                    oPlsDlg.Playlist.AddSong(New MediaFile(SelectedFile.ToLower, Nothing), True)
+                    oPlsDlg.Playlist.AddSong(New MediaFile(SelectedFile, Nothing), True)
                 End If
                 ' The updated list is kept in default.m3u on the storage card.
                 oPlsDlg.Playlist.Save("\Storage Card\default.m3u")
@@ -298,7 +298,7 @@ Partial Public Class Mp3App
                 Try
                     ' The offer counts as consumed only if the playlist loaded. A load that throws
                     ' declines the offer.
-                    consumed = oPlsDlg.Playlist.Load(SelectedFile.ToLower, True)
+                    consumed = oPlsDlg.Playlist.Load(SelectedFile, True)
                     If consumed Then
                         ShowMe()
                         PlayFirstFile()
@@ -318,8 +318,8 @@ Partial Public Class Mp3App
     ''' than treated as the song ending.
     ''' </summary>
     Private Sub oMng_On_RequestSuspend(ByRef deny As Boolean) Handles oMng.On_RequestSuspend
-        If oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.enPlaying Or _
-           oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.enPaused Then
+        If oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.playing Or _
+           oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.paused Then
             bStopCalled = True
         End If
     End Sub
@@ -422,8 +422,8 @@ Partial Public Class Mp3App
     ''' </summary>
     Private Sub oPlayer_OnStateChanged(ByVal nState As Pronto.Audio.MP3Player.enMP3Status) Handles oPlayer.OnStatusChanged
         Select Case nState
-            Case Pronto.Audio.MP3Player.enMP3Status.enPlaying
-            Case Pronto.Audio.MP3Player.enMP3Status.enStopped
+            Case Pronto.Audio.MP3Player.enMP3Status.playing
+            Case Pronto.Audio.MP3Player.enMP3Status.free
                 If oPlsDlg.Playlist.CurrentSong Is Nothing = False Then
                     oPlsDlg.Playlist.CurrentSong.SetPos(0, 0)
                 End If
@@ -468,7 +468,7 @@ Partial Public Class Mp3App
                         Exit Select
                     End If
                 End If
-            Case Pronto.Audio.MP3Player.enMP3Status.enPaused
+            Case Pronto.Audio.MP3Player.enMP3Status.paused
                 ReportText(GetStatusString(nState), True)
                 ShowCurrentSong()
         End Select
@@ -476,7 +476,7 @@ Partial Public Class Mp3App
 
     Private Sub oFileDlg_done(ByVal result As Pronto.StandardDialogs.OpenFileDlg.enButton, _
                               ByVal fullname As String) Handles oFileDlg.done
-        If result <> OpenFileDlg.enButton.Ok_ Then Exit Sub
+        If result <> OpenFileDlg.enButton.BtOpen Then Exit Sub
         Dim sExt As String = Path.GetExtension(fullname.ToLower)
         Select Case sExt
             Case ".aac", _
@@ -514,7 +514,7 @@ Partial Public Class Mp3App
         If File.Exists(oPlsDlg.Playlist.CurrentSong.Path) Then
             oPlayer.Play(oPlsDlg.Playlist.CurrentSong.Path, False)
         Else
-            MsgBox.Show(oSet.Strings.msg_file_not_found, MsgBox.enButtons.Ok_, CType(2, MsgBox.enDefaultBt), Nothing)
+            MsgBox.Show(oSet.Strings.msg_file_not_found, MsgBox.enButtons.OK, CType(2, MsgBox.enDefaultBt), Nothing)
         End If
     End Sub
 
@@ -522,19 +522,19 @@ Partial Public Class Mp3App
         ' Toggles by current status: stopped starts the current song, paused resumes, playing
         ' pauses.
         Select Case oPlayer.Status
-            Case Pronto.Audio.MP3Player.enMP3Status.enStopped
+            Case Pronto.Audio.MP3Player.enMP3Status.free
                 StartPlayback()
-            Case Pronto.Audio.MP3Player.enMP3Status.enPaused
+            Case Pronto.Audio.MP3Player.enMP3Status.paused
                 oPlayer.Resume()
-            Case Pronto.Audio.MP3Player.enMP3Status.enPlaying
+            Case Pronto.Audio.MP3Player.enMP3Status.playing
                 oPlayer.Pause()
         End Select
     End Sub
 
     Private Sub StopPlayback()
         Select Case oPlayer.Status
-            Case Pronto.Audio.MP3Player.enMP3Status.enPlaying, _
-                 Pronto.Audio.MP3Player.enMP3Status.enPaused
+            Case Pronto.Audio.MP3Player.enMP3Status.playing, _
+                 Pronto.Audio.MP3Player.enMP3Status.paused
                 ' Set before Stop so the flag is already up if the stopped status is raised while
                 ' Stop is still running.
                 Me.bStopCalled = True
@@ -649,11 +649,11 @@ Partial Public Class Mp3App
     ''' </summary>
     Private Function GetStatusString(ByVal nStatus As Pronto.Audio.MP3Player.enMP3Status) As String
         Select Case nStatus
-            Case Pronto.Audio.MP3Player.enMP3Status.enStopped
+            Case Pronto.Audio.MP3Player.enMP3Status.free
                 Return oSet.Strings.msg_playback_stopped
-            Case Pronto.Audio.MP3Player.enMP3Status.enPlaying
+            Case Pronto.Audio.MP3Player.enMP3Status.playing
                 Return oSet.Strings.msg_playback_playing
-            Case Pronto.Audio.MP3Player.enMP3Status.enPaused
+            Case Pronto.Audio.MP3Player.enMP3Status.paused
                 Return oSet.Strings.msg_playback_paused
         End Select
         Return String.Empty
@@ -669,7 +669,7 @@ Partial Public Class Mp3App
     ''' flagged as changed.
     ''' </summary>
     Private Sub tmPosWatch_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmPosWatch.Tick
-        If oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.enPlaying Then
+        If oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.playing Then
             Dim tmpMF As MediaFile = MediaFile.Empty
             ' With no current song, an empty media file is written.
             If oPlsDlg.Playlist.CurrentSong Is Nothing = False Then tmpMF = oPlsDlg.Playlist.CurrentSong

@@ -196,7 +196,7 @@ Public Class PlsDlg
 
     ''' <summary>
     ''' Capturing the index here lets Close undo any song the user clicked through while the dialog
-    ''' was open. Setting the check boxes fires their CheckStateChanged handlers.
+    ''' was open. Setting the check boxes fires their CheckedChanged handlers.
     ''' </summary>
     Private Sub PlsDlg_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         nLastIndex = lsFiles.SelectedIndex
@@ -214,11 +214,10 @@ Public Class PlsDlg
     End Sub
 
     Private Sub oFileDlg_done(ByVal result As OpenFileDlg.enButton, ByVal fullname As String) Handles oFileDlg.done
-        If result <> OpenFileDlg.enButton.bt_ok Then Return
+        If result <> OpenFileDlg.enButton.BtOpen Then Return
 
-        ' Lowercasing makes the case-sensitive Select Case match ".MP3" as ".mp3"; the path stored
-        ' in the playlist is lowercase too.
-        fullname = fullname.ToLower()
+        ' Lowercasing the extension makes the case-sensitive Select Case match ".MP3" as ".mp3"; the
+        ' path keeps its case (file names are case-sensitive here).
         ' All three menu entries share oFileDlg; the ShowFoldersOnly value they set is the only
         ' way to tell a folder pick from a file or playlist pick.
         If oFileDlg.FileFilter.ShowFoldersOnly Then
@@ -235,7 +234,7 @@ Public Class PlsDlg
             Next
 
         Else
-            Dim sExtension As String = IO.Path.GetExtension(fullname)
+            Dim sExtension As String = IO.Path.GetExtension(fullname).ToLower()
             Select Case sExtension
                 ' Handle file: add to playlist
                 Case ".aac", ".m4a", ".mp3", ".mp4", ".wav", ".wma", ".flac", ".ogg"
@@ -301,11 +300,11 @@ Public Class PlsDlg
     End Function
 
     Private Sub oSaveDlg_done(ByVal result As SaveAsDlg.enButton, ByVal fullname As String) Handles oSaveDlg.done
-        If result <> SaveAsDlg.enButton.bt_ok Then Return
+        If result <> SaveAsDlg.enButton.BtSave Then Return
 
         ' Checked before sLastPlaylist changes, so a refused save keeps the previous name.
         If IsCardWriteProtected() Then
-            Pronto.StandardDialogs.MsgBox.Show(oSettings.Strings.msg_card_write_protected, Pronto.StandardDialogs.MsgBox.enButtons.bt_Ok, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt1, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(oSettings.Strings.msg_card_write_protected, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
@@ -374,7 +373,7 @@ Public Class PlsDlg
 #End Region
 
 #Region "-- Options --"
-    Private Sub cbAutoAdvance_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbAutoAdvance.CheckStateChanged
+    Private Sub cbAutoAdvance_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbAutoAdvance.CheckedChanged
         ' Activated assigns the stored value, which fires this handler; returning here avoids
         ' writing unchanged settings.
         If oSettings.PlaylistOptions.AutomaticAdvance = cbAutoAdvance.Checked Then Return
@@ -383,14 +382,14 @@ Public Class PlsDlg
         oSettings.Save(oSettings.PlaylistOptions)
     End Sub
 
-    Private Sub cbConinuosPlay_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbConinuosPlay.CheckStateChanged
+    Private Sub cbConinuosPlay_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbConinuosPlay.CheckedChanged
         If oSettings.PlaylistOptions.ContinuousPlay = cbConinuosPlay.Checked Then Return
 
         oSettings.PlaylistOptions.ContinuousPlay = cbConinuosPlay.Checked
         oSettings.Save(oSettings.PlaylistOptions)
     End Sub
 
-    Private Sub cbRandom_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbRandom.CheckStateChanged
+    Private Sub cbRandom_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbRandom.CheckedChanged
         If oSettings.PlaylistOptions.RandomPlayback = cbRandom.Checked Then Return
 
         oSettings.PlaylistOptions.RandomPlayback = cbRandom.Checked

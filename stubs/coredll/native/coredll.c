@@ -12,8 +12,8 @@
  * - The audio player server xasrv.exe (ProntoLib.Mp3PlayerEx): the player starts it with Process.Start
  *   and then looks for its window, FindWindow("Dialog", "<client window> <technology>"). Here that
  *   window is opened in this process when it is first looked for: WM_SETTEXT plays a file (logged as
- *   "SOUND <file>"; nothing is heard, it lasts as long as the file: WAV from its header, other files
- *   at 128 kbit/s), pause/resume/stop/seek/volume/balance as the player sends them, state changes,
+ *   "SOUND <file>"; nothing is heard, it lasts as long as the file: WAV from its header,
+ *   MP3 from its frame header, other files at 128 kbit/s), pause/resume/stop/seek/volume/balance as the player sends them, state changes,
  *   time code and file information go back to the player window.
  * Built by build.sh (every stubs/NAME/native folder) and by ProntoDevice.csproj: gcc -shared -fPIC -o libcoredll.so coredll.c */
 #include <errno.h>
@@ -307,7 +307,11 @@ int SendMessageTimeout(void *h, int msg, int w, intptr_t l, int flags, int timeo
 }
 
 void *GetForegroundWindow(void) { return bridge_foreground ? (void *)bridge_foreground() : NULL; }
-void *GetCapture(void) { return NULL; }
+/* The window holding the mouse capture (the managed stand-in knows which control took it). */
+typedef intptr_t (*capture_cb_t)(void);
+static capture_cb_t bridge_capture;
+void coredll_set_bridge3(capture_cb_t capture) { bridge_capture = capture; }
+void *GetCapture(void) { return bridge_capture ? (void *)bridge_capture() : NULL; }
 
 int GetWindowText(void *h, char *buf, int len)
 {
@@ -452,7 +456,37 @@ enum { PLAYING = 0, PAUSED = 1, STOPPED = 2 };
 
 static void xa_post(window_t *w, int msg, intptr_t wp, intptr_t lp) { deliver_cb_t d = bridge_deliver; if (d) d(w->client, msg, wp, lp, 1); }
 
-/* Duration in seconds and the stream's format: WAV from its header, anything else at 128 kbit/s. */
+/* MPEG audio (MP3) from its first frame header, after an ID3v2 tag: bitrate, channels, frequency;
+ * the duration from the Xing/Info frame count where there is one, else from the size at that bitrate. */
+static int mp3_info(FILE *f, long size, int *bitrate, int *channels, int *frequency)
+{
+    static const int br[2][16] = { { 0, 32, 40, 48, 56, 64, 80, 96, 112, 128, 160, 192, 224, 256, 320, 0 },
+                                   { 0, 8, 16, 24, 32, 40, 48, 56, 64, 80, 96, 112, 128, 144, 160, 0 } };
+    static const int sr[3] = { 44100, 48000, 32000 };
+    unsigned char b[4096]; long start = 0; size_t n, i;
+    fseek(f, 0, SEEK_SET);
+    if (fread(b, 1, 10, f) == 10 && memcmp(b, "ID3", 3) == 0)
+        start = 10 + ((b[6] & 0x7f) << 21 | (b[7] & 0x7f) << 14 | (b[8] & 0x7f) << 7 | (b[9] & 0x7f));
+    fseek(f, start, SEEK_SET);
+    n = fread(b, 1, sizeof b, f);
+    for (i = 0; i + 4 <= n; i++) {
+        if (b[i] != 0xff || (b[i + 1] & 0xe6) != 0xe2) continue;          /* sync, layer III */
+        int ver = (b[i + 1] >> 3) & 3, bi = b[i + 2] >> 4, si = (b[i + 2] >> 2) & 3;
+        if (ver == 1 || bi == 0 || bi == 15 || si == 3) continue;
+        int lsf = ver != 3, kbps = br[lsf][bi], freq = sr[si] >> (ver == 3 ? 0 : ver == 2 ? 1 : 2);
+        int mono = (b[i + 3] >> 6) == 3, side = lsf ? (mono ? 9 : 17) : (mono ? 17 : 32);
+        *bitrate = kbps * 1000; *frequency = freq; *channels = mono ? 1 : 2;
+        size_t x = i + 4 + side;
+        if (x + 12 <= n && (memcmp(b + x, "Xing", 4) == 0 || memcmp(b + x, "Info", 4) == 0) && (b[x + 7] & 1)) {
+            long frames = (long)b[x + 8] << 24 | b[x + 9] << 16 | b[x + 10] << 8 | b[x + 11];
+            return (int)(frames * (lsf ? 576 : 1152) / freq);
+        }
+        return (int)((size - start - (long)i) * 8 / *bitrate);
+    }
+    return -2;
+}
+
+/* Duration in seconds and the stream's format: WAV and MP3 from their headers, anything else at 128 kbit/s. */
 static int media_info(const char *file, int *bitrate, int *channels, int *frequency)
 {
     char path[1024]; size_t i;
@@ -467,6 +501,9 @@ static int media_info(const char *file, int *bitrate, int *channels, int *freque
         int rate = h[24] | h[25] << 8 | h[26] << 16 | h[27] << 24, byterate = h[28] | h[29] << 8 | h[30] << 16 | h[31] << 24;
         *channels = h[22] | h[23] << 8; *frequency = rate; *bitrate = byterate * 8;
         secs = byterate > 0 ? (int)((size - 44) / byterate) : 0;
+    } else {
+        int mp3 = mp3_info(f, size, bitrate, channels, frequency);
+        if (mp3 >= 0) secs = mp3;
     }
     fclose(f);
     return secs;
