@@ -149,4 +149,12 @@ for p in 1143 1993 1110 1995 1025 1465; do
     sleep 0.1
   done
 done
+# MailAgent.exe (a separate process) checks the servers' certificate: trust the test certificate
+# machine-wide, for Mono too (cert-sync).
+if ! cmp -s /etc/mail-test/cert.pem /usr/local/share/ca-certificates/mail-test.crt; then
+  command -v cert-sync >/dev/null || { apt-get update -q; apt-get install -y -q ca-certificates-mono; }
+  cp /etc/mail-test/cert.pem /usr/local/share/ca-certificates/mail-test.crt
+  update-ca-certificates >/dev/null
+  cert-sync --quiet /etc/ssl/certs/ca-certificates.crt
+fi
 echo "Mail servers on 127.0.0.1: IMAP 1143, IMAPS 1993, POP3 1110, POP3S 1995, SMTP 1025, SMTPS 1465"

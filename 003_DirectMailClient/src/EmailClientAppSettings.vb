@@ -80,7 +80,8 @@ Public Class EmailClientAppSettings
     ''' these defaults stay for any element the file lacks.
     ''' </summary>
     Public Sub New()
-        Me.RootDirectoryPath = Path.Combine(Pathes.StorageCard, "Mail\")
+        ' The device form "\Storage Card\Mail\" (Path.Combine would join with "/" off the device).
+        Me.RootDirectoryPath = Pathes.StorageCard & "\Mail\"
         Me.IMAPDataLifeInMinutes = 10
         Me.SendEmailsInRTFFormat = False
         Me.logFileWithPath = Path.Combine(Pathes.StorageCard, "log_email_client.txt")

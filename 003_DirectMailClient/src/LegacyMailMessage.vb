@@ -117,9 +117,9 @@ Public Class LegacyMailMessage
     Public sBCC As String = ""
     Public sReplyTo As String = ""
     Public sDeliveryNotificationTo As String = ""
-    Public eImportance As nsoftware.BribeNex.SmtpImportances = nsoftware.BribeNex.SmtpImportances.imUnspecified
+    Public eImportance As nsoftware.BribeNex.SmtpImportances = nsoftware.BribeNex.SmtpImportances.miUnspecified
     Public sReadReceiptTo As String = ""
-    Public eSensitivity As nsoftware.BribeNex.SmtpSensitivities = nsoftware.BribeNex.SmtpSensitivities.snUnspecified
+    Public eSensitivity As nsoftware.BribeNex.SmtpSensitivities = nsoftware.BribeNex.SmtpSensitivities.esUnspecified
 
     Public Overrides Function ToString() As String
         Return sMessageSubject

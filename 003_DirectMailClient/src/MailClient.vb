@@ -14,7 +14,8 @@ Public Class MailClient
     Inherits MessageWindow
 
     Private Shared MessageIndex As Long
-    Private MAILAGENT_PATH As String = System.IO.Path.Combine(Pronto.Strings.Pathes.Local, "MailAgent.exe")
+    ' A full path: the agent finds its assemblies in the folder it is started from.
+    Private MAILAGENT_PATH As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(Pronto.Strings.Pathes.Local, "MailAgent.exe"))
     Public Enum SMTPErrors
         UNABLE_TO_CONNECT
         CONNECTION_LOST
@@ -576,6 +577,7 @@ exitsub:
         ' The SMTP mode chosen here decides later whether the sent copy goes to Sent. Local mode
         ' is used when the account's default IMAP folders are incomplete, duplicated or missing.
         Me.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.SMTP, CType(IIf(oMailMessage.imapMessage AndAlso Me.AreDefaultFoldersValid(Account), util.eSMTPOperations.SEND_IMAP_MESSAGE, util.eSMTPOperations.SEND_LOCAL_MESSAGE), util.eSMTPOperations), Account.sEmailAddress, oMailMessage, Nothing, Nothing, False), Me)
+        Return True
     End Function
     Public Function SendEmailMessage(ByVal oMailMessage As MailMessage) As Boolean
         ' A single send resets the counters to 1 total, so the first completion message raises
@@ -583,7 +585,7 @@ exitsub:
         Me.iTotalMessagesToSend = 1
         Me.iCurrentMessageToSend = 0
         Me.iSentMessages = 0
-        Me.PostSendMessageOperation(oMailMessage)
+        Return Me.PostSendMessageOperation(oMailMessage)
     End Function
 
     ' The method sends all mail from the outbox one by one.It posts multiple operations on the queue.At the end of each operation for sending one mail, the windowproc mailclient recieves UWM_MA_SMTP_SEND_COMPLETE and performs further actions.
@@ -610,7 +612,7 @@ exitsub:
                 End If
             Next
         Next
-
+        Return True
     End Function
 
 #End Region

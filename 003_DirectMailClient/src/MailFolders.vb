@@ -68,7 +68,7 @@ Imports ProntoLib
     ''' An active IMAP account always gets its user-selected IMAP inbox, or Nothing if that folder
     ''' is not loaded.
     ''' </summary>
-    Default Public ReadOnly Property Inbox(ByVal oAcc As Account) As MailFolder
+    Public ReadOnly Property Inbox(ByVal oAcc As Account) As MailFolder
         Get
             'if account is nothing ... i need to return the local folders inbox
             If oAcc Is Nothing Then

@@ -217,11 +217,11 @@ Public Class MailMessage
         End Set
     End Property
 
-    Public Property sizeInBytes() As [Long]
+    Public Property sizeInBytes() As Long
         Get
             Return Me.iSizeInBytes
         End Get
-        Set(ByVal Value As [Long])
+        Set(ByVal Value As Long)
             Me.iSizeInBytes = Value
         End Set
     End Property
@@ -280,20 +280,20 @@ Public Class MailMessage
         End Set
     End Property
 
-    Public Property folderID() As [Integer]
+    Public Property folderID() As Integer
         Get
             Return Me.iFolderID
         End Get
-        Set(ByVal Value As [Integer])
+        Set(ByVal Value As Integer)
             Me.iFolderID = Value
         End Set
     End Property
 
-    Public Property sequenceNumber() As [Integer]
+    Public Property sequenceNumber() As Integer
         Get
             Return Me.iSequenceNumber
         End Get
-        Set(ByVal Value As [Integer])
+        Set(ByVal Value As Integer)
             Me.iSequenceNumber = Value
         End Set
     End Property

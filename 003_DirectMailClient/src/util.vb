@@ -114,7 +114,7 @@ Public Module util
     Public Const X_MAILER_HEADER As String = "X-Mailer: "
 
     Public Const ONE_MB_IN_BYTES As Integer = 1024 * 1024
-    Public Const ONE_KB_IN_BYTES As Integer = 1048
+    Public Const ONE_KB_IN_BYTES As Integer = 1024
 
     Public Enum ExtractState As Byte
         None = 0
@@ -155,6 +155,7 @@ Public Module util
         CREATE_DEFAULT_MAILBOXES
         SEARCH_IN_FOLDER
         SET_MESSAGE_FLAGS
+        FETCH_UNSEEN_MESSAGES_INFO
     End Enum
 
     Public Enum eLOCALOperations
@@ -178,6 +179,13 @@ Public Module util
         [REPLY_TO_ALL]
         [REPLY_ONLY_TO_SENDER]
         FORWARD
+    End Enum
+
+    ''' <summary>
+    ''' Tags the sender of a WM_COPYDATA in WParam: the receiver reads an IMAPFolderInfoStruct for 1.
+    ''' </summary>
+    Public Enum eMyMailClient
+        Pronto = 1
     End Enum
 
     Public Enum eMessageFormats

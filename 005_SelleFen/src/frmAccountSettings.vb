@@ -153,7 +153,7 @@ Public Class frmAccountSettings
                      oEmailClientStrings.msg_TextField.Trim, _
                      oEmailClientStrings.msg_TheEmailAddressIsNotValid.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -174,7 +174,7 @@ Public Class frmAccountSettings
                 If Not (currentAccount Is oMailAccount) Then
                     txtEmailAddress.Focus()
                     With oEmailClientStrings
-                        Pronto.StandardDialogs.MsgBox.Show(.msg_AnAccountIsAlreadyDefinedForTheProvidedEmailAddress.Trim, .msg_AnAccountIsAlreadyDefinedForTheProvidedEmailAddress.Trim, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+                        Pronto.StandardDialogs.MsgBox.Show(.msg_AnAccountIsAlreadyDefinedForTheProvidedEmailAddress.Trim, .msg_AnAccountIsAlreadyDefinedForTheProvidedEmailAddress.Trim, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
                     End With
                     Return True
                 End If
@@ -192,7 +192,7 @@ Public Class frmAccountSettings
                      lblAccountName.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -206,7 +206,7 @@ Public Class frmAccountSettings
                      lblYourName.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -220,7 +220,7 @@ Public Class frmAccountSettings
                      lblIMAPAddress.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -229,7 +229,7 @@ Public Class frmAccountSettings
     Private Function ValidateIMAPPort() As Boolean
         If Not util.IsValidPortNumber(txtIMAPPort.Text) Then
             With oEmailClientStrings
-                Pronto.StandardDialogs.MsgBox.Show(.msg_NotAValidPortNumberIn.Trim & " " & .msg_IMAPport.Trim, .msg_NotAValidPortNumberIn.Trim & " " & .msg_IMAPport.Trim, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+                Pronto.StandardDialogs.MsgBox.Show(.msg_NotAValidPortNumberIn.Trim & " " & .msg_IMAPport.Trim, .msg_NotAValidPortNumberIn.Trim & " " & .msg_IMAPport.Trim, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             End With
             Return False
         End If
@@ -244,7 +244,7 @@ Public Class frmAccountSettings
                      lblPOP.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -253,7 +253,7 @@ Public Class frmAccountSettings
     Private Function ValidatePOPPort() As Boolean
         If Not util.IsValidPortNumber(txtPOPPort.Text) Then
             With oEmailClientStrings
-                Pronto.StandardDialogs.MsgBox.Show(.msg_NotAValidPortNumberIn.Trim & " " & .msg_POP3port.Trim, .msg_NotAValidPortNumberIn.Trim & " " & .msg_POP3port.Trim, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+                Pronto.StandardDialogs.MsgBox.Show(.msg_NotAValidPortNumberIn.Trim & " " & .msg_POP3port.Trim, .msg_NotAValidPortNumberIn.Trim & " " & .msg_POP3port.Trim, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             End With
             Return False
         End If
@@ -268,7 +268,7 @@ Public Class frmAccountSettings
                      lblSMTPServer.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -277,7 +277,7 @@ Public Class frmAccountSettings
     Private Function ValidateSMTPPort() As Boolean
         If Not util.IsValidPortNumber(txtSMTPPort.Text) Then
             With oEmailClientStrings
-                Pronto.StandardDialogs.MsgBox.Show(.msg_NotAValidPortNumberIn.Trim & " " & .msg_SMTPport.Trim, .msg_NotAValidPortNumberIn.Trim & " " & .msg_SMTPport.Trim, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+                Pronto.StandardDialogs.MsgBox.Show(.msg_NotAValidPortNumberIn.Trim & " " & .msg_SMTPport.Trim, .msg_NotAValidPortNumberIn.Trim & " " & .msg_SMTPport.Trim, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             End With
             Return False
         End If
@@ -292,7 +292,7 @@ Public Class frmAccountSettings
                      lblUserName.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -307,7 +307,7 @@ Public Class frmAccountSettings
                      lblPassword.Text.Replace("&", "").Trim, _
                      oEmailClientStrings.msg_TextField.Trim)
 
-            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(sOver1000Char, sOver1000Char, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return False
         End If
 
@@ -315,7 +315,7 @@ Public Class frmAccountSettings
         ' dialog is closed.
         If txtPassword.Text <> txtPasswordRepeat.Text Then
             txtPassword.Focus()
-            Pronto.StandardDialogs.MsgBox.Show(oEmailClientStrings.msg_YourPasswordsDidNotMatch, oEmailClientStrings.msg_YourPasswordsDidNotMatch, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, AddressOf PasswordNotMatchDialogResult)
+            Pronto.StandardDialogs.MsgBox.Show(oEmailClientStrings.msg_YourPasswordsDidNotMatch, oEmailClientStrings.msg_YourPasswordsDidNotMatch, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, AddressOf PasswordNotMatchDialogResult)
             Return False
         End If
 
@@ -323,7 +323,7 @@ Public Class frmAccountSettings
         ' SMTP credentials are chosen.
         If txtSMTPPassword.Enabled = True AndAlso txtSMTPPassword.Text <> txtSMTPPasswordRepeat.Text Then
             txtSMTPPassword.Focus()
-            Pronto.StandardDialogs.MsgBox.Show(oEmailClientStrings.msg_YourPasswordsDidNotMatch, oEmailClientStrings.msg_YourPasswordsDidNotMatch, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, AddressOf SMTPPasswordNotMatchDialogResult)
+            Pronto.StandardDialogs.MsgBox.Show(oEmailClientStrings.msg_YourPasswordsDidNotMatch, oEmailClientStrings.msg_YourPasswordsDidNotMatch, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, AddressOf SMTPPasswordNotMatchDialogResult)
             Return False
         End If
 
@@ -582,7 +582,7 @@ Public Class frmAccountSettings
         ' For a new account the advanced IMAP settings are refused with a message; only an
         ' existing account is passed on through StartIMAPAdvancedSettings.
         If bNewMailAccount = True Then
-            Pronto.StandardDialogs.MsgBox.Show(oEmailClientStrings.msg_ThisSettingsAreAvailableOnlyAfterYouSaveTheAccountsList, oEmailClientStrings.msg_ThisSettingsAreAvailableOnlyAfterYouSaveTheAccountsList, Pronto.StandardDialogs.MsgBox.enButtons.MBOK, Pronto.StandardDialogs.MsgBox.enDefaultBt.bt2, Nothing)
+            Pronto.StandardDialogs.MsgBox.Show(oEmailClientStrings.msg_ThisSettingsAreAvailableOnlyAfterYouSaveTheAccountsList, oEmailClientStrings.msg_ThisSettingsAreAvailableOnlyAfterYouSaveTheAccountsList, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
         Else
             RaiseEvent StartIMAPAdvancedSettings(oMailAccount)
         End If

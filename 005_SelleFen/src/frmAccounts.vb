@@ -231,7 +231,7 @@ Public Class frmAccounts
                                     oMailClientMessages.msg_Account & " " & lstAccounts.SelectedItem.ToString & " " & _
                                     oMailClientMessages.msg_YouWantToDeleteIt, _
                                     MsgBox.enButtons.YesNo, _
-                                    MsgBox.enDefaultBt.bt_No, AddressOf DeleteAccountDialogResult)
+                                    MsgBox.enDefaultBt.BtNo, AddressOf DeleteAccountDialogResult)
 
                     End If
 

@@ -128,7 +128,7 @@ Imports Pronto
                 oAccount.oIMAPSettings.sUserSelectedDraftsFolder = oMailFolder.name
             Else
                 lstFoldersForDraft.Focus()
-                MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Button3, Nothing)
+                MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
             End If
         End If
@@ -138,7 +138,7 @@ Imports Pronto
                 oAccount.oIMAPSettings.sUserSelectedSentFolder = oMailFolder.name
             Else
                 lstFoldersForSent.Focus()
-                MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Button3, Nothing)
+                MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
             End If
         End If
@@ -148,7 +148,7 @@ Imports Pronto
                 oAccount.oIMAPSettings.sUserSelectedTrashFolder = oMailFolder.name
             Else
                 lstFoldersForTrash.Focus()
-                MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Button3, Nothing)
+                MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
             End If
         End If

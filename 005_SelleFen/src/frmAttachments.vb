@@ -46,8 +46,8 @@ Public Class frmAttachments
                 If (ignoreContext) Then
                     Pronto.StandardDialogs.MsgBox.Show(oTranslation.msg_OperationFailed & oTranslation.msg_OpenAttachment, _
                                                 oTranslation.msg_OperationFailed & oTranslation.msg_OpenAttachment, _
-                                                Pronto.StandardDialogs.MsgBox.enButtons.LEAVE, _
-                                                Pronto.StandardDialogs.MsgBox.enDefaultBt.BT2, _
+                                                Pronto.StandardDialogs.MsgBox.enButtons.OK, _
+                                                Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                                                 Nothing)
 
                 Else
@@ -63,8 +63,8 @@ Public Class frmAttachments
                     Dim errmsg As String = oTranslation.msg_OperationFailed & " " & oTranslation.msg_ThisFileFormatCannotBeOpenDirectly
                     Pronto.StandardDialogs.MsgBox.Show(errmsg, _
                                             errmsg, _
-                                            Pronto.StandardDialogs.MsgBox.enButtons.LEAVE, _
-                                            Pronto.StandardDialogs.MsgBox.enDefaultBt.BT2, _
+                                            Pronto.StandardDialogs.MsgBox.enButtons.OK, _
+                                            Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                                             Nothing)
 
                 End If
@@ -128,7 +128,7 @@ Public Class frmAttachments
                     Pronto.StandardDialogs.MsgBox.Show(msg, _
                                                                        msg, _
                                                                        Pronto.StandardDialogs.MsgBox.enButtons.YESNO, _
-                                                                       Pronto.StandardDialogs.MsgBox.enDefaultBt.BT3, _
+                                                                       Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, _
                                                                        New Pronto.StandardDialogs.MsgBox.MsgBoxDone(AddressOf DeleteCurrentAttachmentDialogResult))
                 Else
                     RemoveAttachmentFromList()
@@ -171,7 +171,7 @@ Public Class frmAttachments
         ShowSaveAttachmentsDialog()
     End Sub
     Private Sub oSaveFileDlg_done(ByVal result As Pronto.StandardDialogs.SaveAsDlg.enButton, ByVal fullname As String) Handles oSaveFileDlg.done
-        If result = StandardDialogs.SaveAsDlg.enButton.SAVE AndAlso String.IsNullOrEmpty(fullname) = False Then
+        If result = StandardDialogs.SaveAsDlg.enButton.BtSave AndAlso String.IsNullOrEmpty(fullname) = False Then
             Dim selectedAttachment As MailAttachment = TryCast(lstAttachments.SelectedItem, MailAttachment)
             If bSaveAllAttachments = True Then
                 ' In save-all mode only the chosen folder is kept, because each attachment is
@@ -186,7 +186,7 @@ Public Class frmAttachments
                 Pronto.StandardDialogs.MsgBox.Show(msg, _
                                                         msg, _
                                                         Pronto.StandardDialogs.MsgBox.enButtons.YESNOCANCEL, _
-                                                        Pronto.StandardDialogs.MsgBox.enDefaultBt.BT3, _
+                                                        Pronto.StandardDialogs.MsgBox.enDefaultBt.BtCancel, _
                                                         New Pronto.StandardDialogs.MsgBox.MsgBoxDone(AddressOf OnSaveOverwrite))
 
                 ' The target is kept in a field because OnSaveOverwrite runs later from the
@@ -271,7 +271,7 @@ Public Class frmAttachments
                 Dim wrnMsg As String = oTranslation.msg_UnableToAttachTheFile & " " & oTranslation.msg_NotEnoughAvailableSpaceOnTheStorageMediaForSavingTheAttachmentFile & " " & _
                 oTranslation.msg_TheAttachmentFileSizeInKBIs & Math.Round(info.Length / 1024, 2).ToString
 
-                StandardDialogs.MsgBox.ShowMessage(wrnMsg, wrnMsg, Pronto.StandardDialogs.MsgBox.enMessageType.WRN)
+                StandardDialogs.MsgBox.ShowMessage(wrnMsg, wrnMsg, Pronto.StandardDialogs.MsgBox.enMessageType.warning)
             Else
                 Dim newAttc As New MailAttachment(sEMLFileName, sEMLFolderName, info.Name, info.DirectoryName, info.Length.ToString, sEMLMessageID)
 
@@ -286,7 +286,7 @@ Public Class frmAttachments
             Dim wrnMsg As String = String.Format("{0} {1}", oTranslation.msg_UnableToAttachTheFile, _
                                                  String.Format(oTranslation.msg_TheTotalSizeOfAttachmentsAllowedForAccountIsXMB_WithThisFileTheAttachmentsSizeIs, currentAccount.sAccountName, _
                                                                currentAccount.MaximumSizeOfAttachmentsInMB, Math.Round((info.Length + ReturnCurrentAttachmentsSizeInBytes()) / (1024 * 1024), 2).ToString))
-            StandardDialogs.MsgBox.ShowMessage(wrnMsg, wrnMsg, StandardDialogs.MsgBox.enMessageType.WRN)
+            StandardDialogs.MsgBox.ShowMessage(wrnMsg, wrnMsg, StandardDialogs.MsgBox.enMessageType.warning)
 
         End If
     End Sub
@@ -454,8 +454,8 @@ Public Class frmAttachments
         Dim msg As String = oTranslation.msg_OperationFailed & " " & oTranslation.msg_EmailClientError_TheStorageMediaIsReadOnly
         Pronto.StandardDialogs.MsgBox.Show(msg, _
                                                     msg, _
-                                                    Pronto.StandardDialogs.MsgBox.enButtons.LEAVE, _
-                                                    Pronto.StandardDialogs.MsgBox.enDefaultBt.BT2, _
+                                                    Pronto.StandardDialogs.MsgBox.enButtons.OK, _
+                                                    Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                                                     Nothing)
     End Sub
     ''' <summary>

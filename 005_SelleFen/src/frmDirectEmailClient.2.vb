@@ -15,5 +15,5 @@ Partial Public Class frmDirectEmailClient
     ''' assigned and detach when it is replaced or set to Nothing. Until then, storage card events
     ''' reach no handler.
     ''' </summary>
-    Private WithEvents oStorageMediaHandling As clsStorageMediaHandling
+    Private WithEvents oStorageMediaHandling As New clsStorageMediaHandling
 End Class

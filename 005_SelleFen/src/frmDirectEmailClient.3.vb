@@ -11,7 +11,6 @@ Partial Public Class frmDirectEmailClient
   Private WithEvents formAdvIMAPSettings As frmAdvIMAPSettings
   Private WithEvents formSearch As frmSearch
 
-  Private oStorageMediaHandling As New clsStorageMediaHandling
 
   Private currentUserOperation As DirectMailClient.util.eUSEROperations = DirectMailClient.util.eUSEROperations.None
   Private listOfCachedTextMessages As New List(Of String)
@@ -77,9 +76,9 @@ Partial Public Class frmDirectEmailClient
         ' selected.
         If tmpFolderNameInfo.AliasName = .AliasName AndAlso _
         tmpFolderNameInfo.Name = .Name Then
-          If .Type = DirectMailClient.util.FolderType.SMARTPHONE_FOLDER Then
+          If .Type = DirectMailClient.util.FolderType.LOCAL Then
             If tmpFolderNameInfo.Type = _
-                    DirectMailClient.util.FolderType.SMARTPHONE_FOLDER Then
+                    DirectMailClient.util.FolderType.LOCAL Then
               lstFolders.SelectedItem = tmpFolderNameInfo
               Return True
             End If
@@ -118,9 +117,9 @@ Partial Public Class frmDirectEmailClient
         ' Only the first match is removed.
         If tmpFolderNameInfo.AliasName = .AliasName AndAlso _
         tmpFolderNameInfo.Name = .Name Then
-          If .Type = DirectMailClient.util.FolderType.SMARTPHONE_FOLDER Then
+          If .Type = DirectMailClient.util.FolderType.LOCAL Then
             If tmpFolderNameInfo.Type = _
-                                  DirectMailClient.util.FolderType.SMARTPHONE_FOLDER Then
+                                  DirectMailClient.util.FolderType.LOCAL Then
               ' Return straight after Remove, because changing Items while the For Each is still
               ' running would break the enumeration.
               lstFolders.Items.Remove(tmpFolderNameInfo)

@@ -24,7 +24,7 @@ Partial Public Class frmDirectEmailClient
 
         Select Case status
             Case clsStorageMediaHandling.StorageMediaState.IS_NEW
-                StandardDialogs.MsgBox.Show(localization.msg_WouldYouLikeToUseTheCurrentStorageCardForEmailData, localization.msg_WouldYouLikeToUseTheCurrentStorageCardForEmailData, StandardDialogs.MsgBox.enButtons.Yes_No, StandardDialogs.MsgBox.enDefaultBt.Yes, AddressOf NewStorageCardMessageDone)
+                StandardDialogs.MsgBox.Show(localization.msg_WouldYouLikeToUseTheCurrentStorageCardForEmailData, localization.msg_WouldYouLikeToUseTheCurrentStorageCardForEmailData, StandardDialogs.MsgBox.enButtons.YesNo, StandardDialogs.MsgBox.enDefaultBt.BtYes, AddressOf NewStorageCardMessageDone)
                 Exit Sub
             Case clsStorageMediaHandling.StorageMediaState.AVAILABLE
                 If Not oMailClient Is Nothing Then
@@ -244,7 +244,7 @@ Partial Public Class frmDirectEmailClient
     Private Sub InitializeQuaneRexpecific()
         oMng = New AppManager(Me)
         oFR = New FormReader(Me, False)
-        oMng.AddMenuItem(sAppName, AppManager.MenuSection.Programs)
+        oMng.AddMenuItem(sAppName, AppManager.MenuSection.main)
 
         Editor_InitializationCodeForEmailMenu()
         Localize()
@@ -638,7 +638,7 @@ bMailToAvailable = False
             If ei.Editor_OpenMailParams Is File Then
                 ' Started_Editing is not stored, so Editor_PreviousStatus keeps the status the
                 ' file had before editing began. Editor_FileClosed reads it.
-                If File.Status <> (Pronto.Editor.API.FileParameters.enFileStatus.Started_Editing) Then
+                If File.Status <> (Pronto.Editor.API.FileParameters.enFileStatus.foreground) Then
                     ei.Editor_PreviousStatus = File.Status
                 End If
                 Exit For
@@ -657,7 +657,7 @@ bMailToAvailable = False
 
                 'file was closed, it was OPENED with Editor, 
                 '  and was NOT in view for EDITING when it was closed
-                If openEmailsList(i).Editor_PreviousStatus <> Pronto.Editor.API.FileParameters.enFileStatus.Started_Editing Then
+                If openEmailsList(i).Editor_PreviousStatus <> Pronto.Editor.API.FileParameters.enFileStatus.foreground Then
                     If tOperation.Enabled Then
                         Me.BringToFront()
                     End If
@@ -699,9 +699,9 @@ bMailToAvailable = False
             If ei.Editor_OpenMailParams Is Pronto.Editor.API.GetForegroundFile Then
 
                 If Not ei.isNewEmail Then
-                    formViewEmail.Show(ei, show:=True, out_strr:=localization, focusSubjectControl:=bForceFocusOnSubject)
+                    formViewEmail.Show(ei, bSetFocusToSubject:=True, oEmailClientStrings:=localization, bForceFocusOnSubject:=bForceFocusOnSubject)
                 Else
-                    formNewEmail.Show(ei, True, oMailClient.accounts, focusSubjectControl:=bForceFocusOnSubject)
+                    formNewEmail.Show(ei, True, oMailClient.accounts, bForceFocusOnSubject:=bForceFocusOnSubject)
                 End If
 
             End If

@@ -1,5 +1,5 @@
-Imports SelleFen.DirectMailClient
-Imports SelleFen.DirectMailClient.util
+Imports DirectMailClient
+Imports DirectMailClient.util
 Imports System.IO
 
 Imports Pronto.AppsLocalization
@@ -59,7 +59,7 @@ Partial Public Class frmDirectEmailClient
             End If
 
             'is it an inbox folder in the POP3 account?
-            If selectedFolder.type = FolderType.Inbox Then
+            If selectedFolder.type = FolderType.IMAP Then
                 'if there no loaded messages all attempts to load a new page will fail
                 If Me.txtEmailMessages.Text = localization.msg_LoadMoreMessages Then
 
@@ -84,7 +84,7 @@ Partial Public Class frmDirectEmailClient
                 End If
             End If
 
-            currentUserOperation = eUSEROperations.EditEmail
+            currentUserOperation = eUSEROperations.OPEN
 
             StartUserOperation(selectedFolder.CurrentMailMessage, selectedFolder)
 
@@ -157,7 +157,7 @@ Partial Public Class frmDirectEmailClient
         ' box callback and reads the path from this field.
         messageDestinationPathAndFileName = fullname
 
-        If result = SaveAsDlg.enButton.bt1 AndAlso String.IsNullOrEmpty(fullname) = False Then
+        If result = SaveAsDlg.enButton.BtSave AndAlso String.IsNullOrEmpty(fullname) = False Then
 
             Dim message As String = ""
 
@@ -168,7 +168,7 @@ Partial Public Class frmDirectEmailClient
 
                 ' The answer arrives asynchronously in OnSaveOverwrite. messageToSave and the
                 ' destination path must stay set until then.
-                MsgBox.Show(message, message, MsgBox.enButtons.btYesNo, MsgBox.enDefaultBt.bt2, AddressOf OnSaveOverwrite)
+                MsgBox.Show(message, message, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo, AddressOf OnSaveOverwrite)
 
             Else
 
@@ -208,7 +208,7 @@ Partial Public Class frmDirectEmailClient
 
                 ' This catches failures of the delete. Copy failures are handled inside
                 ' MessageSaveACopy.
-                MsgBox.ShowMessage(localization.msg_ErrorIn + " " + localization.msg_SaveAttachment, localization.msg_ErrorIn + " " + localization.msg_SaveAttachment, MsgBox.enMessageType.mtError)
+                MsgBox.ShowMessage(localization.msg_ErrorIn + " " + localization.msg_SaveAttachment, localization.msg_ErrorIn + " " + localization.msg_SaveAttachment, MsgBox.enMessageType.[error])
 
             End Try
 
@@ -258,7 +258,7 @@ Partial Public Class frmDirectEmailClient
                 Exit Sub
             End Try
 
-            MsgBox.ShowMessage(localization.msg_FileSaved, localization.msg_FileSaved, MsgBox.enMessageType.mtInformation)
+            MsgBox.ShowMessage(localization.msg_FileSaved, localization.msg_FileSaved, MsgBox.enMessageType.hint)
 
         Else
 
@@ -427,7 +427,7 @@ Partial Public Class frmDirectEmailClient
 
                 'reject the same folder option for both move and copy - it's impossible to move/copy messages in the same folder
 
-                If SelectedFolder.type = FolderType.Inbox Then
+                If SelectedFolder.type = FolderType.IMAP Then
                     'the selected folder is a POP3 inbox and we add also custom IMAP folders that belong to the same account 
 
                     If folderInfo.AccountUID = SelectedFolder.accountUID Then
@@ -436,7 +436,7 @@ Partial Public Class frmDirectEmailClient
 
                     End If
 
-                ElseIf folderInfo.Type = FolderType.CustomFolder Then
+                ElseIf folderInfo.Type = FolderType.LOCAL Then
 
                     'the selected folder is an IMAP folder so we can copy/move the messages to the same account servers
 
@@ -573,7 +573,7 @@ Partial Public Class frmDirectEmailClient
 
             Return info
 
-        ElseIf selectedFolder.type = FolderType.CustomFolder Then
+        ElseIf selectedFolder.type = FolderType.LOCAL Then
 
             'custom folder information consists of numberOfLocalMessages/numberOfUnreadMessages
 
@@ -624,7 +624,7 @@ Partial Public Class frmDirectEmailClient
 
         If selectedFolder.LocalMessagesCount > 0 Then
 
-            If selectedFolder.type = FolderType.Inbox Then
+            If selectedFolder.type = FolderType.IMAP Then
 
                 'inbox folder information consists of numberOfMessagesOnServer, loaded messages, unread messages
 
@@ -647,7 +647,7 @@ Partial Public Class frmDirectEmailClient
 
             End If
 
-        ElseIf selectedFolder.type = FolderType.Inbox Then
+        ElseIf selectedFolder.type = FolderType.IMAP Then
 
             info = String.Format("{0}, {1} {2}, {3} {4}", selectedFolder.ToString, selectedFolder.numberOfMessagesOnServer, _
                                             localization.msg_Messages, selectedFolder.LocalMessagesCount, localization.msg_LoadedMessages)
@@ -695,7 +695,7 @@ Partial Public Class frmDirectEmailClient
 
             info = MessageInfoForSpeech(message, selectedFolder, oMailClient)
 
-        ElseIf (selectedFolder.type = FolderType.Inbox AndAlso selectedFolder.numberOfMessagesOnServer > 0) Then
+        ElseIf (selectedFolder.type = FolderType.IMAP AndAlso selectedFolder.numberOfMessagesOnServer > 0) Then
 
             ' An Inbox with messages on the server but none loaded speaks the server count and the
             ' loaded count.
@@ -735,7 +735,7 @@ Partial Public Class frmDirectEmailClient
                 message = String.Format("{0} {1} {2} {3}. {4} {5}", localization.msg_SearchResult.Trim(), (selectedFolder.messages.IndexOf(selectedFolder.CurrentMailMessage) + 1).ToString(), _
                         localization.msg_Of.Trim(), selectedFolder.LocalMessagesCount, selectedFolder.ReturnNumberOfUnreadEmails, localization.msg_Unread.Trim())
 
-            ElseIf selectedFolder.type = FolderType.Inbox Then
+            ElseIf selectedFolder.type = FolderType.IMAP Then
 
                 message = String.Format("{0} {1} {2} {3} {4}. {5} {6}", localization.msg_Message.Trim(), (selectedFolder.messages.IndexOf(selectedFolder.CurrentMailMessage) + 1).ToString(), _
                         localization.msg_Of.Trim(), selectedFolder.LocalMessagesCount, localization.msg_LoadedMessages, selectedFolder.ReturnNumberOfUnreadEmails, localization.msg_Unread.Trim())
@@ -758,7 +758,7 @@ Partial Public Class frmDirectEmailClient
         Else
 
             ' Inbox folder information consists of numberOfMessagesOnServer/numberOfLocalMessages(Unread)
-            If selectedFolder.type = FolderType.Inbox Then
+            If selectedFolder.type = FolderType.IMAP Then
 
                 ' An Inbox with nothing loaded reports the server count and the loaded count, for
                 ' example "40 messages, 0 loaded messages".
@@ -802,9 +802,9 @@ Partial Public Class frmDirectEmailClient
                 ' the user should be infoformed that there are messages to be loaded - or there are no more
                 ' messages to be loaded from the server
 
-                If selectedFolder.type = FolderType.CustomFolder Then
+                If selectedFolder.type = FolderType.LOCAL Then
 
-                    Pronto.Audio.beep(Pronto.Audio.enBeep.beepError)
+                    Pronto.Audio.beep(Pronto.Audio.enBeep.err)
 
                 ElseIf Me.txtEmailMessages.Text <> localization.msg_LoadMoreMessages AndAlso selectedFolder.filterMode = False Then
 
@@ -817,7 +817,7 @@ Partial Public Class frmDirectEmailClient
 
                 Else
 
-                    Pronto.Audio.beep(Pronto.Audio.enBeep.beepError)
+                    Pronto.Audio.beep(Pronto.Audio.enBeep.err)
 
                 End If
 
@@ -859,7 +859,7 @@ Partial Public Class frmDirectEmailClient
 
             If oPrevMsg Is Nothing Then
 
-                Pronto.Audio.beep(Pronto.Audio.enBeep.beepError)
+                Pronto.Audio.beep(Pronto.Audio.enBeep.err)
                 'there are no previous emails in the current folder
                 'the previous email does not exist
 
@@ -946,7 +946,7 @@ Partial Public Class frmDirectEmailClient
 
             MsgBox.Show(localization.msg_FolderIsNotEmptyAreYouSureYouWantToDeleteIt, _
                 localization.msg_FolderIsNotEmptyAreYouSureYouWantToDeleteIt, _
-                MsgBox.enButtons.btYesNo, MsgBox.enDefaultBt.bt2, AddressOf DeleteCallback)
+                MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo, AddressOf DeleteCallback)
 
             Exit Sub
 
@@ -975,7 +975,7 @@ Partial Public Class frmDirectEmailClient
             ' name.
             message = String.Format("{0} {1} {2}", ls.msg_Folder, folderInfo.AliasName, ls.msg_YouWantToDeleteIt)
 
-            MsgBox.Show(message, message, MsgBox.enButtons.btYesNo, MsgBox.enDefaultBt.bt2, AddressOf DeleteCurrentFolderDialogResult)
+            MsgBox.Show(message, message, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo, AddressOf DeleteCurrentFolderDialogResult)
 
         Else
 
@@ -1013,7 +1013,7 @@ Partial Public Class frmDirectEmailClient
         Else
 
             ' The folder list is rebuilt only after a custom folder is deleted.
-            If oFolder.type = FolderType.CustomFolder Then
+            If oFolder.type = FolderType.LOCAL Then
 
                 ListLocalEmailFolders()
 

@@ -17,14 +17,14 @@ Partial Public Class frmDirectEmailClient
     Inherits System.Windows.Forms.Form
 
     Private Sub ConvertLocalMessagesRequestConfirmation()
-        Pronto.StandardDialogs.MsgBox.Show(localization.msg_YouHaveEmailMessagesStoredOnProntoDeviceInTheOldFormat_ThisMessagesNeedToBeConvertedInOrderToViewThemWithThisVersionOfEmailClient_DoYouWishToConvertThem, localization.msg_YouHaveEmailMessagesStoredOnProntoDeviceInTheOldFormat_ThisMessagesNeedToBeConvertedInOrderToViewThemWithThisVersionOfEmailClient_DoYouWishToConvertThem, enButtons.YesNo, enDefaultBt.Yes, AddressOf ConvertLocalMessagesConfirmationCallback)
+        Pronto.StandardDialogs.MsgBox.Show(localization.msg_YouHaveEmailMessagesStoredOnProntoDeviceInTheOldFormat_ThisMessagesNeedToBeConvertedInOrderToViewThemWithThisVersionOfEmailClient_DoYouWishToConvertThem, localization.msg_YouHaveEmailMessagesStoredOnProntoDeviceInTheOldFormat_ThisMessagesNeedToBeConvertedInOrderToViewThemWithThisVersionOfEmailClient_DoYouWishToConvertThem, enButtons.YesNo, enDefaultBt.BtYes, AddressOf ConvertLocalMessagesConfirmationCallback)
     End Sub
 
     Private Sub ConvertLocalMessagesConfirmationCallback(ByVal dlgRes As System.Windows.Forms.DialogResult)
         If dlgRes = DialogResult.Yes Then
             ' Conversion runs through the operation queue, not inline. Any answer other than Yes
             ' leaves the messages unchanged.
-            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(eMailOperationMode.eConvertLocalEmailMsg, eLOCALOperations.enConvertLocalMessage, Nothing, Nothing, Nothing, Nothing, False), oMailClient)
+            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(eMailOperationMode.LOCAL, eLOCALOperations.CONVERT_MESSAGES, Nothing, Nothing, Nothing, Nothing, False), oMailClient)
         End If
     End Sub
 
@@ -76,7 +76,7 @@ Partial Public Class frmDirectEmailClient
     End Property
 
     Private Function ReplyMessage(ByVal oMessage As MailMessage, ByVal replyType As util.eReply) As Boolean
-        currentUserOperation = eUSEROperations.eNONE
+        currentUserOperation = eUSEROperations.NONE
         ' The account is found from the message's current account address. Replies always clear
         ' currentUserOperation.
         Dim bSuccess As Boolean = formNewEmail.NewEmail(oMessage, oMailClient.accounts.ReturnAccountBasedOnEmailAddress(oMessage.sCurrentAccountMailAddress), oMailClient.accounts, util.eNewEmailType.Reply, replyType, False, False)
@@ -104,12 +104,12 @@ Partial Public Class frmDirectEmailClient
     ''' </summary>
     Private Function ForwardMessage(ByVal oMessage As MailMessage, ByVal bSaveAttachments As Boolean) As Boolean
         If oMessage.attachmentsList.Count > 0 AndAlso bSaveAttachments Then
-            currentUserOperation = eUSEROperations.eFORWARD
+            currentUserOperation = eUSEROperations.FORWARD
             oMessage.attachmentsList.SaveAttachmentsList(EmailClientAppSettings.Instance.RootDirectoryPath & "Temporary\" & ConvertStringToValidFileName(oMessage.messageID) & ".xml")
             oMailClient.SaveAllAttachments(oMessage, EmailClientAppSettings.Instance.RootDirectoryPath & "Temporary\")
             Return True
         Else
-            currentUserOperation = eUSEROperations.eNONE
+            currentUserOperation = eUSEROperations.NONE
             Return formNewEmail.NewEmail(oMessage, oMailClient.accounts.ReturnAccountBasedOnEmailAddress(oMessage.sCurrentAccountMailAddress), oMailClient.accounts, util.eNewEmailType.Forward, util.eReply.ToAll, False, False)
         End If
     End Function
@@ -120,7 +120,7 @@ Partial Public Class frmDirectEmailClient
         If oCurrentOpenEmail Is Nothing OrElse oCurrentOpenEmail.openEmailMessage Is Nothing Then Return False
         ' Headers-only messages are rejected before the window is brought forward.
         If oCurrentOpenEmail.openEmailMessage.headersOnly Then
-            ShowMessage(localization.msg_OperationNotPermittedForIncompleteEmailMessages, localization.msg_OperationNotPermittedForIncompleteEmailMessages, enMessageType.eError)
+            ShowMessage(localization.msg_OperationNotPermittedForIncompleteEmailMessages, localization.msg_OperationNotPermittedForIncompleteEmailMessages, enMessageType.[error])
             Return False
         End If
         Me.BringToFront()
@@ -134,7 +134,7 @@ Partial Public Class frmDirectEmailClient
     End Function
 
     Private Sub ShowOperationNotPermittedMessage()
-        Pronto.StandardDialogs.MsgBox.Show(localization.msg_OperationNotPermitedOnNewCreatedEmails, localization.msg_OperationNotPermitedOnNewCreatedEmails, enButtons.OK, enDefaultBt.OK, Nothing)
+        Pronto.StandardDialogs.MsgBox.Show(localization.msg_OperationNotPermitedOnNewCreatedEmails, localization.msg_OperationNotPermitedOnNewCreatedEmails, enButtons.OK, enDefaultBt.BtOK, Nothing)
     End Sub
 
     ''' <summary>
@@ -184,7 +184,7 @@ Partial Public Class frmDirectEmailClient
                 nSelectedIndex = lstFolders.SelectedIndex
             End If
             For Each imapFolderNameInfo As FolderNameInfo In lstFolders.Items
-                If imapFolderNameInfo.Type = FolderType.eLocal Then
+                If imapFolderNameInfo.Type = FolderType.LOCAL Then
                     oIMAPFolderNameInfoList.Add(imapFolderNameInfo)
                 End If
             Next
@@ -223,7 +223,7 @@ Partial Public Class frmDirectEmailClient
             If bFirstStart AndAlso Not oMailClient.accounts.DefaultAccount Is Nothing AndAlso oMailClient.accounts.DefaultAccount.oPOPSettings.bActive Then
                 SelectFolderFromList(oMailClient.folders.Inbox)
                 bFirstStart = False
-            ElseIf Not oSelectedFolder Is Nothing AndAlso oSelectedFolder.Type = FolderType.eLocal Then
+            ElseIf Not oSelectedFolder Is Nothing AndAlso oSelectedFolder.Type = FolderType.LOCAL Then
                 If lstFolders.Items.IndexOf(oSelectedFolder) > -1 Then
                     SelectFolderFromList(oSelectedFolder)
                 ElseIf nSelectedIndex > -1 Then
@@ -267,7 +267,7 @@ Partial Public Class frmDirectEmailClient
             bLocalAccount = True
         End If
         For nCnt As Integer = 0 To lstFolders.Items.Count - 1
-            If bLocalAccount AndAlso TryCast(lstFolders.Items.Item(nCnt), FolderNameInfo).Type = FolderType.eLocal Then
+            If bLocalAccount AndAlso TryCast(lstFolders.Items.Item(nCnt), FolderNameInfo).Type = FolderType.LOCAL Then
                 nIndex = nCnt
             ElseIf Not bLocalAccount AndAlso TryCast(lstFolders.Items.Item(nCnt), FolderNameInfo).AccountUID = accountUID Then
                 nIndex = nCnt
@@ -295,7 +295,7 @@ Partial Public Class frmDirectEmailClient
             olist.Add(oMailClient.accounts.Item(nCnt))
         Next
         For Each oFolderNameInfo As FolderNameInfo In lstFolders.Items
-            If oFolderNameInfo.Type = FolderType.eLocal Then
+            If oFolderNameInfo.Type = FolderType.LOCAL Then
                 firstInsertionIndex += 1
             Else
                 For Each oAccntInList As Account In olist
@@ -441,7 +441,7 @@ Partial Public Class frmDirectEmailClient
     Private Sub RemoveImapFoldersFromList(ByVal oAccount As Account)
         Dim imapFolderNameInfoList As New List(Of FolderNameInfo)
         For Each imapFolderNameInfo As FolderNameInfo In lstFolders.Items
-            If imapFolderNameInfo.Type = FolderType.eImap AndAlso oAccount.sAccountUID = imapFolderNameInfo.AccountUID Then
+            If imapFolderNameInfo.Type = FolderType.IMAP AndAlso oAccount.sAccountUID = imapFolderNameInfo.AccountUID Then
                 imapFolderNameInfoList.Add(imapFolderNameInfo)
             End If
         Next
@@ -460,7 +460,7 @@ Partial Public Class frmDirectEmailClient
         Next
         Dim newIMAPfolderNameInfoList As New List(Of FolderNameInfo)
         For Each imapFolderName As FolderNameInfo In lstFolders.Items
-            If imapFolderName.Type = FolderType.eImap Then
+            If imapFolderName.Type = FolderType.IMAP Then
                 If oMailClient.accounts.ReturnAccountBasedOnAccountUID(imapFolderName.AccountUID) Is Nothing Then
                     newIMAPfolderNameInfoList.Add(imapFolderName)
                 End If

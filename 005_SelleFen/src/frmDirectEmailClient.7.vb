@@ -56,7 +56,7 @@ Partial Public Class frmDirectEmailClient
                     ' Kept for IgnoreChangesOnCloseMessageDialogResult, which receives only the
                     ' dialog result and needs to know which email to close.
                     currentlyEditedEmail = openEmailData
-                    Pronto.StandardDialogs.MsgBox.Show(msgStr, msgStr, Pronto.StandardDialogs.MsgBox.enButtons.MB_YESNO, Pronto.StandardDialogs.MsgBox.enDefaultBt.MB_No, AddressOf IgnoreChangesOnCloseMessageDialogResult)
+                    Pronto.StandardDialogs.MsgBox.Show(msgStr, msgStr, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, AddressOf IgnoreChangesOnCloseMessageDialogResult)
                 Else
                     AskForSaveOnClosingMessage(openEmailData)
                 End If
@@ -135,7 +135,7 @@ Partial Public Class frmDirectEmailClient
 
         ' The busy indicator is raised only for device-storage folders and is lowered after the
         ' operation below.
-        If SelectedFolder.type = DirectMailClient.util.FolderType.DEVICE_STORAGE Then StartBrailleBusy()
+        If SelectedFolder.type = DirectMailClient.util.FolderType.LOCAL Then StartBrailleBusy()
         ' Messages already in this account's Trash, or a pending full delete, are deleted
         ' outright. bDeleteCompletely is reset afterwards, so the next delete moves to Trash
         ' again.
@@ -146,7 +146,7 @@ Partial Public Class frmDirectEmailClient
             SelectedFolder.MoveMailMessages(trashFolder, oMailClient)
         End If
 
-        If SelectedFolder.type = DirectMailClient.util.FolderType.DEVICE_STORAGE Then StopBrailleBusy()
+        If SelectedFolder.type = DirectMailClient.util.FolderType.LOCAL Then StopBrailleBusy()
 
         DisplayCurrentMessageInfo()
     End Sub
@@ -161,7 +161,7 @@ Partial Public Class frmDirectEmailClient
         ' A missing Trash folder blocks only a move. A permanent delete goes ahead without it.
         If bDeleteCompletely = False AndAlso trashFolder Is Nothing Then Return
 
-        If SelectedFolder.type = DirectMailClient.util.FolderType.DEVICE_STORAGE Then StartBrailleBusy()
+        If SelectedFolder.type = DirectMailClient.util.FolderType.LOCAL Then StartBrailleBusy()
         ' Here Trash is recognized by folder name, not by reference.
         If bDeleteCompletely OrElse ((Not trashFolder Is Nothing) AndAlso SelectedFolder.name = trashFolder.name) Then
             SelectedFolder.DeleteMailMessage(SelectedFolder.CurrentMailMessage, oMailClient)
@@ -170,7 +170,7 @@ Partial Public Class frmDirectEmailClient
             SelectedFolder.MoveMailMessage(SelectedFolder.CurrentMailMessage, oMailClient.folders.Trash(oMailClient.accounts.ReturnAccountBasedOnAccountUID(SelectedFolder.accountUID)), oMailClient)
 
         End If
-        If SelectedFolder.type = DirectMailClient.util.FolderType.DEVICE_STORAGE Then StopBrailleBusy()
+        If SelectedFolder.type = DirectMailClient.util.FolderType.LOCAL Then StopBrailleBusy()
 
         DisplayCurrentMessageInfo()
     End Sub
@@ -185,7 +185,7 @@ Partial Public Class frmDirectEmailClient
         ' for device-storage folders. For example, with 1001 messages in Trash, only the limit
         ' dialog appears. Deleting from Trash itself, or when bDeleteCompletely is already set,
         ' skips this check.
-        If SelectedFolder.type = DirectMailClient.util.FolderType.DEVICE_STORAGE AndAlso (Not SelectedFolder Is oMailClient.folders.Trash()) AndAlso _
+        If SelectedFolder.type = DirectMailClient.util.FolderType.LOCAL AndAlso (Not SelectedFolder Is oMailClient.folders.Trash()) AndAlso _
             oMailClient.folders.Trash().allMessages.Count > 1000 AndAlso (Not bDeleteCompletely) Then
 
             ShowNumberOfLocalMessagesExceededMessage(oMailClient.folders.Trash().ToString())
@@ -194,7 +194,7 @@ Partial Public Class frmDirectEmailClient
 
             ' An IMAP account root with no user-selected Trash folder forces permanent deletion,
             ' and the confirm text below says so.
-            If SelectedFolder.type = DirectMailClient.util.FolderType.EMAIL_ACCOUNT_ROOT Then
+            If SelectedFolder.type = DirectMailClient.util.FolderType.IMAP Then
                 Dim account As Email.Tools.Account = oMailClient.accounts.ReturnAccountBasedOnAccountUID(SelectedFolder.accountUID)
                 If Not account Is Nothing Then
                     If String.IsNullOrEmpty(account.oIMAPSettings.sUserSelectedTrashFolder) Then
@@ -226,7 +226,7 @@ Partial Public Class frmDirectEmailClient
 
                 ' The deletion itself runs in DeleteMessagesDialogResult after the user answers;
                 ' No is the default button.
-                Pronto.StandardDialogs.MsgBox.Show(ConfirmMsg, ConfirmMsg, Pronto.StandardDialogs.MsgBox.enButtons.MB_YESNO, Pronto.StandardDialogs.MsgBox.enDefaultBt.MB_No, AddressOf DeleteMessagesDialogResult)
+                Pronto.StandardDialogs.MsgBox.Show(ConfirmMsg, ConfirmMsg, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, AddressOf DeleteMessagesDialogResult)
             ElseIf Not SelectedFolder.CurrentMailMessage Is Nothing Then
 
                 ' Close all the open files which belongs to the current email
@@ -238,7 +238,7 @@ Partial Public Class frmDirectEmailClient
                 Else
                     ConfirmMsg = localization.msg_YouWantToDeleteTheCurrentMessage
                 End If
-                Pronto.StandardDialogs.MsgBox.Show(ConfirmMsg, ConfirmMsg, Pronto.StandardDialogs.MsgBox.enButtons.MB_YESNO, Pronto.StandardDialogs.MsgBox.enDefaultBt.MB_No, AddressOf DeleteCurrentMessageDialogResult)
+                Pronto.StandardDialogs.MsgBox.Show(ConfirmMsg, ConfirmMsg, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, AddressOf DeleteCurrentMessageDialogResult)
 
             End If
         End If
@@ -284,45 +284,45 @@ Partial Public Class frmDirectEmailClient
         errorMsg = localization.msg_ErrorIn & localization.msg_IMAPOperation + " " + localization.msg_Account + " " + oAccount.sAccountName + ". "
         Dim localizationTmp As clsEmailClientStrings = localization
         Select Case eError
-            Case DirectMailClient.util.eMailClientErrors.INTERNET_CONNECTION_NOT_AVAILABLE
+            Case DirectMailClient.util.eMailClientErrors.NO_INTERNET_CONNECTION
                 errorMsg = errorMsg + localizationTmp.msg_NoInternetConnectionAvailable
 
-            Case DirectMailClient.util.eMailClientErrors.DESKTOP_GPRS_UNKNOWN_HOST
+            Case DirectMailClient.util.eMailClientErrors.CONNECT_FAILED
                 errorMsg = errorMsg + localizationTmp.msg_UnknownHostCheckTheInternetConnectionAndTheIMAPServerAddress
 
             Case DirectMailClient.util.eMailClientErrors.AUTHENTICATION_FAILED
                 errorMsg = errorMsg + localizationTmp.msg_AuthenticationFailedCheckTheIMAPAccountSettings
             ' Raw numeric codes share the generic failure text with DESKTOP_CONNECTION_FAILED.
-            Case 50011, 50012, DirectMailClient.util.eMailClientErrors.DESKTOP_CONNECTION_FAILED '50011, 50012, 50016
+            Case 50011, 50012, DirectMailClient.util.eMailClientErrors.OPERATION_MANUALLY_CANCELED '50011, 50012, 50016
                 errorMsg = errorMsg + localizationTmp.msg_OperationFailed
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_DOWNLOAD_MESSAGES_INFO '50027
+            Case DirectMailClient.util.eMailClientErrors.FETCHING_MESSAGE_INFO_FAILED '50027
                 errorMsg = errorMsg + localizationTmp.msg_UnableToDownloadMessagesInfo
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_DOWNLOAD_THE_MESSAGE '50028
+            Case DirectMailClient.util.eMailClientErrors.FETCHING_COMPLETE_MESSAGE_FAILED '50028
                 errorMsg = errorMsg + localizationTmp.msg_UnableToDownloadTheMessage
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_ADD_MESSAGES  '50021
+            Case DirectMailClient.util.eMailClientErrors.APPENDING_MESSAGE_TO_FOLDER_FAILED  '50021
                 errorMsg = errorMsg + localizationTmp.msg_UnableToAddMessages + ". " + localizationTmp.msg_MessageWasSavedInTheLocalDraftsFolder
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_COPY_MESSAGES  '50022
+            Case DirectMailClient.util.eMailClientErrors.COPYING_MESSAGES_FAILED  '50022
                 errorMsg = errorMsg + localizationTmp.msg_UnableToCopyMessages
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_MOVE_MESSAGES  '50023
+            Case DirectMailClient.util.eMailClientErrors.MOVING_MESSAGES_FAILED  '50023
                 errorMsg = errorMsg + localizationTmp.msg_UnableToMoveMessages
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_DELETE_MESSAGES '50024
+            Case DirectMailClient.util.eMailClientErrors.DELETING_MESSAGES_FAILED '50024
                 errorMsg = errorMsg + localizationTmp.msg_UnableToDeleteMessages
 
-            Case DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_AVAILABLE_DISK_SPACE '50013
+            Case DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_LOCAL_STORAGE '50013
                 errorMsg = errorMsg + localizationTmp.msg_UnableToDownloadTheMessage + ". " + localizationTmp.msg_NotEnoughAvailableMemory
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_DOWNLOAD_SIZE_EXCEEDED '50020
+            Case DirectMailClient.util.eMailClientErrors.MESSAGE_EXCEEDS_THE_LIMIT '50020
                 errorMsg = errorMsg + localizationTmp.msg_UnableToDownloadTheMessage + ". " + String.Format(localizationTmp.msg_TheMessageSizeLimitSetForAccountXIsDependentOfTheAttachmentsSizeYMB, oAccount.sAccountName, oAccount.MaximumSizeOfAttachmentsInMB)
 
             ' A failed folder creation brings the folder form back. When the app is inactive, the
             ' form is queued in listofShownForms instead.
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_CREATE_FOLDER ' 50029
+            Case DirectMailClient.util.eMailClientErrors.CREATING_FOLDER_FAILED ' 50029
                 If IsApplicationActive() Then
                     formEmailFolder.ShowMe()
                 Else
@@ -330,27 +330,27 @@ Partial Public Class frmDirectEmailClient
                 End If
                 errorMsg = errorMsg + localizationTmp.msg_UnableToCreateFolder
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_CREATE_MAILBOXES '50030
+            Case DirectMailClient.util.eMailClientErrors.CREATING_DEFAULT_FOLDERS_FAILED '50030
                 errorMsg = errorMsg + localizationTmp.msg_CreatingDefaultMailboxes.TrimEnd + " " + localizationTmp.msg_LocalFoldersWillBeUsedForTheDraftsAndSentEmailMessages.TrimStart
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_RENAME_FOLDER ' 50031
+            Case DirectMailClient.util.eMailClientErrors.RENAMING_FOLDER_FAILED ' 50031
                 errorMsg = errorMsg + localizationTmp.msg_UnableToRenameFodler
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_DELETE_FOLDER '50032
+            Case DirectMailClient.util.eMailClientErrors.DELETING_FOLDER_FAILED '50032
                 errorMsg = errorMsg + localizationTmp.msg_UnableToDeleteFolder
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_FETCH_FOLDERS_LIST '50025
+            Case DirectMailClient.util.eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED '50025
                 errorMsg = errorMsg + localizationTmp.msg_UnableToFetchIMAPFoldersList
 
-            Case DirectMailClient.util.eMailClientErrors.MISSING_FOLDERS '50026
+            Case DirectMailClient.util.eMailClientErrors.FETCHING_FOLDERS_LIST_PARTIALY_RECEIVED '50026
                 errorMsg = errorMsg + localizationTmp.msg_SomeOfTheIMAPFoldersAreNotAvailable
 
-            Case DirectMailClient.util.eMailClientErrors.SEARCH_OPERATION_FAILED '50033
+            Case DirectMailClient.util.eMailClientErrors.SEARCHING_FOR_MESSAGES_FAILED '50033
                 DisplayCurrentMessageInfo()
                 errorMsg = errorMsg + localizationTmp.msg_SearchOperationFailed
 
             ' Returns with no message and no refresh.
-            Case DirectMailClient.util.eMailClientErrors.SIMULTANEOUS_IMAP_OPERATIONS '50034
+            Case DirectMailClient.util.eMailClientErrors.SETTINGS_MESSAGE_FLAGS '50034
                 Return
         End Select
         localizationTmp = Nothing
@@ -419,10 +419,10 @@ Partial Public Class frmDirectEmailClient
         sMsg = String.Format("{0} {1} {2} {3} {4}. ", localizationTmp.msg_ErrorIn.Trim, localizationTmp.msg_Receiving.Trim, localizationTmp.msg_Messages.Trim, localizationTmp.msg_Account.Trim, AccountName)
 
         Select Case eError
-            Case DirectMailClient.util.eMailClientErrors.INTERNET_CONNECTION_NOT_AVAILABLE
+            Case DirectMailClient.util.eMailClientErrors.NO_INTERNET_CONNECTION
                 sMsg = sMsg + localizationTmp.msg_NoInternetConnectionAvailable
 
-            Case DirectMailClient.util.eMailClientErrors.DESKTOP_GPRS_UNKNOWN_HOST
+            Case DirectMailClient.util.eMailClientErrors.CONNECT_FAILED
                 sMsg = sMsg + localizationTmp.msg_UnknownHostCheckTheInternetConnectionAndTheServerAddress
 
             Case DirectMailClient.util.eMailClientErrors.AUTHENTICATION_FAILED
@@ -435,11 +435,11 @@ Partial Public Class frmDirectEmailClient
             Case 50008
                 Return
 
-            Case DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_AVAILABLE_DISK_SPACE '50013
+            Case DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_LOCAL_STORAGE '50013
                 ' A disk-space error replaces the whole prefix with its own sentence.
                 sMsg = String.Format("{0} {1}.", localizationTmp.msg_NotEnoughAvailableSpaceOnTheStorageMediaForSavingTheEmailsFromAccount.Trim, AccountName)
 
-            Case DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_AVAILABLE_MEMORY '50014
+            Case DirectMailClient.util.eMailClientErrors.OUT_OF_MEMORY '50014
                 ' Out-of-memory shows its own dialog at once, and the generic prefix is still
                 ' cached.
                 ShowOutOfMemoryError()
@@ -478,28 +478,28 @@ Partial Public Class frmDirectEmailClient
             Case DirectMailClient.util.eMailClientErrors.AUTHENTICATION_FAILED
                 sMsg = sMsg + " " + localizationTmp.msg_AuthenticationFailedCheckTheAccountSettings
 
-            Case DirectMailClient.util.eMailClientErrors.AUTHENTICATION_FAILED_SMTP
+            Case DirectMailClient.util.eMailClientErrors.BAD_USERNAME_OR_PASSWORD
                 sMsg = sMsg + " " + localizationTmp.msg_AuthenticationFailed_UsernameOrPasswordAreInvalid
 
-            Case DirectMailClient.util.eMailClientErrors.DESKTOP_GPRS_UNKNOWN_HOST, DirectMailClient.util.eMailClientErrors.SMTP_UNKNOWN_HOST
+            Case DirectMailClient.util.eMailClientErrors.CONNECT_FAILED, DirectMailClient.util.eMailClientErrors.CONNECT_FAILED
                 sMsg = sMsg + " " + localizationTmp.msg_UnknownHostCheckTheInternetConnectionAndTheServerAddress
 
-            Case DirectMailClient.util.eMailClientErrors.SMTP_ERROR_READING_EMAIL_DATA
+            Case DirectMailClient.util.eMailClientErrors.DATA_UNAVAILABLE
                 sMsg = sMsg + " " + localizationTmp.msg_ErrorReadingEmailData_EmailMessageMightBeCorrupted
 
-            Case DirectMailClient.util.eMailClientErrors.INTERNET_CONNECTION_NOT_AVAILABLE
+            Case DirectMailClient.util.eMailClientErrors.NO_INTERNET_CONNECTION
                 sMsg = sMsg + " " + localizationTmp.msg_NoInternetConnectionAvailable
 
-            Case DirectMailClient.util.eMailClientErrors.SMTP_COMM_ERROR
+            Case DirectMailClient.util.eMailClientErrors.COMMUNICATION_FAILURE
                 sMsg = sMsg + " " + localizationTmp.msg_CommuncationFailure
 
-            Case DirectMailClient.util.eMailClientErrors.SMTP_AT_LEAST_ONE_RECIPIENT_ADDRESS_IS_INVALID
+            Case DirectMailClient.util.eMailClientErrors.RCPT_TO_INVALID
                 sMsg = sMsg + " " + localizationTmp.msg_AtLeastOneRecipientAddressIsNotVaild
 
-            Case DirectMailClient.util.eMailClientErrors.SMTP_SENDER_ADDRESS_IS_INVALID
+            Case DirectMailClient.util.eMailClientErrors.MAIL_FROM_INVALID
                 sMsg = sMsg + " " + localizationTmp.msg_SenderAddressIsNotVaild
 
-            Case DirectMailClient.util.eMailClientErrors.UNABLE_TO_SEND_EMAIL
+            Case DirectMailClient.util.eMailClientErrors.SENDING_EMAIL_DATA_FAILED
                 sMsg = sMsg + " " + localizationTmp.msg_ErrorSendingEmailData
 
         End Select
@@ -542,7 +542,7 @@ Partial Public Class frmDirectEmailClient
 #Region " Open Email Functions - Open messages in read only mode or editable mode "
 
     Private Function OpenEmailAsReadOnly(ByVal mailMessage As MailMessage) As Boolean
-        currentUserOperation = DirectMailClient.util.eUSEROperations.OPEN_EMAIL_READ
+        currentUserOperation = DirectMailClient.util.eUSEROperations.OPEN
         Dim openFileParams As FileParameters
         Dim fformat As Pronto.Editor.API.FileFormat
         Dim ed As util.OpenEmailInfo = New util.OpenEmailInfo
@@ -552,15 +552,15 @@ Partial Public Class frmDirectEmailClient
         If String.IsNullOrEmpty(subject) Then subject = localization.msg_NoSubject
         Dim defaultFileName = util.GenerateFileName(subject)
 
-        If mailMessage.messageFormat = DirectMailClient.util.eMessageFormats.RICH_TEXT Then
-            fformat = Pronto.Editor.API.FileFormat.RICH_TEXT
+        If mailMessage.messageFormat = DirectMailClient.util.eMessageFormats.RTF Then
+            fformat = Pronto.Editor.API.FileFormat.RTF
         Else
-            fformat = Pronto.Editor.API.FileFormat.PLAIN_TEXT
+            fformat = Pronto.Editor.API.FileFormat.TXT
         End If
 
         ' Only headers were downloaded, so a plain-text notice is shown in place of the body.
         If mailMessage.headersOnly Then
-            openFileParams = Pronto.Editor.API.NewFile(defaultFileName, Pronto.Editor.API.FileFormat.PLAIN_TEXT, localization.msg_TheContentsOfTheMessageWasNotDownloadAsItExceededTheDefinedMessageSizeLimit, True, True)
+            openFileParams = Pronto.Editor.API.NewFile(defaultFileName, Pronto.Editor.API.FileFormat.TXT, localization.msg_TheContentsOfTheMessageWasNotDownloadAsItExceededTheDefinedMessageSizeLimit, True, True)
         Else
 
             Dim messageBody As String
@@ -603,15 +603,15 @@ Partial Public Class frmDirectEmailClient
             Return True
         End If
 
-        currentUserOperation = DirectMailClient.util.eUSEROperations.OPEN_EMAIL_READ
+        currentUserOperation = DirectMailClient.util.eUSEROperations.OPEN
         ed = New util.OpenEmailInfo
 
         Dim defaultFileName = util.GenerateFileName(localization.msg_NewMessage + ": " + mailMessage.subject)
 
-        If mailMessage.messageFormat = DirectMailClient.util.eMessageFormats.RICH_TEXT Then
-            fformat = Pronto.Editor.API.FileFormat.RICH_TEXT
+        If mailMessage.messageFormat = DirectMailClient.util.eMessageFormats.RTF Then
+            fformat = Pronto.Editor.API.FileFormat.RTF
         Else
-            fformat = Pronto.Editor.API.FileFormat.PLAIN_TEXT
+            fformat = Pronto.Editor.API.FileFormat.TXT
         End If
 
 
@@ -672,7 +672,7 @@ Partial Public Class frmDirectEmailClient
                 HandleMessageEncodeDone(accountEmail, mailboxName, mail)
             Case DirectMailClient.util.eLOCALOperations.DECODE_MESSAGE
                 HandleMessageDecodeDone(accountEmail, mailboxName, mail)
-            Case DirectMailClient.util.eLOCALOperations.SAVE_ATTACHMENT_CONTENT
+            Case DirectMailClient.util.eLOCALOperations.SAVE_ATTACHMENT
                 ' A single saved attachment either continues a pending open in formAttachments or
                 ' is just reported as saved.
                 If formAttachments.bOpenOperationInProgress Then
@@ -680,12 +680,12 @@ Partial Public Class frmDirectEmailClient
                 Else
                     ShowMessageIfAppIsActive(localization.msg_FileSaved, localization.msg_FileSaved, False)
                 End If
-            Case DirectMailClient.util.eLOCALOperations.SAVE_ALL_ATTACHMENT
+            Case DirectMailClient.util.eLOCALOperations.SAVE_ALL_ATTACHMENTS
                 ' Saving all attachments is the first phase of forward or edit. The user operation
                 ' still in effect decides which one resumes.
-                If currentUserOperation = DirectMailClient.util.eUSEROperations.FORWARD_EMAIL Then
+                If currentUserOperation = DirectMailClient.util.eUSEROperations.FORWARD Then
                     ForwardMessage(mail, False)
-                ElseIf currentUserOperation = DirectMailClient.util.eUSEROperations.OPEN_EMAIL_EDIT Then
+                ElseIf currentUserOperation = DirectMailClient.util.eUSEROperations.OPEN Then
                     OpenEmailAsEditable(mail, False)
                 Else
                     ShowMessageIfAppIsActive(localization.msg_FilesSaved, localization.msg_FilesSaved, False)
@@ -701,12 +701,12 @@ Partial Public Class frmDirectEmailClient
         bShowStatusBox = False
 
         Select Case localOperation
-            Case DirectMailClient.util.eLOCALOperations.SAVE_ATTACHMENT_CONTENT, DirectMailClient.util.eLOCALOperations.SAVE_ALL_ATTACHMENT
+            Case DirectMailClient.util.eLOCALOperations.SAVE_ATTACHMENT, DirectMailClient.util.eLOCALOperations.SAVE_ALL_ATTACHMENTS
                 ShowMessageIfAppIsActive(localization.msg_ErrorIn + " " + localization.msg_SaveAttachment, localization.msg_ErrorIn + " " + localization.msg_SaveAttachment, False)
             Case DirectMailClient.util.eLOCALOperations.ENCODE_MESSAGE
                 Dim msgToBeDisp As String
                 msgToBeDisp = localization.msg_ErrorIn & " " & localization.msg_SavingMessage.Trim & " " & localization.msg_PleaseCheckTheAttachmentsList.Trim
-                If localError = DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_AVAILABLE_MEMORY Then
+                If localError = DirectMailClient.util.eMailClientErrors.OUT_OF_MEMORY Then
                     msgToBeDisp = msgToBeDisp & " " & localization.msg_NotEnoughAvailableMemory.Trim
                 End If
                 ' After an encode failure the open email goes back to the new-message form with
@@ -720,7 +720,7 @@ Partial Public Class frmDirectEmailClient
                 ShowMessageIfAppIsActive(msgToBeDisp, msgToBeDisp, False)
 
             Case Else
-                If localError = DirectMailClient.util.eMailClientErrors.NOT_ENOUGH_AVAILABLE_MEMORY Then
+                If localError = DirectMailClient.util.eMailClientErrors.OUT_OF_MEMORY Then
                     oMailClient_OutOfMemoryException()
                 Else
                     ShowMessageIfAppIsActive(localization.msg_OperationFailed, localization.msg_OperationFailed, False)

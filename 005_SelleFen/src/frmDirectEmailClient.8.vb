@@ -128,7 +128,7 @@ Partial Public Class frmDirectEmailClient
         ' Dispatches on the operation chosen before StartUserOperation. An operation not listed
         ' here does nothing after decoding beyond the read mark and the info line.
         Select Case currentUserOperation
-            Case DirectMailClient.util.eUSEROperations.ResumeEmailEditing
+            Case DirectMailClient.util.eUSEROperations.OPEN
                 If bFolderSentOrDraft Then
                     OpenEmailAsEditable(mail, True)
                 Else
@@ -136,9 +136,9 @@ Partial Public Class frmDirectEmailClient
                 End If
             Case DirectMailClient.util.eUSEROperations.Forward
                 ForwardMessage(mail, True)
-            Case DirectMailClient.util.eUSEROperations.Reply_Reply_To
+            Case DirectMailClient.util.eUSEROperations.REPLY
                 ReplyMessage(mail, util.eReply.OnlyTo_ReplyTo)
-            Case DirectMailClient.util.eUSEROperations.Reply_To_Sender
+            Case DirectMailClient.util.eUSEROperations.REPLY_ONLY_TO_SENDER
                 ReplyMessage(mail, util.eReply.OnlyToSender)
             Case DirectMailClient.util.eUSEROperations.Reply_To_All
                 ReplyMessage(mail, util.eReply.ToAll)
@@ -163,7 +163,7 @@ Partial Public Class frmDirectEmailClient
         ' Generic folders keep their .eml files under Temporary\, others under a subdirectory
         ' named after the folder. With rootDirectory "R\", folder "Sent" and file "a.eml", the
         ' path is "R\Sent\a.eml".
-        If folder.type = DirectMailClient.util.FolderType.Generic Then
+        If folder.type = DirectMailClient.util.FolderType.IMAP Then
             sMessagePath &= "Temporary\"
         Else
             sMessagePath &= folder.name & "\"
@@ -173,10 +173,10 @@ Partial Public Class frmDirectEmailClient
             bFolderSentOrDraft = (folder Is oMailClient.folders.Outbox) OrElse (folder Is oMailClient.folders.Drafts(oMailClient.accounts.ReturnAccountBasedOnAccountUID(folder.accountUID)))
             ' Reply and forward are refused for Outbox and Drafts messages. The operation falls
             ' back to Select_Deselect, so a later decode does not act on it.
-            If currentUserOperation <> DirectMailClient.util.eUSEROperations.ResumeEmailEditing AndAlso currentUserOperation <> DirectMailClient.util.eUSEROperations.Select_Deselect Then
+            If currentUserOperation <> DirectMailClient.util.eUSEROperations.OPEN AndAlso currentUserOperation <> DirectMailClient.util.eUSEROperations.NONE Then
                 If bFolderSentOrDraft Then
                     ShowOperationNotPermittedMessage()
-                    currentUserOperation = DirectMailClient.util.eUSEROperations.Select_Deselect
+                    currentUserOperation = DirectMailClient.util.eUSEROperations.NONE
                     Exit Sub
                 End If
             End If
@@ -198,7 +198,7 @@ Partial Public Class frmDirectEmailClient
         Else
             'message incomplete; show only header
             Select Case currentUserOperation
-                Case DirectMailClient.util.eUSEROperations.Read
+                Case DirectMailClient.util.eUSEROperations.OPEN
                     'mark email as read
                     oMailMessage.read = True
                     If oMailMessage.imapMessage = False Then
@@ -207,9 +207,9 @@ Partial Public Class frmDirectEmailClient
                     DisplayEmailInfoLine(oMailMessage, folder)
                     OpenEmailAsReadOnly(oMailMessage)
 
-                Case DirectMailClient.util.eUSEROperations.Reply_Reply_To
+                Case DirectMailClient.util.eUSEROperations.REPLY
                     ReplyMessage(oMailMessage, util.eReply.OnlyTo_ReplyTo)
-                Case DirectMailClient.util.eUSEROperations.Reply_To_Sender
+                Case DirectMailClient.util.eUSEROperations.REPLY_ONLY_TO_SENDER
                     ReplyMessage(oMailMessage, util.eReply.OnlyToSender)
                 Case DirectMailClient.util.eUSEROperations.Reply_To_All
                     ReplyMessage(oMailMessage, util.eReply.ToAll)
@@ -233,7 +233,7 @@ Partial Public Class frmDirectEmailClient
     Private Sub FetchMessagesInfo()
         Dim oMailFolder As DirectMailClient.MailFolder = SelectedMailFolder()
         If oMailFolder IsNot Nothing Then
-            If oMailFolder.type = DirectMailClient.util.FolderType.Generic Then
+            If oMailFolder.type = DirectMailClient.util.FolderType.IMAP Then
                 ' A Generic folder with no local messages starts fetching the first message infos,
                 ' and focus stays on the folder list until they arrive.
                 If oMailFolder.LocalMessagesCount() <= 0 Then
@@ -293,7 +293,7 @@ Partial Public Class frmDirectEmailClient
         Else
             ' For example, 25 messages on the server and 10 local give "25 <Messages>, 10
             ' <LoadedMessages>, <folder> <Folder>".
-            If oMailFolder.type = DirectMailClient.util.FolderType.Generic AndAlso oMailFolder.numberOfMessagesOnServer > 0 Then
+            If oMailFolder.type = DirectMailClient.util.FolderType.IMAP AndAlso oMailFolder.numberOfMessagesOnServer > 0 Then
                 Me.txtEmailMessages.Text = String.Format("{0} {1}, {2} {3}, {4} {5}", oMailFolder.numberOfMessagesOnServer, localization.msg_Messages, oMailFolder.LocalMessagesCount(), localization.msg_LoadedMessages, oMailFolder.ToString, localization.msg_Folder)
             Else
                 Me.txtEmailMessages.Text = localization.msg_NoMessagesIn & oMailFolder.ToString & " " & localization.msg_Folder
@@ -327,10 +327,10 @@ Partial Public Class frmDirectEmailClient
                 End If
 
                 If oOpenedEmailData.Editor_OpenMailParams.Show Then
-                    If oOpenedEmailData.openEmailMessage.messageFormat = DirectMailClient.util.eMessageFormats.Text Then
+                    If oOpenedEmailData.openEmailMessage.messageFormat = DirectMailClient.util.eMessageFormats.TXT Then
                         ' The editor text is read in the format of the message, plain text or RTF,
                         ' so the comparison with MessageBody uses the same form.
-                        sText = oOpenedEmailData.Editor_OpenMailParams.GetText(FileFormat.Text)
+                        sText = oOpenedEmailData.Editor_OpenMailParams.GetText(FileFormat.TXT)
                     Else
                         sText = oOpenedEmailData.Editor_OpenMailParams.GetText(FileFormat.Rtf)
                     End If
@@ -364,7 +364,7 @@ Partial Public Class frmDirectEmailClient
     ''' </summary>
     Private Sub AskForSaveOnClosingMessage(ByVal oOpenedEmailData As util.OpenEmailInfo)
         currentlyEditedEmail = oOpenedEmailData
-        MsgBox.Show(localization.msg_DoYouWantToSaveTheChanges, localization.msg_DoYouWantToSaveTheChanges, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.Bt1, AddressOf Me.SaveMessageOnCloseDialogResult)
+        MsgBox.Show(localization.msg_DoYouWantToSaveTheChanges, localization.msg_DoYouWantToSaveTheChanges, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtYes, AddressOf Me.SaveMessageOnCloseDialogResult)
     End Sub
 
     ''' <summary>
@@ -556,7 +556,7 @@ Partial Public Class frmDirectEmailClient
     End Sub
 
     Private Sub ShowFeatureNotImplementedYetMessage()
-        Pronto.StandardDialogs.MsgBox.Show(localization.msg_FeatureNotImplementedYet, localization.msg_FeatureNotImplementedYet, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Bt3, Nothing)
+        Pronto.StandardDialogs.MsgBox.Show(localization.msg_FeatureNotImplementedYet, localization.msg_FeatureNotImplementedYet, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
     End Sub
 
     Private Sub txtEmailMessages_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtEmailMessages.GotFocus
@@ -576,41 +576,41 @@ Partial Public Class frmDirectEmailClient
         ' name checks apply to local folders.
         If originalOrReferenceFolderInfo IsNot Nothing Then
             Dim account As DirectMailClient.Email.Tools.Account = Nothing
-            If originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.Generic Then
+            If originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.IMAP Then
                 account = oMailClient.accounts.ReturnAccountBasedOnAccountUID(originalOrReferenceFolderInfo.AccountUID)
             End If
             Dim oFolder As DirectMailClient.MailFolder = oMailClient.folders.ReturnFolderBasedOnFolderNameInfo(originalOrReferenceFolderInfo, oMailClient.accounts)
             If oFolder IsNot Nothing Then
-                If originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.ExternalStorage Then
+                If originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.LOCAL Then
                     account = Nothing
                 End If
                 Select Case folderOperation
                     Case frmFolder.eFolderOperationType.NewFolder
                         If oMailClient.folders.FolderExists(folderName, account) = False Then
                             If oMailClient.folders.CreateNewFolder(folderName, originalOrReferenceFolderInfo.AccountUID, originalOrReferenceFolderInfo.Type, originalOrReferenceFolderInfo.HierarchySeparator, oMailClient) = False Then
-                                MsgBox.Show(localization.msg_UnableToCreateFolder, localization.msg_UnableToCreateFolder, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Bt3, Nothing)
+                                MsgBox.Show(localization.msg_UnableToCreateFolder, localization.msg_UnableToCreateFolder, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                             Else
                                 ' Only external-storage folders are listed again here, and the new
                                 ' folder is then selected.
-                                If originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.ExternalStorage Then
+                                If originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.LOCAL Then
                                     ListLocalEmailFolders()
                                     SelectFolderFromList(oMailClient.folders.ReturnFolderBasedOnAccountAndFolderName(Nothing, folderName))
                                 End If
                             End If
                         Else
-                            Pronto.StandardDialogs.MsgBox.Show(localization.msg_FolderAlreadyExists, localization.msg_FolderAlreadyExists, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.Bt3, Nothing)
+                            Pronto.StandardDialogs.MsgBox.Show(localization.msg_FolderAlreadyExists, localization.msg_FolderAlreadyExists, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
                         End If
                     Case frmFolder.eFolderOperationType.RenameFolder
                         ' Open emails of the folder are closed before it is renamed.
                         CloseMarkedOrCurrentEmailsFromFolder(oFolder)
                         If oMailClient.folders.IsFolderValidForDeleteRename(oFolder.name) = False Then
-                            MsgBox.Show(localization.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, localization.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Bt3, Nothing)
+                            MsgBox.Show(localization.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, localization.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                         ElseIf oMailClient.folders.FolderExists(folderName, account) Or String.Compare(oFolder.name.ToLower, folderName.ToLower) = 0 Then
-                            Pronto.StandardDialogs.MsgBox.Show(localization.msg_FolderAlreadyExists, localization.msg_FolderAlreadyExists, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.Bt3, Nothing)
+                            Pronto.StandardDialogs.MsgBox.Show(localization.msg_FolderAlreadyExists, localization.msg_FolderAlreadyExists, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
                         ElseIf oMailClient.folders.RenameFolder(oFolder, folderName, oMailClient) = False Then
-                            MsgBox.Show(localization.msg_UnableToRenameFodler, localization.msg_UnableToRenameFodler, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Bt3, Nothing)
+                            MsgBox.Show(localization.msg_UnableToRenameFodler, localization.msg_UnableToRenameFodler, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                         Else
-                            If oFolder.type = DirectMailClient.util.FolderType.ExternalStorage Then
+                            If oFolder.type = DirectMailClient.util.FolderType.LOCAL Then
                                 ListLocalEmailFolders()
                                 Dim newFolder As DirectMailClient.MailFolder = oMailClient.folders.ReturnFolderBasedOnAccountAndFolderName(Nothing, folderName)
                                 SelectFolderFromList(newFolder)
@@ -636,12 +636,12 @@ Partial Public Class frmDirectEmailClient
 
         CloseMarkedOrCurrentEmailsFromFolder(sourceFolder)
         'check move/copy permissions
-        If sourceFolder.type = DirectMailClient.util.FolderType.ExternalStorage AndAlso destinationFolder.type = DirectMailClient.util.FolderType.Generic Then
+        If sourceFolder.type = DirectMailClient.util.FolderType.LOCAL AndAlso destinationFolder.type = DirectMailClient.util.FolderType.IMAP Then
             ShowMessageIfAppIsActive(localization.msg_OperationNotPermitted, localization.msg_OperationNotPermitted, False)
             Exit Sub
         End If
         'check number of messages
-        If destinationFolder.type = DirectMailClient.util.FolderType.ExternalStorage Then
+        If destinationFolder.type = DirectMailClient.util.FolderType.LOCAL Then
             ' External-storage folders are capped at 1000 messages. A destination with 990
             ' messages and 15 selected gives 1005, so the operation is refused.
             If destinationFolder.allMessages.Count > 1000 OrElse sourceFolder.NumberOfSelectedMessages + destinationFolder.allMessages.Count > 1000 Then
@@ -652,7 +652,7 @@ Partial Public Class frmDirectEmailClient
 
         ' The braille busy indicator covers the whole copy or move from external storage and is
         ' stopped after it.
-        If sourceFolder.type = DirectMailClient.util.FolderType.ExternalStorage Then
+        If sourceFolder.type = DirectMailClient.util.FolderType.LOCAL Then
             StartBrailleBusy()
         End If
 
@@ -682,7 +682,7 @@ Partial Public Class frmDirectEmailClient
                 End If
         End Select
 
-        If sourceFolder.type = DirectMailClient.util.FolderType.ExternalStorage Then
+        If sourceFolder.type = DirectMailClient.util.FolderType.LOCAL Then
             StopBrailleBusy()
         End If
 

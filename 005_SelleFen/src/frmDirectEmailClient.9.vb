@@ -53,12 +53,12 @@ Partial Public Class frmDirectEmailClient
             Try
                 StartBrailleBusy()
                 StopBrailleBusy()
-                MsgBox.ShowMessage(localization.msg_FileSaved, localization.msg_FileSaved, MsgBox.enMessageType.information)
+                MsgBox.ShowMessage(localization.msg_FileSaved, localization.msg_FileSaved, MsgBox.enMessageType.hint)
             Catch ex As Exception
-                MsgBox.ShowMessage(localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, MsgBox.enMessageType.errorr)
+                MsgBox.ShowMessage(localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, MsgBox.enMessageType.[error])
             End Try
         Else
-            MsgBox.ShowMessage(localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, MsgBox.enMessageType.errorr)
+            MsgBox.ShowMessage(localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, localization.msg_ErrorIn & " " & localization.msg_SaveAttachment, MsgBox.enMessageType.[error])
         End If
     End Sub
     Private Sub oMailClient_IMAPMailboxesReceived(ByVal oAccount As Email.Tools.Account) Handles oMailClient.IMAPMailboxesReceived
@@ -81,21 +81,21 @@ Partial Public Class frmDirectEmailClient
         bShowStatusBox = False
 
         Select Case imapOperation
-            Case eIMAPOperations.CreateMailbox, eIMAPOperations.RenameMailbox
+            Case eIMAPOperations.CREATE_FOLDER, eIMAPOperations.RENAME_FOLDER
                 ' A new or renamed mailbox is looked up by account and name and then selected in
                 ' the list.
                 Dim oFolder As MailFolder = oMailClient.folders.ReturnFolderBasedOnAccountAndFolderName(oMailClient.accounts.ReturnAccountBasedOnEmailAddress(accountEmail), mailboxName)
                 SelectFolderFromList(oFolder)
 
-            Case eIMAPOperations.DeleteMessages, eIMAPOperations.MoveMessages
+            Case eIMAPOperations.DELETE_MESSAGE, eIMAPOperations.MOVE_MESSAGE
                 ' After messages are deleted or moved, the next message is shown by calling the
                 ' menu handler directly.
                 miNextEmail_Click(Nothing, Nothing)
 
-            Case eIMAPOperations.FetchExistingMessagesinfo, eIMAPOperations.LoadedMessagesOlderThanCurrent, eIMAPOperations.FetchFirstMessagesinfo
+            Case eIMAPOperations.FETCH_EXISTING_MESSAGES_INFO, eIMAPOperations.FETCH_MORE_MESSAGES_INFO, eIMAPOperations.FETCH_FIRST_MESSAGES_INFO
                 txtEmailMessages.Focus()
 
-            Case eIMAPOperations.SaveDraft
+            Case eIMAPOperations.APPEND_TO_FOLDER
                 Dim Account As Email.Tools.Account = oMailClient.accounts.ReturnAccountBasedOnEmailAddress(accountEmail)
 
                 If Not Account Is Nothing Then
@@ -147,31 +147,31 @@ Partial Public Class frmDirectEmailClient
         Dim sWaitMessage As String = localization.msg_PleaseWait
 
         Select Case imapOperation
-            Case eIMAPOperations.SaveDraft
+            Case eIMAPOperations.APPEND_TO_FOLDER
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_UploadingMessageInTheDraftsFolder, "", True)
-            Case eIMAPOperations.LoadedMessagesOlderThanCurrent
+            Case eIMAPOperations.FETCH_MORE_MESSAGES_INFO
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_LoadingMoreMessages & " " & sFolderName, "", True)
-            Case eIMAPOperations.FetchExistingMessagesinfo, eIMAPOperations.FetchFirstMessagesinfo
+            Case eIMAPOperations.FETCH_EXISTING_MESSAGES_INFO, eIMAPOperations.FETCH_FIRST_MESSAGES_INFO
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_DownloadingMessagesListForTheFolder & " " & sFolderName, "", True)
-            Case eIMAPOperations.FetchMessage
+            Case eIMAPOperations.FETCH_COMPLETE_ENCODED_MESSAGE
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_DownloadingMessage, "", True)
-            Case eIMAPOperations.DownloadAllMailboxesInfo
+            Case eIMAPOperations.LIST_MAILBOXES
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_DownloadingTheImapFoldersList, "", True)
-            Case eIMAPOperations.CreateMailbox
+            Case eIMAPOperations.CREATE_FOLDER
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_CreatingIMAPFolder & " " & sFolderName, "", True)
-            Case eIMAPOperations.RenameMailbox
+            Case eIMAPOperations.RENAME_FOLDER
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_RenamingIMAPFolder & " " & sFolderName, "", True)
-            Case eIMAPOperations.DeleteMailbox
+            Case eIMAPOperations.DELETE_FOLDER
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_DeletingIMAPFolder & " " & sFolderName, "", True)
-            Case eIMAPOperations.CopyMessages
+            Case eIMAPOperations.COPY_MESSAGE
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_CopyMessages, "", True)
-            Case eIMAPOperations.MoveMessages
+            Case eIMAPOperations.MOVE_MESSAGE
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_MoveMessages, "", True)
-            Case eIMAPOperations.DeleteMessages
+            Case eIMAPOperations.DELETE_MESSAGE
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_DeleteMessages, "", True)
-            Case eIMAPOperations.CreateMissingDefaultMailboxes
+            Case eIMAPOperations.CREATE_DEFAULT_MAILBOXES
                 ShowMessageIfAppIsActive(sWaitMessage & " " & localization.msg_CreatingDefaultMailboxes, "", True)
-            Case eIMAPOperations.ResetMailboxesInfo
+            Case eIMAPOperations.LIST_MAILBOXES
                 ShowMessageIfAppIsActive(sWaitMessage, "", True)
         End Select
     End Sub
@@ -183,14 +183,14 @@ Partial Public Class frmDirectEmailClient
         If oAccount Is Nothing Then Exit Sub
         ' Reloading the folder list applies only to IMAP folders of an account whose IMAP settings
         ' are active; otherwise nothing happens.
-        If (oFolderNameInfo.Type = util.FolderType.imap) AndAlso oAccount.oIMAPSettings.bActive Then
+        If (oFolderNameInfo.Type = DirectMailClient.util.FolderType.imap) AndAlso oAccount.oIMAPSettings.bActive Then
             oMailClient.ListMailboxes(oAccount)
         End If
     End Sub
     Private Sub miReloadMessagesInfoForSelectedFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miReloadMessagesInfoForSelectedFolder.Click
         Dim folder As MailFolder = SelectedMailFolder()
         ' The root node holds no messages.
-        If folder Is Nothing OrElse folder.type = DirectMailClient.util.FolderType.root Then Exit Sub
+        If folder Is Nothing OrElse folder.type = DirectMailClient.util.FolderType.LOCAL Then Exit Sub
         ' A folder that already has local messages is refreshed; an empty one fetches its first
         ' batch of messages instead.
         If folder.LocalMessagesCount > 0 Then
@@ -236,7 +236,7 @@ Partial Public Class frmDirectEmailClient
         With oMailClient
             ' Settings are saved only when the choice was not discarded. Either way the view
             ' switches to the default account's inbox.
-            If Not bDiscard Then .Settings.Save(util.EC_ACCOUNTS_DATA_AND_SETTINGS_FILE_WITH_PATH)
+            If Not bDiscard Then .Settings.Save(DirectMailClient.util.EC_ACCOUNTS_DATA_AND_SETTINGS_FILE_WITH_PATH)
 
             SwitchToFolder(oMailClient.folders.Inbox(oMailClient.accounts.DefaultAccount))
         End With
@@ -261,9 +261,9 @@ Partial Public Class frmDirectEmailClient
                         ' When both IMAP and POP are active, IMAP wins: the full mailbox info is
                         ' downloaded and POP retrieval is skipped.
                         If oAccount.oIMAPSettings.bActive Then
-                            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.imapoperation, util.eIMAPOperations.DownloadAllMailboxesInfo, oAccount.sEmailAddress, Nothing, Nothing, Nothing, True), oMailClient)
+                            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(DirectMailClient.util.eMailOperationMode.IMAP, DirectMailClient.util.eIMAPOperations.LIST_MAILBOXES, oAccount.sEmailAddress, Nothing, Nothing, Nothing, True), oMailClient)
                         Else
-                            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(util.eMailOperationMode.retrieveemail, Nothing, oAccount.sEmailAddress, Nothing, Nothing, Nothing, True), oMailClient)
+                            oMailClient.emailOperationsQueue.EnqueueOperation(New MailOperation(DirectMailClient.util.eMailOperationMode.POP, Nothing, oAccount.sEmailAddress, Nothing, Nothing, Nothing, True), oMailClient)
                         End If
                     End If
                 End If
@@ -398,7 +398,7 @@ Partial Public Class frmDirectEmailClient
         StopBrailleBusy()
     End Sub
 
-    Private Sub oMailClient_LOCALOperationStarted(ByVal localOperation As util.eLOCALOperations) Handles oMailClient.LOCALOperationStarted
+    Private Sub oMailClient_LOCALOperationStarted(ByVal localOperation As DirectMailClient.util.eLOCALOperations) Handles oMailClient.LOCALOperationStarted
         ShowMessageIfAppIsActive(localization.msg_PleaseWait, "", True)
     End Sub
 
@@ -487,17 +487,17 @@ Partial Public Class frmDirectEmailClient
     End Sub
     Private Sub miReplyToAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miReplyToAll.Click
         If SelectedMailFolder() Is Nothing Then Exit Sub
-        currentUserOperation = eUSEROperations.ReplyToAll
+        currentUserOperation = eUSEROperations.REPLY_TO_ALL
         StartUserOperation(SelectedMailFolder.CurrentMailMessage, SelectedMailFolder())
     End Sub
     Private Sub miReplyOnlyToSender_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miReplyOnlyToSender.Click
         If SelectedMailFolder() Is Nothing Then Exit Sub
-        currentUserOperation = eUSEROperations.ReplyOnlyToSender
+        currentUserOperation = eUSEROperations.REPLY_ONLY_TO_SENDER
         StartUserOperation(SelectedMailFolder.CurrentMailMessage, SelectedMailFolder())
     End Sub
     Private Sub miForward_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miForward.Click
         If SelectedMailFolder() Is Nothing Then Exit Sub
-        currentUserOperation = eUSEROperations.ForwardMessage
+        currentUserOperation = eUSEROperations.FORWARD
         StartUserOperation(SelectedMailFolder.CurrentMailMessage, SelectedMailFolder())
     End Sub
 #End Region

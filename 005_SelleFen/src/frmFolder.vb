@@ -62,7 +62,7 @@ Public Class frmFolder
             Case eFolderOperationType.NewFolder
                 ' Only mail folders offer a parent list. For other types the list stays empty and
                 ' disabled.
-                If originalOrReferenceFolderInfo IsNot Nothing AndAlso originalOrReferenceFolderInfo.Type = util.FolderType.Mail Then
+                If originalOrReferenceFolderInfo IsNot Nothing AndAlso originalOrReferenceFolderInfo.Type = DirectMailClient.util.FolderType.IMAP Then
 
                     Dim folders As New List(Of MailFolder)
                     Me.lblSubFolderOf.Enabled = True
@@ -133,7 +133,7 @@ Public Class frmFolder
             Exit Sub
         End If
 
-        If util.IsValidFolderName(Me.txtFolderName.Text) = False Then
+        If DirectMailClient.util.IsValidFolderName(Me.txtFolderName.Text) = False Then
             Dim strError As String = oECTranslation.msg_Error_NotAValidFolderName
             Me.txtFolderName.Focus()
             MsgBox.ShowMessage(strError, strError, MsgBox.enMessageType.Error)

@@ -71,7 +71,7 @@ Imports Microsoft.WindowsCE.Forms
         Dim eFormat As Pronto.Editor.API.FileFormat
 
         If oEmailMessage.messageFormat = DirectMailClient.util.eMessageFormats.RTF Then
-            eFormat = Pronto.Editor.API.FileFormat.RTFwithHeader
+            eFormat = Pronto.Editor.API.FileFormat.RTF
         Else
             eFormat = Pronto.Editor.API.FileFormat.Txt
         End If
@@ -114,7 +114,7 @@ Imports Microsoft.WindowsCE.Forms
 
         Dim eFormat As Pronto.Editor.API.FileFormat
         If UseRTFFormatForNewEmails Then
-            eFormat = Pronto.Editor.API.FileFormat.RTFwithHeader
+            eFormat = Pronto.Editor.API.FileFormat.RTF
         Else
             eFormat = Pronto.Editor.API.FileFormat.Txt
         End If
@@ -596,7 +596,7 @@ Imports Microsoft.WindowsCE.Forms
             If openEmailData.Editor_OpenMailParams.Show() Then
                 Dim sText As String
                 If oMailMessage.messageFormat = DirectMailClient.util.eMessageFormats.RTF Then
-                    sText = openEmailData.Editor_OpenMailParams.GetText(Pronto.Editor.API.FileFormat.RTFwithHeader)
+                    sText = openEmailData.Editor_OpenMailParams.GetText(Pronto.Editor.API.FileFormat.RTF)
                 Else
                     sText = openEmailData.Editor_OpenMailParams.GetText(Pronto.Editor.API.FileFormat.Txt)
                 End If
@@ -693,7 +693,7 @@ Imports Microsoft.WindowsCE.Forms
 
             Pronto.StandardDialogs.MsgBox.ShowMessage(sMessage, _
                                                       sMessage, _
-                                                      Pronto.StandardDialogs.MsgBox.enMessageType.ErrorClose)
+                                                      Pronto.StandardDialogs.MsgBox.enMessageType.[error])
         End With
 
         ' True blocks both sending and closing the form until the attachments fit.

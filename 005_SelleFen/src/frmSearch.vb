@@ -96,7 +96,7 @@ Public Class frmSearch
         ' open.
         If String.IsNullOrEmpty(txtSearchText.Text) Then
             txtSearchText.Focus()
-            MsgBox.ShowMessage(frmDirectEmailClient.localization.msg_PleaseEnterSomeText, frmDirectEmailClient.localization.msg_PleaseEnterSomeText, MsgBox.enMessageType.Exclamation)
+            MsgBox.ShowMessage(frmDirectEmailClient.localization.msg_PleaseEnterSomeText, frmDirectEmailClient.localization.msg_PleaseEnterSomeText, MsgBox.enMessageType.warning)
         Else
             Dim scItem As SearchCriterion = Nothing
             Dim scCollection As New SearchCriteriaList()
@@ -116,7 +116,7 @@ Public Class frmSearch
                     ' leaving the dialog open.
                     txtSearchText.Text = Pronto.DateTime.Date2Str(Clock.LocalTime)
                     txtSearchText.Focus()
-                    MsgBox.ShowMessage(frmDirectEmailClient.localization.msg_InvalidDate, frmDirectEmailClient.localization.msg_InvalidDate, MsgBox.enMessageType.Exclamation)
+                    MsgBox.ShowMessage(frmDirectEmailClient.localization.msg_InvalidDate, frmDirectEmailClient.localization.msg_InvalidDate, MsgBox.enMessageType.warning)
                     Exit Sub
                 Else
                     ' The typed date is parsed and reformatted for the IMAP search syntax rather

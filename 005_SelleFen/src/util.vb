@@ -232,7 +232,7 @@ Public Module util
 
     Public Class OpenEmailInfo
         Public Editor_OpenMailParams As Pronto.Editor.API.FileParameters = Nothing
-        Public Editor_PreviousStatus As Pronto.Editor.API.FileParameters.enFileStatus = Pronto.Editor.API.FileParameters.enFileStatus.NEW_FILE
+        Public Editor_PreviousStatus As Pronto.Editor.API.FileParameters.enFileStatus = Pronto.Editor.API.FileParameters.enFileStatus.closed
 
         ' ďî÷ňŕ îňęđűňŕ â đĺäŕęňîđĺ â ňĺęóůčé ěîěĺíň
         Public openEmailMessage As MailMessage = Nothing
@@ -293,7 +293,7 @@ Public Module util
         Dim oAccount As DirectMailClient.Email.Tools.Account
         oAccount = oMailClient.accounts.ReturnAccountBasedOnEmailAddress(oMailMessage.sCurrentAccountMailAddress)
         ' For store folders the account is cleared before Drafts and Sent are looked up.
-        If oFolder.type = FolderType.store Then oAccount = Nothing
+        If oFolder.type = FolderType.LOCAL Then oAccount = Nothing
 
         ' Folders are compared by reference, so only the client's own folder instances match.
         ' Drafts, Outbox and Sent show the first recipient; every other folder shows the first
@@ -360,7 +360,7 @@ Public Module util
 
         Dim oAccount As DirectMailClient.Email.Tools.Account
         oAccount = oMailClient.accounts.ReturnAccountBasedOnEmailAddress(oMailMessage.sCurrentAccountMailAddress)
-        If oFolder.type = FolderType.store Then oAccount = Nothing
+        If oFolder.type = FolderType.LOCAL Then oAccount = Nothing
 
         If oFolder Is oMailClient.folders.Drafts(oAccount) OrElse oFolder Is oMailClient.folders.Outbox Then
             strToEmailString = DirectMailClient.DecodingAndEncodingHelper.SplitEmailLine(oMailMessage.toField)

@@ -91,10 +91,10 @@ Public Class ProntoImapClient
 
         Catch ex As ImapException
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorConnectingToTheServer), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.CONNECT_FAILED), IntPtr.Zero))
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RunTimeException), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
 
         End Try
 
@@ -109,10 +109,10 @@ Public Class ProntoImapClient
         Catch ex As ImapException
             ' Any ImapException during login is reported as invalid credentials.
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.UserNameOrPasswordIsInvalid), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.AUTHENTICATION_FAILED), IntPtr.Zero))
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RunTimeException), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
         End Try
         Return False
 
@@ -127,11 +127,11 @@ Public Class ProntoImapClient
             Return True
         Catch mex As ImapException
             LogEC.LogIt(mex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorTryingToDisconnectFromServer), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.DISCONNECT_FAILED), IntPtr.Zero))
             Return False
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RunTimeException), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
             Return False
         End Try
     End Function
@@ -142,31 +142,31 @@ Public Class ProntoImapClient
     ''' </summary>
     Public Overrides Sub Work()
         Select Case crtImapOperation
-            Case eIMAPOperations.ImapListMailboxes
+            Case eIMAPOperations.LIST_MAILBOXES
                 ListMailboxes()
-            Case eIMAPOperations.ImapCreateDefaultFolders
+            Case eIMAPOperations.CREATE_DEFAULT_MAILBOXES
                 CreateDefaultFolders()
-            Case eIMAPOperations.ImapFetchMessagesInfo, eIMAPOperations.ImapRetrieveHeadersFromOffline, eIMAPOperations.ImapFetchOlderMessagesInfo
+            Case eIMAPOperations.FETCH_FIRST_MESSAGES_INFO, eIMAPOperations.FETCH_EXISTING_MESSAGES_INFO, eIMAPOperations.FETCH_MORE_MESSAGES_INFO
                 FetchMessagesInfo()
-            Case eIMAPOperations.ImapGetMessageBody
-            Case eIMAPOperations.ImapGetMessageBodyFromOffline
-            Case eIMAPOperations.ImapGetCompleteEncodedMessage
+            Case eIMAPOperations.FETCH_MESSAGE_TEXT
+            Case eIMAPOperations.FETCH_MESSAGE_ATTACHMENT
+            Case eIMAPOperations.FETCH_COMPLETE_ENCODED_MESSAGE
                 GetCompleteEncodedMessage()
-            Case eIMAPOperations.ImapAppendToFolder
+            Case eIMAPOperations.APPEND_TO_FOLDER
                 AppendToFolder()
-            Case eIMAPOperations.ImapDeleteMessages
+            Case eIMAPOperations.DELETE_MESSAGE
                 DeleteMessages()
-            Case eIMAPOperations.ImapCopyMessages
+            Case eIMAPOperations.COPY_MESSAGE
                 CopyMessages()
-            Case eIMAPOperations.ImapMoveMessages
+            Case eIMAPOperations.MOVE_MESSAGE
                 MoveMessages()
-            Case eIMAPOperations.ImapCreateFolder
+            Case eIMAPOperations.CREATE_FOLDER
                 CreateFolder()
-            Case eIMAPOperations.ImapDeleteFolder
+            Case eIMAPOperations.DELETE_FOLDER
                 DeleteFolder()
-            Case eIMAPOperations.ImapRenameFolder
+            Case eIMAPOperations.RENAME_FOLDER
                 RenameFolder()
-            Case eIMAPOperations.ImapSetFlagsForMessage
+            Case eIMAPOperations.SET_MESSAGE_FLAGS
                 SetFlagsForMessage()
         End Select
     End Sub
@@ -198,7 +198,7 @@ Public Class ProntoImapClient
             End Try
         Next
         If errorsAreEncountered = True Then
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorCreatingDefaultFolders), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.CREATING_DEFAULT_FOLDERS_FAILED), IntPtr.Zero))
         End If
         ' ListMailboxes opens its own connection, so this one is closed first.
         Disconnect()
@@ -214,7 +214,7 @@ Public Class ProntoImapClient
             oImap.Subscribe(mailbox_name)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorUnableToCreateTheSelectedFolder), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.CREATING_FOLDER_FAILED), IntPtr.Zero))
             errorsAreEncountered = True
         End Try
         Disconnect()
@@ -231,7 +231,7 @@ Public Class ProntoImapClient
             oImap.Subscribe(partID_or_mailbox_name2) 'partID_OR_DestinationMailboxName contains the new folder name of the renamed Folder
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorUnableToRenameTheSelectedFolder), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RENAMING_FOLDER_FAILED), IntPtr.Zero))
             errorsAreEncountered = True
         End Try
         Disconnect()
@@ -245,7 +245,7 @@ Public Class ProntoImapClient
             oImap.DeleteMailbox(mailbox_name)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorUnableToDeleteTheSelectedFolder), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.DELETING_FOLDER_FAILED), IntPtr.Zero))
             errorsAreEncountered = True
         End Try
         Disconnect()
@@ -274,7 +274,7 @@ Public Class ProntoImapClient
             errorsAreEncountered = True
         End Try
         If errorsAreEncountered = True Then
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorCopyingMessages), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.COPYING_MESSAGES_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -298,7 +298,7 @@ Public Class ProntoImapClient
             errorsAreEncountered = True
         End Try
         If errorsAreEncountered Then
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorMovingMessages), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.MOVING_MESSAGES_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -323,7 +323,7 @@ Public Class ProntoImapClient
             errorsAreEncountered = True
         End Try
         If errorsAreEncountered = True Then
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorDeletingMessages), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.DELETING_MESSAGES_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -397,17 +397,17 @@ Public Class ProntoImapClient
             ' list is then reported as a failure. The file is named per account:
             ' Temporary\IMAPFOLDERSFOR_ followed by sAccountUID.
             If folders.Save(EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\IMAPFOLDERSFOR_" + oAcc.sAccountUID) = False Or folders.Count = 0 Then
-                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorRetrievingImapFolders), IntPtr.Zero))
+                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
             ElseIf folders.Count > 0 Then
-                If multipleErrorsAreEncountered Then MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorRetrievingCertainImapFolders), IntPtr.Zero))
+                If multipleErrorsAreEncountered Then MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_PARTIALY_RECEIVED), IntPtr.Zero))
             End If
         Catch ioex As IOException
             ' Any IOException in this block is reported as insufficient storage.
             LogEC.LogIt(ioex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorInsufficientStorageSpace), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.NOT_ENOUGH_LOCAL_STORAGE), IntPtr.Zero))
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorRetrievingImapFolders), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
         Finally
             ' Finally also runs when Connect fails and Return is taken.
             Disconnect()
@@ -427,7 +427,7 @@ Public Class ProntoImapClient
 
             ' A missing file is reported before any connection is made.
             If IO.File.Exists(sMessagePath) = False Then
-                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorAppendingMessagesToFolder), IntPtr.Zero))
+                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.APPENDING_MESSAGE_TO_FOLDER_FAILED), IntPtr.Zero))
                 Return
             End If
             If Not Connect(oAcc) Then Return
@@ -448,7 +448,7 @@ Public Class ProntoImapClient
             errorsAreEncountered = True
         End Try
         If errorsAreEncountered = True Then
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorAppendingMessagesToFolder), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.APPENDING_MESSAGE_TO_FOLDER_FAILED), IntPtr.Zero))
         End If
         Disconnect()
     End Sub
@@ -491,7 +491,7 @@ Public Class ProntoImapClient
 
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorRetrievingImapFolders), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_FOLDERS_LIST_FAILED), IntPtr.Zero))
         End Try
     End Sub
 
@@ -520,7 +520,7 @@ Public Class ProntoImapClient
             Next
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RunTimeException), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
         End Try
     End Function
 
@@ -552,7 +552,7 @@ Public Class ProntoImapClient
             ' ImapFetchMessagesInfo always starts from an empty list, so every entry on the server
             ' counts as new and the saved file is rebuilt from this run alone. The other two
             ' operations continue from the saved list.
-            If oOldlist Is Nothing Or crtImapOperation = eIMAPOperations.ImapFetchMessagesInfo = True Then  'new mailbox encountered with no conversation file or user swiped screen
+            If oOldlist Is Nothing Or crtImapOperation = eIMAPOperations.FETCH_FIRST_MESSAGES_INFO = True Then  'new mailbox encountered with no conversation file or user swiped screen
                 oOldlist = New Evvelio.Net.Mail.Imap.MessageSequence()
             End If
             ' The file is removed here and written again at the end only when oOldlist still has
@@ -569,7 +569,7 @@ Public Class ProntoImapClient
             messagesRetrievedInThisIncrement = New Evvelio.Net.Mail.Imap.MessageSequence
             oNewMessagesToRetrieveFromServerList = New Evvelio.Net.Mail.Imap.MessageSequence
 
-            If crtImapOperation = eIMAPOperations.ImapFetchMessagesInfo Or crtImapOperation = eIMAPOperations.ImapRetrieveHeadersFromOffline Then
+            If crtImapOperation = eIMAPOperations.FETCH_FIRST_MESSAGES_INFO Or crtImapOperation = eIMAPOperations.FETCH_EXISTING_MESSAGES_INFO Then
                 Dim oDifferenceBetweenOlderSequenceAndCurrent = oCurrentHeadersSequence.Difference(oOldlist)
                 oNewMessagesOnServerList.AddRange(oDifferenceBetweenOlderSequenceAndCurrent)
                 Dim m As Integer = 0
@@ -617,7 +617,7 @@ Public Class ProntoImapClient
                 If oOldlist.Count > 0 Then
                     ' Only ImapFetchOlderMessagesInfo sends info for the whole kept list. The
                     ' other operations have already sent their batch above.
-                    If crtImapOperation = eIMAPOperations.ImapFetchOlderMessagesInfo Then
+                    If crtImapOperation = eIMAPOperations.FETCH_MORE_MESSAGES_INFO Then
                         SendMessagesInfo(oImap.ListMessages(oOldlist))
                     End If
                     MessageSequenceToFile(conversationFileName, oOldlist)
@@ -626,7 +626,7 @@ Public Class ProntoImapClient
             SendFolderInfo(mailbox_name)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorFetchingImapMessagesList), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_MESSAGE_INFO_FAILED), IntPtr.Zero))
         End Try
         Disconnect()
     End Sub
@@ -636,7 +636,7 @@ Public Class ProntoImapClient
         Dim messageLocalFullPath As String = ""
         Try
             If String.IsNullOrEmpty(mailbox_name) = True Or String.IsNullOrEmpty(messageUID) = True Then
-                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorDownloadingTheSelectedMessage), IntPtr.Zero))
+                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_COMPLETE_MESSAGE_FAILED), IntPtr.Zero))
                 Return
             End If
             If Not Connect(oAcc) Then Return
@@ -654,13 +654,13 @@ Public Class ProntoImapClient
                     ' A download refused by IsMessageDownloadableOrSendable is reported as the
                     ' account size limit when that is exceeded, and otherwise as lack of storage.
                     If oAcc.IsMessageLimitExceeded(firstMessageInfo.Size) Then
-                        MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.RetrieveSizeLimitExceeded), IntPtr.Zero))
+                        MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.MESSAGE_EXCEEDS_THE_LIMIT), IntPtr.Zero))
                     Else
-                        MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorInsufficientStorageSpace), IntPtr.Zero))
+                        MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.NOT_ENOUGH_LOCAL_STORAGE), IntPtr.Zero))
                     End If
                 End If
             Else
-                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorDownloadingTheSelectedMessage), IntPtr.Zero))
+                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_COMPLETE_MESSAGE_FAILED), IntPtr.Zero))
                 Disconnect()
                 Return
             End If
@@ -669,7 +669,7 @@ Public Class ProntoImapClient
             LogEC.LogIt(ex.ToString)
             ' A partly written file is removed so it is not taken for a full download.
             If String.IsNullOrEmpty(messageLocalFullPath) = False AndAlso IO.File.Exists(messageLocalFullPath) Then IO.File.Delete(messageLocalFullPath)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorDownloadingTheSelectedMessage), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.FETCHING_COMPLETE_MESSAGE_FAILED), IntPtr.Zero))
         End Try
     End Sub
 
@@ -677,7 +677,7 @@ Public Class ProntoImapClient
         Dim messageLocalFullPath As String = ""
         Try
             If String.IsNullOrEmpty(mailbox_name) Then
-                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorCannotSetTheFlagsRequestedForTheSelectedMessage), IntPtr.Zero))
+                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.SETTINGS_MESSAGE_FLAGS), IntPtr.Zero))
                 Return
             End If
             If Not Connect(oAcc) Then Return
@@ -697,13 +697,13 @@ Public Class ProntoImapClient
                 ' Flags are set on the first found message only.
                 If oFlags.Count > 0 Then oImap.SetFlags(firstMessageInfo, oFlags.ToArray)
             Else
-                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorCannotSetTheFlagsRequestedForTheSelectedMessage), IntPtr.Zero))
+                MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.SETTINGS_MESSAGE_FLAGS), IntPtr.Zero))
                 Return
             End If
             Disconnect()
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.ErrorCannotSetTheFlagsRequestedForTheSelectedMessage), IntPtr.Zero))
+            MessageWindow.PostMessage(CEMessage.Create(clientWnd, UWM_MA_IMAP_ERROR, New IntPtr(eMailClientErrors.SETTINGS_MESSAGE_FLAGS), IntPtr.Zero))
         End Try
     End Sub
 

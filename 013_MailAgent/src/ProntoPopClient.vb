@@ -88,12 +88,12 @@ Imports DirectMailClient
                         serverInfo.Security)
         Catch oPOPExc As Evvelio.Net.Mail.POP.POPException
             LogEC.LogIt(oPOPExc.ToString())
-            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.ERR_POP_SERVERNOCONNECT)), IntPtr.Zero)
+            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.CONNECT_FAILED)), IntPtr.Zero)
             MessageWindow.PostMessage(mess)
             Return False
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
-            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.ERR_XMLVALIDITY)), IntPtr.Zero)
+            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.OPERATION_FAILED)), IntPtr.Zero)
             MessageWindow.PostMessage(mess)
             Return False
         End Try
@@ -115,11 +115,11 @@ Imports DirectMailClient
             End If
         Catch oPOPExc As Evvelio.Net.Mail.POP.POPException
             LogEC.LogIt(oPOPExc.ToString())
-            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.ERR_POP_USERNOTAUTH)), IntPtr.Zero)
+            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.AUTHENTICATION_FAILED)), IntPtr.Zero)
             MessageWindow.PostMessage(mess)
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
-            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.ERR_XMLVALIDITY)), IntPtr.Zero)
+            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.OPERATION_FAILED)), IntPtr.Zero)
             MessageWindow.PostMessage(mess)
         End Try
         Return False
@@ -139,13 +139,13 @@ Imports DirectMailClient
 
         Catch oPOPExc As Evvelio.Net.Mail.POP.POPException
             LogEC.LogIt(oPOPExc.ToString())
-            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.INFO_POP_DISCONNECTERROR)), IntPtr.Zero)
+            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.DISCONNECT_FAILED)), IntPtr.Zero)
             MessageWindow.PostMessage(mess)
             Return False
 
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
-            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.ERR_XMLVALIDITY)), IntPtr.Zero)
+            mess = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_POP_ERROR, New IntPtr(CInt(util.eMailClientErrors.OPERATION_FAILED)), IntPtr.Zero)
             MessageWindow.PostMessage(mess)
             Return False
         End Try
@@ -179,7 +179,7 @@ Imports DirectMailClient
                 Else
                     ' This error ends the whole loop. Any other error is recorded and the loop
                     ' goes on, so eError ends up holding the last error seen.
-                    If iRsltErr = util.eMailClientErrors.ERR_POP_LEAVETHEMESSAGETOSERVER Then
+                    If iRsltErr = util.eMailClientErrors.ERROR_RECEIVING_EMAILS Then
                         eError = iRsltErr
                         Exit For
                     End If
@@ -198,7 +198,7 @@ Imports DirectMailClient
             Dim sXMLLstOfMsgsFileName As String
             sXMLLstOfMsgsFileName = EmailClientAppSettings.Instance.RootDirectoryPath + sXMLFileStartName + oAcc.sAccountUID + ".xml"
             If Not oListOfMessagesLeftOnServer.SaveMessagesList(sXMLLstOfMsgsFileName) Then
-                eError = CType(util.eMailClientErrors.ERR_XMLVALIDITY, util.eMailClientErrors)
+                eError = CType(util.eMailClientErrors.OPERATION_FAILED, util.eMailClientErrors)
             End If
 
         End If
@@ -254,7 +254,7 @@ Imports DirectMailClient
 
             ' Missing headers are reported with the same generic code used for unexpected
             ' exceptions.
-            If popMsgInfo Is Nothing Then Return DirectMailClient.util.eMailClientErrors.ERR_XMLVALIDITY
+            If popMsgInfo Is Nothing Then Return DirectMailClient.util.eMailClientErrors.OPERATION_FAILED
 
             oEmailMessage = PopMessageInfoToMessageInfo(popMsgInfo)
             oEmailMessage.sizeInBytes = oPop.GetMessageSize(iMessageNumber)
@@ -269,9 +269,9 @@ Imports DirectMailClient
                                                                       oEmailMessage.messageID, _
                                                                       String.IsNullOrEmpty(popMsgInfo.MessageID)) Then
                     bAlreadyReceived = True
-                    Return DirectMailClient.util.eMailClientErrors.NO_ERROR_NO_MESSAGE
+                    Return DirectMailClient.util.eMailClientErrors.NO_ERROR
                 ElseIf Not AddToListOfMessagesLeftOnServer(popMsgInfo) Then
-                    iRslt = CType(DirectMailClient.util.eMailClientErrors.ERR_POP_LEAVETHEMESSAGETOSERVER, DirectMailClient.util.eMailClientErrors)
+                    iRslt = CType(DirectMailClient.util.eMailClientErrors.ERROR_RECEIVING_EMAILS, DirectMailClient.util.eMailClientErrors)
                 End If
             Else
                 ' The list only matters while messages are kept on the server. With that
@@ -315,7 +315,7 @@ Imports DirectMailClient
 
 
             'Send the message Info Object to the DmailP2P app
-            If Not SendMessageInfo(oEmailMessage) Then Return DirectMailClient.util.eMailClientErrors.ERR_NOTABLETOUSEQUEUE
+            If Not SendMessageInfo(oEmailMessage) Then Return DirectMailClient.util.eMailClientErrors.QUEUE_FAILED
             ' Headers-only messages are never deleted, so the full message stays on the server
             ' for a later download.
             If Not bMessageWasTooLarge AndAlso Not oAcc.oPOPSettings.bLeaveReceivedMessagesOnTheServer Then
@@ -329,7 +329,7 @@ Imports DirectMailClient
 
         Catch ex As OutOfMemoryException
             LogEC.LogIt(ex.ToString())
-            iRslt = CType(DirectMailClient.util.eMailClientErrors.ERR_NOFREEMEMORY, DirectMailClient.util.eMailClientErrors)
+            iRslt = CType(DirectMailClient.util.eMailClientErrors.OUT_OF_MEMORY, DirectMailClient.util.eMailClientErrors)
 
         Catch ex As Evvelio.Net.Mail.POP.POPException
             LogEC.LogIt(ex.ToString())
@@ -337,14 +337,14 @@ Imports DirectMailClient
             ' download loop in ReceiveMessages.
             Select Case ex.ErrorCode
                 Case 1
-                    iRslt = CType(DirectMailClient.util.eMailClientErrors.ERR_POP_MSG_DOES_NOT_EXIST, DirectMailClient.util.eMailClientErrors)
+                    iRslt = CType(DirectMailClient.util.eMailClientErrors.DATA_UNAVAILABLE, DirectMailClient.util.eMailClientErrors)
                 Case Else
-                    iRslt = CType(DirectMailClient.util.eMailClientErrors.ERR_POP_LEAVETHEMESSAGETOSERVER, DirectMailClient.util.eMailClientErrors)
+                    iRslt = CType(DirectMailClient.util.eMailClientErrors.ERROR_RECEIVING_EMAILS, DirectMailClient.util.eMailClientErrors)
             End Select
 
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
-            iRslt = CType(DirectMailClient.util.eMailClientErrors.ERR_POP_LEAVETHEMESSAGETOSERVER, DirectMailClient.util.eMailClientErrors)
+            iRslt = CType(DirectMailClient.util.eMailClientErrors.ERROR_RECEIVING_EMAILS, DirectMailClient.util.eMailClientErrors)
         End Try
         ' This cleanup runs only after one of the catches above. The Returns inside the Try
         ' leave the function directly and keep any file already written.

@@ -11,7 +11,7 @@ Imports DirectMailClient
 ''' from the IMAP drafts folder and uploads it to the IMAP sent folder.
 ''' </summary>
 <CLSCompliant(False)> Public Class ProntoSmtpClient
-    Inherits MailAgent.Client
+    Inherits Client
 
     Private oSmtp As Evvelio.Net.Mail.Smtp.SmtpClient
     Private sMessageUID As String = ""
@@ -54,7 +54,7 @@ Imports DirectMailClient
     Private Function SendEmailMessage(ByVal emlFileName As String, ByVal emlFilePath As String) As Boolean
         Dim strFullEmlFileName As String = emlFilePath & emlFileName
         ' The IMAP route is used for every operation except SENDPOP_STORENO_MOVETOFOLDER.
-        Dim bMoveToIMAPSentFolder As Boolean = crtSMTPOperation <> util.eSMTPOperations.SENDPOP_STORENO_MOVETOFOLDER
+        Dim bMoveToIMAPSentFolder As Boolean = crtSMTPOperation <> util.eSMTPOperations.SEND_LOCAL_MESSAGE
         ' Without a chosen sent folder, the message is filed locally instead.
         If bMoveToIMAPSentFolder Then If String.IsNullOrEmpty(oAcc.oIMAPSettings.sUserSelectedSentFolder) Then bMoveToIMAPSentFolder = False
         ' Posted before connecting so the window shows the sending state for the whole transfer.
@@ -82,7 +82,7 @@ Imports DirectMailClient
             ' The envelope sender and recipients are read from the file itself. Send then
             ' transmits the file as it stands on disk, so this call has to run before Send.
             Dim retLoadEmailAddresses As eMailClientErrors = ReadAddressesAndRemoveBCCFromEmlFile(emlFileName, emlFilePath, smtpFromAddress, smtpToAddresses)
-            If retLoadEmailAddresses <> eMailClientErrors.NO_MAIL_CLIENT_ERRORS Then
+            If retLoadEmailAddresses <> eMailClientErrors.NO_ERROR Then
                 Dim msg As Microsoft.WindowsCE.Forms.Message = Create(clientWnd, util.UWM_MA_SMTP_ERROR, IntPtr.Zero, IntPtr.Zero)
                 ' WParam carries the mail client error code. LParam stays zero.
                 msg.WParam = New IntPtr(CInt(retLoadEmailAddresses))
@@ -106,7 +106,7 @@ Imports DirectMailClient
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
             Dim msgm As Microsoft.WindowsCE.Forms.Message = Create(clientWnd, util.UWM_MA_SMTP_ERROR, IntPtr.Zero, IntPtr.Zero)
-            msgm.WParam = New IntPtr(CInt(eMailClientErrors.SMTP_ERROR_SENDING_EMAIL))
+            msgm.WParam = New IntPtr(CInt(eMailClientErrors.SENDING_EMAIL_DATA_FAILED))
             PostMessage(msgm)
             Return False
         End Try
@@ -125,7 +125,7 @@ Imports DirectMailClient
             ' stopOperation is checked only after the message has gone out, so an abort here
             ' cannot cancel the send. It is reset so the next queued message is processed.
             If stopOperation Then
-                PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(eMailClientErrors.OPERATION_ABORTED_BY_USER), IntPtr.Zero))
+                PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(eMailClientErrors.OPERATION_STOP), IntPtr.Zero))
                 stopOperation = False 'reset stopOperation; continue with the others
             Else
                 ' A WParam of 1 reports success.
@@ -139,7 +139,7 @@ Imports DirectMailClient
                 ' File.Move throws if a file with this name already exists in Sent Items.
                 File.Move(strFullEmlFileName, EmailClientAppSettings.Instance.RootDirectoryPath & "Sent Items\" & emlFileName)
                 If stopOperation Then
-                    PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(eMailClientErrors.OPERATION_ABORTED_BY_USER), IntPtr.Zero))
+                    PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(eMailClientErrors.OPERATION_STOP), IntPtr.Zero))
                     stopOperation = False 'reset stopOperation; continue with the others
                 Else
                     PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(1), IntPtr.Zero))
@@ -149,7 +149,7 @@ Imports DirectMailClient
                 ' only signals that local filing failed.
                 LogEC.LogIt(exfile.ToString())
                 If stopOperation Then
-                    PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(eMailClientErrors.OPERATION_ABORTED_BY_USER), IntPtr.Zero))
+                    PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(eMailClientErrors.OPERATION_STOP), IntPtr.Zero))
                     stopOperation = False 'reset stopOperation; continue with the others
                 Else
                     PostMessage(Create(clientWnd, util.UWM_MA_SMTP_SEND_COMPLETE, New IntPtr(1), IntPtr.Zero))
@@ -303,28 +303,28 @@ Imports DirectMailClient
     'the logged generic error by MailAgent, maybe will not help a lot, but at least give an idea about what was wrong.
     Private Function ConvertSmtpErrorToMailClientError(ByVal smtpError As Evvelio.Net.Mail.Smtp.SmtpException.Errors, ByVal responseCode As Integer) As DirectMailClient.util.eMailClientErrors
         ' This default is never returned, because Case Else covers every remaining error.
-        Dim ret As DirectMailClient.util.eMailClientErrors = DirectMailClient.util.eMailClientErrors.NO_MAIL_CLIENT_ERRORS
+        Dim ret As DirectMailClient.util.eMailClientErrors = DirectMailClient.util.eMailClientErrors.NO_ERROR
         Select Case smtpError
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.NullFromAddress
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_FROM_ADDRESS_NOT_VALID
+                ret = DirectMailClient.util.eMailClientErrors.MAIL_FROM_INVALID
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.NullOrEmptyBodyContent
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_NULL_OR_EMPTY_EMAIL_BODY
+                ret = DirectMailClient.util.eMailClientErrors.DATA_UNAVAILABLE
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.ContentNotLoaded
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_EMAIL_CONTENT_NOT_VALID
+                ret = DirectMailClient.util.eMailClientErrors.DATA_UNAVAILABLE
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.HostUnreachable
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_HOST_UNREACHABLE
+                ret = DirectMailClient.util.eMailClientErrors.CONNECT_FAILED
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.InvalidCredentials
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_INVALID_CREDENTIALS
+                ret = DirectMailClient.util.eMailClientErrors.BAD_USERNAME_OR_PASSWORD
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.ConnectionError
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_CONNECTION_ERROR
+                ret = DirectMailClient.util.eMailClientErrors.CONNECT_FAILED
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.TooManyRecipients
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_TOO_MANY_RECIPIENTS
+                ret = DirectMailClient.util.eMailClientErrors.RCPT_TO_INVALID
             Case Evvelio.Net.Mail.Smtp.SmtpException.Errors.SmtpError
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_ERROR_SENDING_EMAIL
+                ret = DirectMailClient.util.eMailClientErrors.SENDING_EMAIL_DATA_FAILED
             ' Errors without a specific mapping, including OtherError, become the generic sending
             ' error.
             Case Else 'SmtpException.Errors.OtherError
-                ret = DirectMailClient.util.eMailClientErrors.SMTP_ERROR_SENDING_EMAIL
+                ret = DirectMailClient.util.eMailClientErrors.SENDING_EMAIL_DATA_FAILED
         End Select
         Return ret
     End Function

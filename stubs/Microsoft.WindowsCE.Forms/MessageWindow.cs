@@ -73,6 +73,16 @@ namespace Microsoft.WindowsCE.Forms
             Marshal.WriteByte(buffer, n, 0);
             return n;
         };
+        delegate IntPtr CaptureCallback();
+        [DllImport("coredll")] static extern void coredll_set_bridge3(CaptureCallback capture);
+        // GetCapture: the control that holds the mouse capture (Control.Capture), as Mono's XplatUI.GrabInfo tells it.
+        static readonly CaptureCallback captureCallback = () =>
+        {
+            MethodInfo grabInfo = typeof(System.Windows.Forms.Control).Assembly.GetType("System.Windows.Forms.XplatUI")?.GetMethod("GrabInfo", BindingFlags.Static | BindingFlags.NonPublic | BindingFlags.Public);
+            object[] args = new object[3];
+            grabInfo?.Invoke(null, args);
+            return args[0] is IntPtr h ? h : IntPtr.Zero;
+        };
         static bool nativeBridge;
 
         static MessageWindow()
@@ -81,9 +91,10 @@ namespace Microsoft.WindowsCE.Forms
             {
                 coredll_set_bridge(findCallback, isWindowCallback, deliverCallback);
                 coredll_set_bridge2(foregroundCallback, textCallback);
+                coredll_set_bridge3(captureCallback);
                 nativeBridge = true;
                 // Native threads (a playing audio server) must not call back while the runtime shuts down.
-                EventHandler detach = (sender, e) => { coredll_set_bridge(null, null, null); coredll_set_bridge2(null, null); };
+                EventHandler detach = (sender, e) => { coredll_set_bridge(null, null, null); coredll_set_bridge2(null, null); coredll_set_bridge3(null); };
                 AppDomain.CurrentDomain.ProcessExit += detach;
                 AppDomain.CurrentDomain.DomainUnload += detach;
             }
@@ -166,6 +177,9 @@ namespace Microsoft.WindowsCE.Forms
                 new[] { typeof(System.Windows.Forms.Message).MakeByRefType() }, null);
             object[] args = { wm };
             Action call = () => wndProc.Invoke(c, args);
+            // A Windows CE button (or check box) is pressed by a space character as by the space key.
+            if (m.Msg == 0x102 && m.WParam == (IntPtr)' ' && c is System.Windows.Forms.ButtonBase)
+                call = () => { foreach (int k in new[] { 0x100, 0x101 }) wndProc.Invoke(c, args = new object[] { System.Windows.Forms.Message.Create(wm.HWnd, k, (IntPtr)0x20, IntPtr.Zero) }); };
             if (!c.InvokeRequired) call();
             else if (wait) c.Invoke(call);
             else { c.BeginInvoke(call); return true; }

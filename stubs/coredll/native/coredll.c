@@ -344,16 +344,37 @@ int EnumWindows(enumwnd_t fn, int lparam)
 }
 
 /* Registered messages: one number from 0xC000 up per name. */
+#include <sys/file.h>
+#include <sys/stat.h>
+/* Registered window messages are machine-wide on Windows: the same name gives the same number in
+   every process. The names live in one shared file, one per line; the number is 0xC000 + the line. */
 int RegisterWindowMessage(const char *name)
 {
-    static char *names[256]; static int count;
-    if (!name) return 0;
-    pthread_mutex_lock(&lock);
-    int i;
-    for (i = 0; i < count; i++) if (strcmp(names[i], name) == 0) break;
-    if (i == count && count < 256) names[count++] = strdup(name);
-    pthread_mutex_unlock(&lock);
-    return i < 256 ? 0xC000 + i : 0;
+    if (!name || !*name) return 0;
+    const char *dir = getenv("TMPDIR");
+    char path[512];
+    snprintf(path, sizeof path, "%s/pronto-wm", dir && *dir ? dir : "/tmp");
+    mkdir(path, 0777);
+    strncat(path, "/names", sizeof path - strlen(path) - 1);
+    int fd = open(path, O_RDWR | O_CREAT | O_APPEND, 0666);
+    if (fd < 0) return 0;
+    flock(fd, LOCK_EX);
+    FILE *f = fdopen(dup(fd), "r");
+    char line[512];
+    int i = 0, found = -1;
+    while (f && fgets(line, sizeof line, f)) {
+        line[strcspn(line, "\n")] = 0;
+        if (strcmp(line, name) == 0) { found = i; break; }
+        i++;
+    }
+    if (f) fclose(f);
+    if (found < 0 && i < 0x3FFF) {
+        dprintf(fd, "%s\n", name);
+        found = i;
+    }
+    flock(fd, LOCK_UN);
+    close(fd);
+    return found < 0 ? 0 : 0xC000 + found;
 }
 int RegisterWindowMessageW(const char *name) { return RegisterWindowMessage(name); }
 

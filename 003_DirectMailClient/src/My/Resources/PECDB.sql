@@ -1,0 +1,3 @@
+CREATE TABLE [Folders] ([Name] nvarchar(100) NOT NULL, [AliasName] nvarchar(100), [IsImap] bit, [AccountID] nvarchar(100), [FolderID] integer PRIMARY KEY AUTOINCREMENT NOT NULL, UNIQUE ([Name], [FolderID]));
+CREATE TABLE [MessagesInfo] ([MessageUID] nvarchar(256) NOT NULL PRIMARY KEY, [Size] bigint, [Subject] nvarchar(512), [From] nvarchar(256), [Sender] nvarchar(256), [ReplyTo] nvarchar(256), [Cc] nvarchar(512), [Bcc] nvarchar(512), [ToField] nvarchar(512), [InternalDate] datetime, [EmlFileName] nvarchar(256), [HeaderOnly] bit, [NewMessage] bit, [Answered] bit, [Replied] bit, [HasAttachments] bit, [AccountEmailAddress] nvarchar(512), [FolderID] int NOT NULL);
+CREATE TABLE [Attachments] ([MessageID] nvarchar(100), [FileName] nvarchar(512), [Size] nvarchar(100));
