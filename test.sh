@@ -1,8 +1,17 @@
 #!/bin/sh
-# Builds everything, installs it into /Pronto (the tests read its data there), then runs both xunit projects (tests/CsTests, tests/VbTests) under Mono and Xvfb.
+# Builds everything, installs it into /Pronto (the tests read its data there), then runs the xunit
+# projects (tests/CsTests, tests/VbTests) under Mono with a display. Each test file runs in its own
+# test process: the program keeps its state per process (one RunPronto), as on the device.
 set -e
 cd "$(dirname "$0")"
 ./build.sh
 ./install.sh
 export MONO_IOMAP=all
-./with-display.sh dotnet test NoteTaker.slnx -nologo --no-build "$@"
+failed=""
+for f in tests/*/*Tests.cs tests/*/*Tests.vb; do
+  classes=$(grep -ohE '^\s*(Public |public |internal )?(sealed )?(Class|class) [A-Za-z0-9_]+Tests\b' "$f" | awk '{print $NF}')
+  filter=$(for c in $classes; do printf 'FullyQualifiedName~%s.|' "$c"; done | sed 's/|$//')
+  echo "== $f"
+  ./with-display.sh dotnet test "$(dirname "$f")" -nologo --no-build --filter "$filter" "$@" || failed="$failed $f"
+done
+[ -z "$failed" ] || { echo "Failed:$failed"; exit 1; }

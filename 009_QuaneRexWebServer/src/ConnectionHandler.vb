@@ -231,7 +231,7 @@ Public Class ConnectionHandler
                         sRequest = sBuffer.Substring(slashPos + 1, iEndPos - slashPos - 1)
 
                         ' преобразуем символы "\" в символы "/"
-                        sRequest.Replace("\"c, "/"c)
+                        sRequest = sRequest.Replace("\"c, "/"c)
 
                         ' определяем полную позицию имени запрашиваемого файла
                         ' по его локальному пути и сохраняем значения
@@ -334,8 +334,10 @@ Public Class ConnectionHandler
                             ' its own header and body to the same socket.
                             If p.Contains("brailleData") Then
                                 SendDataToBrowser(HttpVersion, Server.UpdateBrailleData)
+                                isParams = False
                             ElseIf p.Contains("deviceData") Then
                                 SendDataToBrowser(HttpVersion, Server.UpdateDeviceData)
+                                isParams = False
                             End If
                         Next
                         If isParams = False Then

@@ -4,6 +4,7 @@ Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Pronto
 Imports ProntoLib
+Imports Braille = Pronto.Braille
 Imports System.IO
 Public Class frmWebServer
     Inherits Form
@@ -63,7 +64,7 @@ Public Class frmWebServer
 
     End Sub
     Private Sub AddToSettingsMenu()
-        AppManager.AddMenuItem(MI_RemoteViewer, AppManager.MenuSection.SETTING, 1000)
+        AppManager.AddMenuItem(MI_RemoteViewer, AppManager.MenuSection.settings, 1000)
     End Sub
     Private Sub OnDisplayData(ByVal txt As String, ByVal curPos As Integer, ByVal selStart As Integer, ByVal selLength As Integer)
         ' Display updates are dropped until the server reports its network as up; AppState
@@ -159,7 +160,7 @@ Public Class Loader
     Public Shared Sub load()
         ' Without WebServer.xml in the localized root no form is built, so no settings menu
         ' entry appears.
-        If File.Exists(Pronto.Strings.Pathes.Localize(Pronto.Strings.Pathes.ELocalInfo.ROOT) + "\WebServer.xml") Then
+        If File.Exists(Pronto.Strings.Pathes.Localize(-1) + "\WebServer.xml") Then
             Dim frm As New frmWebServer
         End If
     End Sub

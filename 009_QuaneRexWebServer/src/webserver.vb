@@ -173,7 +173,7 @@ Public Class WebServer
 
 				While ListenerRunning
 					Dim sock As Socket = sockListener.Accept
-					If Not sockListener.Connected Then Exit Sub
+					If Not ListenerRunning Then Exit Sub
 					Dim remote As String = sock.RemoteEndPoint.ToString
 					PostMessage(Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, UM_WEB_CONNECTION, Marshal.StringToBSTR(remote), IntPtr.Zero))
 					Dim ch As New ConnectionHandler(sock, Me) 'create new thread to handle connection
@@ -260,7 +260,7 @@ Public Class WebServer
 		Dim nbytes As Integer = 0
 		Dim bt_name As String
 
-		If DeviceInfo.DeviceType = DeviceInfo.ProntoDeviceTypes.Classic Then nbytes = 40 Else nbytes = 18
+		If DeviceInfo.DeviceType = DeviceInfo.ProntoDeviceTypes.ProntoClassic Then nbytes = 40 Else nbytes = 18
 
 		key = Registry.LocalMachine.OpenSubKey("Software\EVVELIO\Pronto", True)
 		bt_name = ""

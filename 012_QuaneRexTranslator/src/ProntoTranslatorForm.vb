@@ -40,7 +40,7 @@ Public Class ProntoTranslatorForm
 
         Me.AppManager = New AppManager(Me)
 
-        Me.AppManager.AddMenuItem("Pronto Translator", AppManager.MenuSection.User, 1000)
+        Me.AppManager.AddMenuItem("Pronto Translator", AppManager.MenuSection.main, 1000)
         Me.FormReader = New FormReader(Me, False)
         Me.FormReader.LocalizeControls("Translator.xml", Nothing)
         Me.FormReader.LocalizeStrings(Me.AppStrings, "Translator.xml", "")
@@ -66,7 +66,7 @@ Public Class ProntoTranslatorForm
             infoBox.Hide()
             StandardDialogs.MsgBox.Show(Me.AppStrings.GET_PROVIDERS_FAIL, _
              StandardDialogs.MsgBox.enButtons.ok, _
-             StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+             StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
         End Try
     End Sub
 
@@ -87,7 +87,7 @@ Public Class ProntoTranslatorForm
             Me.Hide()
             StandardDialogs.MsgBox.Show(Me.AppStrings.GET_PROVIDERS_FAIL, _
                                      StandardDialogs.MsgBox.enButtons.ok, _
-                                     StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+                                     StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
@@ -95,7 +95,7 @@ Public Class ProntoTranslatorForm
             Me.Hide()
             StandardDialogs.MsgBox.Show(Me.AppStrings.NO_PROVIDERS_FOUND, _
                                      StandardDialogs.MsgBox.enButtons.ok, _
-                                     StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+                                     StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
@@ -157,7 +157,7 @@ Public Class ProntoTranslatorForm
 
     Private Sub GetBrailleTables()
         Dim b_path As New IO.DirectoryInfo(BRAILLE_PATH)
-        Dim files As IO.FileInfo() = b_path.GetFiles("*.U2B")
+        Dim files As IO.FileInfo() = b_path.GetFiles("*.u2b")
         Dim filename As String
 
         Me.existingBrailleTables = New List(Of String)
@@ -273,7 +273,7 @@ Public Class ProntoTranslatorForm
 #End Region
 
     Private Sub chkAutomatic_CheckStateChanged(ByVal sender As System.Object, _
-     ByVal e As System.EventArgs) Handles chkAutomatic.CheckStateChanged
+     ByVal e As System.EventArgs) Handles chkAutomatic.CheckedChanged
         Me.lstInputLang.Enabled = Not Me.chkAutomatic.Checked
     End Sub
 
@@ -281,14 +281,14 @@ Public Class ProntoTranslatorForm
         If Not chkAutomatic.Checked AndAlso (lstInputLang.SelectedItem Is Nothing) Then
             Pronto.StandardDialogs.MsgBox.Show(Me.AppStrings.SELECT_INPUT_LANG, _
                                       StandardDialogs.MsgBox.enButtons.ok, _
-                                      StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+                                      StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
         If lstOutputLang.SelectedItem Is Nothing Then
-            Pronto.StandardDialogs.MsgBox.Show(Me.AppStrings.SELECT_INPUT_LANG, _
+            Pronto.StandardDialogs.MsgBox.Show(Me.AppStrings.SELECT_OUTPUT_LANG, _
                                       StandardDialogs.MsgBox.enButtons.ok, _
-                                      StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+                                      StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
@@ -299,7 +299,7 @@ Public Class ProntoTranslatorForm
 
             If chkAutomatic.Checked Then
                 Me.oTranslator.BeginTranslateTo("dummy", txtInput.Text, destLang.LangID, _
-                                               AddressOf OnTranslationEnd, Nothing)
+                                               AddressOf OnTranslationEnd, "TranslateTo")
             Else
                 Dim sourceLang As Language = CType(lstInputLang.SelectedItem, Language)
                 Me.oTranslator.BeginTranslateFromTo("dummy", txtInput.Text, _
@@ -311,7 +311,7 @@ Public Class ProntoTranslatorForm
             infoBox.Hide()
             StandardDialogs.MsgBox.Show(Me.AppStrings.TRANSLATE_FAILED, _
                                       StandardDialogs.MsgBox.enButtons.ok, _
-                                      StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+                                      StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
         End Try
     End Sub
 
@@ -320,7 +320,7 @@ Public Class ProntoTranslatorForm
         If message Is Nothing Then
             StandardDialogs.MsgBox.Show(Me.AppStrings.TRANSLATE_FAILED, _
                                       StandardDialogs.MsgBox.enButtons.ok, _
-                                      StandardDialogs.MsgBox.enDefaultBt.default1, Nothing)
+                                      StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
@@ -330,7 +330,11 @@ Public Class ProntoTranslatorForm
     Private Sub OnTranslationEnd(ByVal ar As IAsyncResult)
         Dim result As String = Nothing
         Try
-            result = Me.oTranslator.EndTranslateFromTo(ar)
+            If ar.AsyncState Is Nothing Then
+                result = Me.oTranslator.EndTranslateFromTo(ar)
+            Else
+                result = Me.oTranslator.EndTranslateTo(ar)
+            End If
         Catch ex As Exception
         End Try
 

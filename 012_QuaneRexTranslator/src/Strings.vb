@@ -62,7 +62,7 @@ Public Class Strings
     Public lng_vi As String = "Vietnamese"
 
     ''' <summary>
-    ''' Maps code to display name, e.g. field lng_zh_CHS gives key "zh_CHS" with value "Chinese
+    ''' Maps code to display name, e.g. field lng_zh_CHS gives key "zh-CHS" (the service's code) with value "Chinese
     ''' (Simplified)".
     ''' </summary>
     Friend Function GetLangs() As Dictionary(Of String, String)
@@ -77,7 +77,7 @@ Public Class Strings
                 Dim val As String = field.GetValue(Me).ToString
                 ' Substring(4) strips the "lng_" prefix. Field names are unique, so Add never
                 ' meets a duplicate key.
-                lngs.Add(field.Name.Substring(4).Replace("-"c, "_"c), val)
+                lngs.Add(field.Name.Substring(4).Replace("_"c, "-"c), val)
             End If
         Next
 

@@ -3,7 +3,8 @@ Imports System.Runtime.InteropServices
 Imports System.Xml
 
 Public Class DocReader
-    Private Declare Ansi Function DocReaderGetAsXml Lib "DocreaderWCE.dll" (ByRef filename As String, ByRef password As String) As IntPtr
+    ' The names go as char* (LPStr): a ByRef String is an AnsiBStr, which Mono cannot marshal.
+    Private Declare Ansi Function DocReaderGetAsXml Lib "DocreaderWCE.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal filename As String, <MarshalAs(UnmanagedType.LPStr)> ByVal password As String) As IntPtr
 
     ''' <summary>
     ''' The native reader returns a BSTR; its text is copied into a managed string before the BSTR

@@ -307,23 +307,23 @@ Partial Public Class FormReader
                 ' The mapping depends on the operation, so the same Error value can give different
                 ' codes. For example, AccessDenied becomes NoDataConn for ChangeDirectory and
                 ' GetData.
-                If args.Operation = Operation.ChangeFolder Then
+                If args.Operation = Operation.ChangeFolder OrElse args.Operation = Operation.Connect Then
                     Select Case errType
                         Case [Error].PathNotFound
                             FTP_Err = enFTPerror.FolderNotFound
-                        Case [Error].Forbidden
+                        Case [Error].OpenDataConnectionFailed
                             FTP_Err = enFTPerror.NoDataConn
-                        Case [Error].Unauthorized, [Error].AlreadyExists, [Error].InternalError
+                        Case [Error].BadTokenType, [Error].FileActionNotTaken, [Error].PageTypeUnknown
                             FTP_Err = enFTPerror.LoginFailed
-                        Case [Error].InvalidUsernameOrPassword
+                        Case [Error].NotLoggedIn
                             FTP_Err = enFTPerror.LoginWithParamFailed
                             ' Only this case sets FTP_ErrMsg. FTP_ShowError shows it verbatim for
                             ' LoginWithParamFailed.
                             FTP_ErrMsg = Strings.FilelistboxControl.FTP_ConnectionError & " " & errmsg
                         Case [Error].NoError, [Error].HostNotAvailable, [Error].TransferAborted _
-                                , [Error].FileActionNotTaken, [Error].UserOverQuota, [Error].NotFound _
-                                , [Error].FilenameNotAllowed, [Error].BadRequest, [Error].ActionAborted _
-                                , [Error].OpenDataConnectionFailed, [Error].MethodNotAllowed, [Error].ServiceShuttingDown
+                                , [Error].ActionAborted, [Error].UserOverQuota, [Error].FileUnavailable _
+                                , [Error].FilenameNotAllowed, [Error].BadRequest, [Error].BadCommand _
+                                , [Error].Timeout, [Error].Forbidden, [Error].ServiceShuttingDown
                             FTP_Err = enFTPerror.FolderNotFound
 
                         Case Else
@@ -339,14 +339,14 @@ Partial Public Class FormReader
                         FTP_Err = enFTPerror.CreateFolderFailed
                     End If
                 ElseIf args.Operation = Operation.Download Then
-                    If errType = [Error].Forbidden Then
+                    If errType = [Error].OpenDataConnectionFailed Then
                         FTP_Err = enFTPerror.NoDataConn
                     Else
                         FTP_Err = enFTPerror.DownloadFailed
                     End If
                 ElseIf args.Operation = Operation.Upload Then
                     Select Case errType
-                        Case [Error].NotEnoughSpace, [Error].UserOverQuota, [Error].FileActionNotTaken
+                        Case [Error].NotEnoughSpace, [Error].UserOverQuota, [Error].ActionAborted
                             FTP_Err = enFTPerror.NotEnoughFreeSpace
                         Case Else
                             FTP_Err = enFTPerror.UploadFailed

@@ -822,8 +822,9 @@ Partial Class FormReader
         End Sub
 
         Private Function GetJumpChar(ByVal e As Keyboard.clsPS2Keys, ByRef c As Char) As Boolean
-            ' Characters from GetInvalidPathChars are never used as jump characters.
-            Dim badchars As String = New String(System.IO.Path.GetInvalidPathChars())
+            ' Characters from GetInvalidPathChars are never used as jump characters (on Windows CE they
+            ' include the control characters, such as Tab and Escape; Mono on Linux lists only NUL).
+            Dim badchars As String = New String(System.IO.Path.GetInvalidPathChars()) & New String(Array.ConvertAll(Of Integer, Char)(System.Linq.Enumerable.Range(1, 31).ToArray(), AddressOf ChrW))
 
             c = e.Character
             If Not e.Shift Then

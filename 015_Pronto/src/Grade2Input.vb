@@ -1,7 +1,7 @@
 ''' <summary>
-''' Shown while typing in contracted braille: offers the print text of the contracted word just
-''' typed for correction. OK raises done with the edited text; Cancel raises done with the word as
-''' it was typed, so the text stays unchanged.
+''' Shown while typing in contracted braille with a translator that decontracts whole words only:
+''' the word is typed on in contracted braille, and OK raises done with its print text; Cancel
+''' raises done with the word as it was, so the text stays unchanged.
 ''' </summary>
 Friend Class Grade2Input
 
@@ -28,20 +28,25 @@ Friend Class Grade2Input
     End Sub
 
     ''' <summary>
-    ''' txt is the typed word at position ptxt of the text, cur the cursor, NewTxt its print text.
+    ''' txt is the word before the cursor (print) at position ptxt of the text, cur the cursor, NewTxt the
+    ''' braille just typed. The box holds the word in contracted braille followed by NewTxt, to be typed on.
     ''' </summary>
     Friend Overloads Sub Show(ByVal txt As String, ByVal ptxt As Integer, ByVal cur As Integer, ByVal NewTxt As String)
         OldTxt = txt
         OldPtxt = ptxt
         OldCursor = cur
-        TB_Text.Text = NewTxt
+        TB_Text.Text = clsGrade2Translator.Contract(txt) & NewTxt
+        TB_Text.SelectionStart = TB_Text.Text.Length
         MyBase.Show()
         FormReader.SetInitialFocus(TB_Text)
     End Sub
 
+    ''' <summary>The contracted word is decontracted; the spaces or line end typed after it are kept.</summary>
     Private Sub BT_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_OK.Click
         Hide()
-        RaiseEvent done(DialogResult.OK, OldTxt, OldPtxt, OldCursor, TB_Text.Text)
+        Dim word As String = TB_Text.Text.TrimEnd(" "c, ChrW(13))
+        Dim tail As String = TB_Text.Text.Substring(word.Length)
+        RaiseEvent done(DialogResult.OK, OldTxt, OldPtxt, OldCursor, clsGrade2Translator.Decontract(word) & tail)
     End Sub
 
     Private Sub BT_Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Cancel.Click

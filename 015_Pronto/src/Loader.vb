@@ -214,6 +214,15 @@ Public Class Loader
 
     End Sub
 
+    ''' <summary>
+    ''' Called on changes in the appointment and contact store (Outlook.OnItemChanged): while the
+    ''' start-up message is still pending, it is put off again until the store has settled.
+    ''' </summary>
+    Friend Shared Sub ResetStartupTimer()
+        Dim t As System.Windows.Forms.Timer = ErrorMsgTimer
+        If t IsNot Nothing AndAlso t.Enabled Then t.Enabled = False : t.Enabled = True
+    End Sub
+
     Private Shared Sub ErrorMsgTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ErrorMsgTimer.Tick
 
         ' The timer is disabled first so the box is shown once, not on every 500 ms tick.

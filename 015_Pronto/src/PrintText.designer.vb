@@ -1,3 +1,4 @@
+Namespace StandardDialogs
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class PrintText
     Inherits System.Windows.Forms.Form
@@ -148,3 +149,4 @@ Partial Class PrintText
     Friend WithEvents BT_Change As System.Windows.Forms.Button
     Friend WithEvents BT_Remove As System.Windows.Forms.Button
 End Class
+End Namespace

@@ -28,7 +28,7 @@ Friend Class VisualLCD
     ''' Every change re-initialises the display. If it is checked but not active, the box is
     ''' unchecked again, which re-raises this event, and an error is shown.
     ''' </summary>
-    Private Sub CB_Enabled_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Enabled.CheckStateChanged
+    Private Sub CB_Enabled_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Enabled.CheckedChanged
         Dim OldVal As Boolean = False
         If Not OldVal Then
             Visual_Display.init()

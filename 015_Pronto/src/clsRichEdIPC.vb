@@ -16,14 +16,15 @@ Friend Class clsRichEdIPC
     Private Declare Function _cut_sel_text Lib "RichEdCt" Alias "cut_sel_text" (ByVal hREdit As IntPtr) As Integer
     Private Declare Function _copy_sel_text Lib "RichEdCt" Alias "copy_sel_text" (ByVal hREdit As IntPtr) As Integer
     Private Declare Function _paste Lib "RichEdCt" Alias "paste" (ByVal hREdit As IntPtr) As Integer
-    Private Declare Sub _replace_sel_text Lib "RichEdCt" Alias "replace_sel_text" (ByVal hREdit As IntPtr, ByRef text As String)
-    Private Declare Function _find Lib "RichEdCt" Alias "find" (ByVal hREdit As IntPtr, ByRef text As String, ByVal first As Integer, ByVal last As Integer, ByVal backwards As Boolean, ByVal case_sensitive As Boolean, ByVal whole_words As Boolean) As Int32
-    Private Declare Function _save_file Lib "RichEdCt" Alias "save_file" (ByVal hREdit As IntPtr, ByRef fname As String, ByVal RTF As Boolean, ByVal selection As Boolean) As Integer
-    Private Declare Function _save_file_ex Lib "RichEdCt" Alias "save_file_ex" (ByVal hREdit As IntPtr, ByRef fname As String, ByVal rtf_params As Integer, ByVal selection As Boolean) As Integer
-    Private Declare Function _read_file Lib "RichEdCt" Alias "read_file" (ByVal hREdit As IntPtr, ByRef fname As String, ByVal RTF As Boolean, ByVal insert As Boolean) As Integer
-    Private Declare Function _read_file_ex Lib "RichEdCt" Alias "read_file_ex" (ByVal hREdit As IntPtr, ByRef fname As String, ByVal rtf_params As Integer, ByVal insert As Boolean) As Integer
+    ' Strings go as wide char* (as the device's control took them): a ByRef String is an AnsiBStr and a ByVal one is copied back, which Mono cannot do.
+    Private Declare Sub _replace_sel_text Lib "RichEdCt" Alias "replace_sel_text" (ByVal hREdit As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal text As String)
+    Private Declare Function _find Lib "RichEdCt" Alias "find" (ByVal hREdit As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal text As String, ByVal first As Integer, ByVal last As Integer, ByVal backwards As Boolean, ByVal case_sensitive As Boolean, ByVal whole_words As Boolean) As Int32
+    Private Declare Function _save_file Lib "RichEdCt" Alias "save_file" (ByVal hREdit As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal fname As String, ByVal RTF As Boolean, ByVal selection As Boolean) As Integer
+    Private Declare Function _save_file_ex Lib "RichEdCt" Alias "save_file_ex" (ByVal hREdit As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal fname As String, ByVal rtf_params As Integer, ByVal selection As Boolean) As Integer
+    Private Declare Function _read_file Lib "RichEdCt" Alias "read_file" (ByVal hREdit As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal fname As String, ByVal RTF As Boolean, ByVal insert As Boolean) As Integer
+    Private Declare Function _read_file_ex Lib "RichEdCt" Alias "read_file_ex" (ByVal hREdit As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal fname As String, ByVal rtf_params As Integer, ByVal insert As Boolean) As Integer
     Private Declare Function _set_limit_text Lib "RichEdCt" Alias "set_limit_text" (ByVal hREdit As IntPtr, ByVal limit As Integer) As Integer
-    Private Declare Function _set_cfmt_ex Lib "RichEdCt" Alias "set_charformat_ex" (ByVal hREdit As IntPtr, ByVal effects As CFMT, ByVal mask As CFMT, ByVal size As Integer, ByVal offset As Integer, ByRef font As String, ByVal area As SCF_AREA) As Integer
+    Private Declare Function _set_cfmt_ex Lib "RichEdCt" Alias "set_charformat_ex" (ByVal hREdit As IntPtr, ByVal effects As CFMT, ByVal mask As CFMT, ByVal size As Integer, ByVal offset As Integer, <MarshalAs(UnmanagedType.LPWStr)> ByVal font As String, ByVal area As SCF_AREA) As Integer
 
     Private Declare Function _find_word_start Lib "RichEdCt" Alias "find_word_start" (ByVal hREdit As IntPtr, ByVal pos As Integer, ByVal left As Boolean, ByVal stop_at_changes As Boolean) As Integer
     Private Declare Function _find_sentence_start Lib "RichEdCt" Alias "find_sentence_start" (ByVal hREdit As IntPtr, ByVal pos As Integer, ByVal left As Boolean, ByVal comp_func As fnIsSentenceEnd) As Integer

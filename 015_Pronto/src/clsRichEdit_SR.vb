@@ -813,7 +813,8 @@ Friend Class clsRichEdit_SR
                 Dim filename_for_arguments As String = replaceXMLentities(fname)
                 ' doc2txt takes its arguments as XML, so the file name is escaped. The call
                 ' blocks, polling every 100 ms.
-                Dim doc2txt As Process = Process.Start(Strings.Pathes.Local & "\doc2txt.exe", "<doc2txt><open>" & filename_for_arguments & "</open><save>" & ReaderFileName & "</save></doc2txt>")
+                ' The argument is quoted so that it reaches doc2txt as one argument with its backslashes.
+                Dim doc2txt As Process = Process.Start(Strings.Pathes.Local & "\doc2txt.exe", """<doc2txt><open>" & filename_for_arguments & "</open><save>" & ReaderFileName & "</save></doc2txt>""")
                 While Not doc2txt.HasExited
                     System.Threading.Thread.Sleep(100)
                 End While

@@ -159,7 +159,7 @@ namespace QuaneRexBluetooth
 			catch( Exception )
 			{
 				// Any failure lands here; the text box keeps the typed name.
-				Pronto.StandardDialogs.MsgBox.Show( BluetoothForm.options.localizationStrings.ErrorChangingBTName );
+				Pronto.StandardDialogs.MsgBox.Show( BluetoothForm.options.localizationStrings.ErrorChangingBTName, Pronto.StandardDialogs.MsgBox.enButtons.OK );
 			}
 		}
 

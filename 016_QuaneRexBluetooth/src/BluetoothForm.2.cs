@@ -29,7 +29,7 @@ namespace QuaneRexBluetooth
 			oFr.SetCancelButton(btnOK);
 
 			// add menu and specify connected event
-			oMgr.AddMenuItem("Bluetooth", Pronto.AppManager.MenuSection.Tools, 1000);
+			oMgr.AddMenuItem("Bluetooth", Pronto.AppManager.MenuSection.main, 1000);
 
 			// localize
 			oFr.LocalizeControls("bluetoothAppPronto.xml", "mainform");
@@ -108,7 +108,7 @@ namespace QuaneRexBluetooth
 
 			BringToFront();
 			// Custom code initialization
-			if (ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.ON)
+			if (ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_UP)
 			{
 				setChkChecked(true);
 				updateRefreshButton(true);
@@ -342,19 +342,19 @@ namespace QuaneRexBluetooth
 
 			switch (ProntoLib.Bluetooth.State)  
 			{
-				case ProntoLib.Bluetooth.BT_STATE.INTERMEDIATE:
+				case ProntoLib.Bluetooth.BT_STATE.UNKNOWN:
 				autoDiscoverDevicesTimer.Enabled = false;
 				setFocusOnDevicesList(false);
 				break;
 				
-				case ProntoLib.Bluetooth.BT_STATE.TURNINGON:
+				case ProntoLib.Bluetooth.BT_STATE.TURNING_ON:
 				autoDiscoverDevicesTimer.Enabled = false;
 				// The power-on status box waits on this flag; the ON state clears it and ends that
 				// box.
 				isBtTurningOn = true;
 				break;
 				
-				case ProntoLib.Bluetooth.BT_STATE.ON:
+				case ProntoLib.Bluetooth.BT_STATE.STACK_UP:
 				isBtTurningOn = false;
 				setChkChecked(true);
 				updateRefreshButton(true);
@@ -376,12 +376,12 @@ namespace QuaneRexBluetooth
 				this.hasBTBeenStarted = false;
 				break;
 				
-				case ProntoLib.Bluetooth.BT_STATE.SWITCHINGOFF:
+				case ProntoLib.Bluetooth.BT_STATE.TURNING_OFF:
 				autoDiscoverDevicesTimer.Enabled = false;
 				setFocusOnDevicesList(false);
 				break;
 				
-				case ProntoLib.Bluetooth.BT_STATE.OFF:
+				case ProntoLib.Bluetooth.BT_STATE.STACK_DOWN:
 				setFocusOnDevicesList(false);
 				setChkChecked(false);
 				enableOnOffChkbox(true);
@@ -422,7 +422,7 @@ namespace QuaneRexBluetooth
 				BluetoothForm.options.localizationStrings.LookingForDevices, 
 				(Object obj) => { 
 					// Search for devices
-				    if (ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.ON)
+				    if (ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_UP)
 					{
 				        ProntoLib.Bluetooth.DiscoverDevices();
 					}
@@ -449,7 +449,7 @@ namespace QuaneRexBluetooth
 			if (state)
 			{
 				// State = true -> user wants to switch BT On
-				if (st != ProntoLib.Bluetooth.BT_STATE.ON)
+				if (st != ProntoLib.Bluetooth.BT_STATE.STACK_UP)
 				{
 					String done = BluetoothForm.options.localizationStrings.PleaseWaitWhileBtTurnOn;
 					
@@ -467,7 +467,7 @@ namespace QuaneRexBluetooth
 					);
 				}
 			}
-			else if (st != ProntoLib.Bluetooth.BT_STATE.OFF)
+			else if (st != ProntoLib.Bluetooth.BT_STATE.STACK_DOWN)
 			{
 				// Switching off ends as soon as the reported state reads OFF.
 				StatusBox.Show(
@@ -478,7 +478,7 @@ namespace QuaneRexBluetooth
 						} , 
 					null, 
 					() => {
-  						return ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.OFF;
+  						return ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_DOWN;
 					},
 					null,
 					50,
@@ -529,7 +529,7 @@ namespace QuaneRexBluetooth
 		{
 			// The OR keeps the flag once set across repeated suspend requests, and deny is left
 			// untouched, so suspend is not refused here.
-			hasBTBeenStarted = hasBTBeenStarted || ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.ON;
+			hasBTBeenStarted = hasBTBeenStarted || ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_UP;
 		}
 
 		void oMgr_On_MenuItemClick(System.Windows.Forms.MenuItem mi)
@@ -650,7 +650,7 @@ namespace QuaneRexBluetooth
 							Pronto.StandardDialogs.MsgBox.Show(
 								msg.ToString(), 
 								Pronto.StandardDialogs.MsgBox.enButtons.OK, 
-								Pronto.StandardDialogs.MsgBox.enDefaultBt.OK,
+								Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK,
 								(System.Windows.Forms.DialogResult dlgResult)=> {
 								setFocusOnDevicesList(true);
                             }
@@ -662,7 +662,7 @@ namespace QuaneRexBluetooth
 							Pronto.StandardDialogs.MsgBox.Show(
 								msg.ToString(), 
 								Pronto.StandardDialogs.MsgBox.enButtons.OK, 
-								Pronto.StandardDialogs.MsgBox.enDefaultBt.OK,
+								Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK,
 								(System.Windows.Forms.DialogResult dlgResult)=> {
 								setFocusOnDevicesList(true);
 							});
@@ -730,7 +730,7 @@ namespace QuaneRexBluetooth
             this.isDiscoverDevicesRunning = false;
 
 			// Results are listed only while Bluetooth is ON.
-			if (ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.ON)
+			if (ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_UP)
 			{
 				RefreshDevicesList();
 			}
@@ -738,7 +738,7 @@ namespace QuaneRexBluetooth
 		
 		void Bluetooth_OnDeviceListChanged()
 		{
-			if (ProntoLib.Bluetooth.State != ProntoLib.Bluetooth.BT_STATE.ON)
+			if (ProntoLib.Bluetooth.State != ProntoLib.Bluetooth.BT_STATE.STACK_UP)
 			{
 				return;
 			}
@@ -775,7 +775,7 @@ namespace QuaneRexBluetooth
 					Pronto.StandardDialogs.MsgBox.Show(
 						bldr.ToString(), 
 						Pronto.StandardDialogs.MsgBox.enButtons.OK, 
-						Pronto.StandardDialogs.MsgBox.enDefaultBt.OK,
+						Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK,
 						(System.Windows.Forms.DialogResult dlgResult)=> {
 							setFocusOnDevicesList(true);
        					});
@@ -790,7 +790,7 @@ namespace QuaneRexBluetooth
 					Pronto.StandardDialogs.MsgBox.Show(
 						bldr.ToString(), 
 						Pronto.StandardDialogs.MsgBox.enButtons.OK, 
-						Pronto.StandardDialogs.MsgBox.enDefaultBt.OK,
+						Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK,
 						(System.Windows.Forms.DialogResult dlgResult)=> {
 							setFocusOnDevicesList(true);
        					});

@@ -4,10 +4,12 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using Pronto;
 using Pronto.StandardDialogs;
-using Pronto.Keyboard;
+using static Pronto.Keyboard;
 using ProntoLib;
 using Pronto.Controls;
 using QuaneRexBluetooth;
+using BrailleDisplayMode = ProntoLib.BrailleDisplayMode;
+using Audio = Pronto.Audio;
 
 namespace QuaneRexBrailleDisplay
 {
@@ -110,7 +112,7 @@ namespace QuaneRexBrailleDisplay
         {
             InitializeComponent();
             mng = new AppManager(this);
-            mng.AddMenuItem(appStrings.appTitle, AppManager.MenuSection.Functions, 0);
+            mng.AddMenuItem(appStrings.appTitle, AppManager.MenuSection.main, 0);
             mng.On_MenuItemClick += new AppManager.On_MenuItemClickEventHandler(appManagerClick);
             mng.On_GlobalKeys += new AppManager.On_GlobalKeysEventHandler(mng_On_GlobalKeys);
             AppManager.On_SwitchOn += new AppManager.On_SwitchOnEventHandler(AppManager_On_SwitchOn);
@@ -145,11 +147,11 @@ namespace QuaneRexBrailleDisplay
             // Device key strings that pick a channel from anywhere. B3S2 maps to None, which opens
             // the full device list instead of starting a channel.
             commandDict = new Dictionary<string, BrailleDisplayMode.Channels>();
-            commandDict.Add("B1S2", BrailleDisplayMode.Channels.Address1);
-            commandDict.Add("B4S2", BrailleDisplayMode.Channels.Address4);
-            commandDict.Add("B5S2", BrailleDisplayMode.Channels.Address5);
-            commandDict.Add("B6S2", BrailleDisplayMode.Channels.Address6);
-            commandDict.Add("B8S2", BrailleDisplayMode.Channels.Address8);
+            commandDict.Add("B1S2", BrailleDisplayMode.Channels.USB);
+            commandDict.Add("B4S2", BrailleDisplayMode.Channels.Bluetooth1);
+            commandDict.Add("B5S2", BrailleDisplayMode.Channels.Bluetooth2);
+            commandDict.Add("B6S2", BrailleDisplayMode.Channels.Bluetooth3);
+            commandDict.Add("B8S2", BrailleDisplayMode.Channels.Bluetooth4);
             commandDict.Add("B3S2", BrailleDisplayMode.Channels.None);
             isBtTurningOn = false;
             active = false;
@@ -206,12 +208,12 @@ namespace QuaneRexBrailleDisplay
 
             switch (Bluetooth.State)
             {
-                case Bluetooth.BT_STATE.STARTING:
+                case Bluetooth.BT_STATE.TURNING_ON:
                     {
                         isBtTurningOn = true;
                         break;
                     }
-                case Bluetooth.BT_STATE.STARTED:
+                case Bluetooth.BT_STATE.STACK_UP:
                     {
                         isBtTurningOn = false;
                         break;
@@ -287,12 +289,12 @@ namespace QuaneRexBrailleDisplay
                 MsgBox.ShowVolatile(appStrings.noChannelsConnected, appStrings.noChannelsConnected,2000,null);
                 return;
             }
-            if (Bluetooth.State == Bluetooth.BT_STATE.STARTED)
+            if (Bluetooth.State == Bluetooth.BT_STATE.STACK_UP)
             {
                 ConnectOrShowDevicesList();
                 return;
             }
-            MsgBox.Show(appStrings.bluetoothNotStarted, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.Button2,
+            MsgBox.Show(appStrings.bluetoothNotStarted, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo,
                 delegate(DialogResult dialogRes)
                 {
                     switch (dialogRes)
@@ -300,7 +302,7 @@ namespace QuaneRexBrailleDisplay
                         case DialogResult.Yes:
                             // Yes opens the Bluetooth application when it can be loaded; if not,
                             // nothing further happens.
-                            BluetoothForm form = Loader.getBtAppForm();
+                            BluetoothForm form = QuaneRexBluetooth.Loader.getBtAppForm();
                             if (form != null)
                             {
                                 form.ShowMe();
@@ -336,7 +338,7 @@ namespace QuaneRexBrailleDisplay
         private void BrailleDisplayMode_CustomShortcut(BrailleDisplayMode.BrailleKeys brlKeys)
         {   switch (brlKeys)
             {
-                case BrailleDisplayMode.BrailleKeys.KeysifoDotsNone:
+                case BrailleDisplayMode.BrailleKeys.None:
                     {   hideApplication = false;
                         BrailleDisplayMode.Stop();
                         ShowInfoMessage();
@@ -361,7 +363,7 @@ namespace QuaneRexBrailleDisplay
             string devName = deviceName == string.Empty ? appStrings.unknownDevice : deviceName;
             // Address1 and None need no Bluetooth, so Bluetooth is only started for the other
             // channels, and only when it is not already running.
-            if ( (Bluetooth.State != Bluetooth.BT_STATE.STARTED) && (channel != BrailleDisplayMode.Channels.Address1)
+            if ( (Bluetooth.State != Bluetooth.BT_STATE.STACK_UP) && (channel != BrailleDisplayMode.Channels.USB)
                 && (channel != BrailleDisplayMode.Channels.None))
             {
                 // start Bluetooth
@@ -478,30 +480,30 @@ namespace QuaneRexBrailleDisplay
         {
             int numberOfconnected = 0;
             channelToConnect = channelToConnect = BrailleDisplayMode.Channels.None;
-            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Address1) == BrailleDisplayMode.Channels.Address1)
+            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.USB) == BrailleDisplayMode.Channels.USB)
             {
                 ++numberOfconnected;
-                channelToConnect = BrailleDisplayMode.Channels.Address1;
+                channelToConnect = BrailleDisplayMode.Channels.USB;
             }
-            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Address4) == BrailleDisplayMode.Channels.Address4)
+            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Bluetooth1) == BrailleDisplayMode.Channels.Bluetooth1)
             {
                 ++numberOfconnected;
-                channelToConnect = BrailleDisplayMode.Channels.Address4;
+                channelToConnect = BrailleDisplayMode.Channels.Bluetooth1;
             }
-            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Address5) == BrailleDisplayMode.Channels.Address5)
+            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Bluetooth2) == BrailleDisplayMode.Channels.Bluetooth2)
             {
                 ++numberOfconnected;
-                channelToConnect = BrailleDisplayMode.Channels.Address5;
+                channelToConnect = BrailleDisplayMode.Channels.Bluetooth2;
             }
-            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Address6) == BrailleDisplayMode.Channels.Address6)
+            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Bluetooth3) == BrailleDisplayMode.Channels.Bluetooth3)
             {
                 ++numberOfconnected;
-                channelToConnect = BrailleDisplayMode.Channels.Address6;
+                channelToConnect = BrailleDisplayMode.Channels.Bluetooth3;
             }
-            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Address8) == BrailleDisplayMode.Channels.Address8)
+            if ((BrailleDisplayMode.ConnectedChannels & BrailleDisplayMode.Channels.Bluetooth4) == BrailleDisplayMode.Channels.Bluetooth4)
             {
                 ++numberOfconnected;
-                channelToConnect = BrailleDisplayMode.Channels.Address8;
+                channelToConnect = BrailleDisplayMode.Channels.Bluetooth4;
             }
             // Zero and one connected channel both return false; the caller tells them apart by
             // channelToConnect being None.
@@ -514,7 +516,7 @@ namespace QuaneRexBrailleDisplay
         {
             // Address1 is started directly whatever the Bluetooth state; any other channel waits
             // for Bluetooth to report STARTED.
-            if ((Bluetooth.State == Bluetooth.BT_STATE.STARTED) || (channel == BrailleDisplayMode.Channels.Address1))
+            if ((Bluetooth.State == Bluetooth.BT_STATE.STACK_UP) || (channel == BrailleDisplayMode.Channels.USB))
             {
                 bool success = BrailleDisplayMode.Start(channel);
                 if (!success)
@@ -553,7 +555,7 @@ namespace QuaneRexBrailleDisplay
             // string.
             try
             {
-                int res = Battery.CurrentState.ChargePercent;
+                int res = Battery.CurrentState.Charge;
                 batteryPercentage = res.ToString();
             }
             catch (Exception)

@@ -144,10 +144,10 @@ namespace QuaneRexBrailleDisplay {
         private void LoadChannelList() 
         {
             lsChannels.Items.Clear();
-            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.BT1));
-            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.BT2));
-            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.BT3));
-            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.BT4));
+            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.Bluetooth1));
+            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.Bluetooth2));
+            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.Bluetooth3));
+            lsChannels.Items.Add(new LocBDMChan(ProntoLib.BrailleDisplayMode.Channels.Bluetooth4));
         }
 
 
@@ -171,7 +171,7 @@ namespace QuaneRexBrailleDisplay {
                 }
                 lsChannels.Focus();
             } catch (Exception ex) {
-                StandardDialogs.MsgBox.Show(string.Format("{0} err: {1}", BrlApp.appStrings.internalError, ex), StandardDialogs.MsgBox.enButtons.Ok, StandardDialogs.MsgBox.enDefaultBt.Button1, null);
+                Pronto.StandardDialogs.MsgBox.Show(string.Format("{0} err: {1}", BrlApp.appStrings.internalError, ex), Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, null);
             }
             base.Show();
         }
@@ -185,16 +185,16 @@ namespace QuaneRexBrailleDisplay {
         private void MoveToBTChannel_Click(object sender, System.EventArgs e) {
             LocBDMChan chan = lsChannels.SelectedItem as LocBDMChan;
             if (chan == null) {
-                StandardDialogs.MsgBox.Show(BrlApp.appStrings.noChannelSelected, StandardDialogs.MsgBox.enButtons.Ok, StandardDialogs.MsgBox.enDefaultBt.Button1, null);
+                Pronto.StandardDialogs.MsgBox.Show(BrlApp.appStrings.noChannelSelected, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, null);
                 return;
             }
             PButton b = (PButton)sender;
             // setChan stays None if the sender is none of the three move buttons. The cast throws
             // if the sender is not a PButton.
             ProntoLib.BrailleDisplayMode.Channels setChan = ProntoLib.BrailleDisplayMode.Channels.None;
-            if (b == btMoveToBT1) setChan = ProntoLib.BrailleDisplayMode.Channels.BT1;
-            else if (b == btMoveToBT2) setChan = ProntoLib.BrailleDisplayMode.Channels.BT2;
-            else if (b == btMoveToBT3) setChan = ProntoLib.BrailleDisplayMode.Channels.BT3;
+            if (b == btMoveToBT1) setChan = ProntoLib.BrailleDisplayMode.Channels.Bluetooth1;
+            else if (b == btMoveToBT2) setChan = ProntoLib.BrailleDisplayMode.Channels.Bluetooth2;
+            else if (b == btMoveToBT3) setChan = ProntoLib.BrailleDisplayMode.Channels.Bluetooth3;
             // SwapChannels is called only when the target differs from the selected channel.
             if (chan.Channel != setChan) {
                 ProntoLib.BrailleDisplayMode.SwapChannels(chan.Channel, setChan);            
@@ -205,7 +205,7 @@ namespace QuaneRexBrailleDisplay {
         private void btUnassign_Click(object sender, System.EventArgs e) {
             LocBDMChan chan = lsChannels.SelectedItem as LocBDMChan;
             if (chan == null) {
-                StandardDialogs.MsgBox.Show(BrlApp.appStrings.noChannelSelected, StandardDialogs.MsgBox.enButtons.Ok, StandardDialogs.MsgBox.enDefaultBt.Button1, null);
+                Pronto.StandardDialogs.MsgBox.Show(BrlApp.appStrings.noChannelSelected, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, null);
                 return;
             }
             ProntoLib.BrailleDisplayMode.UnassignChannel(chan.Channel);
@@ -222,9 +222,9 @@ namespace QuaneRexBrailleDisplay {
             LocBDMChan chan = lsChannels.SelectedItem as LocBDMChan;
             if (chan == null) return;
             btUnassign.Enabled = chan.HasDevice;
-            btMoveToBT1.Enabled = chan.HasDevice && (chan.Channel != ProntoLib.BrailleDisplayMode.Channels.BT1);
-            btMoveToBT2.Enabled = chan.HasDevice && (chan.Channel != ProntoLib.BrailleDisplayMode.Channels.BT2);
-            btMoveToBT3.Enabled = chan.HasDevice && (chan.Channel != ProntoLib.BrailleDisplayMode.Channels.BT3);
+            btMoveToBT1.Enabled = chan.HasDevice && (chan.Channel != ProntoLib.BrailleDisplayMode.Channels.Bluetooth1);
+            btMoveToBT2.Enabled = chan.HasDevice && (chan.Channel != ProntoLib.BrailleDisplayMode.Channels.Bluetooth2);
+            btMoveToBT3.Enabled = chan.HasDevice && (chan.Channel != ProntoLib.BrailleDisplayMode.Channels.Bluetooth3);
         }
 
         #region Internal Helper Class
@@ -239,7 +239,7 @@ namespace QuaneRexBrailleDisplay {
             public LocBDMChan(ProntoLib.BrailleDisplayMode.Channels channel) {
                 deviceName = "";
                 Channel = channel;
-                deviceName = ProntoLib.BrailleDisplayMode.GetDeviceName(channel);
+                deviceName = ProntoLib.BrailleDisplayMode.get_GetDeviceName(channel);
                 HasDevice = true;
                 if (deviceName == null) {
                     deviceName = "";
@@ -260,10 +260,10 @@ namespace QuaneRexBrailleDisplay {
             public override string ToString() {
                 string loc = "";
                 switch (Channel) {
-                case ProntoLib.BrailleDisplayMode.Channels.BT1: loc = BrlApp.appStrings.bt1; break;
-                case ProntoLib.BrailleDisplayMode.Channels.BT2: loc = BrlApp.appStrings.bt2; break;
-                case ProntoLib.BrailleDisplayMode.Channels.BT3: loc = BrlApp.appStrings.bt3; break;
-                case ProntoLib.BrailleDisplayMode.Channels.BT4: loc = BrlApp.appStrings.bt4; break;
+                case ProntoLib.BrailleDisplayMode.Channels.Bluetooth1: loc = BrlApp.appStrings.bt1; break;
+                case ProntoLib.BrailleDisplayMode.Channels.Bluetooth2: loc = BrlApp.appStrings.bt2; break;
+                case ProntoLib.BrailleDisplayMode.Channels.Bluetooth3: loc = BrlApp.appStrings.bt3; break;
+                case ProntoLib.BrailleDisplayMode.Channels.Bluetooth4: loc = BrlApp.appStrings.bt4; break;
                 }
                 return String.Format("{0} ({1})", loc, deviceName);
             }

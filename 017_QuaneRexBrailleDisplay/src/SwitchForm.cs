@@ -1,7 +1,7 @@
 namespace QuaneRexBrailleDisplay
 {
   using ProntoLib;
-  using ProntoLib.Bluetooth;
+  using static ProntoLib.Bluetooth;
   using System;
   using System.ComponentModel;
   using System.Drawing;
@@ -214,7 +214,7 @@ namespace QuaneRexBrailleDisplay
       this.btnSwitch.Enabled = false;
       this.btnContinueON.Enabled = false;
       
-      var data = this.fr.get_LocalisationData(this.btnOK);
+      var data = this.fr[this.btnOK];
       data.braille = fr.RTLize(appStrings.connectMessage);
       data.speech = fr.RTLize(appStrings.connectMessage);
       this.fr.SetDefaultButton(this.btnOK);
@@ -233,7 +233,7 @@ namespace QuaneRexBrailleDisplay
         this.txtMessage.Text = string.Empty;
         this.txtMessage.Text = fr.RTLize(appStrings.noAvailableDevices);
 
-        var data1 = this.fr.get_LocalisationData(this.btnOK);
+        var data1 = this.fr[this.btnOK];
         data1.braille = fr.RTLize(appStrings.okMessage);
         data1.speech = fr.RTLize(appStrings.okMessage);
         this.fr.SetDefaultButton(this.btnOK);
@@ -269,7 +269,7 @@ namespace QuaneRexBrailleDisplay
 
       if (!connected)
       {
-        var data = this.fr.get_LocalisationData(this.btnOK);
+        var data = this.fr[this.btnOK];
         data.braille = fr.RTLize(appStrings.okMessage);
         data.speech = fr.RTLize(appStrings.okMessage);
         this.lstConnections.Enabled = false;
@@ -300,11 +300,11 @@ namespace QuaneRexBrailleDisplay
         StringBuilder sbNewChannel = new StringBuilder(appStrings.switchTo);
         sbNewChannel.Append(this.channel);
 
-        var data1 = this.fr.get_LocalisationData(this.btnContinueON);
+        var data1 = this.fr[this.btnContinueON];
         data1.braille = sbOldChannel.ToString();
         data1.speech = sbOldChannel.ToString();
 
-        var data2 = this.fr.get_LocalisationData(this.btnSwitch);
+        var data2 = this.fr[this.btnSwitch];
         data2.braille = sbNewChannel.ToString();
         data2.speech = sbNewChannel.ToString();
 
@@ -354,7 +354,7 @@ namespace QuaneRexBrailleDisplay
     {
       bool ret = false;
       this.lstConnections.Items.Clear();
-      if (ProntoLib.BrailleDisplayMode.ConnectedChannels == ProntoLib.BrailleDisplayMode.Channels.CH_NONE)
+      if (ProntoLib.BrailleDisplayMode.ConnectedChannels == ProntoLib.BrailleDisplayMode.Channels.None)
       {
         this.lstConnections.Enabled = false;
         this.btnCancel.Enabled = false;
@@ -364,7 +364,7 @@ namespace QuaneRexBrailleDisplay
       this.lstConnections.Enabled = true;
       this.txtMessage.Text += fr.RTLize(appStrings.availableConnections);
       
-      var data = this.fr.get_LocalisationData(this.btnOK);
+      var data = this.fr[this.btnOK];
       data.braille = fr.RTLize(appStrings.connectMessage);
       data.speech = fr.RTLize(appStrings.connectMessage);
 
@@ -383,49 +383,49 @@ namespace QuaneRexBrailleDisplay
       }
       if ((ProntoLib.BrailleDisplayMode.ConnectedChannels
                     & ProntoLib.BrailleDisplayMode.Channels.
-                    BT1) == ProntoLib.BrailleDisplayMode.Channels.BT1)
+                    Bluetooth1) == ProntoLib.BrailleDisplayMode.Channels.Bluetooth1)
       {
         var item = new ConnectedDevice(
-               ProntoLib.BrailleDisplayMode.Channels.BT1,
+               ProntoLib.BrailleDisplayMode.Channels.Bluetooth1,
                ProntoLib.BrailleDisplayMode.get_GetDeviceName(
-               ProntoLib.BrailleDisplayMode.Channels.BT1),
+               ProntoLib.BrailleDisplayMode.Channels.Bluetooth1),
                appStrings);
         this.lstConnections.Items.Add(item);
         ret = true;
       }
       if ((ProntoLib.BrailleDisplayMode.ConnectedChannels
-                       & ProntoLib.BrailleDisplayMode.Channels.BT2)
-                       == ProntoLib.BrailleDisplayMode.Channels.BT2)
+                       & ProntoLib.BrailleDisplayMode.Channels.Bluetooth2)
+                       == ProntoLib.BrailleDisplayMode.Channels.Bluetooth2)
       {
         var item = new ConnectedDevice(
-            ProntoLib.BrailleDisplayMode.Channels.BT2,
+            ProntoLib.BrailleDisplayMode.Channels.Bluetooth2,
             ProntoLib.BrailleDisplayMode.get_GetDeviceName(
-              ProntoLib.BrailleDisplayMode.Channels.BT2),
+              ProntoLib.BrailleDisplayMode.Channels.Bluetooth2),
               appStrings);
         this.lstConnections.Items.Add(item);
         ret = true;
       }
       if ((ProntoLib.BrailleDisplayMode.ConnectedChannels
-                       & ProntoLib.BrailleDisplayMode.Channels.BT3)
-                       == ProntoLib.BrailleDisplayMode.Channels.BT3)
+                       & ProntoLib.BrailleDisplayMode.Channels.Bluetooth3)
+                       == ProntoLib.BrailleDisplayMode.Channels.Bluetooth3)
       {
         var item = new ConnectedDevice(
-            ProntoLib.BrailleDisplayMode.Channels.BT3,
+            ProntoLib.BrailleDisplayMode.Channels.Bluetooth3,
             ProntoLib.BrailleDisplayMode.get_GetDeviceName(
-              ProntoLib.BrailleDisplayMode.Channels.BT3),
+              ProntoLib.BrailleDisplayMode.Channels.Bluetooth3),
               appStrings);
         this.lstConnections.Items.Add(item);
         ret = true;
       }
 
       if ((ProntoLib.BrailleDisplayMode.ConnectedChannels
-                       & ProntoLib.BrailleDisplayMode.Channels.BT4)
-                       == ProntoLib.BrailleDisplayMode.Channels.BT4)
+                       & ProntoLib.BrailleDisplayMode.Channels.Bluetooth4)
+                       == ProntoLib.BrailleDisplayMode.Channels.Bluetooth4)
       {
         var item = new ConnectedDevice(
-            ProntoLib.BrailleDisplayMode.Channels.BT4,
+            ProntoLib.BrailleDisplayMode.Channels.Bluetooth4,
             ProntoLib.BrailleDisplayMode.get_GetDeviceName(
-              ProntoLib.BrailleDisplayMode.Channels.BT4),
+              ProntoLib.BrailleDisplayMode.Channels.Bluetooth4),
               appStrings);
         this.lstConnections.Items.Add(item);
         ret = true;
@@ -443,7 +443,7 @@ namespace QuaneRexBrailleDisplay
            ProntoLib.BrailleDisplayMode.Channels chanToSelect)
     {
       this.selectedDevice = null;
-      if (chanToSelect == ProntoLib.BrailleDisplayMode.Channels.CH_NONE)
+      if (chanToSelect == ProntoLib.BrailleDisplayMode.Channels.None)
       {
         // Captured before PopulateListOfAvailableDevices clears the items.
         this.selectedDevice = this.lstConnections.SelectedIndex >= 0 ?
@@ -461,7 +461,7 @@ namespace QuaneRexBrailleDisplay
       {
         this.txtMessage.Text = appStrings.noAvailableDevices;
 
-        var data1 = this.fr.get_LocalisationData(this.btnOK);
+        var data1 = this.fr[this.btnOK];
         data1.braille = fr.RTLize(appStrings.okMessage);
         data1.speech = fr.RTLize(appStrings.okMessage);
 
@@ -508,7 +508,7 @@ namespace QuaneRexBrailleDisplay
           if (selectedItem != null)
             OKPressed(selectedItem.Channel);
           else
-            OKPressed(ProntoLib.BrailleDisplayMode.Channels.CH_NONE);
+            OKPressed(ProntoLib.BrailleDisplayMode.Channels.None);
         }
         else
           OKPressed(oldChannel);
@@ -531,7 +531,7 @@ namespace QuaneRexBrailleDisplay
     private void btnBTMapping_Click(object sender, EventArgs e)
     {
       ProntoLib.BrailleDisplayMode.Channels selectedItm = 
-          ProntoLib.BrailleDisplayMode.Channels.CH_NONE;
+          ProntoLib.BrailleDisplayMode.Channels.None;
       // A disabled list means a message about this.channel is on screen, so that channel is
       // remapped. Otherwise the selected channel is remapped, or CH_NONE if there is none. The
       // form stays open.
@@ -592,7 +592,7 @@ namespace QuaneRexBrailleDisplay
       this.btnSwitch.Enabled = false;
       this.btnContinueON.Enabled = false;
 
-      var chanToSet = ProntoLib.BrailleDisplayMode.Channels.CH_NONE;
+      var chanToSet = ProntoLib.BrailleDisplayMode.Channels.None;
       if (connected)
         chanToSet = channel;
       RePopulateTheDeviceList(chanToSet);
@@ -702,13 +702,13 @@ namespace QuaneRexBrailleDisplay
       {
         case ProntoLib.BrailleDisplayMode.Channels.USB:
           return usb;
-        case ProntoLib.BrailleDisplayMode.Channels.BT1:
+        case ProntoLib.BrailleDisplayMode.Channels.Bluetooth1:
           return bt1;
-        case ProntoLib.BrailleDisplayMode.Channels.BT2:
+        case ProntoLib.BrailleDisplayMode.Channels.Bluetooth2:
           return bt2;
-        case ProntoLib.BrailleDisplayMode.Channels.BT3:
+        case ProntoLib.BrailleDisplayMode.Channels.Bluetooth3:
           return bt3;
-        case ProntoLib.BrailleDisplayMode.Channels.BT4:
+        case ProntoLib.BrailleDisplayMode.Channels.Bluetooth4:
           return bt4;
         // CH_NONE and combined flag values have no name and yield an empty string.
         default:

@@ -5,10 +5,11 @@ using System.IO;
 using System.Globalization;
 using System.Threading;
 using System.Xml;
+using System.Linq;
 using Pronto;
-using Pronto.Audio;
+using static Pronto.Audio;
 using Pronto.Controls;
-using Pronto.Keyboard;
+using static Pronto.Keyboard;
 using Pronto.StandardDialogs;
 using DralaFen.Evvelio;
 
@@ -60,7 +61,7 @@ namespace DralaFen
             Suspend = false;
             AppMgr = new AppManager(this);
             FrmReader = new FormReader(this, false);
-            AppMgr.AddMenuItem(ApplicationStrings.ApplicationName, AppManager.MenuSection.AfterFirst, 1030);
+            AppMgr.AddMenuItem(ApplicationStrings.ApplicationName, AppManager.MenuSection.main, 1030);
             AppMgr.On_MenuItemClick += new AppManager.On_MenuItemClickEventHandler(AppMgr_On_MenuItemClick);
             AppMgr.On_RequestSuspend += new AppManager.On_RequestSuspendEventHandler(AppMgr_On_RequestSuspend);
             FrmReader.ON_SpeechOut += new FormReader.ON_SpeechOutEventHandler(FrmReader_ON_SpeechOut);
@@ -152,7 +153,7 @@ namespace DralaFen
             DisconnectPressed = false;
             // The first of the two BT.xml paths that exists is used. If neither exists, the list
             // stays empty and a message is shown.
-            string BTXMLPath = @"\Pronto\User\BT.xml";
+            string BTXMLPath = @"\Pronto\User\BT.XML";
             if (!File.Exists(BTXMLPath))
             {
                 BTXMLPath = @"\VarioUltra\User\BT.xml";
@@ -161,7 +162,7 @@ namespace DralaFen
                     ButtonConnect.Visible = false;
                     ButtonDisconnect.Visible = false;
                     ButtonRefresh.Focus();
-                    MsgBox.ShowMessage(ApplicationStrings.NoPairedDevices, MsgBox.enMessageType.Asterisk);
+                    MsgBox.ShowMessage(ApplicationStrings.NoPairedDevices, MsgBox.enMessageType.hint);
                     return;
                 }
             }
@@ -213,7 +214,7 @@ namespace DralaFen
                 ButtonConnect.Visible = false;
                 ButtonDisconnect.Visible = false;
                 ButtonRefresh.Focus();
-                MsgBox.ShowMessage(ApplicationStrings.NoPairedDevices, MsgBox.enMessageType.Asterisk);
+                MsgBox.ShowMessage(ApplicationStrings.NoPairedDevices, MsgBox.enMessageType.hint);
             }
             else
             {
@@ -238,9 +239,9 @@ namespace DralaFen
         }
         private void ButtonConnect_Click(object sender, EventArgs e)
         {
-            if (ProntoLib.Bluetooth.State != ProntoLib.Bluetooth.BT_STATE.BT_ON)
+            if (ProntoLib.Bluetooth.State != ProntoLib.Bluetooth.BT_STATE.STACK_UP)
             {
-                MsgBox.ShowMessage(ApplicationStrings.BluetoothOFF, MsgBox.enMessageType.Hand);
+                MsgBox.ShowMessage(ApplicationStrings.BluetoothOFF, MsgBox.enMessageType.@error);
                 return;
             }
             // Suspend is cleared because a suspend request left from an earlier session would end
@@ -273,7 +274,7 @@ namespace DralaFen
                 TextBoxDotsReceived.Text = string.Empty;
                 TextBoxDotsReceived.Visible = false;
                 LabelDotsReceived.Visible = false;
-                MsgBox.ShowMessage(ApplicationStrings.ConnectionError, MsgBox.enMessageType.Hand);
+                MsgBox.ShowMessage(ApplicationStrings.ConnectionError, MsgBox.enMessageType.@error);
             }
         }
         private void ButtonRefresh_Click(object sender, EventArgs e)
@@ -344,7 +345,7 @@ namespace DralaFen
             int Received = 1;
             // Received starts at 1 so the loop runs at least once. The loop ends when the link
             // drops, Bluetooth goes off, Receive returns zero or less, or a suspend is requested.
-            while (BrailleDevice.Connected && ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.BT_ON && Received > 0 && !Suspend)
+            while (BrailleDevice.Connected && ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_UP && Received > 0 && !Suspend)
             {
                 // Receive takes size by ref, so it is reset to the full buffer length before every
                 // call.
@@ -353,8 +354,8 @@ namespace DralaFen
                 // While the form is inactive, received data is not passed to the parser.
                 if (!FormActive)
                     ReceivedBytes = null;
-                if (ReceivedBytes != null)
-                    parser.ProcessData(ReceivedBytes);
+                if (ReceivedBytes != null && Received > 0)
+                    parser.ProcessData(ReceivedBytes.Take(Received).ToArray());
             }
             // When the loop ends for any reason other than the Disconnect button, the UI is reset
             // through the same handler, marshalled to the UI thread.

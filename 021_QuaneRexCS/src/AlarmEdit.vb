@@ -96,7 +96,7 @@ Public Class AlarmEdit
         If TB_Name.Text = "" Then Return 1
 
         Dim b As Boolean
-        Dim new_time As DateTime = Str2Time(TB_Time.Text, b)
+        Dim new_time As Date = Str2Time(TB_Time.Text, b)
         If b = False Then Return 2
 
         ' save days of week
@@ -199,8 +199,8 @@ Public Class AlarmEdit
 
         ' and show error message
         Pronto.StandardDialogs.MsgBox.Show(Msg, _
-            StandardDialogs.MsgBox.enButtons.btOK, _
-            StandardDialogs.MsgBox.enDefaultBt.bt1, _
+            StandardDialogs.MsgBox.enButtons.OK, _
+            StandardDialogs.MsgBox.enDefaultBt.BtOK, _
             AddressOf Me.MB_done)
     End Sub
 
@@ -278,7 +278,7 @@ Public Class AlarmEdit
     Private Sub BT_SoundFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BT_SoundFile.Click
         With OpenFile
             .Directory = Strings.Pathes.Beep
-            .SetShownButtons(StandardDialogs.OpenFileDlg.enShownButtons.btn_Cancel_OK, StandardDialogs.OpenFileDlg.enButton.btOK, "")
+            .SetShownButtons(StandardDialogs.OpenFileDlg.enShownButtons.OpenCancel, StandardDialogs.OpenFileDlg.enButton.BtOpen, "")
             .FileFilter.FileSearchPattern = "*.wav,*.mp3"
             .RefreshFileList(True)
 
@@ -297,7 +297,7 @@ Public Class AlarmEdit
     ''' </summary>
     Private Sub OpenFile_done(ByVal result As StandardDialogs.OpenFileDlg.enButton, ByVal fullname As String) Handles OpenFile.done
         Select Case result
-            Case StandardDialogs.OpenFileDlg.enButton.btOK
+            Case StandardDialogs.OpenFileDlg.enButton.BtOpen
                 Me.TB_SoundFile.Text = fullname
         End Select
     End Sub

@@ -30,7 +30,7 @@ Public Class DirProperties
         'Add any initialization after the InitializeComponent() call.
         FormReader = New Pronto.FormReader(Me, True)
         With FormReader
-            If Pronto.Config.UI_Style = Pronto.Config.enUI_Style.Touch Then
+            If Pronto.Config.UI_Style = Pronto.Config.enUI_Style.screenreader Then
                 .LocalizeControls("FileManager.xml", Nothing)
             End If
             .SetDefaultButton(BT_OK)
@@ -85,7 +85,7 @@ Public Class DirProperties
             CB_System.Visible = False
         End If
         ' FullTouch localizes per mode here, Touch only once in MyNew.
-        If Pronto.Config.UI_Style = Pronto.Config.enUI_Style.FullTouch Then
+        If Pronto.Config.UI_Style = Pronto.Config.enUI_Style.conversational Then
             FormReader.LocalizeControls("FileManager.xml", Mode)
         ElseIf speakName Then
             Dim Title As String = Me.Text
@@ -189,11 +189,11 @@ Public Class DirProperties
             Case 1 'invalid filename
                 fill_controls()
                 TB_Name.Focus()
-                Pronto.StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidDirName, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.None, Nothing)
+                Pronto.StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidDirName, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.no, Nothing)
             Case 2 'invalid attributes
                 fill_controls()
                 CB_Readonly.Focus()
-                Pronto.StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidAttributes, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.None, Nothing)
+                Pronto.StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidAttributes, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.no, Nothing)
         End Select
     End Sub
 

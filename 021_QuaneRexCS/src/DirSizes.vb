@@ -63,7 +63,7 @@ Public Class DirSizes
 			TB_Free.Enabled = False
 			TB_Free.Text = ""
 		End If
-		If speakName AndAlso Config.UI_Style = Config.enUI_Style.kbScreenreader Then
+		If speakName AndAlso Config.UI_Style = Config.enUI_Style.screenreader Then
 			SpeakerSystem.speak(Text, Nothing, False)
 		End If
 		Focus()

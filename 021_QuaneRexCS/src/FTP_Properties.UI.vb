@@ -45,7 +45,7 @@ Public Overloads Sub Show()
  Dim DefaultSpeechMode As Integer = 1
  ' this show is called to create a new folder account
  Fp = Nothing
- If UI_Style = enUI_Style.Classic Then SpeakerSystem.speak(Me.Text, Nothing, False)
+ If UI_Style = enUI_Style.screenreader Then SpeakerSystem.speak(Me.Text, Nothing, False)
  Me.Focus()
  Me.TB_Name.Text = Str.DefaultName
  TB_Server.Text = ""
@@ -61,7 +61,7 @@ End Sub
 Public Overloads Sub Show(ByVal Fp As clsFileProps)
  Dim DefaultSpeechMode As Integer = 1
  Me.Fp = Fp
- If UI_Style = enUI_Style.Classic Then SpeakerSystem.speak(Me.Text, Nothing, False)
+ If UI_Style = enUI_Style.screenreader Then SpeakerSystem.speak(Me.Text, Nothing, False)
  Me.Focus()
  TB_Name.Text = Fp.vi.account.Name
  TB_Server.Text = Fp.vi.account.Server

@@ -43,7 +43,7 @@ Public Class FileFilter
 			CB_ShowSystem.Checked = .ShowSystemFiles
 			CB_ShowInternal.Checked = .ShowInternalFiles
 		End With
-		If speakName AndAlso Config.UI_Style = Config.enUI_Style.kbScreenreader Then
+		If speakName AndAlso Config.UI_Style = Config.enUI_Style.screenreader Then
 			SpeakerSystem.speak(Text, Nothing, False)
 		End If
 		Focus()

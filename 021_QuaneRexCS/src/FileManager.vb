@@ -56,7 +56,7 @@ Public Class FileManager
 
         str = New FileManager_Strings()
 		AppManager = New Pronto.AppManager(Me)
-		AppManager.AddMenuItem("Files", Pronto.AppManager.MenuSection.Applications, 1001)
+		AppManager.AddMenuItem("Files", Pronto.AppManager.MenuSection.main, 1001)
 
 		FormReader = New Pronto.FormReader(Me, False)
 		With FormReader
@@ -202,7 +202,7 @@ Public Class FileManager
 	End Sub
 	Private Sub MI_Zip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_Zip.Click
 		If Zip.Busy Then
-			Pronto.StandardDialogs.MsgBox.ShowMessage(str.Msg_ZipIsBusy, Pronto.StandardDialogs.MsgBox.enMessageType.emtExCharacter)
+			Pronto.StandardDialogs.MsgBox.ShowMessage(str.Msg_ZipIsBusy, Pronto.StandardDialogs.MsgBox.enMessageType.error)
 			Exit Sub
 		End If
 
@@ -211,7 +211,7 @@ Public Class FileManager
 	End Sub
 	Private Sub MI_Unzip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_Unzip.Click
 		If Zip.Busy Then
-			Pronto.StandardDialogs.MsgBox.ShowMessage(str.Msg_ZipIsBusy, Pronto.StandardDialogs.MsgBox.enMessageType.emtExCharacter)
+			Pronto.StandardDialogs.MsgBox.ShowMessage(str.Msg_ZipIsBusy, Pronto.StandardDialogs.MsgBox.enMessageType.error)
 			Exit Sub
 		End If
 
@@ -332,7 +332,7 @@ Public Class FileManager
         Else
             Dim protect As Boolean = fp.IsProtected
             If protect And renameOnly Then
-                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
             Else
                 If fp.isFolder Then
                     If frmDProperties Is Nothing Then frmDProperties = New DirProperties
@@ -354,7 +354,7 @@ Public Class FileManager
 	''' </summary>
 	Private Sub DoDelete()
         If IsWriteProtected(FL_ifc.actualpath) Then
-            ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+            ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
             Exit Sub
         End If
 
@@ -366,7 +366,7 @@ Public Class FileManager
             Dim fp As clsFileListBox.clsFileProps = FL_ifc.SelectedItem
             If fp.isVirtualItem AndAlso fp.vi.IsRoot Then
                 Dim msg As String = str.Msg_FTPAskDeleteAccount.Replace("_FTP_ACCOUNT_", fp.vi.accountName)
-                Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.btYesNo, enDefaultBt.btNO, AddressOf frmAskDelFTP_done)
+                Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.YesNo, enDefaultBt.btNO, AddressOf frmAskDelFTP_done)
 
                 Exit Sub
             End If
@@ -380,7 +380,7 @@ Public Class FileManager
 			msg = msg.Replace("_FILES_", filecnt.ToString).Replace("_DIRS_", dircnt.ToString).Replace("_BYTES_", size.ToString)
 			msg = msg.Replace("_READONLY_", readonlycnt.ToString)
 
-			Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.btYesNoCancel, enDefaultBt.btNO, AddressOf frmAskDelete_done)
+			Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.YesNoCancel, enDefaultBt.btNO, AddressOf frmAskDelete_done)
 		Else
 			' Virtual deletes skip the confirmation.
 			If IsVirtual(DeleteList) Then
@@ -391,7 +391,7 @@ Public Class FileManager
 			If DeleteList.Count > 0 Then
 				Dim msg As String = str.MsgBoxAskDelete
 				msg = msg.Replace("_FILES_", filecnt.ToString).Replace("_DIRS_", dircnt.ToString).Replace("_BYTES_", size.ToString)
-				Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.btYesNo, enDefaultBt.btNO, AddressOf frmAskDelete_done)
+				Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.YesNo, enDefaultBt.btNO, AddressOf frmAskDelete_done)
 			End If
 		End If
 	End Sub
@@ -570,7 +570,7 @@ Public Class FileManager
     End Sub
 
 	Private Sub DoMark()
-        FL_ifc.toggle_marking(clsFileListBox.enItemGroup.current)
+        FL_ifc.toggle_marking(clsFileListBox.enItemGroup.selected)
     End Sub
     Private Sub DoMarkAll()
         Dim MarkCnt As Integer = FL_ifc.set_marking(clsFileListBox.enItemGroup.all, True)
@@ -582,7 +582,7 @@ Public Class FileManager
 
 	Private Sub DoCut()
         If IsWriteProtected(FL_ifc.actualpath) Then
-            ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+            ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
             Exit Sub
         End If
 
@@ -612,10 +612,10 @@ Public Class FileManager
         ElseIf FL_ifc.ParentFolder_IsVirtual OrElse IsVirtual(CutCopyList) Then
             DoPaste_FTP()
         ElseIf IsWriteProtected(FL_ifc.actualpath) Then
-            ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+            ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
         Else
             If CutCopyList_IsPathInsideFolder(FL_ifc.actualpath) Then
-                ShowMessage(str.MsgCannotCopyFolderIntoItself, enMessageType.emtInformation)
+                ShowMessage(str.MsgCannotCopyFolderIntoItself, enMessageType.hint)
             Else
                 Pronto.Audio.BusyBeep_Start(ThreadPriority.Highest, "Progress.wav", False)
                 ' The zip password is cleared so one used in an earlier paste is not reused.
@@ -632,20 +632,20 @@ Public Class FileManager
     ''' </summary>
     Private Sub DoPaste_FTP()
         If FL_ifc.ParentFolder_IsVirtual AndAlso IsVirtual(CutCopyList) Then
-            ShowMessage(str.Msg_FTPCannotCopy, enMessageType.emtInformation)
+            ShowMessage(str.Msg_FTPCannotCopy, enMessageType.hint)
             Exit Sub
         End If
 
         If FL_ifc.ParentFolder_IsVirtual Then
             If IsZipItem(CutCopyList) Then
-                ShowMessage(str.Msg_FTPCannotUploadZipItem, enMessageType.emtInformation)
+                ShowMessage(str.Msg_FTPCannotUploadZipItem, enMessageType.hint)
                 Exit Sub
             End If
 
             FL_ifc.FTP_upload(CutCopyList)
         Else
             If IsWriteProtected(FL_ifc.actualpath) Then
-                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
                 Exit Sub
             End If
 
@@ -1007,7 +1007,7 @@ Public Class FileManager
                 lastFp = fp
 
                 Pronto.Audio.BusyBeep_Stop(False)
-                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", newname), enButtons.btYesNoCancel, enDefaultBt.btNO, AddressOf frmAskOverwrite_done)
+                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", newname), enButtons.YesNoCancel, enDefaultBt.btNO, AddressOf frmAskOverwrite_done)
                 'redirected to frmAskOverwrite_done(...)
 
             ElseIf overwrite_all_files And overwrite_protected_files Then
@@ -1028,7 +1028,7 @@ Public Class FileManager
                 lastFp = fp
 
                 Pronto.Audio.BusyBeep_Stop(False)
-                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteProtectedFile.Replace("_FILENAME_", newname), enButtons.btYesNoCancel, enDefaultBt.btNO, AddressOf frmAskOverwrite_done)
+                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteProtectedFile.Replace("_FILENAME_", newname), enButtons.YesNoCancel, enDefaultBt.btNO, AddressOf frmAskOverwrite_done)
                 'redirected to frmAskOverwrite_done(...)
 
             End If
@@ -1105,7 +1105,7 @@ Public Class FileManager
                             Case 1024, 512
                                 'not enough memory
 
-                                ShowMessage(str.Msg_ZipErrorMemory, enMessageType.emtExCharacter)
+                                ShowMessage(str.Msg_ZipErrorMemory, enMessageType.error)
 
                             Case 4096
                                 'wrong password
@@ -1122,7 +1122,7 @@ Public Class FileManager
                             Case Else
 
                                 'file corrupt or file of unsupported type
-                                ShowMessage(str.Msg_ZipError, enMessageType.emtExCharacter)
+                                ShowMessage(str.Msg_ZipError, enMessageType.error)
                         End Select
                     End If
                 Catch ex As Exception
@@ -1134,7 +1134,7 @@ Public Class FileManager
             ' than 14,096 bytes are free.
             If fp.fi.Length + 4096 >= Pronto.Tools.Memory.GetFreeDiskSpace(IO.Path.GetDirectoryName(fullname)) Then
                 FailureMemory = True
-                ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.emtExCharacter)
+                ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.error)
             End If
 
             If Not FailureMemory Then
@@ -1189,7 +1189,7 @@ Public Class FileManager
                 lastFp = fp
 
                 BusyBeep_Stop(False)
-                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFolder.Replace("_FOLDERNAME_", newname), enButtons.btYesNoCancel, enDefaultBt.btNO, AddressOf frmAskOverwrite_done)
+                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFolder.Replace("_FOLDERNAME_", newname), enButtons.YesNoCancel, enDefaultBt.btNO, AddressOf frmAskOverwrite_done)
                 'redirected to frmAskOverwrite_done(...)
             End If
         Else
@@ -1219,7 +1219,7 @@ Public Class FileManager
                             Case 1024, 512
                                 'not enough memory
 
-                                ShowMessage(str.Msg_ZipErrorMemory, enMessageType.emtExCharacter)
+                                ShowMessage(str.Msg_ZipErrorMemory, enMessageType.error)
 
                             Case 4096
                                 'wrong password
@@ -1236,7 +1236,7 @@ Public Class FileManager
                             Case Else
 
                                 'file corrupt or file of unsupported type
-                                ShowMessage(str.Msg_ZipError, enMessageType.emtExCharacter)
+                                ShowMessage(str.Msg_ZipError, enMessageType.error)
                         End Select
                     End If
                 Catch ex As Exception
@@ -1248,7 +1248,7 @@ Public Class FileManager
                 Try
                     di_target.Create()
                 Catch ex As Exception
-                    ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.emtExCharacter)
+                    ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.error)
                     FailureMemory = True    'if not enough memory
                 End Try
 
@@ -1262,7 +1262,7 @@ Public Class FileManager
 
             If Not FailureMemory AndAlso Pronto.Tools.Memory.GetDirSize(fp.di, False) >= Pronto.Tools.Memory.GetFreeDiskSpace(di_target.FullName) Then
                 FailureMemory = True
-                ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.emtExCharacter)
+                ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.error)
             End If
 
             If Not FailureMemory Then
@@ -1296,13 +1296,13 @@ Public Class FileManager
 
     Private Sub DoMemory()
         Dim msg As String = str.AvailableMemory.Replace("_X_", Pronto.Tools.Memory.FreeRamInKb.ToString)
-        Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.btOK, enDefaultBt.btOK, Nothing)
+        Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.OK, enDefaultBt.btOK, Nothing)
     End Sub
     Private Sub DoMarkedObjects()
         Dim vcnt As Integer, fcnt As Integer
         FL_ifc.GetMarkingsCount(fcnt, vcnt)
         Dim msg As String = str.MsgXObjectsMarked.Replace("_X_", (vcnt + fcnt).ToString)
-        Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.btOK, enDefaultBt.btOK, Nothing)
+        Pronto.StandardDialogs.MsgBox.Show(msg, enButtons.OK, enDefaultBt.btOK, Nothing)
     End Sub
 
 	Private Sub frmDProperties_done() Handles frmDProperties.done
@@ -1403,7 +1403,7 @@ Public Class FileManager
                     Dim success As Boolean = DelFilesInList(DeleteList)
                     FL_ifc.refresh(True, False)
                     If Not success Then
-                        Pronto.StandardDialogs.MsgBox.Show(str.MsgCouldntDelete, enButtons.btOK, enDefaultBt.btOK, AddressOf frmDelErr_done)
+                        Pronto.StandardDialogs.MsgBox.Show(str.MsgCouldntDelete, enButtons.OK, enDefaultBt.btOK, AddressOf frmDelErr_done)
                     End If
                 End If
 
@@ -1499,7 +1499,7 @@ Public Class FileManager
 	''' </summary>
 	Private Sub AppManager_On_RequestSuspend(ByRef deny As Boolean) Handles AppManager.On_RequestSuspend
 		If Zip.Busy Then
-			Pronto.StandardDialogs.MsgBox.ShowMessage(str.Msg_ZipIsBusy, Pronto.StandardDialogs.MsgBox.enMessageType.emtExCharacter)
+			Pronto.StandardDialogs.MsgBox.ShowMessage(str.Msg_ZipIsBusy, Pronto.StandardDialogs.MsgBox.enMessageType.error)
 		End If
 	End Sub
 
@@ -1624,12 +1624,12 @@ Public Class FileManager
     End Sub
     Private Sub oZip_OnError(ByVal ErrorDFZ As Pronto.Tools.Zip.PZipError, ByVal Source As String) Handles oZip.OnError
         ZipProgress.State = ZipProgressData.enState.free
-        ShowMessage(str.Msg_ZipError, enMessageType.emtExCharacter)
+        ShowMessage(str.Msg_ZipError, enMessageType.error)
         frmProgress.Hide()
     End Sub
     Private Sub oZip_OnCorrupt(ByVal source As String) Handles oZip.OnCorrupt
         ZipProgress.State = ZipProgressData.enState.free
-        ShowMessage(str.Msg_ZipCorrupt, enMessageType.emtExCharacter)
+        ShowMessage(str.Msg_ZipCorrupt, enMessageType.error)
         frmProgress.Hide()
     End Sub
     Private Sub oZip_OnNotEnoughSpace(ByVal FreeSpace As Long, ByVal RequiredSpace As Long) Handles oZip.OnNotEnoughSpace
@@ -1641,7 +1641,7 @@ Public Class FileManager
             FileList_RefreshOnGotFocus = True
         End If
 
-        ShowMessage(str.Msg_ZipErrorMemory, enMessageType.emtExCharacter)
+        ShowMessage(str.Msg_ZipErrorMemory, enMessageType.error)
         frmProgress.Hide()
     End Sub
     ''' <summary>
@@ -1674,7 +1674,7 @@ Public Class FileManager
             .password = Password
         End With
 
-        Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", FileName), enButtons.btYesNoCancel, enDefaultBt.btNO, AddressOf AskOverwriteUnzipAsync_done)
+        Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", FileName), enButtons.YesNoCancel, enDefaultBt.btNO, AddressOf AskOverwriteUnzipAsync_done)
     End Sub
 
     Private Class ZipDlgData
@@ -1684,7 +1684,7 @@ Public Class FileManager
         Public CurrentIndex As Integer
         Public operation As Pronto.Tools.Zip.PZipOperation
         Public TotalNumber As Integer
-        Public overwrite As Pronto.Tools.Zip.PZipOverwrite = Pronto.Tools.Zip.PZipOverwrite.ecAsk
+        Public overwrite As Pronto.Tools.Zip.PZipOverwrite = Pronto.Tools.Zip.PZipOverwrite.None
         Public password As String = ""
     End Class
     ''' <summary>
@@ -1743,7 +1743,7 @@ Public Class FileManager
     Private Sub StartUnzip(ByVal Zipfile As String, ByVal Destination As String, ByVal Password As String)
         ZipProgress.State = ZipProgressData.enState.initiated
         ZipProgress.ZipFilename = Zipfile
-        oZip.Unzip(Zipfile, Destination, Password, 0, -1, Pronto.Tools.Zip.PZipOverwrite.ecAsk)
+        oZip.Unzip(Zipfile, Destination, Password, 0, -1, Pronto.Tools.Zip.PZipOverwrite.None)
         frmProgress.Show(AddressOf ZipProgressCallback)
     End Sub
     Private Sub ResumeUnzip(ByVal pd As ZipDlgData, ByVal Password As String)
@@ -1762,7 +1762,7 @@ Public Class FileManager
             If path <> IO.Path.DirectorySeparatorChar Then path &= IO.Path.DirectorySeparatorChar
 
             If Me.IsWriteProtected(path) Then
-                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
             Else
                 StartUnzip(Zipfile, fullname, "")
             End If
@@ -1820,13 +1820,13 @@ Public Class FileManager
             If path <> IO.Path.DirectorySeparatorChar Then path &= IO.Path.DirectorySeparatorChar
 
             If Me.IsWriteProtected(path) Then
-                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.emtInformation)
+                ShowMessage(Pronto.Strings.General.Msg_StorageMediaIsWriteprotected, enMessageType.hint)
             ElseIf IO.File.Exists(fullname) Then
                 With Me.AskOverwriteAsyncDlgData
                     .Zipfile = fullname
                     .password = Password
                 End With
-                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), enButtons.btOKCancel, enDefaultBt.btOK, AddressOf AskOverwriteZipAsync_done)
+                Pronto.StandardDialogs.MsgBox.Show(str.MsgBoxAskOverwriteFile.Replace("_FILENAME_", fullname), enButtons.OKCancel, enDefaultBt.btOK, AddressOf AskOverwriteZipAsync_done)
             Else
                 ' The source is the item selected now, which is also the case when the overwrite
                 ' prompt is answered.
@@ -1854,12 +1854,12 @@ Public Class FileManager
         With AskOverwriteAsyncDlgData
             Select Case result
                 Case Windows.Forms.DialogResult.Yes
-                    .overwrite = Pronto.Tools.Zip.PZipOverwrite.ecOverwrite
+                    .overwrite = Pronto.Tools.Zip.PZipOverwrite.OverWriteThis
                 Case Windows.Forms.DialogResult.OK
-                    .overwrite = Pronto.Tools.Zip.PZipOverwrite.ecOverwriteAll
+                    .overwrite = Pronto.Tools.Zip.PZipOverwrite.OverWriteAll
                 Case Windows.Forms.DialogResult.No
                     'skip
-                    .overwrite = Pronto.Tools.Zip.PZipOverwrite.ecSkip
+                    .overwrite = Pronto.Tools.Zip.PZipOverwrite.Skip
             End Select
             If result = Windows.Forms.DialogResult.Cancel Then
                 Zip_Cancel()

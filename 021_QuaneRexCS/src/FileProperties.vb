@@ -27,7 +27,7 @@ Partial Public Class FileProperties
         FormReader = New Pronto.FormReader(Me, True)
   
         With FormReader
-            If Config.UI_Style = Config.enUI_Style.Classic Then
+            If Config.UI_Style = Config.enUI_Style.screenreader Then
                 .LocalizeControls("FileManager.xml", Nothing)
             End If
             .SetDefaultButton(BT_OK)
@@ -83,7 +83,7 @@ Partial Public Class FileProperties
         CB_System.AutoCheck = Not IsProtected_Attr
 
         ' Classic style was already localized in MyNew without a form name.
-        If Config.UI_Style = Config.enUI_Style.XPGUI Then
+        If Config.UI_Style = Config.enUI_Style.conversational Then
             Me.FormReader.LocalizeControls("FileManager.xml", formname)
         Else
             If speakName Then
@@ -131,15 +131,15 @@ Partial Public Class FileProperties
             Case 1
                 fill_controls()
                 TB_Name.Focus()
-                StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidFileName, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.second, Nothing)
+                StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidFileName, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Case 2
                 fill_controls()
                 CB_Readonly.Focus()
-                StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidAttributes, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.second, Nothing)
+                StandardDialogs.MsgBox.Show(FileManager.str.MsgInvalidAttributes, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Case 3
                 fill_controls()
                 TB_Name.Focus()
-                StandardDialogs.MsgBox.Show(FileManager.str.MsgFileAlreadyExists, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.second, Nothing)
+                StandardDialogs.MsgBox.Show(FileManager.str.MsgFileAlreadyExists, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
         End Select
     End Sub
     '========================================================

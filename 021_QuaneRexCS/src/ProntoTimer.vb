@@ -37,6 +37,27 @@ Public Class ProntoTimer
         MI_TimerFolder.MenuItems.Add(MI_Alarms)
     End Sub
 
+    Private Sub MyNew()
+        str = New ProntoTimer_Strings
+        sett = New ProntoTimer_Settings
+        AppManager = New AppManager(Me)
+        FormReader = New FormReader(Me, True)
+        With FormReader
+            .LocalizeControls("Timers.xml", Nothing)
+            .LocalizeStrings(str, "Timers.xml", "")
+            .ReadUserData(sett, "Timers.xml", "")
+        End With
+        CommonNew()
+        AppManager.AddMenuItem(MI_TimerFolder)
+        ReadDuration()
+        UpdateStatus()
+        UpdateTextboxes()
+    End Sub
+
+    Private Sub ReadDuration()
+        Duration = TimeSpan.FromSeconds(sett.duration)
+    End Sub
+
     ''' <summary>
     ''' Items are matched by reference, so only the MenuItem instances created in CommonNew are
     ''' recognised.
@@ -247,7 +268,7 @@ Public Class ProntoTimer
         ' An alarm arriving after Stop is ignored, because Stop does not clear alarms; only Start
         ' and this handler do.
         If status = enStatus.running Then
-            Audio.beep(Audio.enBeep.highbeep, True)
+            Audio.beep(Audio.enBeep.timalarm, True)
             AlarmManager.ClearAlarms(AddressOf On_Alarm)
             Me.ShowMe()
             TB_TimeElapsed.Focus()

@@ -47,7 +47,7 @@ Public Class Sorting
             Select Case sort.SortCriteria(1)
                 Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.name
                     M = 0
-                Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.date_modified
+                Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.[date]
                     M = 1
                 Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.extension
                     M = 2
@@ -85,12 +85,12 @@ Public Class Sorting
     ''' Setting not_sorted first covers the case where nothing is selected (SelectedIndex -1).
     ''' </summary>
     Private Sub read_controls()
-        sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.not_sorted
+        sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.placeholder
         Select Case LB_SortCriterion.SelectedIndex
             Case 0
                 sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.name
             Case 1
-                sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.date_modified
+                sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.[date]
             Case 2
                 sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.extension
             Case 3

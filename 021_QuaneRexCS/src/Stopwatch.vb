@@ -59,6 +59,17 @@ Partial Public Class Stopwatch
         MyNew()
     End Sub
 
+    Private Sub MyNew()
+        str = New Stopwatch_Strings
+        AppManager = New Pronto.AppManager(Me)
+        FormReader = New Pronto.FormReader(Me, True)
+        With FormReader
+            .LocalizeControls("Timers.xml", Nothing)
+            .LocalizeStrings(str, "Timers.xml", "")
+        End With
+        UpdateStatus()
+    End Sub
+
     Friend Sub ShowMe()
         ' Show is called only when hidden. Focusing TB_Time raises GotFocus, which lets the time
         ' be spoken once.
@@ -194,7 +205,7 @@ Partial Public Class Stopwatch
                 InfoTimeSpan = Pronto.DateTime.GetLocalTime.Subtract(EquivalentStartTime)
                 InfoString = str.interim
         End Select
-        Pronto.StandardDialogs.MsgBox.ShowMessage(InfoString & " " & TimeSpanFn.ts2DHMSstr(InfoTimeSpan, False, True), Pronto.StandardDialogs.MsgBox.enMessageType.information)
+        Pronto.StandardDialogs.MsgBox.ShowMessage(InfoString & " " & TimeSpanFn.ts2DHMSstr(InfoTimeSpan, False, True), Pronto.StandardDialogs.MsgBox.enMessageType.hint)
     End Sub
 
     Private Sub DoShowTime(ByVal ts As TimeSpan)
@@ -283,7 +294,7 @@ Partial Public Class Stopwatch
     Private Sub FormReader_ON_SpeechOut(ByVal C As Pronto.FormReader.clsControl, ByRef Content As String, ByRef Label As String, ByRef ContentSpeechControl As Pronto.ParserControl) Handles FormReader.ON_SpeechOut
         ' When the window itself is announced, it is prefixed with "stopwatch". SpeakNext is
         ' cleared so the next TB_Time read is silenced.
-        If Pronto.FormReader.IsFocusedElementMessage() Then
+        If Pronto.FormReader.IsFocusedElementMessage Then
             Content = str.Sp_Stopwatch & ": " & Content
             SpeakNext = False
         Else

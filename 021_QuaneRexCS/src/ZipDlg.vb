@@ -120,7 +120,7 @@ Partial Public Class ZipDlg
     Private Sub frmSaveAs_done(ByVal result As Pronto.StandardDialogs.SaveAsDlg.enButton, ByVal fullname As String) Handles frmSaveAs.done
 
         ' Only OK replaces the suggested path.
-        If result = Pronto.StandardDialogs.SaveAsDlg.enButton.bOK Then
+        If result = Pronto.StandardDialogs.SaveAsDlg.enButton.BtSave Then
             TB_File.Text = fullname
             TB_Password.Focus()
         Else

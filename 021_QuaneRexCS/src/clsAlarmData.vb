@@ -29,6 +29,30 @@ Public Class clsAlarmData
         all = Su Or Mo Or Tu Or We Or Th Or Fr Or Sa
     End Enum
 
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' A new alarm: off, sound on at full volume, every day at 00:00 until the stored values are read.
+    ''' </summary>
+    Public Sub New(ByVal Name As String, ByVal SoundFile As String)
+        Me.Name = Name
+        Me.SoundFile = SoundFile
+        SoundOn = True
+        SoundVolume = 100
+        daymask = enDaysOfWeek.all
+        WriteStrings()
+    End Sub
+
+    ''' <summary>
+    ''' The reverse of WriteStrings: sets mytime and daymask from Time and ActiveOnWeekdays after
+    ''' LoadUserSettings has read them.
+    ''' </summary>
+    Friend Sub ReadStrings()
+        mytime = DateTime.Str2Time(Time)
+        daymask = GetDayMask(ActiveOnWeekdays)
+    End Sub
+
     ''' <summary>
     ''' Refreshes Time and ActiveOnWeekdays from mytime and daymask. SaveUserSettings calls this
     ''' before writing each alarm.

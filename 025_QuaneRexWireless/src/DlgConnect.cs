@@ -1,7 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using ProntoLib.WLAN;
+using static ProntoLib.WLAN;
 
 
 namespace QuaneRexWireless
@@ -60,8 +60,8 @@ namespace QuaneRexWireless
 		bool isActive;
 		bool isInitialized;
 		bool authOnly;
-		AuthenticationMode	authMode		= AuthenticationMode.Invalid;
-		EncryptionMode		privacyMode		= EncryptionMode.Invalid;
+		AuthenticationMode	authMode		= AuthenticationMode.Unknown;
+		EncryptionMode		privacyMode		= EncryptionMode.Unknown;
 		int					keyIndex;
 
 		#endregion //Local members
@@ -445,7 +445,7 @@ namespace QuaneRexWireless
 			if(txtSSID.Text.Equals(String.Empty))
 			{
 				this.txtSSID.Focus();
-				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_SSID, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_SSID, Pronto.StandardDialogs.MsgBox.enMessageType.@error);
 				return false; 
 			}
 
@@ -463,14 +463,14 @@ namespace QuaneRexWireless
 			catch
 			{
 				this.lstAuthType.Focus();
-				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_AUTH_MODE, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_AUTH_MODE, Pronto.StandardDialogs.MsgBox.enMessageType.@error);
 				return false;
 			}
 
 			if(txtKey.Text.Equals(String.Empty))
 			{
 				this.txtKey.Focus();
-				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_KEY, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_KEY, Pronto.StandardDialogs.MsgBox.enMessageType.@error);
 				return false;	
 			}
 
@@ -483,7 +483,7 @@ namespace QuaneRexWireless
 			catch
 			{
 				this.txtKeyIndex.Focus();
-				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_KEY_INDEX, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_KEY_INDEX, Pronto.StandardDialogs.MsgBox.enMessageType.@error);
 				return false;		
 			}
 
@@ -494,7 +494,7 @@ namespace QuaneRexWireless
 			catch
 			{
 				this.lstPrivacy.Focus();
-				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_PRIVACY, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+				Pronto.StandardDialogs.MsgBox.ShowMessage(ProntoWirelessForm.appStrings.CD_MISSING_PRIVACY, Pronto.StandardDialogs.MsgBox.enMessageType.@error);
 				return false;
 			}
 
@@ -505,7 +505,7 @@ namespace QuaneRexWireless
 		{
 			AuthorizationWrapper AWrapper;
 			
-			AWrapper = new AuthorizationWrapper(AuthenticationMode.AutoSwitch);
+			AWrapper = new AuthorizationWrapper(AuthenticationMode.Auto);
 			this.lstAuthType.Items.Add(AWrapper);
 
 			AWrapper = new AuthorizationWrapper(AuthenticationMode.Open);
@@ -514,7 +514,7 @@ namespace QuaneRexWireless
 			AWrapper = new AuthorizationWrapper(AuthenticationMode.Shared);
 			this.lstAuthType.Items.Add(AWrapper);
 
-			AWrapper = new AuthorizationWrapper(AuthenticationMode.Invalid);
+			AWrapper = new AuthorizationWrapper(AuthenticationMode.Unknown);
 			this.lstAuthType.Items.Add(AWrapper);
 
 			AWrapper = new AuthorizationWrapper(AuthenticationMode.WPA);
@@ -539,31 +539,31 @@ namespace QuaneRexWireless
 		{
 			PrivacyWrapper PWrapper;
 			
-			PWrapper = new PrivacyWrapper(EncryptionMode.AES);
+			PWrapper = new PrivacyWrapper(EncryptionMode.AESEnabled);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.AES_PS);
+			PWrapper = new PrivacyWrapper(EncryptionMode.AESKeyAbsent);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.TKIP);
+			PWrapper = new PrivacyWrapper(EncryptionMode.TKIPEnabled);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.TKIP_PS);
+			PWrapper = new PrivacyWrapper(EncryptionMode.TKIPKeyAbsent);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.Invalid);
+			PWrapper = new PrivacyWrapper(EncryptionMode.Unknown);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.Disabled);
+			PWrapper = new PrivacyWrapper(EncryptionMode.WEPDisabled);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.WEP);
+			PWrapper = new PrivacyWrapper(EncryptionMode.WEPEnabled);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.WEP_PS);
+			PWrapper = new PrivacyWrapper(EncryptionMode.WEPKeyAbsent);
 			this.lstPrivacy.Items.Add(PWrapper);
 
-			PWrapper = new PrivacyWrapper(EncryptionMode.NotSupported);
+			PWrapper = new PrivacyWrapper(EncryptionMode.WEPNotSupported);
 			this.lstPrivacy.Items.Add(PWrapper);
 
 			// The same applies here: this sets privacyMode to AES.
@@ -585,7 +585,7 @@ namespace QuaneRexWireless
 			if(!state)
 			{
 				authMode = AuthenticationMode.Open;
-				privacyMode = EncryptionMode.Disabled;
+				privacyMode = EncryptionMode.WEPDisabled;
 				keyIndex = 1;
 			}
 			else
@@ -622,7 +622,7 @@ namespace QuaneRexWireless
 
 					if(OKHandler != null)
 					{
-						OKHandler(network, string.Empty, AuthenticationMode.Invalid, String.Empty, 0, EncryptionMode.Invalid, true);
+						OKHandler(network, string.Empty, AuthenticationMode.Unknown, String.Empty, 0, EncryptionMode.Unknown, true);
 					}
 					this.Hide();
 				}
@@ -630,7 +630,7 @@ namespace QuaneRexWireless
 				{
 					String msg = String.Format(ProntoWirelessForm.appStrings.ENTER_SECURIY_KEY, network.SSID);
 					this.txtKey.Focus();
-					Pronto.StandardDialogs.MsgBox.ShowMessage(msg, msg, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+					Pronto.StandardDialogs.MsgBox.ShowMessage(msg, msg, Pronto.StandardDialogs.MsgBox.enMessageType.@error);
 				}
 			}
 			else

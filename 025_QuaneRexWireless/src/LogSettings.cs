@@ -18,7 +18,7 @@ namespace QuaneRexWireless
         {
             ConfigFileName = "WlanLogConfig.xml";
             allowLogging = false;
-            filePath = Path.Combine("Pronto\\User", ConfigFileName);
+            filePath = Path.Combine("\\Pronto\\User", ConfigFileName);
         }
 
         

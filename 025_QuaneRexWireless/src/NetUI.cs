@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using System.Windows.Forms;
-using ProntoLib.WLAN;
+using static ProntoLib.WLAN;
 
 namespace QuaneRexWireless
 {

@@ -14,6 +14,8 @@ using WlanState = ProntoLib.WLAN.WlanState;
 using WlanError = ProntoLib.WLAN.WlanError;
 using AuthenticationMode = ProntoLib.WLAN.AuthenticationMode;
 using EncryptionMode = ProntoLib.WLAN.EncryptionMode;
+using Braille = Pronto.Braille;
+using Audio = Pronto.Audio;
 
 namespace QuaneRexWireless
 {
@@ -142,7 +144,7 @@ namespace QuaneRexWireless
             suspending = false;
 
             mng = new AppManager(this);
-            mng.AddMenuItem(appStrings.APP_NAME, AppManager.MenuSection.APPS, 0);
+            mng.AddMenuItem(appStrings.APP_NAME, AppManager.MenuSection.main, 0);
             mng.On_MenuItemClick += new AppManager.On_MenuItemClickEventHandler(appManagerClick);
             AppManager.On_SwitchOn += new AppManager.On_SwitchOnEventHandler(AppManager_On_SwitchOn);
             mng.On_RequestSuspend += new AppManager.On_RequestSuspendEventHandler(mng_On_RequestSuspend);
@@ -289,7 +291,7 @@ namespace QuaneRexWireless
                     {                        
                         StartBusyState(String.Format(appStrings.CONNECTING, network.SSID));
                         
-                        if (WLAN.State == WlanState.AP_AUTHENTICATED)
+                        if (WLAN.State == WlanState.Connected)
                         {
                             WLAN.Disconnect(WLAN.Connected);
                         }
@@ -308,7 +310,7 @@ namespace QuaneRexWireless
                         stopScanning = false;
                         MsgBox.Show(errMsg.ToString()
                             , MsgBox.enButtons.YesNo
-                            , MsgBox.enDefaultBt.Second
+                            , MsgBox.enDefaultBt.BtNo
                             , new MsgBox.MsgBoxDone(Result));
                     }
                 },
@@ -329,7 +331,7 @@ namespace QuaneRexWireless
                     {                        
                         StartBusyState(String.Format(appStrings.CONNECTING, ssid));
                         
-                        if (WLAN.State == WlanState.AP_AUTHENTICATED)
+                        if (WLAN.State == WlanState.Connected)
                         {
                             WLAN.Disconnect(WLAN.Connected);
                         }
@@ -348,7 +350,7 @@ namespace QuaneRexWireless
                         stopScanning = false;
                         MsgBox.Show(errMsg.ToString()
                             , MsgBox.enButtons.YesNo
-                            , MsgBox.enDefaultBt.Second
+                            , MsgBox.enDefaultBt.BtNo
                             , new MsgBox.MsgBoxDone(Result));
                     }
                 },
@@ -713,7 +715,7 @@ namespace QuaneRexWireless
                     {
                         log.WriteLine("NET NAME: " + candidate.SSID);
 
-                        if (WLAN.State == WlanState.AP_AUTHENTICATED)
+                        if (WLAN.State == WlanState.Connected)
                         {
                             WLAN.Disconnect(WLAN.Connected);
                         }
@@ -1035,7 +1037,7 @@ namespace QuaneRexWireless
                 {                    
                     ClearAPsList();
                     setFocus(chkToggleWireless);
-                    MsgBox.ShowMessage(appStrings.NO_NETWORK_AVAILABLE, MsgBox.enMessageType.Info);                    
+                    MsgBox.ShowMessage(appStrings.NO_NETWORK_AVAILABLE, MsgBox.enMessageType.hint);                    
                 }
             }
             else
@@ -1090,7 +1092,7 @@ namespace QuaneRexWireless
                 {
                     showStartingOrStopingDlg = false;
                     StopBusyState();
-                    MsgBox.ShowMessage(appStrings.ERR_STARTING, MsgBox.enMessageType.Error);
+                    MsgBox.ShowMessage(appStrings.ERR_STARTING, MsgBox.enMessageType.@error);
                 }
             },
             delegate()
@@ -1118,7 +1120,7 @@ namespace QuaneRexWireless
                     {
                         showStartingOrStopingDlg = false;
                         StopBusyState();
-                        MsgBox.ShowMessage(appStrings.ERR_STOPPING, MsgBox.enMessageType.Error);
+                        MsgBox.ShowMessage(appStrings.ERR_STOPPING, MsgBox.enMessageType.@error);
                     }
                 },
                 delegate()
@@ -1193,13 +1195,13 @@ namespace QuaneRexWireless
 
             if (usedNetwork == null)
             {
-                MsgBox.ShowMessage(appStrings.NETWORK_IS_NOT_LONGER_AVAILABLE, appStrings.NETWORK_IS_NOT_LONGER_AVAILABLE, MsgBox.enMessageType.Error);
+                MsgBox.ShowMessage(appStrings.NETWORK_IS_NOT_LONGER_AVAILABLE, appStrings.NETWORK_IS_NOT_LONGER_AVAILABLE, MsgBox.enMessageType.@error);
                 return;
             }
 
             // The credentials dialog is skipped for a preferred network with a stored key and for
             // an open network without encryption. Every other network goes through dlgConnect.
-            if ((usedNetwork.Preferred && usedNetwork.AuthKey != string.Empty) || (usedNetwork.AuthMode == AuthenticationMode.Open && usedNetwork.PrivacyMode == EncryptionMode.None))
+            if ((usedNetwork.Preferred && usedNetwork.AuthKey != string.Empty) || (usedNetwork.AuthMode == AuthenticationMode.Open && usedNetwork.PrivacyMode == EncryptionMode.WEPDisabled))
             {
                 stopScanning = true;
                 SetShowConnectingDialog(true);
@@ -1213,7 +1215,7 @@ namespace QuaneRexWireless
 
                         // An existing authenticated link is dropped before the new one is
                         // requested.
-                        if (WLAN.State == WlanState.AP_AUTHENTICATED)
+                        if (WLAN.State == WlanState.Connected)
                         {
                             WLAN.Disconnect(WLAN.Connected);
                         }
@@ -1230,7 +1232,7 @@ namespace QuaneRexWireless
                         stopScanning = false;
                         MsgBox.Show(errMsg.ToString()
                             , MsgBox.enButtons.YesNo
-                            , MsgBox.enDefaultBt.Second
+                            , MsgBox.enDefaultBt.BtNo
                             , new MsgBox.MsgBoxDone(Result));
                     }
                 },
@@ -1290,7 +1292,7 @@ namespace QuaneRexWireless
                             // network is already non-null at this point. Only SSID can be missing,
                             // and UNKNOWN stands in for it.
                             String ssid = network == null ? appStrings.UNKNOWN : network.SSID == null ? appStrings.UNKNOWN : network.SSID;
-                            MsgBox.ShowMessage(String.Format(appStrings.FORGET_ERROR, ssid), MsgBox.enMessageType.Error);
+                            MsgBox.ShowMessage(String.Format(appStrings.FORGET_ERROR, ssid), MsgBox.enMessageType.@error);
                             stopScanning = false;
                             SetShowConnectingDialog(false);
                         }
@@ -1346,7 +1348,7 @@ namespace QuaneRexWireless
             }
 
             // if no access points are connected attempt to connect on strongest signal
-            if (WLAN.State == WlanState.AP_DISCONNECTED || WLAN.State == WlanState.AP_CONNECTED)
+            if (WLAN.State == WlanState.Disconnected || WLAN.State == WlanState.PoweredOn)
             {
                 // While this flag is set, AutomaticConnect returns at once, so it cannot read a
                 // stack that is being refilled.
@@ -1360,7 +1362,7 @@ namespace QuaneRexWireless
             }
 
             // if we are connected we need to update the stack
-            if (WLAN.State == WlanState.AP_AUTHENTICATED)
+            if (WLAN.State == WlanState.Connected)
             {
                 autoConnectStack.Clear();
                 autoConnectStack.SetNetworks(networks);
@@ -1471,21 +1473,22 @@ namespace QuaneRexWireless
 
             switch (connected)
             {
-                case WlanState.AP_ASSOCIATING:
+                case WlanState.Connecting:
                     // Scanning pauses while associating. Both a successful authentication and a
                     // disconnect set stopScanning back to false.
                     stopScanning = true;
                     StopScanTimer();
                     break;
 
-                case WlanState.AP_AUTHENTICATING:
+                case WlanState.Authenticating:
                     // Kept so that the authentication-error timer knows which network to forget.
                     authNetwork = network;
+                    StartTimer(TIMERS_ENUM.TIMER_AUTHERROR);
                     break;
 
 
 
-                case WlanState.AP_AUTHENTICATED:                     
+                case WlanState.Connected:                     
                     // A completed connection ends any automatic or manual attempt and empties the
                     // candidate stack.
                     lastConnectedNet = network;
@@ -1497,7 +1500,7 @@ namespace QuaneRexWireless
                     SetAutoconnectNetwork(null);
                     break;
 
-                case WlanState.AP_ASSOCIATED:
+                case WlanState.ObtainingIp:
                    
                     // Association succeeded, so any pending authentication-error timeout is
                     // cancelled.
@@ -1516,12 +1519,12 @@ namespace QuaneRexWireless
                     ShowObtainingIPStatusBox(network);
                     break;
 
-                case WlanState.AP_CONNECTING:
+                case WlanState.Authenticated:
                     break;
 
 
 
-                case WlanState.AP_DISCONNECTED:
+                case WlanState.Disconnected:
                     if (!tmrScan.Enabled)
                     { StartScanTimer(); }
 
@@ -1534,7 +1537,7 @@ namespace QuaneRexWireless
 
                     switch (error)
                     {
-                        case WlanError.ASSOCIATION_FAIL:
+                        case WlanError.AssociationFailed:
                             // Failure messages are shown when the obtaining-IP box is up, or when
                             // the network was not the automatic-connect target and the user is in
                             // the app or connecting manually. Failures of automatic attempts
@@ -1546,13 +1549,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.AUTHENTICATION_FAIL:
+                        case WlanError.AuthenticationFailed:
                             if (isObtainingIPMessageShowing || ((network != autoConnectNetwork) && (isActive || manualConnect)))
                             {
                                 Braille.Busy.stop();
@@ -1560,13 +1563,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.AUTHENTICATION_MODE_FAIL:
+                        case WlanError.AuthModeFailed:
                             if (isObtainingIPMessageShowing || ((network != autoConnectNetwork) && (isActive || manualConnect)))
                             {
                                 Braille.Busy.stop();
@@ -1574,13 +1577,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.BAD_ENCRYPTION_KEY:
+                        case WlanError.BadEncryptionKey:
                             if (isObtainingIPMessageShowing || ((network != autoConnectNetwork) && (isActive || manualConnect)))
                             {
                                 Braille.Busy.stop();
@@ -1588,13 +1591,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.COULD_NOT_SET_SSID:
+                        case WlanError.CouldNotSetSSID:
                             if (isObtainingIPMessageShowing || ((network != autoConnectNetwork) && (isActive || manualConnect)))
                             {
                                 Braille.Busy.stop();
@@ -1602,13 +1605,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.ENCRYPTION_FAIL:
+                        case WlanError.EncryptionFailed:
                             if (isObtainingIPMessageShowing || ((network != autoConnectNetwork) && (isActive || manualConnect)))
                             {
                                 Braille.Busy.stop();
@@ -1616,13 +1619,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.INFRASTRUCTURE_MODE_FAIL:
+                        case WlanError.InfrastructureModeFailed:
                             if (isObtainingIPMessageShowing || ((network != autoConnectNetwork) && (isActive || manualConnect)))
                             {
                                 Braille.Busy.stop();
@@ -1630,13 +1633,13 @@ namespace QuaneRexWireless
                                 msg.Append(appStrings.RETRY_CONNECTING);
                                 MsgBox.Show(msg.ToString()
                                     , MsgBox.enButtons.YesNo
-                                    , MsgBox.enDefaultBt.Second
+                                    , MsgBox.enDefaultBt.BtNo
                                     , new MsgBox.MsgBoxDone(Result));
                             }
                             SetShowConnectingDialog(false);
                             break;
 
-                        case WlanError.SUCCESS:
+                        case WlanError.NoError:
                             // A clean disconnect is announced for the obtaining-IP box, for a
                             // disconnect while the form is active and no manual connect is
                             // running, and for a Forget. usedConnectedMAC makes the next refresh
@@ -2097,7 +2100,7 @@ namespace QuaneRexWireless
                 msg.Append(appStrings.RETRY_CONNECTING);
                 MsgBox.Show(msg.ToString()
                     , MsgBox.enButtons.YesNo
-                    , MsgBox.enDefaultBt.Second
+                    , MsgBox.enDefaultBt.BtNo
                     , new MsgBox.MsgBoxDone(Result));
             }
             

@@ -3,9 +3,10 @@ using Pronto;
 using ProntoLib;
 using System.IO;
 using System.Text;
-using ProntoLib.WLAN;
+using static ProntoLib.WLAN;
 using System.Resources;
 using Microsoft.Win32;
+using DateTime = System.DateTime;
 
 namespace QuaneRexWireless
 {
@@ -21,22 +22,22 @@ namespace QuaneRexWireless
 
 			switch (sQuality)
 			{
-				case StrengthType.VERY_LOW:
+				case StrengthType.VeryLow:
 					result = ProntoWirelessForm.appStrings.SQ_VERY_LOW;
 					break;
-				case StrengthType.LOW:
+				case StrengthType.Low:
 					result = ProntoWirelessForm.appStrings.SQ_LOW;
 					break;
-				case StrengthType.GOOD:
+				case StrengthType.Good:
 					result = ProntoWirelessForm.appStrings.SQ_GOOD;
 					break;
-				case StrengthType.VERY_GOOD:
+				case StrengthType.VeryGood:
 					result = ProntoWirelessForm.appStrings.SQ_VERY_GOOD;
 					break;
-				case StrengthType.EXCELENT:
+				case StrengthType.Excellent:
 					result = ProntoWirelessForm.appStrings.SQ_EXCELENT;
 					break;
-				case StrengthType.NO_SIGNAL:
+				case StrengthType.NoSignal:
 					result = ProntoWirelessForm.appStrings.SQ_NO_SIGNAL;
 					break;
 			}
@@ -50,32 +51,32 @@ namespace QuaneRexWireless
 
 			switch (AM)
 			{
-				case AuthenticationMode.UNKNOWN:
+				case AuthenticationMode.Unknown:
 					result = ProntoWirelessForm.appStrings.AM_UNKNOWN;
 					break;
-				case AuthenticationMode.OPEN:
+				case AuthenticationMode.Open:
 					result = ProntoWirelessForm.appStrings.AM_OPEN;
 					break;
-				case AuthenticationMode.SHARED:
+				case AuthenticationMode.Shared:
 					result = ProntoWirelessForm.appStrings.AM_SHARED;
 					break;
-				case AuthenticationMode.AUTO_SWITCH:
+				case AuthenticationMode.Auto:
 					result = ProntoWirelessForm.appStrings.AM_AUTO_SWITCH;
 					break;
 				case AuthenticationMode.WPA:
 					result = ProntoWirelessForm.appStrings.AM_WPA;
 					break;
-				case AuthenticationMode.WPA_PSK:
+				case AuthenticationMode.WPAPSK:
 					result = ProntoWirelessForm.appStrings.AM_WPAPSK;
 					break;
 				// WPA_NONE maps to no text and yields an empty string, the same as a value not
 				// listed here.
-				case AuthenticationMode.WPA_NONE:
+				case AuthenticationMode.WPANone:
 					break;
 				case AuthenticationMode.WPA2:
 					result = ProntoWirelessForm.appStrings.AM_WPA2;
 					break;
-				case AuthenticationMode.WPA2_PSK:
+				case AuthenticationMode.WPA2PSK:
 					result = ProntoWirelessForm.appStrings.AM_WPA2PSK;
 					break;
 			}
@@ -89,31 +90,31 @@ namespace QuaneRexWireless
 
 			switch (PM)
 			{
-				case EncryptionMode.UNKNOWN_PRIV:
+				case EncryptionMode.Unknown:
 					result = ProntoWirelessForm.appStrings.PM_UNKNOWN;
 					break;
-				case EncryptionMode.WEP_ENABLED:
+				case EncryptionMode.WEPEnabled:
 					result = ProntoWirelessForm.appStrings.PM_WEPENABLED;
 					break;
-				case EncryptionMode.WEP_DISABLED:
+				case EncryptionMode.WEPDisabled:
 					result = ProntoWirelessForm.appStrings.PM_WEPDISABLED;
 					break;
-				case EncryptionMode.WEP_KEY_ABSENT:
+				case EncryptionMode.WEPKeyAbsent:
 					result = ProntoWirelessForm.appStrings.PM_WEPKEYABSENT;
 					break;
-				case EncryptionMode.WEP_NOT_SUPPORTED:
+				case EncryptionMode.WEPNotSupported:
 					result = ProntoWirelessForm.appStrings.PM_WEPNOTSUPPORTED;
 					break;
-				case EncryptionMode.TKIP_ENABLED:
+				case EncryptionMode.TKIPEnabled:
 					result = ProntoWirelessForm.appStrings.PM_TKIPENABLED;
 					break;
-				case EncryptionMode.TKIP_KEY_ABSENT:
+				case EncryptionMode.TKIPKeyAbsent:
 					result = ProntoWirelessForm.appStrings.PM_TKIPKEYABSENT;
 					break;
-				case EncryptionMode.AES_ENABLED:
+				case EncryptionMode.AESEnabled:
 					result = ProntoWirelessForm.appStrings.PM_AESENABLED;
 					break;
-				case EncryptionMode.AES_KEY_ABSENT:
+				case EncryptionMode.AESKeyAbsent:
 					result = ProntoWirelessForm.appStrings.PM_AESKEYABSENT;
 					break;
 			}

@@ -126,6 +126,7 @@ Public Class Bluetooth
     ''' </summary>
     Shared Sub New()
 
+        Dim handle As IntPtr = uit_translator.Handle
         visibleTimer.Enabled = False
         visibleTimer.Interval = 1000
         GetLocalAddress()
@@ -493,7 +494,7 @@ Public Class Bluetooth
         Dim buffer As IntPtr = IntPtr.Zero
         Dim resultSize As Int32
         Dim found As BluetoothDevice()
-        Dim ptr As Int32
+        Dim ptr As Int64
         Dim untrusted As Int64()
         Dim inquiryResult As NativeStructures.BTHINQUIRYRESULT
         Dim device As BluetoothDevice
@@ -506,8 +507,8 @@ Public Class Bluetooth
             buffer = System.Runtime.InteropServices.Marshal.AllocHGlobal(resultSize * 64)
             lRes = NativeMethods.BthPerformInquiry(10390323, 10, 0, 64, devicesCnt, buffer)
             If lRes = 0 Then
-                ' Pointer arithmetic is done in Int32, which assumes 32-bit addresses.
-                ptr = buffer.ToInt32()
+                ' Pointer arithmetic is done in Int64, so 64-bit addresses fit.
+                ptr = buffer.ToInt64()
                 found = New BluetoothDevice(devicesCnt - 1) {}
                 For i As Int32 = 0 To devicesCnt - 1
                     inquiryResult = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(New IntPtr(ptr), GetType(NativeStructures.BTHINQUIRYRESULT)), NativeStructures.BTHINQUIRYRESULT)

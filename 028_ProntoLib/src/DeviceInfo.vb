@@ -37,6 +37,11 @@ Public Class DeviceInfo
         MobileBraille_
         MK2000
         DbPlayer
+        PANTHER10
+        PANTHER10_BRAILLE_BOX
+        PRONTO_18_BRAILLE_BOX_18
+        PRONTO_70
+        PRONTO_UNDEFINED
     End Enum
 
     Public Enum ControllerType

@@ -152,4 +152,25 @@ Public Class Utilities
     End Try
   End Sub
 
+  ''' <summary>The object store's PIM databases (calendar, contacts, notes).</summary>
+  Public Enum DBID
+    DB_POutlookCalendar
+    DB_Contacts
+    DB_POutlookNotes
+  End Enum
+
+  ''' <summary>Writes the database into the database volume file (created when missing; other databases in it are kept).</summary>
+  Public Sub BackupDatabaseByID(ByVal id As DBID, ByVal volumeFile As String)
+    ProntoDevice.ObjectStore.Backup(id.ToString(), volumeFile)
+  End Sub
+
+  ''' <summary>Replaces the database by the one the volume file holds; False when the file holds none.</summary>
+  Public Function RestoreDatabaseByID(ByVal id As DBID, ByVal volumeFile As String) As Boolean
+    Return ProntoDevice.ObjectStore.Restore(id.ToString(), volumeFile)
+  End Function
+
+  ''' <summary>Stops an ActiveSync connection before the databases are replaced; none runs on the device stand-in.</summary>
+  Public Shared Sub StopActiveSync()
+  End Sub
+
 End Class

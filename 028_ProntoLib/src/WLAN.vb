@@ -140,6 +140,7 @@ Partial Public Class WLAN
 
         Public Sub New()
             nativeCallback = AddressOf OnStateChanged
+            Dim handle As IntPtr = syncCtrl.Handle
             Card.Init(nativeCallback)
         End Sub
         Public Sub Dispose() Implements System.IDisposable.Dispose

@@ -164,6 +164,7 @@ namespace ProntoDevice
             int ms;
             string[] w = l.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
             if (w.Length == 2 && w[0].ToLowerInvariant() == "wait" && int.TryParse(w[1], out ms)) { Thread.Sleep(ms); return; }
+            if (DeviceEvents.Run(l)) return;
             Chord c = Parse(l);
             if (c == null) { DeviceLog.Write("KEY", "? " + l); return; }
             DeviceLog.Write("KEY", l);

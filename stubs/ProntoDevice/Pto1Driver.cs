@@ -114,22 +114,16 @@ namespace ProntoDevice
                     case Ioctl.requestCompass:
                         RaiseEvent(EVID_COMPASS_DATA, new byte[] { 0, 0, 100, 0 }); // cy 0, cx 100
                         return true;
-                    case Ioctl.brailleDisplaySendKeys:
-                        return false; // no host connected in braille display mode
-                    case Ioctl.brailleDisplayShutdown:
-                        registers.Remove(Ioctl.brailleDisplayStartup);
-                        return true;
-                    case Ioctl.brailleDisplayGetStatus:
-                        return Out(outBuf, outSize, new byte[8]);
-                    case Ioctl.brailleDisplayGetDeviceMap:
-                        {
-                            // The request (channel or address) comes in the output buffer.
-                            byte[] req = Read(outBuf, outSize);
-                            foreach (var kv in registers)
-                                if (kv.Key == Ioctl.brailleDisplaySetDeviceMap && kv.Value.Length >= 16 && BitConverter.ToInt32(kv.Value, 0) == BitConverter.ToInt32(req, 0))
-                                    return Out(outBuf, outSize, kv.Value);
-                            return Out(outBuf, outSize, req);
-                        }
+                    // Braille display mode, Bluetooth and WLAN power: their stand-ins (BrailleDisplayModeDriver, Btdrt, Wlan).
+                    case Ioctl.brailleDisplaySendKeys: return BrailleDisplayModeDriver.SendKeys(input);
+                    case Ioctl.brailleDisplayStartup: return BrailleDisplayModeDriver.Start(input);
+                    case Ioctl.brailleDisplayShutdown: return BrailleDisplayModeDriver.Stop();
+                    case Ioctl.brailleDisplayGetStatus: return Out(outBuf, outSize, BrailleDisplayModeDriver.Status());
+                    case Ioctl.brailleDisplaySetFocusChannel: return BrailleDisplayModeDriver.SetFocusChannel(input);
+                    case Ioctl.brailleDisplaySetDeviceMap: return BrailleDisplayModeDriver.SetDeviceMap(input);
+                    case Ioctl.brailleDisplayGetDeviceMap: return Out(outBuf, outSize, BrailleDisplayModeDriver.GetDeviceMap(Read(outBuf, outSize))); // the request comes in the output buffer
+                    case Ioctl.setBluetoothPower: registers[code] = input; Btdrt.SetPower(input.Length >= 4 && BitConverter.ToInt32(input, 0) != 0); return true;
+                    case Ioctl.setWLanpower: registers[code] = input; Wlan.SetPower(input.Length >= 4 && BitConverter.ToInt32(input, 0) != 0); return true;
                     case Ioctl.getBrailleCalibrationData:
                         return Out(outBuf, outSize, Register(Ioctl.setBrailleCalibrationData, new byte[] { 6, 0, 0, 0, 100, 200 }));
                     case Ioctl.getKbdMode:

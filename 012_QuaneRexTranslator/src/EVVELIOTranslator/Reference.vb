@@ -25,6 +25,9 @@ Namespace EVVELIOTranslator
             ' Default endpoint; assign Url on the instance before calling to target another
             ' server.
             Me.Url = "https://translator.example:8443/ProntoTranslator/API"
+            ' The setting PRONTO_TRANSLATOR_URL (environment) points the proxy at another
+            ' service, e.g. the local stand-in; without it the default above stays.
+            If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("PRONTO_TRANSLATOR_URL")) Then Me.Url = Environment.GetEnvironmentVariable("PRONTO_TRANSLATOR_URL")
         End Sub
 
         ''' <summary>

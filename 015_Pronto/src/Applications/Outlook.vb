@@ -721,7 +721,7 @@ OnError:
 		''' dropped. For example, 24 March 2006 09:05 gives "2006-03-24 09:05", and midnight gives
 		''' "2006-03-24". GetDate expects the year in the first four characters.
 		''' </summary>
-		Private Shared Sub AddChild(ByVal e As System.Xml.XmlElement, ByVal key As String, ByVal value As DateTime)
+		Private Shared Sub AddChild(ByVal e As System.Xml.XmlElement, ByVal key As String, ByVal value As System.DateTime)
 			Dim e2 As Xml.XmlElement = e.OwnerDocument.CreateElement(key)
 			Dim str As String = ""
 			str = value.Year.ToString & "-"
@@ -1111,8 +1111,8 @@ OnError:
 			Public BusyStatus As BusyStatus = BusyStatus.Busy
 			Public Recipients As New List(Of Recipient)
 			Public AllDayEvent As Boolean = False
-			Public Start As DateTime = DateTime.MinValue
-			Public [End] As DateTime = DateTime.MinValue
+			Public Start As System.DateTime = System.DateTime.MinValue
+			Public [End] As System.DateTime = System.DateTime.MinValue
 			Public Duration As TimeSpan = TimeSpan.MinValue
 			Public RecurrencePattern As MyReccurrencePattern = Nothing
 
@@ -1247,8 +1247,8 @@ OnError:
 			Public DaysOfWeekMask As DaysOfWeek = DaysOfWeek.Monday
 			Public DayOfMonth As Integer = 1
 			Public MonthOfYear As Month = Month.January
-			Public PatternStart As DateTime = DateTime.MinValue
-			Public PatternEndDate As DateTime = DateTime.MinValue
+			Public PatternStart As System.DateTime = System.DateTime.MinValue
+			Public PatternEndDate As System.DateTime = System.DateTime.MinValue
 			Public Duration As TimeSpan = TimeSpan.MinValue
 			Public NoEndDate As Boolean = False
 			Public Occurrences As Integer = 10
@@ -1260,7 +1260,7 @@ OnError:
 		''' </summary>
 		''' <remarks></remarks>
 		Private Class MyRecurrenceException
-			Public OriginalDate As Date = DateTime.MinValue
+			Public OriginalDate As Date = System.DateTime.MinValue
 			Public Deleted As Boolean = False
 			Public App As MyApp = Nothing
 		End Class
@@ -1338,15 +1338,15 @@ OnError:
 		''' Returns DateTime.MinValue for text shorter than 10 characters or an invalid date.
 		''' Returns the date alone when there is no valid " HH:mm" part.
 		''' </summary>
-		Private Shared Function GetDate(ByVal txt As String) As DateTime
-			Dim retval As DateTime = DateTime.MinValue
+		Private Shared Function GetDate(ByVal txt As String) As System.DateTime
+			Dim retval As System.DateTime = System.DateTime.MinValue
 			If txt.Length < 10 Then Return retval
 			Dim y As Integer, mon As Integer, d As Integer, h As Integer, mins As Integer
 			Try
 				y = Convert.ToInt32(txt.Substring(0, 4))
 				mon = Convert.ToInt32(txt.Substring(5, 2))
 				d = Convert.ToInt32(txt.Substring(8, 2))
-				retval = New DateTime(y, mon, d)
+				retval = New System.DateTime(y, mon, d)
 			Catch ex As Exception
 				Return retval
 			End Try

@@ -136,7 +136,7 @@ Partial Public Class MsgBox
         MyCallBackFn = callback_fn
         IsHelpBox = IsHelp
         TbMessage.Text = BrlMsg
-        DefaultButton = defaultbutton
+        Me.DefaultButton = defaultbutton
         ' Nothing means the braille text is spoken; an empty string means nothing is spoken.
         If SpeechMsg Is Nothing Then
             Me.SpeechMsg = TbMessage.Text

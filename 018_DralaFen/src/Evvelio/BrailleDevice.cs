@@ -1,5 +1,4 @@
 using System;
-using Pronto_API;
 using System.Windows.Forms;
 using System.Text;
 namespace DralaFen.Evvelio

@@ -51,7 +51,7 @@ namespace DralaFen.Evvelio
 			// if we're inside an info block, wake up to check if we 
 			// didn't have an ESC char inside an info block : example is the IB of cells count
 			// == 0x1B that is transported unaltered ==> no ESC char doubling
-			if(crtIB != null)
+			if(crtIB != null && state != State.IBLength)
 				state = ProcessCompleteInfoBlock();
 		}
 

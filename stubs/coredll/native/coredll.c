@@ -739,3 +739,76 @@ int GetStoredTimeZoneInformation(unsigned char *info)
 static __thread uint32_t last_error;
 uint32_t GetLastError(void) { return last_error; }
 void SetLastError(uint32_t code) { last_error = code; }
+
+/* Windows CE point-to-point message queues for the code that declares them from coredll (Pronto's OSUI.CEMsgQueue
+ * answers the system's certificate and network-login prompts through them): a queue is found by its name, so a
+ * reader and a writer that open the same name share it; messages are read in order. */
+typedef struct msgq { struct msgq *next; char name[128]; int refs; int maxmsg; int count, head;
+                      char *data[64]; int len[64]; } msgq_t;
+typedef struct { int dwSize, dwFlags, dwMaxMessages, cbMaxMessage, bReadAccess; } msgqopts_t;
+static msgq_t *queues;
+static pthread_mutex_t qlock = PTHREAD_MUTEX_INITIALIZER;
+static pthread_cond_t qcond = PTHREAD_COND_INITIALIZER;
+
+void *CreateMsgQueue(const char *name, msgqopts_t *opts)
+{
+    pthread_mutex_lock(&qlock);
+    msgq_t *q = NULL;
+    if (name && *name) for (q = queues; q && strcmp(q->name, name) != 0; q = q->next) ;
+    if (!q) {
+        q = calloc(1, sizeof *q);
+        if (name) strncpy(q->name, name, sizeof q->name - 1);
+        q->maxmsg = opts && opts->cbMaxMessage > 0 ? opts->cbMaxMessage : 4096;
+        q->next = queues; queues = q;
+    }
+    q->refs++;
+    pthread_mutex_unlock(&qlock);
+    return q;
+}
+
+int WriteMsgQueue(void *h, const void *buf, int size, int timeout, int flags)
+{
+    msgq_t *q = h; int ok = 0;
+    pthread_mutex_lock(&qlock);
+    if (q && size >= 0 && size <= q->maxmsg && q->count < 64) {
+        int i = (q->head + q->count) % 64;
+        q->data[i] = malloc(size > 0 ? size : 1); memcpy(q->data[i], buf, size); q->len[i] = size;
+        q->count++; ok = 1;
+        pthread_cond_broadcast(&qcond);
+    }
+    pthread_mutex_unlock(&qlock);
+    return ok;
+}
+
+int ReadMsgQueue(void *h, void *buf, int size, int *read, int timeout, int *flags)
+{
+    msgq_t *q = h; int ok = 0;
+    struct timespec until; clock_gettime(CLOCK_REALTIME, &until);
+    if (timeout > 0) { until.tv_sec += timeout / 1000; until.tv_nsec += (long)(timeout % 1000) * 1000000; if (until.tv_nsec >= 1000000000) { until.tv_sec++; until.tv_nsec -= 1000000000; } }
+    pthread_mutex_lock(&qlock);
+    while (q && q->count == 0 && timeout != 0)
+        if (timeout < 0) pthread_cond_wait(&qcond, &qlock);
+        else if (pthread_cond_timedwait(&qcond, &qlock, &until) != 0) break;
+    if (q && q->count > 0) {
+        int n = q->len[q->head] < size ? q->len[q->head] : size;
+        memcpy(buf, q->data[q->head], n); free(q->data[q->head]);
+        q->head = (q->head + 1) % 64; q->count--;
+        if (read) *read = n;
+        if (flags) *flags = 0;
+        ok = 1;
+    }
+    pthread_mutex_unlock(&qlock);
+    return ok;
+}
+
+int CloseMsgQueue(void *h)
+{
+    msgq_t *q = h;
+    pthread_mutex_lock(&qlock);
+    if (q) q->refs--;
+    pthread_mutex_unlock(&qlock);
+    return q != NULL;
+}
+
+/* Z-order and placement of a window: this stand-in has no screen of its own; it reports success. */
+int SetWindowPos(intptr_t hwnd, int after, int x, int y, int cx, int cy, int flags) { return 1; }

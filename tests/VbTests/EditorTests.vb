@@ -1,0 +1,298 @@
+Imports System.Reflection
+Imports Xunit
+Imports Pronto
+
+''' <summary>
+''' The Editor's jobs, run in the started program (Loader creates the Editor because Editor.xml is
+''' installed); the text store is the RichEdCt stand-in (stubs/RichEdCt).
+''' </summary>
+<Collection("Pronto started")>
+Public Class EditorTests
+
+    Private ReadOnly start As StartFixture
+
+    Public Sub New(ByVal start As StartFixture)
+        Me.start = start
+        ' As the main menu's Editor item does (AppManager_On_MenuItemClick): the Editor loads when first shown.
+        Ui(Sub() If Not Ed.Created Then CallOn(Ed, "ShowMe"))
+    End Sub
+
+    '''<summary>Runs an action on the program's UI thread (the main menu's; the Editor is made there).</summary>
+    Private Shared Sub Ui(ByVal action As MethodInvoker)
+        Pronto.Globals.ProntoMenu.Invoke(action)
+    End Sub
+
+    Private Shared ReadOnly Property Ed As Editor
+        Get
+            Return Editor.MyInstance
+        End Get
+    End Property
+
+    ''' <summary>Runs a private member of the Editor (or of another object) on the Editor's UI thread.</summary>
+    Private Shared Function CallOn(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Dim result As Object = Nothing
+        Ui(New MethodInvoker(Sub()
+                                        Dim t As Type = target.GetType()
+                                        Dim m As MethodInfo = t.GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+                                        Dim p As PropertyInfo = If(m Is Nothing, t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public), Nothing)
+                                        If p IsNot Nothing Then
+                                            result = p.GetValue(target, Nothing)
+                                        Else
+                                            Dim a(m.GetParameters().Length - 1) As Object
+                                            For i As Integer = 0 To a.Length - 1
+                                                a(i) = If(i < args.Length, args(i), m.GetParameters()(i).DefaultValue)
+                                            Next
+                                            result = m.Invoke(target, a)
+                                        End If
+                                    End Sub))
+        Return result
+    End Function
+
+    Private Shared Function NewFile(ByVal name As String, ByVal text As String) As clsRichEdit_SR
+        Dim fp As Editor.API.FileParameters = Nothing
+        Ui(New MethodInvoker(Sub() fp = Editor.API.NewFile("\Flashdisk\" & name, Editor.API.FileFormat.TXT, text, False, False)))
+        Return fp.Fparams.textbox
+    End Function
+
+    '''<summary>The Editor's foreground file (FParam) and its text box (TB).</summary>
+    Private Shared Function FParam() As clsFParam
+        Return CType(CallOn(Ed, "FParam"), clsFParam)
+    End Function
+
+    Private Shared Function TB() As clsRichEdit_SR
+        Return FParam().textbox
+    End Function
+
+    '''<summary>The whole text of the foreground file as the control keeps it (lines end in Cr).</summary>
+    Private Shared Function ForegroundText() As String
+        Dim t As String = ""
+        Ui(New MethodInvoker(Sub() t = TB().RichTextBox.GetText(0, TB().length)))
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub SaveAsUtf8AndRtf_ReopenGivesTheSameText()
+        Assert.NotNull(Ed)
+        Dim text As String = "The house is in the city." & vbCrLf & "Grüße {aus} C:\Temp"
+        Dim box As clsRichEdit_SR = NewFile("h006_files.txt", text)
+        Assert.Equal(text.Replace(vbLf, ""), ForegroundText())
+        For Each f In {New With {.name = "/Temp/h006.utf8.txt", .type = enEditorFileType.UTF8},
+                       New With {.name = "/Temp/h006.rtf", .type = enEditorFileType.RTF}}
+            Dim err As Integer = -1
+            Ui(Sub() err = box.save_file(f.name, New clsEditorFileType(f.type), FParam().BRFsettings, False, ""))
+            Assert.Equal(0, err)
+            Assert.True(IO.File.Exists(f.name), f.name)
+            CallOn(Ed, "open_file", f.name, False, False)
+            Assert.Equal(f.name, FParam().fullname)
+            Assert.Equal(text.Replace(vbLf, ""), ForegroundText())
+        Next
+        Assert.Equal(text, IO.File.ReadAllText("/Temp/h006.utf8.txt"))
+    End Sub
+
+    '''<summary>BRF is written through the braille translator as ASCII braille and comes back as braille cells.</summary>
+    <Fact>
+    Public Sub SaveAsBrf_ReopenGivesTheTextInBraille()
+        Dim box As clsRichEdit_SR = NewFile("h006_brf.txt", "The house is in the city.")
+        Dim err As Integer = -1
+        Ui(Sub() err = box.save_file("/Temp/h006.brf", New clsEditorFileType(enEditorFileType.BRF), FParam().BRFsettings, False, ""))
+        Assert.Equal(0, err)
+        CallOn(Ed, "open_file", "/Temp/h006.brf", False, False)
+        Assert.Equal("/Temp/h006.brf", FParam().fullname)
+        Dim back As String = ""
+        Ui(Sub() back = TB().DecontractContent(ForegroundText()))
+        Assert.StartsWith("the house is in the city.", back.ToLower())
+    End Sub
+
+    '''<summary>Search, replace, bookmark, and a marked sentence copied and pasted at the end.</summary>
+    <Fact>
+    Public Sub SearchReplaceBookmarkAndCopyPasteSentence()
+        Dim box As clsRichEdit_SR = NewFile("h006_edit.txt", "One cat sat. The dog ran. End.")
+        Dim found As Integer
+        Ui(Sub()
+               box.cursor = 0
+               found = box.find(New clsDlgSearchData With {.SearchFor = "DOG"})
+               box.replace(found, 3, "cow")
+               box.SetBookmark()
+               box.cursor = 0
+           End Sub)
+        Assert.Equal(17, found)
+        Assert.Equal("One cat sat. The cow ran. End.", ForegroundText())
+        Ui(Sub() box.JumpToBookmark())
+        Assert.Equal(17, box.cursor)
+        Ui(Sub()
+               CallOn(box, "mark_sentence")
+               box.copy()
+               box.cursor = box.length
+               box.paste()
+           End Sub)
+        Assert.Equal("One cat sat. The cow ran. End.The cow ran. ", ForegroundText())
+    End Sub
+
+    '''<summary>Print (Editor.print): both pages go through the dialog, the preview and a braille profile to the printer port's file.</summary>
+    <Fact>
+    Public Sub PrintTwoPages_SendsThemToThePrinterPort()
+        Dim out As String = "/Temp/h006_printer.out"
+        IO.File.Delete(out)
+        Environment.SetEnvironmentVariable("PRONTO_PRINTER", out)
+        NewFile("h006_print.txt", "Page one." & ChrW(12) & "Page two.")
+        Dim preview As PrintPreview = Nothing
+        Ui(Sub()
+               PrinterProfile.Profiles.Clear()
+               PrinterProfile.Profiles.Add(New PrinterProfile.Profile With {.Name = "Embosser"})
+               PrinterProfile.SaveProfiles()
+               CallOn(Ed, "print")
+               Dim dlg = CType(GetType(StandardDialogs.PrintText).GetField("dlg", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), StandardDialogs.PrintText)
+               dlg.BtOK.PerformClick()
+               preview = CType(CallOn(dlg, "frmPreview"), PrintPreview)
+               Assert.Equal(2, preview.LB_Pages.Items.Count)
+               preview.BT_Print.PerformClick()
+           End Sub)
+        Assert.Equal("Page one." & ChrW(12) & "Page two." & ChrW(12) & ChrW(26), IO.File.ReadAllText(out))
+    End Sub
+    Private Shared Function LogSince(ByVal start As Long) As String
+        Using s As New IO.FileStream(ProntoDevice.DeviceLog.Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+            s.Position = start
+            Return New IO.StreamReader(s).ReadToEnd
+        End Using
+    End Function
+
+    ''' <summary>Read from cursor speaks the text sentence by sentence; the braille display follows with the line at the cursor.</summary>
+    <Fact>
+    Public Sub ReadFromCursor_SpeaksSentenceBySentence()
+        NewFile("h006_read.txt", "First sentence here. Second one follows. Third ends it.")
+        Dim start As Long = New IO.FileInfo(ProntoDevice.DeviceLog.Path).Length
+        Ui(Sub()
+               TB().cursor = 0
+               CallOn(Ed, "MI_ReadFromCursor_Click", Nothing, EventArgs.Empty)
+           End Sub)
+        Dim deadline As Date = Date.Now.AddSeconds(20)
+        Do While Date.Now < deadline AndAlso Not LogSince(start).Contains(" BRAILLE ⡞⠓⠊⠗⠙⠀⠑⠝⠙⠎")
+            Threading.Thread.Sleep(200)
+        Loop
+        Dim log As String = LogSince(start)
+        Dim lines = log.Split(ChrW(10)).Where(Function(l) l.Contains(" SPEECH ")).ToList()
+        Dim first = lines.FindIndex(Function(l) l.Contains("First sentence here."))
+        Dim second = lines.FindIndex(Function(l) l.Contains("Second one follows."))
+        Dim third = lines.FindIndex(Function(l) l.Contains("Third ends it."))
+        Assert.True(first >= 0 AndAlso first < second AndAlso second < third, log)
+        Assert.Contains(" BRAILLE ⡞⠓⠊⠗⠙⠀⠑⠝⠙⠎", log)
+    End Sub
+    ''' <summary>Grade 2 in the Editor (issue 7): contract the whole file with the English translator and decontract it back.</summary>
+    <Fact>
+    Public Sub Grade2_ContractAndDecontractWholeFile()
+        NewFile("h006_g2.txt", "The house is in the city.")
+        Dim contracted As String = "", back As String = ""
+        Ui(Sub()
+               clsGrade2Translator.ActualTranslator = clsGrade2Translator.AvailableTranslators.First(Function(t) t.Name = "USA English contracted braille")
+               CallOn(Ed, "MBGrade2Contract_done", DialogResult.OK)
+           End Sub)
+        contracted = ForegroundText()
+        Ui(Sub() CallOn(Ed, "MBGrade2Decontract_done", DialogResult.OK))
+        back = ForegroundText()
+        ' What liblouis (en-us-g2.ctb) gives: lou_translate --forward en-us-g2.ctb
+        Assert.Equal(",! h|se is 9 ! c;y4", contracted)
+        Assert.Equal("The house is in the city.", back)
+    End Sub
+    ''' <summary>Save As into a folder of a storage medium that is not there is refused with its message.</summary>
+    <Fact>
+    Public Sub SaveOnMissingMedium_IsRefusedWithItsMessage()
+        NewFile("h006_medium.txt", "Some text.")
+        Dim start As Long = New IO.FileInfo(ProntoDevice.DeviceLog.Path).Length
+        Dim data As New clsDlgSaveOrNew_data
+        data.init("\Stick\Letters\", "h006", New clsEditorFileType(enEditorFileType.UTF8), 1033)
+        Dim result As Integer = CInt(CallOn(Ed, "SaveFile", data, False))
+        Assert.Equal(3, result)
+        Assert.False(IO.Directory.Exists("/Stick"))
+        Threading.Thread.Sleep(500)
+        Assert.Contains("SPEECH Storagemedium Stick is not available", LogSince(start))
+    End Sub
+    ''' <summary>Writes a zip package (an Office file) from part names and their XML.</summary>
+    Private Shared Sub WritePackage(ByVal file As String, ByVal ParamArray parts() As String)
+        IO.File.Delete(file)
+        Using z As New IO.Compression.ZipArchive(IO.File.Create(file), IO.Compression.ZipArchiveMode.Create)
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                Using w As New IO.StreamWriter(z.CreateEntry(parts(i)).Open())
+                    w.Write("<?xml version=""1.0"" encoding=""UTF-8"" standalone=""yes""?>" & parts(i + 1))
+                End Using
+            Next
+        End Using
+    End Sub
+
+    Private Const Rels As String = "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships"">"
+    Private Const DocRel As String = "<Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target="
+
+    ''' <summary>Word (docx, through doc2txt.exe) and PowerPoint (pptx, through DocreaderWCE.dll) files open read-only with their text.</summary>
+    <Fact>
+    Public Sub OpenDocxAndPptx_ShowsTheirText()
+        WritePackage("/Temp/h006.docx",
+            "[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Override PartName=""/word/document.xml"" ContentType=""application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml""/></Types>",
+            "_rels/.rels", Rels & DocRel & """word/document.xml""/></Relationships>",
+            "word/document.xml", "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p><w:r><w:t>Dear reader,</w:t></w:r></w:p><w:p><w:r><w:t>the letter.</w:t></w:r></w:p></w:body></w:document>")
+        WritePackage("/Temp/h006.pptx",
+            "[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Override PartName=""/ppt/presentation.xml"" ContentType=""application/vnd.openxmlformats-officedocument.presentationml.presentation.main+xml""/><Override PartName=""/ppt/slides/slide1.xml"" ContentType=""application/vnd.openxmlformats-officedocument.presentationml.slide+xml""/></Types>",
+            "_rels/.rels", Rels & DocRel & """ppt/presentation.xml""/></Relationships>",
+            "ppt/_rels/presentation.xml.rels", Rels & "<Relationship Id=""rId2"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/slide"" Target=""slides/slide1.xml""/></Relationships>",
+            "ppt/presentation.xml", "<p:presentation xmlns:p=""http://schemas.openxmlformats.org/presentationml/2006/main"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships""><p:sldIdLst><p:sldId id=""256"" r:id=""rId2""/></p:sldIdLst></p:presentation>",
+            "ppt/slides/slide1.xml", "<p:sld xmlns:p=""http://schemas.openxmlformats.org/presentationml/2006/main"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main""><p:cSld><p:spTree>" &
+                "<p:sp><p:nvSpPr><p:cNvPr id=""2"" name=""Body""/><p:cNvSpPr/><p:nvPr><p:ph idx=""1""/></p:nvPr></p:nvSpPr><p:spPr/><p:txBody><a:p><a:r><a:t>Second point</a:t></a:r></a:p></p:txBody></p:sp>" &
+                "<p:sp><p:nvSpPr><p:cNvPr id=""3"" name=""Title""/><p:cNvSpPr/><p:nvPr><p:ph type=""title""/></p:nvPr></p:nvSpPr><p:spPr/><p:txBody><a:p><a:r><a:t>First title</a:t></a:r></a:p></p:txBody></p:sp>" &
+                "</p:spTree></p:cSld></p:sld>")
+        CallOn(Ed, "open_file", "\Temp\h006.docx", False, False)
+        Assert.Equal("\Temp\h006.docx", FParam().fullname)
+        Assert.Equal("Dear reader," & vbCr & "the letter." & vbCr, ForegroundText())
+        CallOn(Ed, "open_file", "\Temp\h006.pptx", False, False)
+        Assert.Equal("\Temp\h006.pptx", FParam().fullname)
+        Assert.Equal("First title" & vbCr & vbCr & "Second point" & vbCr & ChrW(12), ForegroundText())
+    End Sub
+    ''' <summary>A changed file is backed up into the suspend folder when the device asks to sleep.</summary>
+    <Fact>
+    Public Sub SuspendRequest_BacksUpTheChangedFile()
+        Dim box As clsRichEdit_SR = NewFile("h006_suspend.txt", "Kept text.")
+        Dim deny As Boolean = False
+        Dim backup As String = ""
+        Ui(Sub()
+               box.cursor = box.length
+               box.insert(" More.")
+               Dim args() As Object = {deny}
+               GetType(Editor).GetMethod("AppManager_On_RequestSuspend", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Ed, args)
+               deny = CBool(args(0))
+               backup = FParam().TempFileName
+           End Sub)
+        Assert.False(deny)
+        Assert.StartsWith(EditorSettings.FilePath_SuspendBackup, backup)
+        Assert.EndsWith("_h006_suspend.txt", backup)
+        Assert.Equal("Kept text. More.", IO.File.ReadAllText(backup))
+    End Sub
+    ''' <summary>Previous file swaps the two front files; the list of loaded files brings the chosen one to the front.</summary>
+    <Fact>
+    Public Sub PreviousFileAndFileList_BringAFileToTheFront()
+        NewFile("h006_a.txt", "A")
+        NewFile("h006_b.txt", "B")
+        Ui(Sub() CallOn(Ed, "MenuFileLast_Click", Nothing, EventArgs.Empty))
+        Assert.Equal("\Flashdisk\h006_a.txt", FParam().fullname)
+        Ui(Sub()
+               CallOn(Ed, "MenuFileList_Click", Nothing, EventArgs.Empty)
+               Dim list = CType(CallOn(Ed, "frmFileList"), FileList)
+               Assert.Equal("\Flashdisk\h006_b.txt", list.LB_Files.SelectedItem)
+               list.BT_OK.PerformClick()
+           End Sub)
+        Assert.Equal("\Flashdisk\h006_b.txt", FParam().fullname)
+        Assert.Equal("B", ForegroundText())
+    End Sub
+    ''' <summary>Typing contracted (issue 7): a word typed in contracted braille goes through Grade2Input and is written in print.</summary>
+    <Fact>
+    Public Sub TypeContracted_WordIsWrittenInPrint()
+        NewFile("h006_g2type.txt", "The ")
+        Dim text As String = ""
+        Ui(Sub()
+               clsGrade2Translator.ActualTranslator = clsGrade2Translator.AvailableTranslators.First(Function(t) t.Name = "USA English contracted braille")
+               TB().cursor = TB().length
+               CallOn(TB(), "insert_char_contracted", "h"c, False)
+               Dim input = CType(CallOn(Ed, "frmGrade2Input"), Grade2Input)
+               Assert.Equal("h", input.TB_Text.Text)
+               input.TB_Text.Text &= "|se "
+               input.BT_OK.PerformClick()
+           End Sub)
+        Assert.Equal("The house ", ForegroundText())
+    End Sub
+End Class

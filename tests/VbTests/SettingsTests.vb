@@ -1,0 +1,245 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>
+''' 015_Pronto: the main menu's settings dialogs, global keys and standard dialogs in the running
+''' program, driven by the device stand-in's keys (ProntoDevice.DeviceKeys) as a user presses them.
+''' </summary>
+<Collection("Pronto started")>
+Public Class SettingsTests
+
+    Public Sub New(ByVal start As StartFixture)
+        Assert.True(start.Shown, "the main menu was not shown")
+        ' Each test starts from the main menu, as after S3: messages left open are cancelled (D4) and
+        ' the menu is brought to the front over the screens of other tests.
+        For i As Integer = 1 To 5
+            If Shown() = "" Then Exit For
+            ProntoDevice.DeviceKeys.RunLine("D4")
+            WaitFor(Function() Shown() = "", 2)
+        Next
+        OnUi(Function()
+                 Pronto.Globals.ProntoMenu.Activate()
+                 Return Nothing
+             End Function)
+        WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is Pronto.Globals.ProntoMenu, 5)
+    End Sub
+
+    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
+        Return Pronto.Globals.ProntoMenu.Invoke(f)
+    End Function
+
+    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
+        Dim t As Type = obj.GetType()
+        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim p As PropertyInfo = t.GetProperty(name, all)
+        If p IsNot Nothing Then Return p.GetValue(obj)
+        Return t.GetField(name, all).GetValue(obj)
+    End Function
+
+    ''' <summary>Clicks a main-menu item as the menu does (its MI_*_Click handler opens the dialog).</summary>
+    Private Shared Function Open(ByVal item As String, ByVal dialog As String) As Form
+        Return CType(OnUi(Function()
+                              CType(Member(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
+                              Return Member(Pronto.Globals.ProntoMenu, dialog)
+                          End Function), Form)
+    End Function
+
+    Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal seconds As Integer = 10) As Boolean
+        Dim deadline As Date = Date.Now.AddSeconds(seconds)
+        Do
+            If CBool(OnUi(Function() cond())) Then Return True
+            Threading.Thread.Sleep(100)
+        Loop While Date.Now < deadline
+        Return False
+    End Function
+
+    ''' <summary>The text of the message box FormReader presents, or "".</summary>
+    Private Shared Function Shown() As String
+        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
+        If f Is Nothing OrElse Not TypeOf f.pF Is Pronto.StandardDialogs.MsgBox Then Return ""
+        Return CType(Member(f.pF, "TbMessage"), TextBox).Text
+    End Function
+
+    ''' <summary>The control FormReader presents in the active form.</summary>
+    Private Shared Function Focused() As Control
+        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
+        If f Is Nothing OrElse f.ActiveControl Is Nothing Then Return Nothing
+        Return f.ActiveControl.C
+    End Function
+
+    ''' <summary>
+    ''' In a dialog, D3 (Dialog_Next) moves to the next control, an accelerator (left space with the
+    ''' letter) reaches its check box, and D4 (Button_ActivateCancelButton) presses Cancel, which
+    ''' closes the dialog.
+    ''' </summary>
+    <Fact>
+    Public Sub Dialog_DeviceKeysMoveFocus_PressAccelerator_AndCancel()
+        Dim dlg As Form = Open("MI_AutoSuspend", "SuspSettings")
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is dlg), "dialog not active")
+        Dim first As Control = CType(OnUi(Function() Focused()), Control)
+        ProntoDevice.DeviceKeys.RunLine("D3")
+        Assert.True(WaitFor(Function() Focused() IsNot first AndAlso Focused() IsNot Nothing), "D3 did not move the focus")
+        Dim box As CheckBox = CType(Member(dlg, "CB_EnableAutoSuspend"), CheckBox)
+        Dim was As Boolean = box.Checked
+        ProntoDevice.DeviceKeys.RunLine("lspace dots 1 5")
+        Assert.True(WaitFor(Function() box.Checked <> was AndAlso Focused() Is box), "the accelerator 'e' did not toggle its check box")
+        ProntoDevice.DeviceKeys.RunLine("D4")
+        Assert.True(WaitFor(Function() Not dlg.Visible), "D4 did not close the dialog")
+    End Sub
+
+    ''' <summary>
+    ''' PC keyboard: Escape in a dialog whose focus is in a list (the system voice settings) presses
+    ''' Cancel; a control character is no jump character for the list.
+    ''' </summary>
+    <Fact>
+    Public Sub Dialog_PcEscapeInList_ClosesDialog()
+        OnUi(Function()
+                 CType(Member(Pronto.Globals.ProntoMenu, "MI_SystemVoice"), MenuItem).PerformClick()
+                 Return Nothing
+             End Function)
+        Dim dlg As Form = Pronto.Globals.ProntoMenu.SpeakerSettings
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is dlg AndAlso TypeOf Focused() Is ListBox), "dialog with its list not active")
+        OnUi(Function()
+                 For Each make As Boolean In {True, False}
+                     Pronto.FormReader.PS2KeyInfo(New Pronto.Keyboard.clsPS2Keys(make, Keys.Escape, ChrW(27), False, False, False))
+                 Next
+                 Return Nothing
+             End Function)
+        Assert.True(WaitFor(Function() Not dlg.Visible), "Escape did not close the dialog")
+    End Sub
+
+    ''' <summary>
+    ''' The appointment and contact database through its settings screen: "save to flash disk"
+    ''' writes the contacts into Databases.pdb and the appointments into their XML file; after the
+    ''' store is emptied, "load from flash disk" (its question answered with the default button) brings both
+    ''' back, and a caller's name is then found by the phone number.
+    ''' </summary>
+    <Fact>
+    Public Sub OutlookDatabase_SaveAndLoadFromFlashdisk_ThenContactFoundByNumber()
+        Dim file As String = Pronto.OutlookDatabaseSettings.OutlookDatabaseSettings_Strings.Path_BackupFlash
+        If IO.File.Exists(file) Then IO.File.Delete(file)
+        Dim s As InTheHand.WindowsMobile.PocketOutlook.OutlookSession = Pronto.Applications.Outlook.OutlookSession
+        Dim screen As Form = CType(OnUi(Function()
+                                            s.Contacts.Items.Clear()
+                                            s.Appointments.Items.Clear()
+                                            Dim c = s.Contacts.Items.AddNew()
+                                            c.FirstName = "Ada" : c.LastName = "Lovelace" : c.MobileTelephoneNumber = "0151 2345678"
+                                            c.Update()
+                                            Dim a = s.Appointments.Items.AddNew()
+                                            a.Subject = "dentist" : a.Start = New Date(2026, 12, 20, 10, 0, 0) : a.End = a.Start.AddHours(1)
+                                            a.Update()
+                                            Dim f As New Pronto.OutlookDatabaseSettings
+                                            f.Show()
+                                            CType(Member(f, "BtSaveToFlashdisk"), Button).PerformClick()
+                                            Return f
+                                        End Function), Form)
+        Dim str As Object = Member(screen, "str")
+        Assert.True(WaitFor(Function() Shown().Contains(CStr(Member(str, "Msg_DatabaseSaved"))), 30), "the database was not saved")
+        Assert.True(IO.File.Exists(file))
+
+        ' "load from flash disk" asks first; left space answers with the default button, OK.
+        OnUi(Function()
+                 s.Contacts.Items.Clear()
+                 s.Appointments.Items.Clear()
+                 CType(Member(screen, "BtLoadFromFlashdisk"), Button).PerformClick()
+                 Return Nothing
+             End Function)
+        Assert.True(WaitFor(Function() Shown().Contains(CStr(Member(str, "Msg_DisconnectPC"))) AndAlso Focused() IsNot Nothing), "no question before loading")
+        ProntoDevice.DeviceKeys.RunLine("lspace")
+        Assert.True(WaitFor(Function() Shown().Contains(CStr(Member(str, "Msg_DatabaseLoaded"))) AndAlso Focused() IsNot Nothing, 30), "the database was not loaded")
+        ProntoDevice.DeviceKeys.RunLine("D4")
+        Assert.Equal(1, s.Contacts.Items.Count)
+        Assert.Equal(1, s.Appointments.Items.Count)
+        Assert.Equal("dentist", s.Appointments.Items(0).Subject)
+        Assert.Equal(New Date(2026, 12, 20, 10, 0, 0), s.Appointments.Items(0).Start)
+        Dim name As String = ""
+        Pronto.Applications.Phone.clsPhoneContacts.Search_NameForCallPhoneNo("0151 2345678", 0, name)
+        Assert.Equal("Ada Lovelace", name)
+        OnUi(Function()
+                 screen.Close()
+                 Return Nothing
+             End Function)
+    End Sub
+
+    ''' <summary>
+    ''' Auto-suspend: a time outside 1..1000 minutes is refused with a message and the dialog stays;
+    ''' a valid time is kept (Power.PowerSettings, saved to Pronto.xml) and the dialog closes.
+    ''' </summary>
+    <Fact>
+    Public Sub AutoSuspend_RefusesOutOfRange_KeepsValidMinutes()
+        Dim dlg As Form = Open("MI_AutoSuspend", "SuspSettings")
+        Dim tb As TextBox = CType(Member(dlg, "TB_AutoSuspend"), TextBox)
+        Dim ok As Button = CType(Member(dlg, "BT_OK"), Button)
+        Dim before As Integer = Pronto.Power.PowerSettings.AutoPowerOffMinutes
+        OnUi(Function()
+                 tb.Text = "1001"
+                 ok.PerformClick()
+                 Return Nothing
+             End Function)
+        Assert.True(WaitFor(Function() Shown().Contains("1000") AndAlso Focused() IsNot Nothing), "no message for 1001 minutes")
+        ProntoDevice.DeviceKeys.RunLine("D4")
+        Assert.True(WaitFor(Function() Shown() = ""), "the message did not close")
+        Assert.Equal(before, Pronto.Power.PowerSettings.AutoPowerOffMinutes)
+        Assert.True(dlg.Visible)
+        Try
+            OnUi(Function()
+                     tb.Text = "25"
+                     ok.PerformClick()
+                     Return Nothing
+                 End Function)
+            Assert.Equal(25, Pronto.Power.PowerSettings.AutoPowerOffMinutes)
+            Assert.False(dlg.Visible)
+        Finally
+            Pronto.Power.PowerSettings.AutoPowerOffMinutes = before
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Global keys from any screen: S4 shows the time, and D2 with D5 (D25) switches speech off
+    ''' and on.
+    ''' </summary>
+    <Fact>
+    Public Sub GlobalKeys_S4ShowsTime_D25TogglesSpeech()
+        ProntoDevice.DeviceKeys.RunLine("S4")
+        Dim time As String = Pronto.DateTime.Time2HMStr(ProntoLib.Clock.LocalTime)
+        Assert.True(WaitFor(Function() Shown().Contains(time) AndAlso Focused() IsNot Nothing), "S4 did not show the time " & time)
+        ProntoDevice.DeviceKeys.RunLine("D4")
+        Dim muted As Boolean = Pronto.Audio.clsSpeaker.common.mute
+        ProntoDevice.DeviceKeys.RunLine("D2 D5")
+        Assert.True(WaitFor(Function() Pronto.Audio.clsSpeaker.common.mute <> muted), "D25 did not switch speech")
+        ProntoDevice.DeviceKeys.RunLine("D2 D5")
+        Assert.True(WaitFor(Function() Pronto.Audio.clsSpeaker.common.mute = muted), "D25 did not switch speech back")
+    End Sub
+
+    Private Structure MsgQueueOptions
+        Public dwSize, dwFlags, dwMaxMessages, cbMaxMessage, bReadAccess As Integer
+    End Structure
+    Private Declare Function CreateMsgQueue Lib "coredll" (ByVal name As String, ByRef options As MsgQueueOptions) As IntPtr
+    Private Declare Function ReadMsgQueue Lib "coredll" (ByVal q As IntPtr, ByVal buffer() As Byte, ByVal size As Integer, ByRef read As Integer, ByVal timeout As Integer, ByRef flags As Integer) As Boolean
+
+    ''' <summary>
+    ''' A system message: the OS message window "ProntoOSMsgWnd" gets "CERTMSG:..." as its text,
+    ''' asks the certificate question, and sends the answer ("ok" for the default button) into the
+    ''' message queue the message names.
+    ''' </summary>
+    <Fact>
+    Public Sub SystemMessage_CertificateQuestion_AnswersThroughQueue()
+        Dim wnd As IntPtr = Microsoft.WindowsCE.Forms.MessageWindow.FindWindow("ProntoOSMsgWnd")
+        Assert.NotEqual(IntPtr.Zero, wnd)
+        Dim opts As New MsgQueueOptions With {.dwSize = 20, .cbMaxMessage = 5000, .bReadAccess = 1}
+        Dim q As IntPtr = CreateMsgQueue("H005CertAnswer", opts)
+        For Each text As String In {"init", "CERTMSG:H005CertAnswer,ERROR_INTERNET_INVALID_CA"}
+            Dim p As IntPtr = Runtime.InteropServices.Marshal.StringToHGlobalUni(text)
+            Dim m As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(wnd, Pronto.OSUI.OSMsgWnd.WM_SETTEXT, IntPtr.Zero, p)
+            Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(m)
+            Runtime.InteropServices.Marshal.FreeHGlobal(p)
+        Next
+        Assert.True(WaitFor(Function() Shown().Contains(New Pronto.OSUI.OSUI_Strings().error_internet_invalid_ca) AndAlso Focused() IsNot Nothing), "no certificate question")
+        ProntoDevice.DeviceKeys.RunLine("lspace")
+        Dim buf(99) As Byte, read As Integer, flags As Integer
+        Assert.True(ReadMsgQueue(q, buf, buf.Length, read, 10000, flags), "no answer in the queue")
+        Assert.Equal("ok", Text.Encoding.Unicode.GetString(buf, 0, read))
+    End Sub
+
+End Class
