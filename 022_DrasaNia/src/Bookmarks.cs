@@ -177,6 +177,8 @@ namespace DrasaNia
                         AddBookmark(ref n, bmi, l);
                     }
                 }
+                else
+                    n = n.NextSibling;
             }        
         }
 

@@ -20,7 +20,7 @@ namespace DrasaNia
 	/// </summary>
 	public class PDFViewer : System.Windows.Forms.Form
 	{
-		const string fileParameter = "_FILE_";
+		const string fileParameter = "__FILE__";
 
 		string Filename = "";
 		Pronto.AppManager AppManager;
@@ -117,7 +117,7 @@ namespace DrasaNia
 			Strings = new PDFViewer_Strings();
 			SettingsStore = new PDFViewer_Settings();
 			AppManager = new Pronto.AppManager( this );
-			AppManager.AddMenuItem( "PDF Viewer", Pronto.AppManager.MenuSection.AddIns, 1000 );
+			AppManager.AddMenuItem( "PDF Viewer", Pronto.AppManager.MenuSection.main, 1000 );
 			FormReader = new Pronto.FormReader( this, false );
 			FormReader.LocalizeControls( @"PDFViewer.xml", null );
 			FormReader.LocalizeStrings( Strings, @"PDFViewer.xml", "" );
@@ -238,7 +238,7 @@ namespace DrasaNia
 					{
 						p.Dispose();
 					}
-					MsgBox.Show( Strings.FailedToStart, MsgBox.enButtons.Ok, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone( msg_done ) );
+					MsgBox.Show( Strings.FailedToStart, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone( msg_done ) );
 					return;
 				}
 
@@ -293,7 +293,7 @@ namespace DrasaNia
 			}
 			else
 			{
-				MsgBox.Show( Strings.ProblemStarting, MsgBox.enButtons.Ok, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone( msg_done ) );
+				MsgBox.Show( Strings.ProblemStarting, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone( msg_done ) );
 			}
 
 			// A search that is still running gets its dialog back.
@@ -316,12 +316,12 @@ namespace DrasaNia
 			string str = fn;
 			str = Pronto.Strings.Pathes.filename( str );
 
-			// Only the file name, without its directory, replaces _FILE_.
+			// Only the file name, without its directory, replaces __FILE__.
 			string msg = s.Replace( fileParameter, str );
-			MsgBox.ShowMessage( msg, MsgBox.enMessageType.Info );
+			MsgBox.ShowMessage( msg, MsgBox.enMessageType.hint );
 
 			// In the RoadieGPS style the current word is also read after the message.
-			if ( Config.UI_Style == Config.enUI_Style.RoadieGPS )
+			if ( Config.UI_Style == Config.enUI_Style.conversational )
 			{
 				menuItemCurWord_Click( null, null );
 			}
@@ -368,7 +368,7 @@ namespace DrasaNia
 			if ( pageNum < 1 || pageNum > PageCount )
 			{
 				string s = Strings.InvalidPageMsg.Replace( "_X_", PageCount.ToString() );
-				MsgBox.Show( s, MsgBox.enButtons.Ok, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone( gotopage_failed_done ) );
+				MsgBox.Show( s, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone( gotopage_failed_done ) );
 			}
 			else
 			{
@@ -455,7 +455,7 @@ namespace DrasaNia
 
 		private void OpenFile_done( OpenFileDlg.enButton result, string fullname )
 		{
-			if ( result == OpenFileDlg.enButton.Open )
+			if ( result == OpenFileDlg.enButton.BtOpen )
 			{
 				Filename = fullname;
 				SendOpenCmd( Filename, null, false );
@@ -544,10 +544,10 @@ namespace DrasaNia
 						BeepStop();
 						KeepAwakeTimer.Off();
 						n = ( XmlElement )node;
-						// GetAttribute returns "" when "pages" is missing, and Convert.ToInt32("")
-						// throws; the catch below then skips OnOpenedPDF, though the beep and
-						// keep-awake are already stopped.
-						PageCount = Convert.ToInt32( n.GetAttribute( "pages" ) );
+						// GetAttribute returns "" when "pages" is missing (a failed open); the count
+						// then stays 0.
+						string pages = n.GetAttribute( "pages" );
+						PageCount = pages.Length > 0 ? Convert.ToInt32( pages ) : 0;
 						string s = n.GetAttribute( "has_bkmks" );
 						HasBookmarks = !String.IsNullOrEmpty( s ) && s == "true";
 						OnOpenedPDF( node.InnerText );
@@ -573,7 +573,7 @@ namespace DrasaNia
 
 							case "no_bookmarks":
 					BeepStop();
-					Pronto.Audio.beep( Pronto.Audio.enBeep.BusyBeep, false );
+					Pronto.Audio.beep( Pronto.Audio.enBeep.busy, false );
 					break;
 
 							case "found":
@@ -584,7 +584,7 @@ namespace DrasaNia
 						FindDlg.Hide();
 						// _TEXT_ is replaced with the current search text.
 						string s = Strings.FoundMsg.Replace( "_TEXT_", FindDlg.GetText() );
-						MsgBox.ShowMessage( s, MsgBox.enMessageType.Info );
+						MsgBox.ShowMessage( s, MsgBox.enMessageType.hint );
 					}
 					break;
 
@@ -595,25 +595,25 @@ namespace DrasaNia
 						SuppressActivateMsg = true;
 						FindDlg.Hide();
 						string s = Strings.NotFoundMsg.Replace( "_TEXT_", FindDlg.GetText() );
-						MsgBox.ShowMessage( s, MsgBox.enMessageType.Error );
+						MsgBox.ShowMessage( s, MsgBox.enMessageType.error );
 					}
 					break;
 
 							case "copy_protected":
 					BeepStop();
-					MsgBox.ShowMessage( Strings.CopyProtectedMsg, MsgBox.enMessageType.Error );
+					MsgBox.ShowMessage( Strings.CopyProtectedMsg, MsgBox.enMessageType.error );
 					break;
 
 							case "save_succeeded":
 					BeepStop();
 					KeepAwakeTimer.Off();
-					MsgBox.ShowMessage( Strings.SaveSucceededMsg, MsgBox.enMessageType.Success );
+					MsgBox.ShowMessage( Strings.SaveSucceededMsg, MsgBox.enMessageType.reply );
 					break;
 
 							case "save_failed":
 					BeepStop();
 					KeepAwakeTimer.Off();
-					MsgBox.ShowMessage( Strings.SaveFailedMsg, MsgBox.enMessageType.Error );
+					MsgBox.ShowMessage( Strings.SaveFailedMsg, MsgBox.enMessageType.error );
 					break;
 
 							case "uri":
@@ -621,15 +621,15 @@ namespace DrasaNia
 					break;
 
 							case "at_top":
-					MsgBox.ShowMessage( Strings.AtTopOfDocMsg, MsgBox.enMessageType.Info );
+					MsgBox.ShowMessage( Strings.AtTopOfDocMsg, MsgBox.enMessageType.hint );
 					break;
 
 							case "at_end":
-					MsgBox.ShowMessage( Strings.AtEndOfDocMsg, MsgBox.enMessageType.Info );
+					MsgBox.ShowMessage( Strings.AtEndOfDocMsg, MsgBox.enMessageType.hint );
 					break;
 
 							case "move_failed":
-					Pronto.Audio.beep( Pronto.Audio.enBeep.BusyBeep, false );
+					Pronto.Audio.beep( Pronto.Audio.enBeep.busy, false );
 					break;
 
 							case "link_done":
@@ -645,7 +645,7 @@ namespace DrasaNia
 					BeepStop();
 					// The copied text goes to the clipboard, then block_copied is passed to the
 					// IPC control locally.
-					Pronto.Tools.Clipboard.SetData( Pronto.Tools.Clipboard.ClipboardFormats.Text, node.InnerText );
+					Pronto.Tools.Clipboard.SetData( Pronto.Tools.Clipboard.ClipboardFormats.CF_TEXT, node.InnerText );
 					{
 						XmlDocument d2 = new XmlDocument();
 						XmlElement n2 = d2.CreateElement( "block_copied" );
@@ -655,7 +655,7 @@ namespace DrasaNia
 
 							case "copy_no_data":
 					BeepStop();
-					MsgBox.ShowMessage( Pronto.Strings.RichtextboxControl.Sp_NothingMarked, MsgBox.enMessageType.Error );
+					MsgBox.ShowMessage( Pronto.Strings.RichtextboxControl.Sp_NothingMarked, MsgBox.enMessageType.error );
 					break;
 
 							case "query_cursor_result":
@@ -671,7 +671,7 @@ namespace DrasaNia
 					break;
 
 							case "error":
-					Pronto.Audio.beep( Pronto.Audio.enBeep.BusyBeep, false );
+					Pronto.Audio.beep( Pronto.Audio.enBeep.busy, false );
 					break;
 
 						}
@@ -715,7 +715,7 @@ namespace DrasaNia
 
 		public void SpeakMainWndFocusMsg()
 		{
-			if ( Config.UI_Style == Config.enUI_Style.RoadieGPS )
+			if ( Config.UI_Style == Config.enUI_Style.conversational )
 			{
 				menuItemCurWord_Click( null, null );
 			}
@@ -780,7 +780,7 @@ namespace DrasaNia
 							break;
 					}
 
-					MsgBox.Show( msg, MsgBox.enButtons.Ok, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone( msg_done ) );
+					MsgBox.Show( msg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone( msg_done ) );
 				}
 				break;
 			}
@@ -802,7 +802,7 @@ namespace DrasaNia
 				if ( filedConsumed == false )
 				{
 					string msg = Strings.FailedToOpenURIMsg.Replace( "_X_", uri );
-					MsgBox.Show( msg, MsgBox.enButtons.Ok, MsgBox.enDefaultBt.bt1, null );
+					MsgBox.Show( msg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null );
 				}
 			}
 		}
@@ -821,7 +821,7 @@ namespace DrasaNia
 				ret	= ret.Replace( "__LINE__", line );
 				ret = ret.Replace( "__COL__", col );
 
-				MsgBox.ShowMessage( ret, MsgBox.enMessageType.Database );
+				MsgBox.ShowMessage( ret, MsgBox.enMessageType.reply );
 			}
 		}
 
@@ -842,7 +842,7 @@ namespace DrasaNia
 				// not parse is ignored.
 				int pageNum = Convert.ToInt32( pageNumStr ) + 1;
 				string msg = Strings.PageNumberMsg.Replace( "__X__", pageNum.ToString() );
-				MsgBox.ShowMessage( msg, MsgBox.enMessageType.Info );
+				MsgBox.ShowMessage( msg, MsgBox.enMessageType.hint );
 			}
 			catch ( Exception )
 			{
@@ -941,7 +941,7 @@ namespace DrasaNia
 		private void SaveAs_done( SaveAsDlg.enButton result, string fullname )
 		{
 			SuppressActivateMsg = true;
-			if ( result == SaveAsDlg.enButton.Save )
+			if ( result == SaveAsDlg.enButton.BtSave )
 			{
 				// Stopped by save_succeeded or save_failed.
 				KeepAwakeTimer.On();

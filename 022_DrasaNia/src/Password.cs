@@ -137,7 +137,7 @@ namespace DrasaNia
             if (PasswordTextBox.Text.Length == 0)
             {
                 PasswordTextBox.Focus();
-                MsgBox.ShowMessage(OwnerPDFViewer.Strings.PWRequiredMsg, Pronto.StandardDialogs.MsgBox.enMessageType.Warning);
+                MsgBox.ShowMessage(OwnerPDFViewer.Strings.PWRequiredMsg, Pronto.StandardDialogs.MsgBox.enMessageType.warning);
                 return;
             }
             // Set before Hide, so it is already in place when the viewer becomes active again.

@@ -11,7 +11,7 @@ namespace QuaneRexSSViewer {
 		FormReader FormReader;
 		private string SheetNameStr;
 		private System.ComponentModel.IContainer components;
-		private Button OkButton;
+		private System.Windows.Forms.Button OkButton;
 		private Label FilenameLabel;
 		private Pronto.Controls.TextBox FilenameTextBox;
 		private Pronto.Controls.TextBox SheetCountTextBox;

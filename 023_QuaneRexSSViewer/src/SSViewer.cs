@@ -13,6 +13,7 @@ using System.Xml;
 
 using Pronto;
 using Pronto.StandardDialogs;
+using StandardDialogs = Pronto.StandardDialogs;
 
 namespace QuaneRexSSViewer
 {
@@ -170,7 +171,7 @@ namespace QuaneRexSSViewer
 			SSData = new Spreadsheet();
 
 			AppManager = new AppManager(this);
-			AppManager.AddMenuItem("Spreadsheet Viewer", AppManager.MenuSection.Contents, 1000);
+			AppManager.AddMenuItem("Spreadsheet Viewer", AppManager.MenuSection.main, 1000);
 
 			FormReader = new FormReader(this, false);
 			FormReader.LocalizeControls("SSViewer.xml", null);
@@ -322,7 +323,7 @@ namespace QuaneRexSSViewer
 				{
 					if (null != proc)
 						proc.Dispose();
-					MsgBox.Show(Strings.FailedToStart, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					MsgBox.Show(Strings.FailedToStart, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					return;
 				}
 
@@ -387,7 +388,7 @@ namespace QuaneRexSSViewer
 					}
 					else
 					{
-						MsgBox.Show(Strings.FailedToStartService, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, null);
+						MsgBox.Show(Strings.FailedToStartService, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 						return;
 					}
 				}
@@ -417,7 +418,7 @@ namespace QuaneRexSSViewer
 			}
 			else
 			{
-				MsgBox.Show(Strings.ProblemStarting, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+				MsgBox.Show(Strings.ProblemStarting, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 			}
 
 			// It's possible that a find is happening while we are waiting for keypress to save a file, etc.
@@ -553,7 +554,7 @@ namespace QuaneRexSSViewer
 
 		void OpenFile_done(StandardDialogs.OpenFileDlg.enButton result, String fullname)    // this also handles the situation when the FileBrowser dialog closes without returning a file
 		{
-			if (result == StandardDialogs.OpenFileDlg.enButton.OK)
+			if (result == StandardDialogs.OpenFileDlg.enButton.BtOpen)
 			{
 				SSData.Set(fullname);
 				SendOpenCmd(fullname, null);  // first try to open without password
@@ -581,7 +582,7 @@ namespace QuaneRexSSViewer
 			filename = Pronto.Strings.Pathes.filename(filename);
 			string msg = s.Replace(fileParameter, filename);
 
-			StandardDialogs.MsgBox.ShowMessage(msg, StandardDialogs.MsgBox.enMessageType.Message);
+			StandardDialogs.MsgBox.ShowMessage(msg, StandardDialogs.MsgBox.enMessageType.hint);
 		}
 
 		private void msg_done(DialogResult result)
@@ -606,7 +607,7 @@ namespace QuaneRexSSViewer
 
 		void ErrorBeep()
 		{
-			Audio.beep(Audio.enBeep.Highlight, false);
+			Audio.beep(Audio.enBeep.err, false);
 		}
 
 		/// <summary>
@@ -647,15 +648,15 @@ namespace QuaneRexSSViewer
 								BeepStop();
 								if (String.IsNullOrEmpty(node.InnerText))
 								{
-									StandardDialogs.MsgBox.ShowMessage(Strings.NoCommentMsg, StandardDialogs.MsgBox.enMessageType.Alert);
+									StandardDialogs.MsgBox.ShowMessage(Strings.NoCommentMsg, StandardDialogs.MsgBox.enMessageType.warning);
 									break;
 								}
-								StandardDialogs.MsgBox.ShowMessage(node.InnerText, StandardDialogs.MsgBox.enMessageType.Information);
+								StandardDialogs.MsgBox.ShowMessage(node.InnerText, StandardDialogs.MsgBox.enMessageType.hint);
 								break;
 							case "save_succeeded":
 								BeepStop();
 								KeepAwakeTimer.Off();
-								StandardDialogs.MsgBox.ShowMessage(Strings.SaveSucceededMsg, StandardDialogs.MsgBox.enMessageType.Information);
+								StandardDialogs.MsgBox.ShowMessage(Strings.SaveSucceededMsg, StandardDialogs.MsgBox.enMessageType.hint);
 								// The save status replaced the cell text, so the last cell is
 								// presented again.
 								RecallLastCell();
@@ -663,7 +664,7 @@ namespace QuaneRexSSViewer
 							case "save_failed":
 								BeepStop();
 								KeepAwakeTimer.Off();
-								StandardDialogs.MsgBox.ShowMessage(Strings.SaveFailedMsg, StandardDialogs.MsgBox.enMessageType.Alert);
+								StandardDialogs.MsgBox.ShowMessage(Strings.SaveFailedMsg, StandardDialogs.MsgBox.enMessageType.warning);
 								RecallLastCell();
 								break;
 							case "found":
@@ -675,7 +676,7 @@ namespace QuaneRexSSViewer
 									SuppressActivateMsg = true;
 									FindDlg.Hide();
 									string foundMsg = Strings.FoundMsg.Replace("_TEXT_", FindDlg.GetText());
-									StandardDialogs.MsgBox.ShowMessage(foundMsg, StandardDialogs.MsgBox.enMessageType.Message);
+									StandardDialogs.MsgBox.ShowMessage(foundMsg, StandardDialogs.MsgBox.enMessageType.hint);
 								}
 								// Only the position moves here; the found cell is not requested.
 								UpdatePosition((XmlElement)node);
@@ -687,7 +688,7 @@ namespace QuaneRexSSViewer
 									SuppressActivateMsg = true;
 									FindDlg.Hide();
 									string notFoundMsg = Strings.NotFoundMsg.Replace("_TEXT_", FindDlg.GetText());
-									StandardDialogs.MsgBox.ShowMessage(notFoundMsg, StandardDialogs.MsgBox.enMessageType.Alert);
+									StandardDialogs.MsgBox.ShowMessage(notFoundMsg, StandardDialogs.MsgBox.enMessageType.warning);
 								}
 								break;
 						}
@@ -765,32 +766,32 @@ namespace QuaneRexSSViewer
 				case "Ok":
 					// Titles of -1 request the cell without header labels.
 					GetCell(SSData.Sheet, -1, -1);
-					FormReader.ShowActiveControl(FormReader.enPresentationType.Information, true, true, false);
+					FormReader.ShowActiveControl(FormReader.enPresentationType.ValueChanged, true, true, false);
 					break;
 				case "OutOfMemory":
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.OutOfMemory, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.OutOfMemory, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 				case "WriteError":
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.WriteError, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.WriteError, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 				case "LoadError":
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.LoadError, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.LoadError, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 				case "UnsupportedContent":
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.UnsupportedContent, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.UnsupportedContent, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 				case "TempFileFail":
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.TempFileFail, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.TempFileFail, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 				case "NeedPassword":
 					// The file name is copied before Reset clears it, so the password retry knows
@@ -803,18 +804,20 @@ namespace QuaneRexSSViewer
 				case "BadPassword":
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.BadPassword, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.BadPassword, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 				default:
 					SSData.Reset();
 					SetStatus("");
-					StandardDialogs.MsgBox.Show(Strings.UnknownResult, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, new MsgBox.MsgBoxDone(this.msg_done));
+					StandardDialogs.MsgBox.Show(Strings.UnknownResult, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(this.msg_done));
 					break;
 			}
 		}
 
 		void PasswordDlg_OnOk(object sender, EventArgs e)
 		{
+			// OnOpenedSS's Reset cleared the name; the retry opens the same file again.
+			SSData.Set(PasswordDlg.Filename);
 			SendOpenCmd(PasswordDlg.Filename, PasswordDlg.GetPassword());
 		}
 
@@ -998,7 +1001,7 @@ namespace QuaneRexSSViewer
 			Cell.Focus();
 			// Cleared after focusing and just before presenting, so the cell itself is spoken.
 			SuppressActivateMsg = false;
-			FormReader.ShowActiveControl(FormReader.enPresentationType.Information, true, true, false);
+			FormReader.ShowActiveControl(FormReader.enPresentationType.ValueChanged, true, true, false);
 		}
 
 		void SetCell(int r, int c, string val, bool hasComment)
@@ -1032,7 +1035,7 @@ namespace QuaneRexSSViewer
 		{
 			string lineFmt = hasComment ? Strings.CellLabelWithComment : Strings.CellLabel;
 			// Add symbols used by screen reader to adjust content display position.
-			FormReader.clsLocData ld = FormReader.get_LocalisationData(Cell);
+			FormReader.clsLocData ld = FormReader[Cell];
 			ld.braille = CellHead + lineFmt.Replace("_CELL_", labelBrl) + CellTail;
 			if (hasComment)
 			{
@@ -1064,7 +1067,7 @@ namespace QuaneRexSSViewer
 		void SetStatus(string status)
 		{
 			CellIdxList.Clear();
-			FormReader.clsLocData ld = FormReader.get_LocalisationData(Cell);
+			FormReader.clsLocData ld = FormReader[Cell];
 			ld.braille = "";
 			ld.speech = "";
 			Cell.Text = status;
@@ -1398,7 +1401,7 @@ namespace QuaneRexSSViewer
 		{
 			if (null == SSData)
 			{
-				StandardDialogs.MsgBox.Show(Strings.NoInfoMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.bt1, null);
+				StandardDialogs.MsgBox.Show(Strings.NoInfoMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 			}
 			else
 			{
@@ -1426,7 +1429,7 @@ namespace QuaneRexSSViewer
 
 		void SaveAs_done(StandardDialogs.SaveAsDlg.enButton result, String fullname)
 		{
-			if (result == StandardDialogs.SaveAsDlg.enButton.OK)
+			if (result == StandardDialogs.SaveAsDlg.enButton.BtSave)
 			{
 				SuppressActivateMsg = true;
 				SetStatus(Strings.SaveWaitMsg);

@@ -78,6 +78,6 @@ Public Class StartTests
     <Fact>
     Public Sub LoadApplications_AddsPluginItemsToMainMenu()
         Assert.Contains("LookupWord", start.MainMenuTexts)
-        Assert.Contains("Flashdisk", start.MainMenuTexts)
+        Assert.Contains("Welcome", start.MainMenuTexts)
     End Sub
 End Class

@@ -17,6 +17,7 @@
  *   time code and file information go back to the player window.
  * Built by build.sh (every stubs/NAME/native folder) and by ProntoDevice.csproj: gcc -shared -fPIC -o libcoredll.so coredll.c */
 #include <errno.h>
+#include <signal.h>
 #include <fcntl.h>
 #include <pthread.h>
 #include <stdint.h>
@@ -259,6 +260,20 @@ static window_t *get_window(intptr_t h)
 
 static intptr_t xasrv_open(const char *caption);
 
+/* Windows of other processes (the viewers' helper services) publish themselves as a file named after
+ * their caption ('/' as '_') in $CORE_WINDOWS_DIR (default /tmp/coredll-windows), holding "<pid> <hwnd>". */
+static intptr_t find_published(const char *caption)
+{
+    const char *dir = getenv("CORE_WINDOWS_DIR"); if (!dir || !*dir) dir = "/tmp/coredll-windows";
+    char path[1024]; int n = snprintf(path, sizeof path, "%s/", dir);
+    for (const char *c = caption; *c && n < (int)sizeof path - 1; c++) path[n++] = *c == '/' ? '_' : *c;
+    path[n] = 0;
+    FILE *f = fopen(path, "r"); if (!f) return 0;
+    long pid = 0; long long h = 0; int ok = fscanf(f, "%ld %lld", &pid, &h) == 2; fclose(f);
+    if (ok && pid > 0 && (kill((pid_t)pid, 0) == 0 || errno == EPERM)) return (intptr_t)h;
+    unlink(path); return 0;
+}
+
 void *FindWindow(const char *cls, const char *caption)
 {
     pthread_mutex_lock(&lock);
@@ -267,6 +282,7 @@ void *FindWindow(const char *cls, const char *caption)
         if ((!cls || !*cls || strcmp(cls, w->cls) == 0) && caption && strcmp(caption, w->caption) == 0) found = w->hwnd;
     pthread_mutex_unlock(&lock);
     if (!found && cls && strcmp(cls, "Dialog") == 0) found = xasrv_open(caption);
+    if (!found && caption && *caption) found = find_published(caption);
     if (!found && bridge_find && caption) found = bridge_find(caption);
     return (void *)found;
 }
