@@ -61,9 +61,10 @@ namespace CsTests
 			return Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MsgBox" && f.Visible).SelectMany(f => f.Controls.Cast<Control>()).Select(c => c.Text).FirstOrDefault(t => t.Contains(part));
 		}
 
+		/// <summary>Waits for an item; the wireless list is emptied after each connection until its next scan.</summary>
 		string WaitItem(Form f, string list, string part)
 		{
-			return Until(() => p.Ui(() => Ctl<ListBox>(f, list).Items.Cast<object>().Select(o => o.ToString()).FirstOrDefault(t => t.Contains(part))));
+			return Until(() => p.Ui(() => Ctl<ListBox>(f, list).Items.Cast<object>().Select(o => o.ToString()).FirstOrDefault(t => t.Contains(part))), 60000);
 		}
 
 		void Select(Form f, string list, string part)
