@@ -472,8 +472,8 @@ Public Class FTP
             Try
                 Log_FTP("client.ChangeFolder(" + newDir.Path + ")")
                 If IsConnected(err) Then
-                    client.ChangeFolder(newDir)
                     SetCallback(fnCallback)
+                    client.ChangeFolder(newDir)
 
                 End If
             Catch ex As Exception
@@ -516,8 +516,8 @@ Public Class FTP
                 Try
                     Log_FTP("client.UploadFile(" + localPath + ")")
                     If IsConnected(err) Then
-                        client.UploadFile(localPath)
                         SetCallback(fnCallback)
+                        client.UploadFile(localPath)
                     End If
                 Catch ex As Exception
                     Log_FTP("ERROR: client.UploadFile (" + ex.Message + ")")
@@ -545,8 +545,8 @@ Public Class FTP
             Try
 
                 If IsConnected(err) Then
-                    client.CopyEntry(source, client.CurrentFolder)
                     SetCallback(fnCallback)
+                    client.CopyEntry(source, client.CurrentFolder)
                 End If
             Catch ex As Exception
                 Log_FTP("ERROR: FTP.Copy (" + ex.Message + ")")
@@ -598,8 +598,8 @@ Public Class FTP
                 Exit Sub
             End If
             Try
-                client.Refresh()
                 SetCallback(fnCallback)
+                client.Refresh()
             Catch ex As Exception
             End Try
         End Sub
@@ -609,8 +609,8 @@ Public Class FTP
             Try
                 Log_FTP("client.CreateFolder(" + folderName + ")")
                 If IsConnected(err) Then
-                    client.CreateFolder(folderName)
                     SetCallback(fnCallback)
+                    client.CreateFolder(folderName)
                 End If
             Catch ex As Exception
                 Log_FTP("ERROR: client.CreateFolder (" + ex.Message + ")")
@@ -628,8 +628,8 @@ Public Class FTP
             Try
                 Log_FTP("client.DeleteEntry(" + entry.Path + ")")
                 If IsConnected(err) Then
-                    client.DeleteEntry(entry)
                     SetCallback(fnCallback)
+                    client.DeleteEntry(entry)
                 End If
             Catch ex As Exception
                 Log_FTP("ERROR: client.DeleteEntry (" + ex.Message + ")")
@@ -670,8 +670,8 @@ Public Class FTP
                 If entry Is Nothing OrElse client Is Nothing Then err = 107 : Return False
                 Try
                     If IsConnected(err) Then
-                        client.DownloadFile(entry, localPath)
                         SetCallback(fnCallback)
+                        client.DownloadFile(entry, localPath)
                     End If
                 Catch ex As Exception
                     If TypeOf ex Is ConectionLostException Then
@@ -814,8 +814,8 @@ Public Class FTP
 
             Try
                 If account.IsConnected(err) Then
-                    account.client.JumpToParent()
                     account.SetCallback(fnCallback)
+                    account.client.JumpToParent()
 
 
                 End If
@@ -837,8 +837,8 @@ Public Class FTP
             Else
                 Try
                     If account.IsConnected(err) Then
-                        account.client.ChangeFolder(entry.Parent)
                         account.SetCallback(fnCallback)
+                        account.client.ChangeFolder(entry.Parent)
                     End If
                 Catch ex As Exception
                     Log_FTP("ERROR: vi.StepTo (" + ex.Message + ")")
@@ -857,8 +857,8 @@ Public Class FTP
             Else
                 Try
                     If account.IsConnected(err) Then
-                        account.client.RenameEntry(entry, NewName)
                         account.SetCallback(fnCallback)
+                        account.client.RenameEntry(entry, NewName)
                     End If
                 Catch ex As Exception
                     If TypeOf ex Is ConectionLostException Then
@@ -876,8 +876,8 @@ Public Class FTP
             Else
                 Try
                     If account.IsConnected(err) Then
-                        account.client.ShareLink(entry)
                         account.SetCallback(fnCallback)
+                        account.client.ShareLink(entry)
                     End If
                 Catch ex As Exception
                     If TypeOf ex Is ConectionLostException Then
