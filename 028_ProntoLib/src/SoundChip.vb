@@ -70,6 +70,13 @@ Public Class SoundChip
         Preset3
     End Enum
 
+    ''' <summary>
+    ''' Recording devices as the sound recorder's native helper numbers them (SRCheckRecord: internal 0, USB 1).
+    ''' </summary>
+    Public Enum SoundValuesEnum
+        RecordUsbMic = 1
+    End Enum
+
     Public Class AdvancedAudio
 
         ''' <summary>

@@ -43,7 +43,7 @@ Public Class SoundRecorder
     Private Declare Function SRInitialize Lib "NativeHelpers" (ByVal Hwnd As Integer) As Integer
     Private Declare Function SRInitializeEx2 Lib "NativeHelpers" (ByVal inputDevice As Integer, ByVal outputDevice As Integer, ByVal Hwnd As Integer) As Boolean
     Private Declare Function SRTerminate Lib "NativeHelpers" () As Integer
-    Private Declare Function SRRecord Lib "NativeHelpers" (ByVal Format As Int16, ByVal Stereo As Int16, ByVal BPS As Int16, ByVal SampleRate As Integer, ByVal BitRate As Integer, ByRef FileName As String, ByVal MaxTime As Integer, ByRef Encoding As String) As Integer
+    Private Declare Function SRRecord Lib "NativeHelpers" (ByVal Format As Int16, ByVal Stereo As Int16, ByVal BPS As Int16, ByVal SampleRate As Integer, ByVal BitRate As Integer, ByVal FileName As String, ByVal MaxTime As Integer, ByVal Encoding As String) As Integer
     Private Declare Function SRPlayback Lib "NativeHelpers" (ByRef FileName As String) As Integer
     Private Declare Function SRStop Lib "NativeHelpers" () As Integer
     Private Declare Function SRPausePlayback Lib "NativeHelpers" () As Integer

@@ -108,6 +108,9 @@ namespace Microsoft.WindowsCE.Forms
             catch (IOException) { }
         }
 
+        /// <summary>True when a running process holds the handle as a message window.</summary>
+        public static bool IsWindow(IntPtr hwnd) { return Owner(hwnd) != null; }
+
         /// <summary>Hands a message for a window of another process to that process. False when no running process owns the handle.</summary>
         public static bool Deliver(ref Message m, bool wait)
         {

@@ -45,7 +45,7 @@ namespace Microsoft.WindowsCE.Forms
         [DllImport("coredll")] static extern void coredll_set_bridge(FindCallback find, IsWindowCallback isWindow, DeliverCallback deliver);
         [DllImport("coredll")] static extern IntPtr coredll_deliver(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, int post, out int handled);
         static readonly FindCallback findCallback = c => FindWindow(Marshal.PtrToStringAnsi(c));
-        static readonly IsWindowCallback isWindowCallback = h => Lookup(h) != null || System.Windows.Forms.Control.FromHandle(h) != null ? 1 : 0;
+        static readonly IsWindowCallback isWindowCallback = h => Lookup(h) != null || System.Windows.Forms.Control.FromHandle(h) != null || CrossProcess.IsWindow(h) ? 1 : 0;
         static readonly DeliverCallback deliverCallback = (h, msg, w, l, post) =>
         {
             Message m = Message.Create(h, msg, w, l);
@@ -150,8 +150,9 @@ namespace Microsoft.WindowsCE.Forms
         void Deliver(ref Message m, bool wait)
         {
             if (hwnd == IntPtr.Zero) return;
-            // A window whose thread has ended has no message loop left: its messages go to the pool.
-            if (context == null || context == SynchronizationContext.Current || !owner.IsAlive)
+            // A window whose thread has ended has no message loop left: its messages go to the pool. A post from the
+            // window's own thread is queued to its own loop, as on Windows.
+            if (context == null || !owner.IsAlive || (wait && context == SynchronizationContext.Current))
             {
                 if (wait) { WndProc(ref m); return; }
                 Message copy = m;

@@ -198,7 +198,7 @@ namespace System.Data.SqlServerCe
         {
             if (Connection == null || Connection.Inner == null) throw new InvalidOperationException("The connection is not open.");
             var c = Connection.Inner.CreateCommand();
-            c.CommandText = Dialect(CommandText);
+            c.CommandText = Dialect(DateLiterals(CommandText));
             foreach (SqlCeParameter p in parameters)
             {
                 object v = p.Value;
@@ -206,6 +206,27 @@ namespace System.Data.SqlServerCe
                 c.Parameters.Add(sp);
             }
             return c;
+        }
+
+        static readonly System.Text.RegularExpressions.Regex literal = new System.Text.RegularExpressions.Regex("'((?:[^']|'')*)'");
+
+        /// <summary>
+        /// SQL Server Compact reads a string literal stored in or compared with a datetime column as a date; SQLite keeps
+        /// the text. So a literal that is a date and time as this culture writes it (DateTime.ToString(), e.g. in given
+        /// SQL "Visited >= '12/15/2026 00:00:00'") becomes ISO 8601 text, the form in which SQLite stores, orders and
+        /// reads back dates.
+        /// </summary>
+        static string DateLiterals(string sql)
+        {
+            if (sql == null || sql.IndexOf('\'') < 0) return sql;
+            return literal.Replace(sql, m =>
+            {
+                DateTime d;
+                if (DateTime.TryParseExact(m.Groups[1].Value, new[] { "G", "g", "d" }, System.Globalization.CultureInfo.CurrentCulture,
+                        System.Globalization.DateTimeStyles.None, out d))
+                    return "'" + d.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) + "'";
+                return m.Value;
+            });
         }
 
         static readonly System.Text.RegularExpressions.Regex identity = new System.Text.RegularExpressions.Regex(
