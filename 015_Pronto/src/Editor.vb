@@ -1236,6 +1236,7 @@ Public Class Editor
 						Directory.CreateDirectory(data.path)
 					End If
 					Dim fs As System.IO.FileStream = f.Create()
+					f.Refresh() ' the Exists answer above stays cached in f otherwise (Mono)
 					f.Attributes = FileAttributes.Normal
 
 					' UTF-16 text files get their byte order mark: FE FF for big endian, FF FE for

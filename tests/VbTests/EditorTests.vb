@@ -103,6 +103,17 @@ Public Class EditorTests
         Assert.StartsWith("the house is in the city.", back.ToLower())
     End Sub
 
+    '''<summary>File, new: the FileSaveOrNew dialog's answer creates the empty file of the chosen type and opens it.</summary>
+    <Fact>
+    Public Sub NewFile_CreatesTheFileOfTheChosenTypeAndOpensIt()
+        If IO.File.Exists("/Temp/h006_new.brf") Then IO.File.Delete("/Temp/h006_new.brf")
+        Dim data As New clsDlgSaveOrNew_data
+        data.init("\Temp\", "h006_new", New clsEditorFileType(enEditorFileType.BRF), BrailleCoding.BrailleServices.ContentLCID)
+        Assert.False(CBool(CallOn(Ed, "CreateNewFile", data)))
+        Assert.True(IO.File.Exists("/Temp/h006_new.brf"))
+        Assert.EndsWith("h006_new.brf", FParam().fullname)
+    End Sub
+
     '''<summary>Search, replace, bookmark, and a marked sentence copied and pasted at the end.</summary>
     <Fact>
     Public Sub SearchReplaceBookmarkAndCopyPasteSentence()
