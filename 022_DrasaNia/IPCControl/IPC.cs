@@ -7,6 +7,7 @@
 //   shows), cursor pos="n" (the braille cursor in it), speak (optionally with a sys or def child: system or
 //   reading voice), read, word and character (spoken), block_* and deleted (marking, spoken), read_start
 //   and read_stop (continuous reading: asked of the service, speech stopped). Other elements are ignored.
+// - SetHasControls(true) (the web browser): the keys the control gets are sent on to the service.
 using System;
 using System.IO;
 using System.IO.Pipes;
@@ -61,6 +62,19 @@ namespace IPCControl
 				if (rxPipe != null) rxPipe.Dispose();
 				txPipe = rxPipe = null;
 			}
+		}
+
+		/// <summary>Tells the control that what it shows holds controls of its own (the web browser's pages: links, form
+		/// fields); the keys it gets then go on to the service as &lt;key code="n" /&gt; (n: the virtual key code).</summary>
+		public void SetHasControls(bool hasControls) { this.hasControls = hasControls; }
+		bool hasControls;
+
+		protected override bool IsInputKey(Keys keyData) { return hasControls || base.IsInputKey(keyData); }
+
+		protected override void OnKeyDown(KeyEventArgs e)
+		{
+			base.OnKeyDown(e);
+			if (hasControls && !e.Handled) Send("<key code=\"" + (int)e.KeyCode + "\" />");
 		}
 
 		/// <summary>Sends one message to the service; nothing happens while not connected.</summary>

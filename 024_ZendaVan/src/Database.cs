@@ -152,6 +152,37 @@ namespace ZendaVan
         }
 
 
+        protected int Exec(string sql, params object[] values)
+        {
+            using (SqlCeCommand cmd = Command(sql, values))
+                return cmd.ExecuteNonQuery();
+        }
+
+        protected DataTable Select(string sql, params object[] values)
+        {
+            DataTable table = new DataTable();
+            using (SqlCeCommand cmd = Command(sql, values))
+            using (IDataReader r = cmd.ExecuteReader())
+                table.Load(r);
+            return table;
+        }
+
+        /// <summary>A command whose values are given as parameters @p0, @p1, ...</summary>
+        SqlCeCommand Command(string sql, object[] values)
+        {
+            SqlCeCommand cmd = new SqlCeCommand(sql, Connection);
+            for (int i = 0; i < values.Length; i++)
+            {
+                SqlCeParameter p = new SqlCeParameter("@p" + i, values[i] ?? DBNull.Value);
+                if (values[i] is DateTime)
+                    p.DbType = DbType.DateTime;
+                else if (values[i] is int)
+                    p.DbType = DbType.Int32;
+                cmd.Parameters.Add(p);
+            }
+            return cmd;
+        }
+
         protected virtual string GetCreateTableSQL() { return ""; }
 
 

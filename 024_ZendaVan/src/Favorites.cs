@@ -101,7 +101,8 @@ namespace ZendaVan
         {
           FavMI mi = new FavMI();
           mi.Text = Path.GetFileNameWithoutExtension(fileInfo.FullName);
-          mi.Filename = fileInfo.FullName;
+          // As a device path (backslashes): UrlFile strips '/' from names.
+          mi.Filename = fileInfo.FullName.Replace(Path.DirectorySeparatorChar, '\\');
           mi.Click += new System.EventHandler(this.mi_Click);
           parentMi.MenuItems.Add(mi);
           anythingFound = true;

@@ -5,7 +5,7 @@ namespace ZendaVan
   /// <summary>
   /// Local history of visited pages, kept in webhistory.sdf under the user folder.
   /// </summary>
-  public class HistoryDB : Pronto.Database
+  public class HistoryDB : Database
   {
     public HistoryDB()
       : base(Pronto.Strings.Pathes.User + @"\webhistory.sdf")
@@ -89,9 +89,8 @@ namespace ZendaVan
 
       // A first visit is stored with a count of 0, so the count is the number of repeat visits.
       int hitCount = 0;
-      // When the URL is already stored, every existing row gets the incremented count, and then a
-      // further row is still inserted below, so one URL can have several rows, each with its own
-      // Visited time.
+      // A URL keeps one row: a repeat visit gives that row the incremented count and the new
+      // Visited time, and no further row is inserted.
       if (recordsRD.Read()) // URL exists?
       {
         hitCount = Convert.ToInt32(recordsRD[HistoryDB.FieldHitCount].ToString());
@@ -99,8 +98,10 @@ namespace ZendaVan
         string updataeExpr = "";
         updataeExpr += HistoryDB.FieldHitCount + " = '" + hitCount.ToString() + "'";
         UpdateRecords(HistoryDB.Table, HistoryDB.FieldURL + " = '" + EscapeSql(url) + "'", updataeExpr);
+        Exec("UPDATE " + Table + " SET " + FieldVisited + " = @p0 WHERE " + FieldURL + " = @p1", DateTime.Now, url);
       }
-
+      else
+      {
       string sql = "";
       // Title is escaped inline rather than through EscapeSql, so a null title throws here, after
       // the database was opened.
@@ -112,6 +113,7 @@ namespace ZendaVan
       // this class must build them the same way.
       sql += "'" + DateTime.Now.ToString() + "'";
       AddRecord(HistoryDB.Table, sql);
+      }
 
       recordsRD.Close();
       recordsDS.Dispose();

@@ -47,7 +47,7 @@ namespace ZendaVan
           {
             Pronto.StandardDialogs.MsgBox.Show(OwnerWebBrowser.Strings.FileDoesNotExistMsg,
               Pronto.StandardDialogs.MsgBox.enButtons.OK,
-              Pronto.StandardDialogs.MsgBox.enDefaultBt.Button3,
+              Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK,
               new Pronto.StandardDialogs.MsgBox.MsgBoxDone(msgbox_done));
             // Returning keeps the dialog open; msgbox_done puts focus back on the address once the
             // message is dismissed.

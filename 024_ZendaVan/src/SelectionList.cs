@@ -183,7 +183,7 @@ namespace ZendaVan
 
 			// Post speech and braille for the title on form load
 			// which also activates the form
-			Pronto.FormReader.clsLocData locData = formReader.get_LocalisationData( SelectListBox );
+			Pronto.FormReader.clsLocData locData = formReader[ SelectListBox ];
 			locData.braille = selectionLabel;
 			locData.speech = selectionLabel;
 			}

@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Collections.Generic;
 
-using Pronto.Audio;
+using static Pronto.Audio;
 using System.Windows.Forms;
 using System.Net;
 using System.Xml;
@@ -43,13 +43,13 @@ namespace ZendaVan
         public bool StreamAudioFile(string file, bool definatelyAudioStream)
         {
             string playUrl = null;
-            MP3Player.MP3Technology playerType = MP3Player.MP3Technology.NpAudio;
+            MP3Player.MP3Technology playerType = MP3Player.MP3Technology.XAUDIO;
             string playTitle = null;
 
             if (file.StartsWith("mms:") || file.StartsWith("mmsu:") || file.StartsWith("mmst:") || file.StartsWith("rtsp:"))
             {
                 playUrl = file;
-                playerType = MP3Player.MP3Technology.WMP;
+                playerType = MP3Player.MP3Technology.DIRECTSHOW;
             }
             else
             {
@@ -83,7 +83,7 @@ namespace ZendaVan
                     case ".asx":   
                     case ".wax":    
                         playUrl = GetUrlFromASX(playlist, out playTitle);
-                        playerType = MP3Player.MP3Technology.WMP;
+                        playerType = MP3Player.MP3Technology.DIRECTSHOW;
                         break;
                     case ".mp3": 
                         playUrl = file; 
@@ -98,7 +98,7 @@ namespace ZendaVan
                 if (definatelyAudioStream)
                 {
                     playUrl = file;
-                    playerType = MP3Player.MP3Technology.WMP;
+                    playerType = MP3Player.MP3Technology.DIRECTSHOW;
                 }
             }
 
@@ -125,17 +125,17 @@ namespace ZendaVan
             MP3Player oldPlayer = Player;
             Player = null;
 
-            if (playerType == MP3Player.MP3Technology.NpAudio)
+            if (playerType == MP3Player.MP3Technology.XAUDIO)
             {
-                MP3Player = new MP3Player(playerType, enPriority.Normal);
+                MP3Player = new MP3Player(playerType, enPriority.NORMAL);
                 MP3Player.OnTimecode += Player_OnTimecode;
                 MP3Player.OnPlayerError += MP3Player_OnPlayerError;
             }
 
             // WMPLayer
-            if ((WMPlayer == null) && playerType == MP3Player.MP3Technology.WMP)
+            if ((WMPlayer == null) && playerType == MP3Player.MP3Technology.DIRECTSHOW)
             {
-                WMPlayer = new MP3Player(playerType, enPriority.Normal);
+                WMPlayer = new MP3Player(playerType, enPriority.NORMAL);
                 WMPlayer.OnTimecode += Player_OnTimecode;
                 WMPlayer.OnPlayerError += WMPlayer_OnPlayerError;
             }
@@ -143,7 +143,7 @@ namespace ZendaVan
             // pick player
             switch (playerType)
             {
-                case MP3Player.MP3Technology.WMP:
+                case MP3Player.MP3Technology.DIRECTSHOW:
                     Player = WMPlayer;
                     break;
                 default:
@@ -190,7 +190,7 @@ namespace ZendaVan
         {
             if (CurrentAudioUrl.StartsWith("http://"))
             {
-                Play(CurrentAudioUrl, MP3Player.MP3Technology.NpAudio, CurrentURL, CurrentTitle);
+                Play(CurrentAudioUrl, MP3Player.MP3Technology.XAUDIO, CurrentURL, CurrentTitle);
             }
             else
             {
@@ -212,7 +212,7 @@ namespace ZendaVan
             
             if (WB != null)
             {
-                Pronto.StandardDialogs.MsgBox.ShowMessage(WB.Strings.AudioStreamingFailed, Pronto.StandardDialogs.MsgBox.enMessageType.Error);
+                Pronto.StandardDialogs.MsgBox.ShowMessage(WB.Strings.AudioStreamingFailed, Pronto.StandardDialogs.MsgBox.enMessageType.error);
             }
         }
 
@@ -222,7 +222,7 @@ namespace ZendaVan
         }
 
         /// <summary>
-        /// pause followed by resume while playing.
+        /// Pauses while playing, else resumes.
         /// </summary>
         public void ResumePause()
         {
@@ -231,11 +231,10 @@ namespace ZendaVan
                 if (Player.status() == MP3Player.enMP3Status.playing)
                 {
                     Player.pause();
-                    Player.resume();
                 }
                 else
                 {
-                    Player.pause();
+                    Player.resume();
                 }
             }
         }
@@ -555,7 +554,7 @@ namespace ZendaVan
         /// </summary>
         bool OverrideStreamPlayerType(string audioUrl, out MP3Player.MP3Technology playerType)
         {
-            playerType = MP3Player.MP3Technology.NpAudio;
+            playerType = MP3Player.MP3Technology.XAUDIO;
 
             if (_streamOverrides == null)
             {

@@ -8,11 +8,10 @@ using System.IO;
 using System.Reflection;
 using System.Runtime.InteropServices;
 
-using OpenNETCF.Win32;
 using IPCControl;
 using System.Xml;
 using Pronto;
-using Pronto.Strings;
+using static Pronto.Strings;
 using Pronto.StandardDialogs;
 using Pronto.Tools;
 
@@ -1084,7 +1083,7 @@ namespace ZendaVan
 			OpenFile.FileFilter.FileSearchPattern = "*.htm,*.html,*.txt,*.asx,*.m3u,*.pls";
 
 			AppManager = new AppManager(this);
-			AppManager.AddMenuItem("Web Browser", AppManager.MenuSection.GENERAL, 1000);
+			AppManager.AddMenuItem("Web Browser", AppManager.MenuSection.main, 1000);
 
 			// Translations and saved user settings are loaded before the certificate option below
 			// is read from Settings.
@@ -1139,7 +1138,7 @@ namespace ZendaVan
 		{
 			// In the PRONTO interface style, the focus message reads the current word. Other
 			// styles speak the browser's name.
-			if (Config.UI_Style == Config.enUI_Style.PRONTO)
+			if (Config.UI_Style == Config.enUI_Style.screenreader)
 			{
 				menuItemCurWord_Click(null, null);
 			}
@@ -1167,7 +1166,7 @@ namespace ZendaVan
             menuItemHistoryThursday.Enabled = false;
             menuItemHistoryFriday.Enabled = false;
             menuItemHistorySaturday.Enabled = false;
-			DayOfWeek Today = DateTime.Now.DayOfWeek;
+			DayOfWeek Today = System.DateTime.Now.DayOfWeek;
             switch (Today)
             {
 				case DayOfWeek.Saturday:
@@ -1218,7 +1217,7 @@ namespace ZendaVan
 			// started.
 			if (!File.Exists(@"\windows\mshtml.dll"))
 			{
-				MsgBox.Show(Strings.NoMSHTMLDll, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, null);
+				MsgBox.Show(Strings.NoMSHTMLDll, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 				return;
 			}
 
@@ -1279,7 +1278,7 @@ namespace ZendaVan
 				}
 				else
 				{
-					MsgBox.Show(Strings.FailedToStartWebService, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, null);
+					MsgBox.Show(Strings.FailedToStartWebService, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 					return;
 				}
 
@@ -1345,7 +1344,7 @@ namespace ZendaVan
 				System.Threading.Thread.Sleep(50);
 			}
 			
-			MsgBox.Show(Strings.ProblemLoadingPageMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, new MsgBox.MsgBoxDone(request_restart_handler));
+			MsgBox.Show(Strings.ProblemLoadingPageMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(request_restart_handler));
 		}
 
 		private void request_restart_handler(DialogResult result)
@@ -1531,7 +1530,7 @@ namespace ZendaVan
 									SuppressActivateMsg = true;
 									FindDlg.Hide();
 									str_buf = Strings.FoundMsg.Replace("_TEXT_", FindDlg.GetText());
-									MsgBox.ShowMessage(str_buf, MsgBox.enMessageType.NOTIFY);
+									MsgBox.ShowMessage(str_buf, MsgBox.enMessageType.hint);
 								}
 								break;
 
@@ -1541,7 +1540,7 @@ namespace ZendaVan
 									SuppressActivateMsg = true;
 									FindDlg.Hide();
 									str_buf = Strings.NotFoundMsg.Replace("_TEXT_", FindDlg.GetText());
-									MsgBox.ShowMessage(str_buf, MsgBox.enMessageType.ERROR);
+									MsgBox.ShowMessage(str_buf, MsgBox.enMessageType.error);
 								}
 								break;
 								
@@ -1569,23 +1568,23 @@ namespace ZendaVan
 								break;
 
 							case "save_target_failed" :
-								MsgBox.ShowMessage(Strings.SaveTargetFailedMsg, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Strings.SaveTargetFailedMsg, MsgBox.enMessageType.error);
 								break;
 
 							case "save_succeeded" :
-								MsgBox.ShowMessage(Strings.SaveSucceededMsg, MsgBox.enMessageType.SUCCESS);
+								MsgBox.ShowMessage(Strings.SaveSucceededMsg, MsgBox.enMessageType.reply);
 								break;
 
 							case "save_failed" :
-								MsgBox.ShowMessage(Strings.SaveFailedMsg, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Strings.SaveFailedMsg, MsgBox.enMessageType.error);
 								break;
 
 							case "frame" :
-								MsgBox.ShowMessage(Strings.Frame + " " + node.InnerText, MsgBox.enMessageType.INFO);
+								MsgBox.ShowMessage(Strings.Frame + " " + node.InnerText, MsgBox.enMessageType.hint);
 								break;
 
 							case "invalid_access_key" :
-								MsgBox.ShowMessage(Strings.InvalidAccessKey, MsgBox.enMessageType.INFO);
+								MsgBox.ShowMessage(Strings.InvalidAccessKey, MsgBox.enMessageType.hint);
 								break;
 
 							case "navigating" :
@@ -1605,7 +1604,7 @@ namespace ZendaVan
 								break;
 
 							case "no_info":
-								MsgBox.ShowMessage(Strings.NoInfoMsg, MsgBox.enMessageType.INFO);
+								MsgBox.ShowMessage(Strings.NoInfoMsg, MsgBox.enMessageType.hint);
 								break;
 
 							case "link_info":
@@ -1629,7 +1628,7 @@ namespace ZendaVan
 								{
 									DLProgressDlg.Hide();
 								}
-								MsgBox.ShowMessage(Strings.DownloadFailed, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Strings.DownloadFailed, MsgBox.enMessageType.error);
 								break;
 
 							case "download_failed_create_file" :
@@ -1637,7 +1636,7 @@ namespace ZendaVan
 								{
 									DLProgressDlg.Hide();
 								}
-								MsgBox.ShowMessage(Strings.DownloadFailedCreateFileMsg, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Strings.DownloadFailedCreateFileMsg, MsgBox.enMessageType.error);
 								break;
 
 							case "download_failed_write_file" :
@@ -1647,7 +1646,7 @@ namespace ZendaVan
 								{
 									DLProgressDlg.Hide();
 								}
-								MsgBox.ShowMessage(Strings.DownloadFailedWriteFileMsg, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Strings.DownloadFailedWriteFileMsg, MsgBox.enMessageType.error);
 								break;
 
 							case "dl_no_connection" :
@@ -1655,19 +1654,19 @@ namespace ZendaVan
 								{
 									DLProgressDlg.Hide();
 								}
-								MsgBox.Show(Strings.DownloadNoConnection, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, new MsgBox.MsgBoxDone(DLNoConnCallback));
+								MsgBox.Show(Strings.DownloadNoConnection, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, new MsgBox.MsgBoxDone(DLNoConnCallback));
 								break;
 
 							case "move_failed":
-								Pronto.Audio.beep(Pronto.Audio.enBeep.ERROR, false);
+								Pronto.Audio.beep(Pronto.Audio.enBeep.err, false);
 								break;
 						
 							case "at_top" :
-								MsgBox.ShowMessage(Strings.AtTopOfDocMsg, MsgBox.enMessageType.NOTIFY);
+								MsgBox.ShowMessage(Strings.AtTopOfDocMsg, MsgBox.enMessageType.hint);
 								break;
 
 							case "at_end" :
-								MsgBox.ShowMessage(Strings.AtEndOfDocMsg, MsgBox.enMessageType.NOTIFY);
+								MsgBox.ShowMessage(Strings.AtEndOfDocMsg, MsgBox.enMessageType.hint);
 								break;
 
 							case "copy_start" :
@@ -1676,14 +1675,14 @@ namespace ZendaVan
 
 							case "copy_data" :
 								BeepStop();
-								Pronto.Tools.Clipboard.SetData(Pronto.Tools.Clipboard.ClipboardFormats.CLIPBOARD_TEXT, node.InnerText);
+								Pronto.Tools.Clipboard.SetData(Pronto.Tools.Clipboard.ClipboardFormats.CF_TEXT, node.InnerText);
 								XmlElement copied = xmlDoc.CreateElement("block_copied");
 								BrowserIPC.Text = copied.OuterXml;
 								break;
 
 							case "copy_no_data" :
 								BeepStop();
-								MsgBox.ShowMessage(Pronto.Strings.RichtextboxControl.Sp_NothingMarked, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Pronto.Strings.RichtextboxControl.Sp_NothingMarked, MsgBox.enMessageType.error);
 								break;
 
 							case "offer_file" :
@@ -1695,11 +1694,11 @@ namespace ZendaVan
 								break;
 
 							case "temp_files_deleted" :
-								MsgBox.ShowMessage(Strings.TempFilesDeletedMsg, MsgBox.enMessageType.SUCCESS);
+								MsgBox.ShowMessage(Strings.TempFilesDeletedMsg, MsgBox.enMessageType.reply);
 								break;
 
 							case "temp_files_delete_failed" :
-								MsgBox.ShowMessage(Strings.TempFilesDeleteFailedMsg, MsgBox.enMessageType.ERROR);
+								MsgBox.ShowMessage(Strings.TempFilesDeleteFailedMsg, MsgBox.enMessageType.error);
 								break;
 
 							case "request_restart":
@@ -1716,15 +1715,15 @@ namespace ZendaVan
 
 							//Table feature
 							case "not_in_table":
-								MsgBox.ShowMessage(Strings.NotInTableMsg, MsgBox.enMessageType.NOTIFY);
+								MsgBox.ShowMessage(Strings.NotInTableMsg, MsgBox.enMessageType.hint);
 								break;
 
 							case "not_in_cell":
-								MsgBox.ShowMessage(Strings.NotInCellMsg, MsgBox.enMessageType.NOTIFY);
+								MsgBox.ShowMessage(Strings.NotInCellMsg, MsgBox.enMessageType.hint);
 								break;
 
 							case "not_in_row":
-								MsgBox.ShowMessage(Strings.NotInRowMsg, MsgBox.enMessageType.NOTIFY);
+								MsgBox.ShowMessage(Strings.NotInRowMsg, MsgBox.enMessageType.hint);
 								break;
 
 							case "table":
@@ -1868,7 +1867,7 @@ namespace ZendaVan
 			// announced.
 			if (WindowsDlg.BrowsersListBox.Items.Count > 0)
 			{
-				MsgBox.ShowMessage(Strings.NewWindowHasOpenedMsg, MsgBox.enMessageType.INFO);
+				MsgBox.ShowMessage(Strings.NewWindowHasOpenedMsg, MsgBox.enMessageType.hint);
 			}
 
 			XmlElement myXml = (XmlElement) node;
@@ -2112,7 +2111,7 @@ namespace ZendaVan
 				DLProgressDlg.Hide();
 			}
 
-			MsgBox.ShowMessage(Strings.DownloadCompleteMsg, MsgBox.enMessageType.INFO);
+			MsgBox.ShowMessage(Strings.DownloadCompleteMsg, MsgBox.enMessageType.hint);
 			OnDownloadComplete(file);
 		}
 
@@ -2325,13 +2324,13 @@ namespace ZendaVan
 			/// </summary>
 			private void ShowInfoMessage(string s)
 		{
-			if (Config.UI_Style == Config.enUI_Style.PRONTO)
+			if (Config.UI_Style == Config.enUI_Style.screenreader)
 			{
-				MsgBox.ShowMessage(s, MsgBox.enMessageType.SUCCESS);
+				MsgBox.ShowMessage(s, MsgBox.enMessageType.reply);
 			}
 			else
 			{
-				MsgBox.ShowMessage(s, MsgBox.enMessageType.NOTIFY);
+				MsgBox.ShowMessage(s, MsgBox.enMessageType.hint);
 			}
 		}
 
@@ -2340,7 +2339,7 @@ namespace ZendaVan
 			string str = caption + ": " + text;
 			// The service sends MessageBox style flags as a decimal string. The low nibble selects
 			// the button set and bits 8 to 11 select the default button. For example, 0x104 (260)
-			// gives YESNO with iDefaultButton 1, which is Defbt3. A type string that is not a
+			// gives YesNo with iDefaultButton 1, which is BtNo. A type string that is not a
 			// number throws, and OnRxedMsg swallows that, so no box is shown.
 			uint iType = (Convert.ToUInt32(type)) & 0x0F;
 			uint iDefaultButton = (Convert.ToUInt32(type) & 0xF00) >> 8;
@@ -2351,60 +2350,60 @@ namespace ZendaVan
 			{
 				case 0:
 					buttons = MsgBox.enButtons.OK;
-					defBt = MsgBox.enDefaultBt.Defbt2;
+					defBt = MsgBox.enDefaultBt.BtOK;
 					break;
 
 				case 1:
-					buttons = MsgBox.enButtons.OKCANCEL;
-					defBt = (iDefaultButton == 0) ? MsgBox.enDefaultBt.Defbt2 : MsgBox.enDefaultBt.Defbt4;
+					buttons = MsgBox.enButtons.OKCancel;
+					defBt = (iDefaultButton == 0) ? MsgBox.enDefaultBt.BtOK : MsgBox.enDefaultBt.BtCancel;
 					break;
 
 				// Button set 2 has no case and falls through to default together with 5 and every
 				// value that is not listed.
 				case 3:
-					buttons = MsgBox.enButtons.YESNOCANCEL;
+					buttons = MsgBox.enButtons.YesNoCancel;
 					switch (iDefaultButton)
 					{
 						case 0:
-							defBt = MsgBox.enDefaultBt.Defbt1;
+							defBt = MsgBox.enDefaultBt.BtYes;
 							break;
 
 						case 1:
-							defBt = MsgBox.enDefaultBt.Defbt3;
+							defBt = MsgBox.enDefaultBt.BtNo;
 							break;
 
 						case 2:
-							defBt = MsgBox.enDefaultBt.Defbt4;
+							defBt = MsgBox.enDefaultBt.BtCancel;
 							break;
 
 						default:
-							defBt = MsgBox.enDefaultBt.Defbt1;
+							defBt = MsgBox.enDefaultBt.BtYes;
 							break;
 					}
 					break;
 
 				case 4:
-					buttons = MsgBox.enButtons.YESNO;
+					buttons = MsgBox.enButtons.YesNo;
 					switch (iDefaultButton)
 					{
 						case 0:
-							defBt = MsgBox.enDefaultBt.Defbt1;
+							defBt = MsgBox.enDefaultBt.BtYes;
 							break;
 
 						case 1:
-							defBt = MsgBox.enDefaultBt.Defbt3;
+							defBt = MsgBox.enDefaultBt.BtNo;
 							break;
 
 						default:
-							defBt = MsgBox.enDefaultBt.Defbt1;
+							defBt = MsgBox.enDefaultBt.BtYes;
 							break;
 					}
 					break;
 
 				case 5:
 				default:
-					buttons = MsgBox.enButtons.OKCANCEL;
-					defBt = MsgBox.enDefaultBt.Defbt4;
+					buttons = MsgBox.enButtons.OKCancel;
+					defBt = MsgBox.enDefaultBt.BtCancel;
 					break;
 			}
 			MsgBox.Show(str, buttons, defBt, new MsgBox.MsgBoxDone(msgbox_done));
@@ -2419,8 +2418,8 @@ namespace ZendaVan
 
 		private void OnMsgBoxLoopQu()
 		{
-			MsgBox.enButtons buttons = MsgBox.enButtons.YESNO;
-			MsgBox.enDefaultBt defBt = MsgBox.enDefaultBt.Defbt1;
+			MsgBox.enButtons buttons = MsgBox.enButtons.YesNo;
+			MsgBox.enDefaultBt defBt = MsgBox.enDefaultBt.BtYes;
 			MsgBox.Show(Strings.MsgboxLoopQuMsg, buttons, defBt, new MsgBox.MsgBoxDone(msgbox_done));
 		}
 
@@ -2455,7 +2454,7 @@ namespace ZendaVan
 
 		private void DownloadSaveAs_done(SaveAsDlg.enButton result, string fullname)
 		{
-			if (result == SaveAsDlg.enButton.SAVE)
+			if (result == SaveAsDlg.enButton.BtSave)
 			{
 				// The move is skipped when the chosen name equals the source, because File.Move
 				// onto the same path would fail.
@@ -2481,8 +2480,8 @@ namespace ZendaVan
 							// This is kept in a static field so play_audio_done can find the file
 							// after the asynchronous message box closes.
 							LastAudioDLFile = fullname;
-							MsgBox.enButtons buttons = MsgBox.enButtons.YESNO;
-							MsgBox.enDefaultBt defBt = MsgBox.enDefaultBt.Defbt1;
+							MsgBox.enButtons buttons = MsgBox.enButtons.YesNo;
+							MsgBox.enDefaultBt defBt = MsgBox.enDefaultBt.BtYes;
 							string msg = Strings.PlayAudioFileDLMsg.Replace("_FILE_", Path.GetFileName(fullname));
 							MsgBox.Show(msg, buttons, defBt, new MsgBox.MsgBoxDone(play_audio_done));
 							break;
@@ -2528,7 +2527,7 @@ namespace ZendaVan
 		/// </summary>
 		private void SelectFile_done(OpenFileDlg.enButton result, string fullname)
 		{
-			if (result != OpenFileDlg.enButton.OK)
+			if (result != OpenFileDlg.enButton.BtOpen)
 			{
 				fullname = "";
 			}
@@ -2554,12 +2553,12 @@ namespace ZendaVan
 				AppManager.OfferFile(file, null, ref consumed);
 				if (!consumed)
 				{
-					MsgBox.Show(Strings.CouldNotOpenFileMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, null);
+					MsgBox.Show(Strings.CouldNotOpenFileMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 				}
 			}
 			catch (System.Exception ex)
 			{
-				MsgBox.ShowMessage(ex.Message, MsgBox.enMessageType.ERROR);
+				MsgBox.ShowMessage(ex.Message, MsgBox.enMessageType.error);
 			}
 		}
 
@@ -2755,7 +2754,7 @@ namespace ZendaVan
 				// last item. With no items left this sets -1, which clears the selection.
 				WindowsDlg.BrowsersListBox.SelectedIndex = (removeIndex >= itemsRemaining) ? itemsRemaining - 1 : removeIndex;
 				
-				MsgBox.ShowMessage(Strings.WindowClosedMsg, MsgBox.enMessageType.INFO);
+				MsgBox.ShowMessage(Strings.WindowClosedMsg, MsgBox.enMessageType.hint);
 				WindowsDlg.BrowsersListBox.Focus();
 			}
 		}
@@ -2833,7 +2832,7 @@ namespace ZendaVan
 
 		private void SaveAs_done(SaveAsDlg.enButton result, string fullname)
 		{
-			if (result == SaveAsDlg.enButton.SAVE)
+			if (result == SaveAsDlg.enButton.BtSave)
 			{
 				SuppressActivateMsg = true;
 				// Characters that are not allowed in file names are removed. The backslash is
@@ -2972,7 +2971,7 @@ namespace ZendaVan
 
 		private void OpenFile_done(OpenFileDlg.enButton result, string fullname)
 		{
-			if (result == OpenFileDlg.enButton.OK)
+			if (result == OpenFileDlg.enButton.BtOpen)
 			{
 				SuppressActivateMsg = true;
 
@@ -3039,7 +3038,7 @@ namespace ZendaVan
 				}
 				historyDataRecords.Dispose();
 			}
-			MsgBox.Show(Strings.NoHistoryMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, null);
+			MsgBox.Show(Strings.NoHistoryMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 		}
 
 		private string FavoritesPath()
@@ -3138,7 +3137,7 @@ namespace ZendaVan
 		{
 			// FavSaveUrl is set by FavSave before the dialog opens. An empty url means there is
 			// nothing to store.
-			if (result != SaveAsDlg.enButton.SAVE || string.IsNullOrEmpty(FavSaveUrl)) return;
+			if (result != SaveAsDlg.enButton.BtSave || string.IsNullOrEmpty(FavSaveUrl)) return;
 
 			// The .url extension is added if it is missing, so the favorite is still recognised as
 			// a shortcut by AppManager_On_FileOffered.
@@ -3168,7 +3167,7 @@ namespace ZendaVan
 			{
 				FavDlg.Dispose();
 				FavDlg = null;
-				MsgBox.Show(Strings.NoFavoritesMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.Defbt2, null);
+				MsgBox.Show(Strings.NoFavoritesMsg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null);
 			}
 		}
 
@@ -3180,7 +3179,7 @@ namespace ZendaVan
 
 		private void menuItemHistoryDelete_Click(object sender, System.EventArgs e)
 		{
-			MsgBox.Show(Strings.DeleteHistoryQu, MsgBox.enButtons.YESNO, MsgBox.enDefaultBt.Defbt1, new MsgBox.MsgBoxDone(menuItemHistoryDelete_done));
+			MsgBox.Show(Strings.DeleteHistoryQu, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtYes, new MsgBox.MsgBoxDone(menuItemHistoryDelete_done));
 		}
 
 		private void menuItemHistoryDelete_done(DialogResult result)
@@ -3189,7 +3188,7 @@ namespace ZendaVan
 			{
 				History.DeleteDatabase();
 				IPCSend("history_delete", null);
-				MsgBox.ShowMessage(Strings.HistoryDeletedMsg, MsgBox.enMessageType.SUCCESS);
+				MsgBox.ShowMessage(Strings.HistoryDeletedMsg, MsgBox.enMessageType.reply);
 			}
 		}
 
@@ -3234,7 +3233,7 @@ namespace ZendaVan
 			{
 				// A clipboard that has no text sends an empty paste element. Clipboard errors are
 				// ignored.
-				string str = Pronto.Tools.Clipboard.GetData(Pronto.Tools.Clipboard.ClipboardFormats.CLIPBOARD_TEXT) as string;
+				string str = Pronto.Tools.Clipboard.GetData(Pronto.Tools.Clipboard.ClipboardFormats.CF_TEXT) as string;
 				IPCSend("paste", str);
 			}
 			catch (Exception)
@@ -3453,7 +3452,7 @@ namespace ZendaVan
 			}
 			else
 			{
-				MsgBox.ShowMessage(Strings.NoAudioStreamMsg, MsgBox.enMessageType.ERROR);
+				MsgBox.ShowMessage(Strings.NoAudioStreamMsg, MsgBox.enMessageType.error);
 			}
 
 		}
@@ -3604,7 +3603,7 @@ namespace ZendaVan
 			if (feeds == null)
 			{
 				string msg = Strings.WebFeedNoneOnThisPage;
-				MsgBox.ShowMessage(msg, MsgBox.enMessageType.WARNING);
+				MsgBox.ShowMessage(msg, MsgBox.enMessageType.warning);
 			}
 			else
 			{

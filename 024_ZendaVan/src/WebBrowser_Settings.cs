@@ -1,5 +1,5 @@
 using Pronto;
-using Pronto.Strings;
+using static Pronto.Strings;
 using Pronto.StandardDialogs;
 
 namespace ZendaVan

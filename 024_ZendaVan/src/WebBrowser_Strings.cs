@@ -1,7 +1,7 @@
 using System;
 using System.IO;
 using Pronto;
-using Pronto.Strings;
+using static Pronto.Strings;
 using Pronto.StandardDialogs;
 
 namespace ZendaVan

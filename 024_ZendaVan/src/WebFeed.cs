@@ -4,8 +4,6 @@ using System.Data;
 
 using System.IO;
 
-using QuaneRex.Utility;
-using Dorbero;
 
 namespace ZendaVan
 {

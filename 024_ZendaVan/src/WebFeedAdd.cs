@@ -79,14 +79,14 @@ namespace ZendaVan
         Hide();
         // wf is non-null here because subscribed is only set inside the block that creates it.
         string msg = Strings.WebFeedSubscribed.Replace("_TITLE_", wf.Title);
-        Pronto.StandardDialogs.MsgBox.ShowMessage(msg, Pronto.StandardDialogs.MsgBox.enMessageType.Success); 
+        Pronto.StandardDialogs.MsgBox.ShowMessage(msg, Pronto.StandardDialogs.MsgBox.enMessageType.reply); 
       }
       else // failed
       {
         // On failure the dialog stays open with focus on the address so it can be edited.
         FeedUrlTextBox.Focus();
         string msg = Strings.WebFeedAddFailed.Replace("_URL_", s);
-        Pronto.StandardDialogs.MsgBox.ShowMessage(msg, Pronto.StandardDialogs.MsgBox.enMessageType.Warning); 
+        Pronto.StandardDialogs.MsgBox.ShowMessage(msg, Pronto.StandardDialogs.MsgBox.enMessageType.warning); 
       }
     }
 

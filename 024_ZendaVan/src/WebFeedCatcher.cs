@@ -1,7 +1,6 @@
 using System;
 using System.Threading;
 using System.Windows.Forms;
-using OpenNETCF.Threading;
 
 namespace ZendaVan
 {
@@ -23,7 +22,7 @@ namespace ZendaVan
         }
         private WebFeedDB _DB;
         private Thread _Thread;
-        private OpenNETCF.Threading.EventWaitHandle[] _Events;
+        private EventWaitHandle[] _Events;
 
         private enum ThreadEvents : int
         {
@@ -45,11 +44,11 @@ namespace ZendaVan
 
             // One auto-reset handle per ThreadEvents value; WaitAny's returned index maps back to
             // that enum.
-            this._Events = new OpenNETCF.Threading.EventWaitHandle[(int)ThreadEvents.EventCount];
+            this._Events = new EventWaitHandle[(int)ThreadEvents.EventCount];
 
             for (ThreadEvents i = ThreadEvents.ClosingEvent; i < ThreadEvents.EventCount; i++)
             {
-                this._Events[(int)i] = new OpenNETCF.Threading.EventWaitHandle(false, OpenNETCF.Threading.EventResetMode.AutoReset);
+                this._Events[(int)i] = new EventWaitHandle(false, EventResetMode.AutoReset);
             }
 
 
@@ -94,7 +93,7 @@ namespace ZendaVan
 
                 }
 
-                int iSignalIndex = OpenNETCF.Threading.EventWaitHandle.WaitAny(this._Events, iSleep, false);
+                int iSignalIndex = EventWaitHandle.WaitAny(this._Events, iSleep, false);
 
                 // Reset to the maximum so the loop below can lower it to the nearest channel
                 // expiry.

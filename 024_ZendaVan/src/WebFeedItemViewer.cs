@@ -421,7 +421,7 @@ namespace ZendaVan
 				// later through DLCallback, not here.
 				if (System.IO.File.Exists(fn))
 				{
-					MsgBox.Show(FileExistsStr, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.Button2, new MsgBox.MsgBoxDone(DLCallback));
+					MsgBox.Show(FileExistsStr, MsgBox.enButtons.YesNo, MsgBox.enDefaultBt.BtNo, new MsgBox.MsgBoxDone(DLCallback));
 				}
 				else
 				{
@@ -432,7 +432,7 @@ namespace ZendaVan
 		}
 		private void DLCallback (DialogResult result)
 		{
-			if (result == DialogResult.OK)
+			if (result == DialogResult.Yes)
 			{
 				// The current entry is read again here because the dialog is not modal, so the
 				// view may have moved on in between.

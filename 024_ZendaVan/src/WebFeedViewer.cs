@@ -183,7 +183,7 @@ namespace ZendaVan
                 msgStr = msgStr.Replace("_TITLE_", selItem.Title);
                 // The second button is the default, so pressing enter cancels the destructive
                 // action.
-                MsgBox.Show(msgStr, MsgBox.enButtons.OkCancel, MsgBox.enDefaultBt.Button2,
+                MsgBox.Show(msgStr, MsgBox.enButtons.OKCancel, MsgBox.enDefaultBt.BtCancel,
                             new MsgBox.MsgBoxDone(unsubscribe_handler));
             }
         }
@@ -193,8 +193,7 @@ namespace ZendaVan
         /// </summary>
         private void unsubscribe_handler(DialogResult result)
         {
-            // The dialog shows OK and Cancel, yet only Yes is acted on here.
-            if (result == DialogResult.Yes)
+            if (result == DialogResult.OK)
             {
                 ListItem selItem = (ListItem)WebFeedsList.SelectedItem;
                 if (selItem != null)
@@ -210,7 +209,7 @@ namespace ZendaVan
                     {
                         WebBrowser.BeepStop();
                         string str = Strings.WebFeedUnsubribedFailed.Replace("_TITLE_", selItem.Title);
-                        MsgBox.ShowMessage(str, MsgBox.enMessageType.Error);
+                        MsgBox.ShowMessage(str, MsgBox.enMessageType.error);
                     }
                 }
             }
@@ -238,7 +237,7 @@ namespace ZendaVan
                 {
                     WebBrowser.BeepStop();
                     string str = Strings.WebFeedNoItems;
-                    MsgBox.ShowMessage(str, MsgBox.enMessageType.Message);
+                    MsgBox.ShowMessage(str, MsgBox.enMessageType.hint);
                 }
             }
         }
@@ -259,12 +258,12 @@ namespace ZendaVan
             {
                 WebFeedsList.Focus();
                 string str = Strings.WebFeedSubscribed.Replace("_TITLE_", selItem.Title);
-                MsgBox.ShowMessage(str, MsgBox.enMessageType.Done);
+                MsgBox.ShowMessage(str, MsgBox.enMessageType.reply);
             }
             else
             {
                 string str = Strings.WebFeedSubscribedFailed.Replace("_TITLE_", selItem.Title);
-                MsgBox.ShowMessage(str, MsgBox.enMessageType.Error);
+                MsgBox.ShowMessage(str, MsgBox.enMessageType.error);
             }
         }
 
@@ -278,14 +277,14 @@ namespace ZendaVan
                                                         Strings.WebFeedDeleteItems;
                 msgStr = msgStr.Replace("_TITLE_", selItem.Title);
                 msgStr = msgStr.Replace("_UNREAD_", selItem.Unread.ToString());
-                MsgBox.Show(msgStr, MsgBox.enButtons.OkCancel, MsgBox.enDefaultBt.Button2,
+                MsgBox.Show(msgStr, MsgBox.enButtons.OKCancel, MsgBox.enDefaultBt.BtCancel,
                             new MsgBox.MsgBoxDone(delete_items_handler));
             }
         }
 
         private void delete_items_handler(DialogResult result)
         {
-            if (result == DialogResult.Yes)
+            if (result == DialogResult.OK)
             {
                 ListItem selItem = (ListItem)WebFeedsList.SelectedItem;
                 if (selItem != null)

@@ -69,7 +69,7 @@ namespace ZendaVan
 
 			// The page's label replaces the control's braille and speech text, so it must be set
 			// after LocalizeControls or localisation would override it.
-			Pronto.FormReader.clsLocData	locInfo = this.FormReader.get_LocalisationData (this.TextBoxData);
+			Pronto.FormReader.clsLocData	locInfo = this.FormReader[this.TextBoxData];
 			locInfo.braille = labelText;
 			locInfo.speech = labelText;
 
