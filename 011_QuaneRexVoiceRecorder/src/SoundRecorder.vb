@@ -47,7 +47,7 @@ Public Class SoundRecorder
         dataList.Add(data)
 
         REM start playing
-        data.num = ifc.request(Pronto.Audio.enPriority.capek_zpravy, unerasable, False, data)
+        data.num = ifc.request(Pronto.Audio.enPriority.NORMAL, unerasable, False, data)
     End Sub
     Public Sub record(ByVal fname As String, ByVal maxtime As Int32, ByVal SampleRate As Integer, ByVal BitRate As Integer, ByVal sEncoding As String, Optional ByVal stereo As Int16 = 0)
         Dim data As SrData = New SrData(fname, 0)
@@ -64,7 +64,7 @@ Public Class SoundRecorder
 
 
         REM start recording
-        data.num = ifc.request(Pronto.Audio.enPriority.capek_zpravy, False, False, data)
+        data.num = ifc.request(Pronto.Audio.enPriority.NORMAL, False, False, data)
     End Sub
 
     Public Sub stop_recording()
@@ -138,8 +138,8 @@ Public Class SoundRecorder
 
         If data.rec Then
             REM startrecording
-            If sr.get_DeviceCheckRecord(ProntoLib.SoundChip.SoundValuesEnum.RecordUsbMic) = 1 Then
-                sr.set_MicrophoneVolume("USB", ProntoLib.SoundChip.USBMicrophoneVolume)
+            If sr.DeviceCheckRecord(ProntoLib.SoundChip.SoundValuesEnum.RecordUsbMic) = 1 Then
+                sr.MicrophoneVolume("USB") = ProntoLib.SoundChip.USBMicrophoneVolume
                 sr.ChangeDevice("USB")
                 ' Only the USB path passes the requested stereo value; the internal path always
                 ' passes 0.

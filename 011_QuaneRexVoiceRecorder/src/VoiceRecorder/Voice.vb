@@ -2,6 +2,7 @@ Option Explicit On
 Option Strict On
 Imports Pronto
 Imports ProntoLib
+Imports Audio = Pronto.Audio
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -109,7 +110,7 @@ Public Class Voice
         oSet = New Voice_Settings
 
         AppManager = New Pronto.AppManager(Me)
-        AppManager.AddMenuItem("Voicerecorder", Pronto.AppManager.MenuSection.TopLevelMenu, 1000)
+        AppManager.AddMenuItem("Voicerecorder", Pronto.AppManager.MenuSection.main, 1000)
         FormReader = New Pronto.FormReader(Me, False)
         FormReader.LocalizeControls("Voice.xml", Nothing)
         FormReader.LocalizeStrings(str, "Voice.xml", "")
@@ -147,7 +148,7 @@ Public Class Voice
         ' The write check comes before the selection check, so a protected card is reported even
         ' when nothing is selected.
         If IsCardWriteProtected() Then
-            StandardDialogs.MsgBox.Show(str.Msg_CardWriteProtected, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.DefaultButton2, Nothing)
+            StandardDialogs.MsgBox.Show(str.Msg_CardWriteProtected, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
 
@@ -155,7 +156,7 @@ Public Class Voice
             Audio.SpeakerSystem.speak(str.Msg_CouldntDeleteFile, Nothing, False)
         ElseIf File.Exists(sf) Then
             StandardDialogs.MsgBox.Show(str.MB_DeleteFile.Replace("_FILE_", Path.GetFileName(sf)), _
-             StandardDialogs.MsgBox.enButtons.YesNo, StandardDialogs.MsgBox.enDefaultBt.DefaultButton2, _
+             StandardDialogs.MsgBox.enButtons.YesNo, StandardDialogs.MsgBox.enDefaultBt.BtNo, _
              AddressOf DoDeleteFile)
         End If
 
@@ -179,7 +180,7 @@ Public Class Voice
                 StandardDialogs.MsgBox.Show( _
                     str.Msg_CardIDOverride, str.Msg_CardIDOverride, _
                     StandardDialogs.MsgBox.enButtons.OKCancel, _
-                    StandardDialogs.MsgBox.enDefaultBt.DefaultButton1, _
+                    StandardDialogs.MsgBox.enDefaultBt.BtOK, _
                     AddressOf OverrideCardID)
             Else
                 record_file(sCardID, True)
@@ -190,9 +191,8 @@ Public Class Voice
     End Sub
 
     ''' <summary>
-    ''' Takes the number between the last "_" and the last "." of each timalarm* name. iMax is set
-    ''' from each such name in turn, so the last name in the returned order decides. With no match,
-    ''' iMax goes from -1 to 0 and the result is timalarm_00.wav.
+    ''' Takes the number between the last "_" and the last "." of each timalarm* name; the largest
+    ''' one plus 1 is the next. With no match, iMax goes from -1 to 0 and the result is timalarm_00.wav.
     ''' </summary>
     Private Function GetTimAlarmFile() As String
         Dim sFiles() As String
@@ -210,7 +210,7 @@ Public Class Voice
                 pe = sTemp.LastIndexOf("."c)
                 If pe >= 0 Then
                     If pe >= pi Then
-                        iMax = CInt(sTemp.Substring(pi + 1, pe - pi))
+                        iMax = Math.Max(iMax, CInt(sTemp.Substring(pi + 1, pe - pi)))
                     End If
                 End If
             End If
@@ -279,7 +279,7 @@ Public Class Voice
             SpeakFileName = True
             FormReader.GotInfo()
         Else
-            Audio.beep(Audio.enBeep.recoverable_error, False)
+            Audio.beep(Audio.enBeep.err, False)
         End If
     End Sub
     Private Sub PlaySelectedFile()
@@ -288,7 +288,7 @@ Public Class Voice
         If FN <> "" Then
             start_playback(FN, True)
         Else
-            Audio.beep(Audio.enBeep.recoverable_error, False)
+            Audio.beep(Audio.enBeep.err, False)
         End If
     End Sub
     ''' <summary>
@@ -385,7 +385,7 @@ Public Class Voice
     Private Sub DoDeleteFile(ByVal DlgResult As System.Windows.Forms.DialogResult)
         Dim sf As String
         Select Case DlgResult
-            Case DialogResult.OK
+            Case DialogResult.Yes
                 Try
                     sf = ActualFile()
                     File.Delete(sf)
@@ -584,14 +584,14 @@ Public Class Voice
 #Region " record a wav card id and play it back "
     Private Sub OnWavRecComplete(ByVal oCookie As Object)
         status = enStatus.free
-        Audio.beep(Audio.enBeep.event_done, True)
+        Audio.beep(Audio.enBeep.finished, True)
         start_playback(CType(oCookie, String))
     End Sub
 
 #End Region
 
     Private Sub record_file(ByVal sFile As String, Optional ByVal bSpecialWav As Boolean = False, Optional ByVal stereoOptions As Boolean = False)
-        Audio.beep(Audio.enBeep.go_on, False)
+        Audio.beep(Audio.enBeep.ok, False)
         ' Status is set before Record starts, so the menu items are disabled and the shutdown
         ' timer runs for the whole recording.
         status = enStatus.recording
@@ -771,7 +771,7 @@ Public Class Voice
     Private Sub On_RecordComplete(ByVal oCookie As Object)
 
         status = enStatus.free
-        Audio.beep(Audio.enBeep.event_done, True)
+        Audio.beep(Audio.enBeep.finished, True)
 
         ' Selects the newest entry so the fresh recording is the shown file.
         JumpLastRecordedFile()
