@@ -13,7 +13,7 @@ Public Class FrmInternetRadio
         InitializeComponent()
         mng = New AppManager(Me)
         fr = New FormReader(Me, False)
-        mng.AddMenuItem(Me.Text, AppManager.MenuSection.Applications, 1000)
+        mng.AddMenuItem(Me.Text, AppManager.MenuSection.main, 1000)
 
         ' This must be created before LocalizeStrings fills it. The Load handler reads
         ' msg_PressStartMessage from it.
@@ -69,14 +69,14 @@ Public Class FrmInternetRadio
         If formManageRadioStations.MoveToNextStation Then
             tbInfo.Text = formManageRadioStations.PlayCurrentStation
         Else
-            Pronto.Audio.beep(Pronto.Audio.enBeep.EndOfList, False)
+            Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
         End If
     End Sub
     Private Sub miSeekDN_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miSeekDN.Click
         If formManageRadioStations.MoveToPreviousStation Then
             tbInfo.Text = formManageRadioStations.PlayCurrentStation
         Else
-            Pronto.Audio.beep(Pronto.Audio.enBeep.EndOfList, False)
+            Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
         End If
     End Sub
 
@@ -188,7 +188,7 @@ Public Class FrmInternetRadio
         If FrmRadioStationsManager.preferences.presetStations.MoveToPreviousPresetStation Then
             tbInfo.Text = formManageRadioStations.PlayCurrentStation
         Else
-            Pronto.Audio.beep(Pronto.Audio.enBeep.EndOfList, False)
+            Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
         End If
 
     End Sub
@@ -198,7 +198,7 @@ Public Class FrmInternetRadio
         If FrmRadioStationsManager.preferences.presetStations.MoveToNextPresetStation Then
             tbInfo.Text = formManageRadioStations.PlayCurrentStation
         Else
-            Pronto.Audio.beep(Pronto.Audio.enBeep.EndOfList, False)
+            Pronto.Audio.beep(Pronto.Audio.enBeep.err, False)
         End If
 
     End Sub
@@ -212,7 +212,7 @@ Public Class FrmInternetRadio
                 ' IndexOf is zero-based, so the position shown to the user is one-based. A match
                 ' at index 0 is reported as 1.
                 Dim msg = System.String.Format(localizationStrings.msg_ThisStationIsAlreadyPresentInTheList, formManageRadioStations.lstRadioStations.Items.IndexOf(s) + 1)
-                Pronto.StandardDialogs.MsgBox.Show(msg, msg, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.Button3, Nothing)
+                Pronto.StandardDialogs.MsgBox.Show(msg, msg, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
                 Return
             End If
         Next

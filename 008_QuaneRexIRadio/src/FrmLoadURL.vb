@@ -31,10 +31,10 @@ Public Class FrmLoadURL
         ' Whitespace-only text passes both checks.
         If String.IsNullOrEmpty(txtStationName.Text) Then
             txtStationName.Focus()
-            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_NoNameProvidedForTheCustomStation, FrmInternetRadio.localizationStrings.msg_NoNameProvidedForTheCustomStation, MsgBox.enMessageType.Information)
+            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_NoNameProvidedForTheCustomStation, FrmInternetRadio.localizationStrings.msg_NoNameProvidedForTheCustomStation, MsgBox.enMessageType.hint)
         ElseIf String.IsNullOrEmpty(txtURL.Text) Then
             txtURL.Focus()
-            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_NoURLProvidedForTheCustomStation, FrmInternetRadio.localizationStrings.msg_NoURLProvidedForTheCustomStation, MsgBox.enMessageType.Information)
+            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_NoURLProvidedForTheCustomStation, FrmInternetRadio.localizationStrings.msg_NoURLProvidedForTheCustomStation, MsgBox.enMessageType.hint)
         Else
             If Is_Playlist_File(txtURL.Text) Then
                 'it is a playlist
@@ -42,7 +42,7 @@ Public Class FrmLoadURL
                 If Not sta Is Nothing Then
                     RaiseEvent NewStationAdded(sta)
                 Else
-                    MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_InvalidStationURL, FrmInternetRadio.localizationStrings.msg_InvalidStationURL, MsgBox.enMessageType.Information)
+                    MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_InvalidStationURL, FrmInternetRadio.localizationStrings.msg_InvalidStationURL, MsgBox.enMessageType.hint)
                 End If
                 ' The dialog hides whether or not parsing succeeded; no station event is raised on
                 ' failure.

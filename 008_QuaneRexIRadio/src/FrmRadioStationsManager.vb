@@ -62,11 +62,11 @@ Public Class FrmRadioStationsManager
     ''' </summary>
     Public Sub PlayerPause()
         If PlayerStatus <> enPlayerStatus.playing Then Exit Sub
-        player.Stop()
+        player.Pause()
     End Sub
     Public Sub PlayerResume()
         If PlayerStatus <> enPlayerStatus.paused Then Exit Sub
-        player.Play()
+        player.Resume()
     End Sub
     ''' <summary>
     ''' From free, playback goes through PlayCurrentStation and so starts only after the tStartPlay
@@ -188,7 +188,7 @@ Public Class FrmRadioStationsManager
         Dim msg As String = ""
         If lstRadioStations.Items.Count = 0 Then
             msg = FrmInternetRadio.localizationStrings.msg_NoRadioStationsAvailable
-            MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.msgboxError)
+            MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.[error])
             Exit Sub
         End If
         Dim ok As Boolean = False
@@ -210,22 +210,22 @@ Public Class FrmRadioStationsManager
         End If
         If ok = True Then
             msg = FrmInternetRadio.localizationStrings.msg_UnableToSaveRadioStations
-            MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.msgboxError)
+            MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.[error])
         Else
             msg = String.Format(FrmInternetRadio.localizationStrings.msg_NStationsWerePreset, idx)
-            MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.msgboxInfo)
+            MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.hint)
         End If
     End Sub
     Public Sub QuickStoreCurrentStation(ByVal qsNbr As Integer)
         If lstRadioStations.Items.Count = 0 AndAlso lstRadioStations.SelectedIndex = -1 Then
-            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_RadioStationNotAvailable, FrmInternetRadio.localizationStrings.msg_RadioStationNotAvailable, MsgBox.enMessageType.msgboxError)
+            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_RadioStationNotAvailable, FrmInternetRadio.localizationStrings.msg_RadioStationNotAvailable, MsgBox.enMessageType.[error])
             Exit Sub
         End If
         If Not preferences.presetStations.StoreStation(TryCast(lstRadioStations.SelectedItem, Station), qsNbr) Then
-            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToSaveRadioStations, FrmInternetRadio.localizationStrings.msg_UnableToSaveRadioStations, MsgBox.enMessageType.msgboxError)
+            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToSaveRadioStations, FrmInternetRadio.localizationStrings.msg_UnableToSaveRadioStations, MsgBox.enMessageType.[error])
         Else
             preferences.SaveToFile()
-            Audio.beep(Audio.enBeep.MessageBeep, False)
+            Audio.beep(Audio.enBeep.ok, False)
         End If
     End Sub
 
@@ -245,7 +245,7 @@ Public Class FrmRadioStationsManager
             Catch ex As Exception
                 busy = False
                 infoBox.Hide()
-                MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToFetchGenresList, FrmInternetRadio.localizationStrings.msg_UnableToFetchGenresList, MsgBox.enMessageType.msgboxError)
+                MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToFetchGenresList, FrmInternetRadio.localizationStrings.msg_UnableToFetchGenresList, MsgBox.enMessageType.[error])
             End Try
         End If
     End Sub
@@ -270,7 +270,7 @@ Public Class FrmRadioStationsManager
         lstGenres.Items.Clear()
         genresList.Clear()
         If genres Is Nothing OrElse genres.Length = 0 Then
-            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_NoGenreAvailable, FrmInternetRadio.localizationStrings.msg_NoGenreAvailable, MsgBox.enMessageType.msgboxError)
+            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_NoGenreAvailable, FrmInternetRadio.localizationStrings.msg_NoGenreAvailable, MsgBox.enMessageType.[error])
             Exit Sub
         End If
         genresList.AddRange(genres)
@@ -333,7 +333,7 @@ Public Class FrmRadioStationsManager
             lstRadioStations.Focus()
             msg = String.Format(FrmInternetRadio.localizationStrings.msg_FetchedNStations, stations.Count)
         End If
-        MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.msgboxInfo)
+        MsgBox.ShowMessage(msg, msg, MsgBox.enMessageType.hint)
     End Sub
 
     Private Sub LoadBitratesList()
@@ -474,17 +474,17 @@ Public Class FrmRadioStationsManager
     Private Sub player_OnPlayerError(ByVal err As ProntoLib.Mp3PlayerEx.PlayerError) Handles player.OnPlayerError
         tmr_NoSuspend.Enabled = False
         PlayerStatus = enPlayerStatus.free
-        MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToPlayTheSelectedStation, FrmInternetRadio.localizationStrings.msg_UnableToPlayTheSelectedStation, MsgBox.enMessageType.msgboxError)
+        MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToPlayTheSelectedStation, FrmInternetRadio.localizationStrings.msg_UnableToPlayTheSelectedStation, MsgBox.enMessageType.[error])
     End Sub
     Private Sub player_onStatusChanges(ByVal nState As ProntoLib.Mp3PlayerEx.PlayerState) Handles player.onStatusChanges
         Select Case nState
-            Case ProntoLib.Mp3PlayerEx.PlayerState.Pause
+            Case ProntoLib.Mp3PlayerEx.PlayerState.Paused
                 PlayerStatus = enPlayerStatus.paused
                 tmr_NoSuspend.Enabled = False
-            Case ProntoLib.Mp3PlayerEx.PlayerState.Play
+            Case ProntoLib.Mp3PlayerEx.PlayerState.Playing
                 PlayerStatus = enPlayerStatus.playing
                 tmr_NoSuspend.Enabled = True
-            Case ProntoLib.Mp3PlayerEx.PlayerState.Stop
+            Case ProntoLib.Mp3PlayerEx.PlayerState.Stopped
                 PlayerStatus = enPlayerStatus.free
                 tmr_NoSuspend.Enabled = False
         End Select
@@ -496,7 +496,7 @@ Public Class FrmRadioStationsManager
     ''' The Try covers a list with no selection: SelectedItem is then Nothing, and the genre falls
     ''' back to "".
     ''' </summary>
-    Private Sub chkFilterByGenre_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFilterByGenre.CheckStateChanged
+    Private Sub chkFilterByGenre_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFilterByGenre.CheckedChanged
         StartIndex = 0
         lstGenres.Enabled = chkFilterByGenre.Checked
         Try
@@ -510,7 +510,7 @@ Public Class FrmRadioStationsManager
         End Try
     End Sub
 
-    Private Sub chkFilterByBitRate_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFilterByBitRate.CheckStateChanged
+    Private Sub chkFilterByBitRate_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkFilterByBitRate.CheckedChanged
         StartIndex = 0
         lstBitRates.Enabled = chkFilterByBitRate.Checked
         Try
@@ -582,7 +582,7 @@ Public Class FrmRadioStationsManager
         Catch ex As Exception
             busy = False
             infoBox.Hide()
-            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToFetchRadioStations, FrmInternetRadio.localizationStrings.msg_UnableToFetchRadioStations, MsgBox.enMessageType.msgboxError)
+            MsgBox.ShowMessage(FrmInternetRadio.localizationStrings.msg_UnableToFetchRadioStations, FrmInternetRadio.localizationStrings.msg_UnableToFetchRadioStations, MsgBox.enMessageType.[error])
         End Try
     End Sub
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click

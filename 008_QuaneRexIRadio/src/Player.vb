@@ -31,8 +31,14 @@ Public Class Player
     Public Sub [Stop]()
         AudioRelease()
     End Sub
+    Public Sub Pause()
+        If oPlayer IsNot Nothing Then oPlayer.Pause()
+    End Sub
+    Public Sub [Resume]()
+        If oPlayer IsNot Nothing Then oPlayer.Resume()
+    End Sub
 #Region "Audio Control & Getting Access? Set. Stop?"
-    Private WithEvents DRAudio As Audio.clsAudioIfc
+    Private WithEvents DRAudio As Pronto.Audio.clsAudioIfc
     ''' <summary>
     ''' Marks that no channel is held. Request and release both test against it.
     ''' </summary>
@@ -41,13 +47,13 @@ Public Class Player
     ' initialization - called by constructor
     Private Sub AudioInit()
         nChNum = CH_EMPTY
-        DRAudio = New Audio.clsAudioIfc
+        DRAudio = New Pronto.Audio.clsAudioIfc
     End Sub
     ' acquire the audio resource
     Private Sub AudioRequest()
         ' Ask only when no channel is held, so repeated Play calls never request a second channel.
         If nChNum = CH_EMPTY Then
-            nChNum = DRAudio.request(Audio.enPriority.medium, False, False, Nothing)
+            nChNum = DRAudio.request(Pronto.Audio.enPriority.BACKGROUND, False, False, Nothing)
         End If
     End Sub
 

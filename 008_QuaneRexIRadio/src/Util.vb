@@ -139,7 +139,7 @@ Module Util
             result = New Station(irs.Name, irs.Senders(0).URL, irs.Genre, irs.Bitrate)
         Catch e As Exception
             ' Shows the error and returns Nothing.
-            Pronto.StandardDialogs.MsgBox.Show(e.Message, e.Message)
+            Pronto.StandardDialogs.MsgBox.Show(e.Message, e.Message, Pronto.StandardDialogs.MsgBox.enButtons.OK)
 
         End Try
 

@@ -23,6 +23,9 @@ Namespace RadioDirectory
             ' This is only the default endpoint. Set Url on the instance before calling to reach
             ' another host.
             Me.Url = "http://www.evvelio.ro:8080/InternetRadio/RadioService"
+            ' The setting PRONTO_RADIO_DIRECTORY_URL (environment) points the proxy at another
+            ' service, e.g. the local stand-in; without it the default above stays.
+            If Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("PRONTO_RADIO_DIRECTORY_URL")) Then Me.Url = Environment.GetEnvironmentVariable("PRONTO_RADIO_DIRECTORY_URL")
         End Sub
         
         ''' <summary>

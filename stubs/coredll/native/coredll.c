@@ -15,6 +15,8 @@
  *   "SOUND <file>"; nothing is heard, it lasts as long as the file: WAV from its header,
  *   MP3 from its frame header, other files at 128 kbit/s), pause/resume/stop/seek/volume/balance as the player sends them, state changes,
  *   time code and file information go back to the player window.
+ *   An http:// URL is a stream: the server connects to it and asks for it (GET); a 200 answer gives
+ *   "playing" (time code each second, no length) until Stop or the end of the stream, no answer the player error.
  * Built by build.sh (every stubs/NAME/native folder) and by ProntoDevice.csproj: gcc -shared -fPIC -o libcoredll.so coredll.c */
 #include <errno.h>
 #include <signal.h>
@@ -28,6 +30,9 @@
 #include <sys/time.h>
 #include <time.h>
 #include <sys/mman.h>
+#include <netdb.h>
+#include <poll.h>
+#include <sys/socket.h>
 #include <unistd.h>
 
 #define WAIT_OBJECT_0 0
@@ -580,11 +585,75 @@ static void xa_set_state(window_t *w, int state)
     if (changed) xa_post(w, XA_STATE, state, 0);
 }
 
+typedef struct { window_t *w; int generation; char *url; } stream_t;
+
+/* An http:// stream: connect (5 s at most), GET, a 200 status gives "playing"; the data is read and
+ * dropped, a time code goes back each second while playing; Stop, a new file or the stream's end ends it. */
+static void *xa_stream(void *arg)
+{
+    stream_t *st = arg; window_t *w = st->w;
+    char host[256] = "", port[16] = "80", buf[4096]; const char *path = "/";
+    const char *h = st->url + 7, *e = h + strcspn(h, ":/");
+    snprintf(host, sizeof host, "%.*s", (int)(e - h), h);
+    if (*e == ':') { snprintf(port, sizeof port, "%.*s", (int)strcspn(e + 1, "/"), e + 1); e += 1 + strcspn(e + 1, "/"); }
+    if (*e == '/') path = e;
+    int fd = -1, ok = 0;
+    struct addrinfo hints = { 0 }, *ai = NULL;
+    hints.ai_socktype = SOCK_STREAM;
+    if (getaddrinfo(host, port, &hints, &ai) == 0 && (fd = socket(ai->ai_family, SOCK_STREAM, 0)) >= 0) {
+        fcntl(fd, F_SETFL, O_NONBLOCK);
+        struct pollfd pf = { fd, POLLOUT, 0 }; int err = 0; socklen_t len = sizeof err;
+        if (connect(fd, ai->ai_addr, ai->ai_addrlen) == 0 ||
+            (errno == EINPROGRESS && poll(&pf, 1, 5000) == 1 && getsockopt(fd, SOL_SOCKET, SO_ERROR, &err, &len) == 0 && err == 0)) {
+            fcntl(fd, F_SETFL, 0);
+            struct timeval tv = { 5, 0 }; setsockopt(fd, SOL_SOCKET, SO_RCVTIMEO, &tv, sizeof tv);
+            int n = snprintf(buf, sizeof buf, "GET %s HTTP/1.0\r\nHost: %s\r\n\r\n", path, host);
+            ssize_t got = send(fd, buf, n, MSG_NOSIGNAL) == n ? recv(fd, buf, sizeof buf - 1, 0) : -1;
+            if (got > 0) { buf[got] = 0; const char *sp = strchr(buf, ' '); ok = sp && strncmp(sp + 1, "200", 3) == 0; }
+        }
+    }
+    if (ai) freeaddrinfo(ai);
+    pthread_mutex_lock(&lock);
+    int current = w->generation == st->generation;
+    pthread_mutex_unlock(&lock);
+    if (current && !ok) xa_post(w, 0x801A, 0 /* CannotStartPlayback */, 0);
+    if (current && ok) {
+        xa_set_state(w, PLAYING);
+        xa_post(w, XA_TIMECODE, 0, 0);
+        struct timeval tv = { 0, 100000 }; setsockopt(fd, SOL_SOCKET, SO_RCVTIMEO, &tv, sizeof tv);
+        for (;;) {
+            ssize_t got = recv(fd, buf, sizeof buf, 0);
+            int end = got == 0 || (got < 0 && errno != EAGAIN && errno != EWOULDBLOCK), tick = 0;
+            struct timeval now; gettimeofday(&now, NULL);
+            pthread_mutex_lock(&lock);
+            if (w->generation != st->generation || w->state == STOPPED) { pthread_mutex_unlock(&lock); break; }
+            if (w->state == PLAYING && now.tv_sec != w->params[6]) { w->params[6] = (int)now.tv_sec; w->position++; tick = 1; }
+            int pos = w->position;
+            pthread_mutex_unlock(&lock);
+            if (end) { xa_set_state(w, STOPPED); break; }
+            if (tick) xa_post(w, XA_TIMECODE, pos, 0);
+        }
+    }
+    if (fd >= 0) close(fd);
+    free(st->url); free(st);
+    return NULL;
+}
+
 static intptr_t xasrv_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
 {
     switch (msg) {
     case WM_SETTEXT: {
         const char *file = lp ? (const char *)lp : "";
+        if (strncasecmp(file, "http://", 7) == 0) {
+            log_line("SOUND", file);
+            stream_t *st = malloc(sizeof *st); st->w = w; st->url = strdup(file);
+            pthread_mutex_lock(&lock);
+            st->generation = ++w->generation; w->position = 0; w->duration = 0; w->state = STOPPED;
+            struct timeval now; gettimeofday(&now, NULL); w->params[6] = (int)now.tv_sec;
+            pthread_mutex_unlock(&lock);
+            pthread_t t; pthread_create(&t, NULL, xa_stream, st); pthread_detach(t);
+            return 1;
+        }
         int bitrate, channels, frequency, secs = media_info(file, &bitrate, &channels, &frequency);
         log_line("SOUND", file);
         if (secs < 0) { xa_post(w, 0x801A, 0 /* CannotStartPlayback */, 0); return 0; }
@@ -603,7 +672,9 @@ static intptr_t xasrv_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
     }
     case UM_PAUSE: if (w->state == PLAYING) xa_set_state(w, PAUSED); return 0;
     case UM_RESUME: if (w->state == PAUSED) xa_set_state(w, PLAYING); return 0;
-    case UM_STOP: xa_set_state(w, STOPPED); return 0;
+    case UM_STOP: /* a new generation also ends a stream still connecting */
+        pthread_mutex_lock(&lock); w->generation++; pthread_mutex_unlock(&lock);
+        xa_set_state(w, STOPPED); return 0;
     case UM_SEEK:
         pthread_mutex_lock(&lock);
         w->position = wp < 0 ? 0 : wp > w->duration ? w->duration : (int)wp;
