@@ -14,6 +14,9 @@ for s in stubs/*/native/*.so; do [ -f "$s" ] && cp -f --remove-destination "$s" 
 for d in */data stubs/*/data; do [ -d "$d" ] && cp -rf "$d/." "$P/"; done
 # The code also plays the beeps from the flash disk (\Flashdisk\Pronto\Beep).
 mkdir -p /Flashdisk/Pronto/Beep && cp -f 015_Pronto/data/Beep/* /Flashdisk/Pronto/Beep/
+# The DAISY reader starts \pronto\daisy\daisyserver.exe (lower case; /pronto leads to /Pronto).
+mkdir -p "$P/daisy" && cp -f stubs/daisyserver/bin/Debug/*.exe stubs/daisyserver/bin/Debug/*.dll "$P/daisy/"
+[ -e /pronto ] || ln -s /Pronto /pronto
 # The web browser starts only where the HTML engine \Windows\mshtml.dll is (its stand-in note).
 mkdir -p /windows && cp -f stubs/WebBrowserService/windows/mshtml.dll /windows/
 exit 0

@@ -77,10 +77,11 @@ Public Class MediaDlg
     Public Sub RefreshList(ByVal crtPath As String)
         Me.lsBookShelves.Items.Clear()
         ' Only top-level root folders match; the suffix allows digits 1-9, so "\Storage Card2"
-        ' matches but "\Storage Card10" does not.
-        Const patt As String = "^\\(Flashdisk|HardDisk|Stick|Storage Card)[1-9]*$"
+        ' matches but "\Storage Card10" does not. The root is named "/", which both systems take,
+        ' so its folders come back as "/Storage Card" here.
+        Const patt As String = "^[\\/](Flashdisk|HardDisk|Stick|Storage Card)[1-9]*$"
         Dim foldersRgx As New System.Text.RegularExpressions.Regex(patt, System.Text.RegularExpressions.RegexOptions.Compiled)
-        Dim root() As String = Directory.GetDirectories("\")
+        Dim root() As String = Directory.GetDirectories("/")
         For Each dirPath As String In root
             Dim m As System.Text.RegularExpressions.Match = foldersRgx.Match(dirPath)
             ' Media without a Daisy folder are not offered as bookshelves.

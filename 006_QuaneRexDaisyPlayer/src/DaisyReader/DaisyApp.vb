@@ -66,7 +66,7 @@ Partial Public Class DaisyApp
 
 
         'register in application manager
-        oMng.AddMenuItem(sAppName, AppManager.MenuSection.Daisy, 1000)
+        oMng.AddMenuItem(sAppName, AppManager.MenuSection.main, 1000)
 
         'strings
         oStrings = New DaisyStrings()
@@ -154,7 +154,7 @@ Partial Public Class DaisyApp
                 End If
             Else
                 'handle error
-                Pronto.StandardDialogs.MsgBox.Show(oStrings.msg_app_cannot_start_srv)
+                Pronto.StandardDialogs.MsgBox.Show(oStrings.msg_app_cannot_start_srv, Pronto.StandardDialogs.MsgBox.enButtons.OK)
             End If
         End If
     End Sub
@@ -174,7 +174,7 @@ Partial Public Class DaisyApp
             Case Pronto.Audio.clsSpeaker.SpeechNotifications.NotificationTypes.endOfSpeech
                 speechData = oCookie
                 oPlayer.EndOfSpeech(speechData)
-            Case Pronto.Audio.clsSpeaker.SpeechNotifications.NotificationTypes.operationInterrupted
+            Case Pronto.Audio.clsSpeaker.SpeechNotifications.NotificationTypes.SpeechDiscarded
                 speechData = oCookie
                 oPlayer.EndOfSpeech(speechData)
         End Select
@@ -197,7 +197,7 @@ Partial Public Class DaisyApp
         tbInfo.Text = String.Empty
         ' Answering Yes reruns StartingApplication through RestartDialogCallback. The default
         ' button is No.
-        Pronto.StandardDialogs.MsgBox.Show(oStrings.msg_app_dsy_server_error, oStrings.msg_app_dsy_server_error, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.second, AddressOf RestartDialogCallback)
+        Pronto.StandardDialogs.MsgBox.Show(oStrings.msg_app_dsy_server_error, oStrings.msg_app_dsy_server_error, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, AddressOf RestartDialogCallback)
     End Sub
 
     Private Sub oPlayer_TTSShutup() Handles oPlayer.TTSShutup
@@ -212,11 +212,13 @@ Partial Public Class DaisyApp
     ''' is after a key press or the clock display.
     ''' </summary>
     Private Sub oPlayer_TTSTalk(ByVal spData As SpeechData) Handles oPlayer.TTSTalk
-        Dim defaultText As String = Me.Text
+        Dim defaultText As String = spData.msg
         Select Case defaultText
             Case "msg_no_book_on_media"
-                If cardInserted = False Then
-                    spData.msg = oStrings.GetVal("msg_no_card")
+                If oPlayer.CardInserted = False Then
+                    spData.msg = oStrings.GetVal("msg_no_media")
+                Else
+                    spData.msg = oStrings.GetVal(spData.msg)
                 End If
 
             Case Else
@@ -278,7 +280,7 @@ Partial Public Class DaisyApp
         Dim str As String = String.Format(oStrings.msg_brl_new_booklist, path)
         newMedia = path
         ' The default button is the second one (No).
-        Pronto.StandardDialogs.MsgBox.Show(str, oStrings.msg_spk_new_booklist, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.second, AddressOf OnSelectSMDone)
+        Pronto.StandardDialogs.MsgBox.Show(str, oStrings.msg_spk_new_booklist, Pronto.StandardDialogs.MsgBox.enButtons.YesNo, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtNo, AddressOf OnSelectSMDone)
     End Sub
 
 #End Region
@@ -428,14 +430,14 @@ Partial Public Class DaisyApp
             oPlayer.StopFF()
             FFWPlaying = False
             ret = True
-            msg = oStrings.GetVal("msg-ff-stopped")
+            msg = oStrings.GetVal("msg_ff_stopped")
         End If
 
         If FBWPlaying Then
             oPlayer.StopREW()
             FBWPlaying = False
             ret = True
-            msg = oStrings.GetVal("msg-rew-stopped")
+            msg = oStrings.GetVal("msg_rew_stopped")
         End If
 
         If ret = True Then
@@ -451,7 +453,7 @@ Partial Public Class DaisyApp
     ''' does not start fast forward.
     ''' </summary>
     Public Sub PlayStopFFW()
-        Dim msg As String = oStrings.GetVal("msg-ff-started")
+        Dim msg As String = oStrings.GetVal("msg_ff_started")
         If StopFastPlayback() Then Exit Sub
         oPlayer.PlayFF()
         FFWPlaying = True
@@ -460,7 +462,7 @@ Partial Public Class DaisyApp
     End Sub
 
     Public Sub PlayStopFBW()
-        Dim msg As String = oStrings.GetVal("msg-rew-started")
+        Dim msg As String = oStrings.GetVal("msg_rew_started")
         If StopFastPlayback() Then Exit Sub
         oPlayer.PlayREW()
         FBWPlaying = True
@@ -628,7 +630,7 @@ Partial Public Class DaisyApp
     ''' </summary>
     Private Sub AudioRequest()
         If nChNum = CH_EMPTY Then
-            nChNum = DRAudio.request
+            nChNum = DRAudio.request(Pronto.Audio.enPriority.NORMAL, False, False)
         End If
     End Sub
 
@@ -742,6 +744,29 @@ Partial Public Class DaisyApp
     End Sub
 
     Private restart As Boolean
+    ''' <summary>
+    ''' A new bookshelf is stored, and the server is stopped and started again on it in ServerStopped.
+    ''' </summary>
+    Private Sub dlgSet_OnBookshelfChanged(ByVal path As String)
+        oOpt.Bookshelf = path
+        oOpt.SaveData()
+        restart = True
+        StopServer(oStrings.msg_app_brl_player_restarting, oStrings.msg_app_spk_player_restarting)
+    End Sub
+    Private Sub miExit_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        restart = False
+        StopServer(oStrings.msg_app_brl_stopping_server, oStrings.msg_app_spk_stopping_server)
+    End Sub
+    ''' <summary>
+    ''' A status box waits until the server process has ended, then calls ServerStopped.
+    ''' </summary>
+    Private Sub StopServer(ByVal brlMsg As String, ByVal spkMsg As String)
+        If oPlayer.ServerStarted Then
+            Pronto.StandardDialogs.StatusBox.Show(brlMsg, spkMsg, AddressOf oPlayer.StopServer, Nothing, AddressOf oPlayer.IsServerStopped, AddressOf ServerStopped)
+        Else
+            ServerStopped(DialogResult.OK)
+        End If
+    End Sub
     Private Sub ServerStopped(ByVal res As DialogResult)
         If restart Then
             If oPlayer.StartServer(Path.Combine(oOpt.Bookshelf, "Daisy")) Then

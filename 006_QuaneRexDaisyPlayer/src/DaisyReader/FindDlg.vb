@@ -30,8 +30,8 @@ Public Class FindDlg
     End Sub
 
     Public Enum Direction
-        FORWARD = +1
-        BACKWORD = -1
+        FORWARD = 1
+        BACKWORD = 0
     End Enum
 
     Public Event FindEvent(ByVal sText As String, ByVal bTitles As Boolean, ByVal oDir As Direction)
@@ -62,7 +62,7 @@ Public Class FindDlg
         ' Only empty text is rejected; text with only spaces is passed on. The message box
         ' callback puts focus back in the text box, and the dialog stays open.
         If Me.tbFind.Text.Equals(String.Empty) Then
-            StandardDialogs.MsgBox.Show(oStrings.msg_no_text, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BT_OK, New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MBDone))
+            StandardDialogs.MsgBox.Show(oStrings.msg_no_text, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK, New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MBDone))
             Return
         End If
 

@@ -87,7 +87,7 @@ Public Class GotoDlg
         ' On failure the message box is shown and the dialog stays open. Its callback puts focus
         ' back in the text box.
         If Not bRes Then
-            StandardDialogs.MsgBox.Show(oStrings.msg_not_a_number, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BT_OK, New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MBDone))
+            StandardDialogs.MsgBox.Show(oStrings.msg_not_a_number, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK, New StandardDialogs.MsgBox.MsgBoxDone(AddressOf MBDone))
             Return
         End If
 

@@ -293,12 +293,24 @@ void *FindWindow(const char *cls, const char *caption)
 }
 void *FindWindowA(const char *cls, const char *caption) { return FindWindow(cls, caption); }
 
+/* A message window of another process: the managed MessageWindow stand-in claims each handle as the file
+ * $TMPDIR/pronto-hwnd/<handle> holding "<pid> <port>"; it is a window while that process runs. */
+static int claimed_window(intptr_t h)
+{
+    const char *t = getenv("TMPDIR"); if (!t || !*t) t = "/tmp";
+    char path[1024]; snprintf(path, sizeof path, "%s/pronto-hwnd/%lld", t, (long long)h);
+    FILE *f = fopen(path, "r"); if (!f) return 0;
+    long pid = 0; int ok = fscanf(f, "%ld", &pid) == 1; fclose(f);
+    return ok && pid > 0 && (kill((pid_t)pid, 0) == 0 || errno == EPERM);
+}
+
 int IsWindow(void *h)
 {
     pthread_mutex_lock(&lock);
     int yes = get_window((intptr_t)h) != NULL;
     pthread_mutex_unlock(&lock);
     if (!yes && bridge_iswindow) yes = bridge_iswindow((intptr_t)h);
+    if (!yes) yes = claimed_window((intptr_t)h);
     return yes;
 }
 

@@ -177,8 +177,9 @@ Namespace DaisyReader.Player
         End If
         bMediaAvailable = IsMediaAvailable()
         ' The server gets three arguments: this window handle, the user path with a trailing
-        ' backslash, and the bookshelf, for example 1234 "userpath\" "\Storage Card\Daisy\".
-        Dim arguments As String = String.Format(CMD_LINE_FMT, Hwnd.ToInt32, Pathes.User & "\", crtBookshelf)
+        ' backslash, and the bookshelf, for example 1234 "userpath\\" "\Storage Card\Daisy\". The
+        ' backslash before the closing quote is doubled, or it would escape the quote.
+        Dim arguments As String = String.Format(CMD_LINE_FMT, Hwnd.ToInt32, Pathes.User & "\\", crtBookshelf)
         server.StartInfo.Arguments = arguments
         server.StartInfo.FileName = SERVER_PATH
         If Not server.Start Then
@@ -270,7 +271,7 @@ Namespace DaisyReader.Player
     ''' <summary>
     ''' Blocks until the server handles the message. result is changed only when the window exists.
     ''' </summary>
-    Private Function SendSrvMsg(ByVal msg As Integer, Optional ByRef result As Integer = 0, Optional ByVal wParam As Integer = 0, Optional ByVal lParam As Integer = 0) As Boolean
+    Private Function SendSrvMsg(ByVal msg As Integer, Optional ByRef result As Integer = 0, Optional ByVal wParam As Integer = 0, Optional ByVal lParam As Long = 0) As Boolean
         If Win32.IsWindow(wndSrv) = 0 Then Return False
         Dim msgstruct As Message = Message.Create(Me.wndSrv, msg, New IntPtr(wParam), New IntPtr(lParam))
         MessageWindow.SendMessage(msgstruct)
@@ -570,9 +571,9 @@ Namespace DaisyReader.Player
             Dim sd As SpeedData
             ' Each limit is a separate synchronous request. A field stays 0 when the server window
             ' is missing.
-            SendSrvMsg(UM_SPEED_GET, sd.nMinSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedType.SPEED_TYPE_MIN)
-            SendSrvMsg(UM_SPEED_GET, sd.nNrmSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedType.SPEED_TYPE_NORMAL)
-            SendSrvMsg(UM_SPEED_GET, sd.nMaxSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedType.SPEED_TYPE_MAX)
+            SendSrvMsg(UM_SPEED_GET, sd.nMinSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedParam.SPD_MIN)
+            SendSrvMsg(UM_SPEED_GET, sd.nNrmSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedParam.SPD_NORM)
+            SendSrvMsg(UM_SPEED_GET, sd.nMaxSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedParam.SPD_MAX)
             Return sd
         End Get
     End Property
@@ -581,7 +582,7 @@ Namespace DaisyReader.Player
         Get
             Dim crtSpd As Integer = 0
             ' Returns 0 when the server window is missing.
-            If Me.SendSrvMsg(UM_SPEED_GET, crtSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedType.SPEED_TYPE_CURRENT) Then
+            If Me.SendSrvMsg(UM_SPEED_GET, crtSpd, ScaleType.SPEED_SCALE_DEFAULT, SpeedParam.SPD_CRT) Then
                 Return crtSpd
             End If
         End Get
@@ -636,7 +637,8 @@ Namespace DaisyReader.Player
         Dim ptrCDS As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(GetType(Win32.COPYDATASTRUCT)))
         Marshal.StructureToPtr(cds, ptrCDS, False)
         Dim result As Integer = 0
-        SendSrvMsg(&H4A, result, Hwnd.ToInt32, ptrCDS.ToInt32)
+        SendSrvMsg(&H4A, result, Hwnd.ToInt32, ptrCDS.ToInt64)
+        foundText = result <> 0
         ' Both unmanaged blocks can be freed here because SendMessage returns only after the
         ' server has handled the data.
         Marshal.FreeHGlobal(cds.lpData)

@@ -13,6 +13,13 @@ Namespace DaisyReader.Player
     End Enum
 
     ''' <summary>
+    ''' The speed scale UM_SPEED_GET and UM_SPEED_SET name in wParam; the server has one.
+    ''' </summary>
+    Public Enum ScaleType
+        SPEED_SCALE_DEFAULT = 0
+    End Enum
+
+    ''' <summary>
     ''' With sequential layout, the field order is the memory layout when passed to native code.
     ''' Reordering the fields changes what each slot receives.
     ''' </summary>
