@@ -283,7 +283,7 @@ Friend Class BatterySettings
     ''' or the power warning handlers that log through here.
     ''' </summary>
     Private Shared Sub write_to_file(ByVal s As String, ByVal header As String)
-        Dim path As String = "Storage Card\acculog.txt"
+        Dim path As String = "\Storage Card\acculog.txt"
 
         Dim sw As StreamWriter = Nothing
         Try

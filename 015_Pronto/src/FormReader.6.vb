@@ -663,7 +663,7 @@ Partial Public Class FormReader
                 MyBase.ResetCursor()
                 brl_cursor_line = 0
                 ' The text cursor and the braille line both return to the start.
-                TB.SelectionStart = 0
+                TB.Select(0, TB.SelectionLength)
             End Sub
 
             Public Sub bind_vcursor()

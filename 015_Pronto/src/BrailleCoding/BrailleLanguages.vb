@@ -33,7 +33,7 @@ Namespace BrailleCoding
 
             ' The list is built after this call, so any value it assigns to
             ' LanguagesSupportedInBraille is the one parsed.
-            FormReader.LocalizeStrings_Shared(Me, "mainmenu.xml", "BrailleLanguageSupport", Nothing)
+            FormReader.LocalizeStrings_Shared(Me, "MainMenu.xml", "BrailleLanguageSupport", Nothing)
             GenerateLanguageList()
         End Sub
 
