@@ -557,7 +557,7 @@ Friend Class BRF
 		RaiseEvent done(System.Windows.Forms.DialogResult.Cancel)
 	End Sub
 
-	Private Sub CB_AddFormatting_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_AddFormatting.CheckStateChanged
+	Private Sub CB_AddFormatting_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_AddFormatting.CheckedChanged
 		UpdateVisibility()
 	End Sub
 

@@ -74,11 +74,10 @@ Friend Class FileOpen
             FormReader.SpeechOut(L_Path.Text.Replace("&", "") & " " & FL_ifc.actualpath.Replace("\"c, " "c), True, Nothing, False)
         End If
 
+        MyBase.Show() ' first: a control of a hidden form takes no focus (Mono), the dialog would open on the path
         'forcing focus:
         Me.Focus()
         LB_Files.Focus()
-
-        MyBase.Show()
     End Sub
 
 

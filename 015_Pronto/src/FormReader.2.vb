@@ -489,6 +489,7 @@ Partial Public Class FormReader
             foundForm = CType(FR, FormReader)
             If foundForm.pF Is sender Then
                 foundForm.RaiseEvent_ON_MenuClosed(Manually)
+                GotInfo_Shared(True, False, False) ' the display shows the form again, not the closed menu
                 Exit For
             End If
         Next

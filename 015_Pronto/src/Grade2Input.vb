@@ -25,6 +25,8 @@ Friend Class Grade2Input
             .SetDefaultButton(BT_OK)
             .SetCancelButton(BT_Cancel)
         End With
+        ' Added after FormReader's, which selects the whole box on focus: the word is typed on at its end.
+        AddHandler TB_Text.GotFocus, Sub() TB_Text.Select(TB_Text.TextLength, 0)
     End Sub
 
     ''' <summary>

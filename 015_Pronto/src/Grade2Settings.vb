@@ -116,7 +116,7 @@ Private Sub LB_Translator_SelectedIndexChanged(ByVal sender As Object, ByVal e A
     UpdateControls()
 End Sub
 
-Private Sub CB_MasterswitchComputerbraille_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_MasterswitchComputerbraille.CheckStateChanged
+Private Sub CB_MasterswitchComputerbraille_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_MasterswitchComputerbraille.CheckedChanged
     UpdateControls()
 
 End Sub

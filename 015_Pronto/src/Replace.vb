@@ -37,9 +37,9 @@ Friend Class Replace
 		Audio.BusyBeep_Stop(False)
 
 		FillIndexCountText(ActIndex)
+		MyBase.Show() ' first: a control of a hidden form takes no focus (Mono), the dialog would open on a button
 		Me.Focus()
 		TB_Found.Focus()
-		MyBase.Show()
 	End Sub
 
 	Private Sub BtSkip_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BT_Skip.Click

@@ -69,14 +69,14 @@ Friend Class SearchReplace
                 Me.TB_Replace.Enabled = False
             Else
                 Me.CB_Replace.Enabled = True
-                ' Set here as well, because CheckStateChanged does not fire when the loaded value
+                ' Set here as well, because CheckedChanged does not fire when the loaded value
                 ' matches the current one.
                 Me.TB_Replace.Enabled = Me.CB_Replace.Checked
             End If
         End With
+        MyBase.Show() ' first: a control of a hidden form takes no focus (Mono), the dialog would open on OK
         Me.Focus()
         Me.TB_SearchFor.Focus()
-        MyBase.Show()
     End Sub
 
 #End Region
@@ -94,7 +94,7 @@ Friend Class SearchReplace
     End Sub
 
     Private Sub CbReplace_CheckStateChanged(ByVal sender As Object, _
-                                            ByVal e As System.EventArgs) Handles CB_Replace.CheckStateChanged
+                                            ByVal e As System.EventArgs) Handles CB_Replace.CheckedChanged
         Me.TB_Replace.Enabled = Me.CB_Replace.Checked
         If Me.CB_Replace.Checked Then
             Me.TB_Replace.Focus()

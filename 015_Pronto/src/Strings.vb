@@ -70,7 +70,7 @@ Partial Public Class Strings
         ' returns the parent path of the given file
         Public Shared Function parent_path(ByVal fullname As String) As String
             Dim parentpath As String
-            parentpath = System.IO.Path.GetDirectoryName(fullname)
+            parentpath = System.IO.Path.GetDirectoryName(fullname)?.Replace("/"c, "\"c) ' Mono (MONO_IOMAP) answers with "/"
             ' A file in the root gives "\" here; it is returned as "". So "\a.txt" yields "" while
             ' "\Temp\a.txt" yields "\Temp".
             If parentpath = "\" Then parentpath = ""

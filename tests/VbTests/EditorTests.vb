@@ -139,6 +139,47 @@ Public Class EditorTests
         Assert.Equal("One cat sat. The cow ran. End.The cow ran. ", ForegroundText())
     End Sub
 
+    ''' <summary>Edit, replace (the menu's DoReplace) opens on the box for the searched text, its replace box follows the check box, its OK opens the replace dialog on the found text; File, open opens on the files.</summary>
+    <Fact>
+    Public Sub OpenAndReplaceDialogs_OpenOnTheirMainControl()
+        NewFile("h006_find.txt", "Text.")
+        ' File, open starts on the list of files, too.
+        CallOn(Ed, "DoFileOpen")
+        Dim open = CType(CallOn(Ed, "frmFileOpen"), FileOpen)
+        Assert.True(FocusArrives(CType(CallOn(open, "LB_Files"), Control)))
+        Ui(Sub() open.BT_Cancel.PerformClick())
+        CallOn(Ed, "DoReplace")
+        Dim dlg = CType(CallOn(Ed, "frmSearchReplace"), SearchReplace)
+        Assert.True(FocusArrives(dlg.TB_SearchFor))
+        ' The replace check box enables the box for the replacement (as the dialog's key toggles it).
+        Dim enabled(1) As Boolean
+        Ui(Sub()
+               dlg.CB_Replace.Checked = False
+               enabled(0) = dlg.TB_Replace.Enabled
+               dlg.CB_Replace.Checked = True
+               enabled(1) = dlg.TB_Replace.Enabled
+           End Sub)
+        Assert.Equal({False, True}, enabled)
+        Ui(Sub()
+               dlg.TB_SearchFor.Text = "Text"
+               dlg.TB_Replace.Text = "Word"
+               dlg.BT_OK.PerformClick()
+           End Sub)
+        Dim rep = CType(CallOn(Ed, "frmReplace"), Replace)
+        Assert.True(FocusArrives(rep.TB_Found))
+        Ui(Sub() rep.BT_Cancel.PerformClick())
+    End Sub
+
+    Private Shared Function FocusArrives(ByVal c As Control) As Boolean
+        Dim focused As Boolean = False
+        For i As Integer = 1 To 50
+            Ui(Sub() focused = c.Focused)
+            If focused Then Return True
+            Threading.Thread.Sleep(100)
+        Next
+        Return False
+    End Function
+
     '''<summary>Print (Editor.print): both pages go through the dialog, the preview and a braille profile to the printer port's file.</summary>
     <Fact>
     Public Sub PrintTwoPages_SendsThemToThePrinterPort()
@@ -204,13 +245,13 @@ Public Class EditorTests
         Assert.Equal(",! h|se is 9 ! c;y4", contracted)
         Assert.Equal("The house is in the city.", back)
     End Sub
-    ''' <summary>Save As into a folder of a storage medium that is not there is refused with its message.</summary>
+    ''' <summary>Saving a file whose storage medium is no longer there (File, save) is refused with its message.</summary>
     <Fact>
     Public Sub SaveOnMissingMedium_IsRefusedWithItsMessage()
         NewFile("h006_medium.txt", "Some text.")
+        Ui(Sub() FParam().fullname = "\Stick\Letters\h006.txt")
         Dim start As Long = New IO.FileInfo(ProntoDevice.DeviceLog.Path).Length
-        Dim data As New clsDlgSaveOrNew_data
-        data.init("\Stick\Letters\", "h006", New clsEditorFileType(enEditorFileType.UTF8), 1033)
+        Dim data = CallOn(Ed, "GetSaveOrNewData", False)
         Dim result As Integer = CInt(CallOn(Ed, "SaveFile", data, False))
         Assert.Equal(3, result)
         Assert.False(IO.Directory.Exists("/Stick"))
@@ -255,6 +296,25 @@ Public Class EditorTests
         Assert.Equal("\Temp\h006.pptx", FParam().fullname)
         Assert.Equal("First title" & vbCr & vbCr & "Second point" & vbCr & ChrW(12), ForegroundText())
     End Sub
+    ''' <summary>A password-protected pptx asks for its password (InputBox); a wrong one is refused and asked again, the right one opens it.</summary>
+    <Fact>
+    Public Sub OpenProtectedPptx_AsksForThePasswordUntilItIsRight()
+        ' EditorTests.locked.pptx: one slide "Secret plan", ECMA-376 agile encryption, password "secret".
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "EditorTests.locked.pptx"), "/Temp/h006_locked.pptx", True)
+        CallOn(Ed, "open_file", "\Temp\h006_locked.pptx", False, False)
+        Dim box = CType(GetType(StandardDialogs.InputBox).GetField("InputBoxObject", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), StandardDialogs.InputBox)
+        For Each password As String In {"wrong", "secret"}
+            Ui(Sub()
+                   Assert.True(box.Visible)
+                   box.TB_Input.Text = password
+                   box.BtOK.PerformClick()
+               End Sub)
+        Next
+        Assert.False(box.Visible)
+        Assert.Equal("\Temp\h006_locked.pptx", FParam().fullname)
+        Assert.Equal("Secret plan" & vbCr & ChrW(12), ForegroundText())
+    End Sub
+
     ''' <summary>A changed file is backed up into the suspend folder when the device asks to sleep.</summary>
     <Fact>
     Public Sub SuspendRequest_BacksUpTheChangedFile()
@@ -299,7 +359,17 @@ Public Class EditorTests
                clsGrade2Translator.ActualTranslator = clsGrade2Translator.AvailableTranslators.First(Function(t) t.Name = "USA English contracted braille")
                TB().cursor = TB().length
                CallOn(TB(), "insert_char_contracted", "h"c, False)
-               Dim input = CType(CallOn(Ed, "frmGrade2Input"), Grade2Input)
+           End Sub)
+        Dim input = CType(CallOn(Ed, "frmGrade2Input"), Grade2Input)
+        ' Once the box has the focus, the word is typed on at its end (nothing selected, so nothing is replaced).
+        Dim caret As Integer = -1
+        For i As Integer = 1 To 50
+            Ui(Sub() If input.TB_Text.Focused Then caret = input.TB_Text.SelectionStart + 100 * input.TB_Text.SelectionLength)
+            If caret >= 0 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(1, caret)
+        Ui(Sub()
                Assert.Equal("h", input.TB_Text.Text)
                input.TB_Text.Text &= "|se "
                input.BT_OK.PerformClick()
