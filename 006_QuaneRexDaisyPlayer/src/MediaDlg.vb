@@ -15,7 +15,7 @@ Public Class MediaDlg
 
         Public Sub New(ByVal path As String)
             Me.path = path
-            Me.name = IO.Path.GetFileName(path)
+            Me.name = IO.Path.GetFileName(path.Replace("\"c, "/"c))
         End Sub
 
         Public Overrides Function ToString() As String
@@ -78,7 +78,8 @@ Public Class MediaDlg
         Me.lsBookShelves.Items.Clear()
         ' Only top-level root folders match; the suffix allows digits 1-9, so "\Storage Card2"
         ' matches but "\Storage Card10" does not. The root is named "/", which both systems take,
-        ' so its folders come back as "/Storage Card" here.
+        ' so its folders come back as "/Storage Card" here; they are listed by the device's name,
+        ' "\Storage Card", which media notifications carry.
         Const patt As String = "^[\\/](Flashdisk|HardDisk|Stick|Storage Card)[1-9]*$"
         Dim foldersRgx As New System.Text.RegularExpressions.Regex(patt, System.Text.RegularExpressions.RegexOptions.Compiled)
         Dim root() As String = Directory.GetDirectories("/")
@@ -86,7 +87,7 @@ Public Class MediaDlg
             Dim m As System.Text.RegularExpressions.Match = foldersRgx.Match(dirPath)
             ' Media without a Daisy folder are not offered as bookshelves.
             If m.Success AndAlso Directory.Exists(IO.Path.Combine(dirPath, "Daisy")) Then
-                Me.lsBookShelves.Items.Add(New Folder(dirPath))
+                Me.lsBookShelves.Items.Add(New Folder(dirPath.Replace("/"c, "\"c)))
             End If
         Next
         If crtPath IsNot Nothing Then

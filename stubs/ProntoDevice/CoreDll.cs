@@ -117,10 +117,10 @@ namespace ProntoDevice
             return true;
         }
 
-        // ---- shell change notifications (no removable media here: nothing is ever notified) ----
-        public static int SHChangeNotifyRegister<T>(IntPtr hwnd, ref T entry) where T : struct { return 1; }
-        public static bool SHChangeNotifyDeregister(IntPtr hwnd) { return true; }
-        public static void SHChangeNotifyFree(IntPtr notify) { }
+        // ---- shell change notifications: the storage card's insert and remove (StorageCard) ----
+        public static int SHChangeNotifyRegister<T>(IntPtr hwnd, ref T entry) where T : struct { StorageCard.Register(hwnd, entry); return 1; }
+        public static bool SHChangeNotifyDeregister(IntPtr hwnd) { StorageCard.Deregister(hwnd); return true; }
+        public static void SHChangeNotifyFree(IntPtr notify) { StorageCard.Free(notify); }
 
         // ---- sound ----
         static readonly object soundSync = new object();

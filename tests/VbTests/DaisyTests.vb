@@ -347,7 +347,24 @@ Public Class DaisyTests
         Spoken(BookCount(), "books on media")
         WaitFor(Function() CBool(M(Player, "ServerStarted")))
         Dim x As XDocument = XDocument.Load("/Pronto/User/DaisyReader.xml")
-        Assert.Equal("Storage Card", Path.GetFileName(x.Root.Element("Booklist").Element("BookSource").Value))
+        Assert.Equal("\Storage Card", x.Root.Element("Booklist").Element("BookSource").Value)
+    End Sub
+
+    ''' <summary>
+    ''' The card taken out and put back, as the device signals it (key script lines "card remove" and
+    ''' "card insert"): the server is told and announces it, and an inserted card's shelf is listed again.
+    ''' The folder stays on disk, so the program first waits its 10 s for the removed card to unmount.
+    ''' </summary>
+    <Fact>
+    Public Sub CardRemovedAndInserted_IsAnnounced_TheShelfIsListedAgain()
+        Dim keys As String = If(Environment.GetEnvironmentVariable("PRONTO_KEYS"), "/Temp/keys.txt")
+        Mark()
+        File.AppendAllText(keys, "card remove" & vbLf)
+        WaitFor(Function() SpokenSince(logStart).Contains("Media removed"), 25)
+        Assert.False(CBool(M(Player, "CardInserted")))
+        Mark()
+        File.AppendAllText(keys, "card insert" & vbLf)
+        Spoken("Media inserted", BookCount(), "books on media")
     End Sub
 
     <Fact>
