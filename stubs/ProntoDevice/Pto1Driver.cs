@@ -1,10 +1,12 @@
 // Stand-in for the note-taker's PTO1: device driver as ProntoLib reaches it through DeviceIoControl:
 // device information, EEPROM (erased, 0xFF; nothing writes it), power lines, braille display output
 // (written to the device log as Unicode braille plus the text), key state, the event queues that
-// registered readers get device events through (keys from DeviceKeys), battery and braille display mode.
+// registered readers get device events through (keys from DeviceKeys), the battery (with its gauge's
+// calibration and capacity learning, see Battery) and braille display mode.
 // Settings the driver keeps (dot pressure, masks, names ...) read back what was last written.
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.InteropServices;
 using System.Text;
 
@@ -97,11 +99,15 @@ namespace ProntoDevice
                     case Ioctl.ResetRecovery: DeviceLog.Write("POWER", "restart (recovery)"); return true;
                     case Ioctl.Suspend: DeviceLog.Write("POWER", "suspend"); return true;
                     case Ioctl.getBatteryParameters:
-                        // On its charger and full: 4.1 V, no current, 100 % capacity and charge, AC connected.
-                        return Out(outBuf, outSize, new byte[] { 0x04, 0x10, 0, 0, 100, 0, 100, 0, 1, 0, 0, 0 });
+                        return Out(outBuf, outSize, Battery.Parameters());
                     case Ioctl.getBatteryCalibration:
-                        // Battery full, voltage reference calibrated, no process running.
-                        return Out(outBuf, outSize, new byte[] { 1, 1, 1, 0, 0, 1, 0, 1 });
+                        return Out(outBuf, outSize, Battery.Calibration());
+                    case Ioctl.setBatteryCalibrationProcess:
+                        Battery.ToggleCalibration(input.Length >= 4 && BitConverter.ToInt32(input, 0) != 0);
+                        return true;
+                    case Ioctl.setBatteryLearningProcess:
+                        Battery.ToggleLearning(input.Length >= 4 && BitConverter.ToInt32(input, 0) != 0);
+                        return true;
                     case Ioctl.SetVolFromPot:
                         return Out(outBuf, outSize, BitConverter.GetBytes(1));
                     // The ambient sensor and compass of this device sit in a still room: zero calibration words,
@@ -147,6 +153,101 @@ namespace ProntoDevice
                     return Out(outBuf, outSize, Register(set, new byte[outSize]));
                 }
                 return false;
+            }
+        }
+
+        /// <summary>The charger is plugged in (true) or pulled out; see Battery.</summary>
+        public static bool SetACPower(bool on)
+        {
+            lock (registers) Battery.SetAC(on);
+            return true;
+        }
+
+        /// <summary>
+        /// The battery and its gauge. It starts on its charger and full (4.1 V), the voltage reference
+        /// calibrated, the gauge (BQ) not yet calibrated and no capacity learnt. The processes run at a
+        /// quick pace, worked out from the time whenever the driver is asked:
+        ///  - calibration (setBatteryCalibrationProcess, start): runs CalibrationMs, then the gauge is
+        ///    calibrated; stop while it runs aborts it, stop otherwise clears the calibration;
+        ///  - learning (setBatteryLearningProcess, start): step 1 discharges the battery down to 3 %,
+        ///    only off the charger; step 2 charges it to full, only on the charger; then the learning is
+        ///    complete. Stop while it runs aborts it, stop otherwise clears the result.
+        /// Off the charger outside learning the charge stays; on it, it charges up. Charge moves
+        /// PercentPerSecond. The charger: SetACPower (the key script's "ac on"/"ac off").
+        /// </summary>
+        static class Battery
+        {
+            const int CalibrationMs = 3000;
+            const double PercentPerSecond = 20, DischargedPercent = 3;
+            static bool ac = true, calibrated, calibrating, learning, discharging, learnt, discharged;
+            static double charge = 100;
+            static int calibrationEnd, last = Environment.TickCount;
+
+            static void Advance()
+            {
+                int now = Environment.TickCount;
+                double step = (now - last) / 1000.0 * PercentPerSecond;
+                last = now;
+                if (calibrating && now - calibrationEnd >= 0) { calibrating = false; calibrated = true; }
+                if (discharging && !ac)
+                {
+                    charge = Math.Max(DischargedPercent, charge - step);
+                    if (charge <= DischargedPercent) { discharging = false; discharged = true; DeviceLog.Write("POWER", "battery discharged (learning step 1 done)"); }
+                }
+                else if (ac && !discharging && charge < 100)
+                {
+                    charge = Math.Min(100, charge + step);
+                    if (charge >= 100 && learning) { learning = false; learnt = true; DeviceLog.Write("POWER", "battery charged (learning done)"); }
+                }
+            }
+
+            internal static void SetAC(bool on)
+            {
+                Advance();
+                ac = on;
+                DeviceLog.Write("POWER", on ? "charger plugged in" : "charger pulled out");
+            }
+
+            /// <summary>BATTERY_PARAMS: voltage (mV), current (mA), capacity, charge, AC, charging, empty, padding.</summary>
+            internal static byte[] Parameters()
+            {
+                Advance();
+                var b = new byte[12];
+                int percent = (int)Math.Round(charge);
+                bool charging = ac && !discharging && charge < 100;
+                BitConverter.GetBytes((short)(3400 + 7 * percent)).CopyTo(b, 0);
+                BitConverter.GetBytes((short)(charging ? 500 : discharging && !ac ? -500 : 0)).CopyTo(b, 2);
+                BitConverter.GetBytes((short)100).CopyTo(b, 4);
+                BitConverter.GetBytes((short)percent).CopyTo(b, 6);
+                b[8] = (byte)(ac ? 1 : 0);
+                b[9] = (byte)(charging ? 1 : 0);
+                return b;
+            }
+
+            /// <summary>BATTERY_CALIBRATION_PARAMS: full, voltage reference calibrated, gauge calibrated,
+            /// gauge calibration running, learning running, learning complete, discharge running, discharge complete.</summary>
+            internal static byte[] Calibration()
+            {
+                Advance();
+                return new[] { charge >= 100, true, calibrated, calibrating, learning, learnt, discharging, discharged }.Select(f => (byte)(f ? 1 : 0)).ToArray();
+            }
+
+            internal static void ToggleCalibration(bool start)
+            {
+                Advance();
+                if (start) { if (!calibrating) { calibrating = true; calibrationEnd = Environment.TickCount + CalibrationMs; } }
+                else if (calibrating) calibrating = false;
+                else calibrated = false;
+                DeviceLog.Write("POWER", "gauge calibration " + (start ? "started" : "stopped"));
+            }
+
+            internal static void ToggleLearning(bool start)
+            {
+                Advance();
+                if (start) { learning = discharging = true; learnt = discharged = false; }
+                else if (learning || discharging) learning = discharging = false;
+                else learnt = discharged = false;
+                DeviceLog.Write("POWER", "battery learning " + (start ? "started" : "stopped"));
             }
         }
 

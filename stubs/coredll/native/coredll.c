@@ -200,17 +200,22 @@ void NKDbgPrintfW(const char *text) { if (text) { fputs(text, stderr); fflush(st
 
 /* Local memory comes from the low 2 GB of the address space, as handles did on Windows CE: the
  * program keeps some of them in 32-bit integers (e.g. SetClipboardData(format, hMem As Integer)). */
+/* A process's memory ends with its 32 MB slot on the device: LocalAlloc fails once the blocks it holds
+ * would pass that (the program measures free RAM by allocating 100 KB blocks until one fails). */
 typedef struct { size_t size, mapped; } lhdr_t;
+#define PROCESS_SLOT_BYTES 0x02000000u
+static size_t local_bytes;
 void *LocalAlloc(int flags, int bytes)
 {
     size_t n = sizeof(lhdr_t) + (bytes > 0 ? (size_t)bytes : 0);
+    if (__atomic_add_fetch(&local_bytes, n, __ATOMIC_SEQ_CST) > PROCESS_SLOT_BYTES) { __atomic_sub_fetch(&local_bytes, n, __ATOMIC_SEQ_CST); return NULL; }
     void *m = mmap(NULL, n, PROT_READ | PROT_WRITE, MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
-    if (m == MAP_FAILED) return NULL;                 /* mmap memory is zeroed: LMEM_ZEROINIT holds */
+    if (m == MAP_FAILED) { __atomic_sub_fetch(&local_bytes, n, __ATOMIC_SEQ_CST); return NULL; }   /* mmap memory is zeroed: LMEM_ZEROINIT holds */
     lhdr_t *p = m;
     p->size = bytes > 0 ? (size_t)bytes : 0; p->mapped = n;
     return p + 1;
 }
-void *LocalFree(void *mem) { if (mem) { lhdr_t *p = (lhdr_t *)mem - 1; munmap(p, p->mapped); } return NULL; }
+void *LocalFree(void *mem) { if (mem) { lhdr_t *p = (lhdr_t *)mem - 1; __atomic_sub_fetch(&local_bytes, p->mapped, __ATOMIC_SEQ_CST); munmap(p, p->mapped); } return NULL; }
 int LocalSize(void *mem) { return mem ? (int)((lhdr_t *)mem - 1)->size : 0; }
 
 typedef struct { unsigned length, load, totalPhys, availPhys, totalPage, availPage, totalVirtual, availVirtual; } memstat_t;
@@ -218,12 +223,80 @@ void GlobalMemoryStatus(memstat_t *m)
 {
     long pages = sysconf(_SC_PHYS_PAGES), avail = sysconf(_SC_AVPHYS_PAGES), page = sysconf(_SC_PAGESIZE);
     unsigned long long total = (unsigned long long)pages * page, free_ = (unsigned long long)avail * page;
-    if (total > 0xFFFFFFFFull) { free_ = free_ * 0xFFFFFFFFull / total; total = 0xFFFFFFFFull; }
+    if (total > 0xFFFFFFFFull) { free_ = (unsigned long long)((double)free_ * 0xFFFFFFFFull / total); total = 0xFFFFFFFFull; }
     m->length = sizeof *m;
     m->totalPhys = (unsigned)total; m->availPhys = (unsigned)free_;
     m->load = total ? (unsigned)(100 - free_ * 100 / total) : 0;
     m->totalPage = m->availPage = 0;
     m->totalVirtual = 0x7FFFFFFF; m->availVirtual = 0x7FFFFFFF;
+}
+
+/* The object store (the device's RAM file system): this machine's root file system; above 4 GB scaled
+ * down to 4 GB as GlobalMemoryStatus does. */
+#include <sys/statvfs.h>
+typedef struct { unsigned storeSize, freeSize; } store_info_t;
+int GetStoreInformation(store_info_t *s)
+{
+    struct statvfs v;
+    if (!s || statvfs("/", &v) != 0) return 0;
+    unsigned long long total = (unsigned long long)v.f_blocks * v.f_frsize, free_ = (unsigned long long)v.f_bavail * v.f_frsize;
+    if (total > 0xFFFFFFFFull) { free_ = (unsigned long long)((double)free_ * 0xFFFFFFFFull / total); total = 0xFFFFFFFFull; }
+    s->storeSize = (unsigned)total; s->freeSize = (unsigned)free_;
+    return 1;
+}
+
+/* VirtualQuery over the device's process slots. The Toolhelp stand-in's snapshot hands over which
+ * process sits in which slot (coredll_set_process_slots). A slot is described from that process's
+ * resident memory (/proc/<pid>/status): its first 64 KB unused, then the image pages (RssFile: program
+ * and DLLs), the private memory (RssAnon: heap and stacks), the rest free; a process bigger than its
+ * slot fills it, both parts scaled down alike. */
+#define MAX_SLOTS 32
+static int slot_pid[MAX_SLOTS], slot_count;
+static unsigned first_slot, slot_size;
+void coredll_set_process_slots(const int *pids, int n, unsigned first, unsigned size)
+{
+    pthread_mutex_lock(&lock);
+    slot_count = n < 0 ? 0 : n > MAX_SLOTS ? MAX_SLOTS : n;
+    memcpy(slot_pid, pids, slot_count * sizeof *pids);
+    first_slot = first; slot_size = size;
+    pthread_mutex_unlock(&lock);
+}
+static unsigned long long status_bytes(int pid, const char *key)
+{
+    char path[64], line[256];
+    unsigned long long kb = 0;
+    snprintf(path, sizeof path, "/proc/%d/status", pid);
+    FILE *f = fopen(path, "r");
+    if (!f) return 0;
+    while (fgets(line, sizeof line, f))
+        if (strncmp(line, key, strlen(key)) == 0 && line[strlen(key)] == ':') { sscanf(line + strlen(key) + 1, "%llu", &kb); break; }
+    fclose(f);
+    return kb * 1024;
+}
+typedef struct { unsigned base, allocBase, allocProtect, size, state, protect, type; } mbi_t;
+int VirtualQuery(unsigned addr, mbi_t *m, unsigned size)
+{
+    pthread_mutex_lock(&lock);
+    unsigned slot_bytes = slot_size, slot = slot_bytes ? addr / slot_bytes : 0;
+    int pid = slot_bytes && slot >= first_slot && slot - first_slot < (unsigned)slot_count ? slot_pid[slot - first_slot] : 0;
+    pthread_mutex_unlock(&lock);
+    if (!pid || !m || size < sizeof *m) return 0;
+    unsigned long long room = slot_bytes - 0x10000u;
+    unsigned long long image = (status_bytes(pid, "RssFile") + 0xFFF) & ~0xFFFull, heap = (status_bytes(pid, "RssAnon") + 0xFFF) & ~0xFFFull;
+    if (image + heap > room) { image = (room * image / (image + heap)) & ~0xFFFull; heap = room - image; }
+    unsigned end[4] = { 0x10000u, 0x10000u + (unsigned)image, 0x10000u + (unsigned)(image + heap), slot_bytes };
+    static const unsigned state[4] = { 0x10000, 0x1000, 0x1000, 0x10000 };   /* MEM_FREE, MEM_COMMIT */
+    static const unsigned protect[4] = { 1, 0x20, 4, 1 };                     /* PAGE_NOACCESS, PAGE_EXECUTE_READ, PAGE_READWRITE */
+    static const unsigned type[4] = { 0, 0x1000000, 0x20000, 0 };             /* MEM_IMAGE, MEM_PRIVATE */
+    unsigned page = (addr - slot * slot_bytes) & ~0xFFFu;
+    int r = 0;
+    while (r < 3 && page >= end[r]) r++;
+    m->base = slot * slot_bytes + page;
+    m->allocBase = slot * slot_bytes + (r ? end[r - 1] : 0);
+    m->allocProtect = protect[r];
+    m->size = end[r] - page;
+    m->state = state[r]; m->protect = protect[r]; m->type = type[r];
+    return sizeof *m;
 }
 
 /* The device follows the time zone rule itself; nothing to switch here. */
