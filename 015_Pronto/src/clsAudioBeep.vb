@@ -19,14 +19,14 @@ Class clsAudioBeep
 
 
     Public Sub play(ByVal filepath As String, Optional ByVal unerasable As Boolean = False)
-        ' The path is lowercased, so ".MP3" also matches. A missing file does nothing, and an
+        ' The extension is compared lowercased, so ".MP3" also matches. A missing file does nothing, and an
         ' existing file with another extension is logged.
         Dim s As String = filepath.ToLower
-        If System.IO.File.Exists(s) Then
+        If System.IO.File.Exists(filepath) Then
             If s.EndsWith(".mp3") Then
-                Me.mp3.play(s, unerasable)
+                Me.mp3.play(filepath, unerasable)
             ElseIf s.EndsWith(".wav") Then
-                Me.sp.play(s, unerasable)
+                Me.sp.play(filepath, unerasable)
             Else
                 err_file.write("file not found: " & s, False)
             End If

@@ -57,7 +57,7 @@ namespace QuaneRexBluetooth
 			btNameDlg = new BTNameDlg();
 
 			// GUI event handlers
-			chkBTOnOff.CheckStateChanged += new System.EventHandler(chkBTOnOff_CheckStateChanged);
+			chkBTOnOff.CheckedChanged += new System.EventHandler(chkBTOnOff_CheckStateChanged);
 
 			ProntoLib.Bluetooth.OnDiscoverDevicesComplete += new ProntoLib.Bluetooth.OnDiscoverDevicesCompleteEventHandler(Bluetooth_onDiscoverDevicesComplete);
 			ProntoLib.Bluetooth.OnDeviceListChanged += new ProntoLib.Bluetooth.OnDeviceListChangedEventHandler(Bluetooth_OnDeviceListChanged);
@@ -405,9 +405,9 @@ namespace QuaneRexBluetooth
 		{
 			if (chkBTOnOff.Checked != check)
 			{
-				chkBTOnOff.CheckStateChanged -= new System.EventHandler(this.chkBTOnOff_CheckStateChanged); // unsubscribing to the event
+				chkBTOnOff.CheckedChanged -= new System.EventHandler(this.chkBTOnOff_CheckStateChanged); // unsubscribing to the event
 				chkBTOnOff.Checked = check;
-				chkBTOnOff.CheckStateChanged += new System.EventHandler(this.chkBTOnOff_CheckStateChanged);
+				chkBTOnOff.CheckedChanged += new System.EventHandler(this.chkBTOnOff_CheckStateChanged);
 			}
 		}
 

@@ -124,7 +124,7 @@ namespace DralaFen
             this.CheckBoxSpeakEvents.Size = new System.Drawing.Size(116, 20);
             this.CheckBoxSpeakEvents.TabIndex = 4;
             this.CheckBoxSpeakEvents.Text = "Always speak events";
-            this.CheckBoxSpeakEvents.CheckStateChanged += new System.EventHandler(this.CheckBoxSpeakEvents_CheckStateChanged);
+            this.CheckBoxSpeakEvents.CheckedChanged += new System.EventHandler(this.CheckBoxSpeakEvents_CheckStateChanged);
             // 
             // FormBrailleMonitor
             // 

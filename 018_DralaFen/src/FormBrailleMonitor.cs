@@ -231,7 +231,7 @@ namespace DralaFen
         private void FormBrailleMonitor_Load(object sender, EventArgs e)
         {
             initform();
-            // Checking the box raises CheckStateChanged, and both flags are also set here
+            // Checking the box raises CheckedChanged, and both flags are also set here
             // directly.
             CheckBoxSpeakEvents.Checked = true;
             SpeakEventsChecked = true;

@@ -299,9 +299,9 @@ Partial Public Class AlarmReminder
         UpdListbox_lastUpdateMinute = -1
 
         Me.Focus()
-        Me.LB_Reminders.Focus()
         Me.Visible = True
         Me.Show()
+        Me.LB_Reminders.Focus()
 
     End Sub
 

@@ -44,6 +44,7 @@ Public Class CategoryList
         EnableButtons()
         LB_MyCategories.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
     Private Sub BT_Add_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Add.Click

@@ -31,6 +31,7 @@ Public Class CategoryMngm
         fillcontrols()
         LB_MyCategories.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
     ''' <summary>
     ''' Fills lb in the order of ar, so SelectedIndex stays a valid index into ar; the click

@@ -38,6 +38,7 @@ Public Class CategoryNew
         TB_NewCategory.Text = ""
         TB_NewCategory.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
 #End Region

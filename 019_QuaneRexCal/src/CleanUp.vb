@@ -84,6 +84,7 @@ Public Class CleanUp
 
         TB_Date.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
     Private AppsToBeDeleted As List(Of Cal.App)

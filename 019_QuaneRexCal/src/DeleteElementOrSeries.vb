@@ -48,6 +48,7 @@ Public Class DeleteElementOrSeries
         mycookie = cookie
         BT_ThisElement.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
 

@@ -152,7 +152,6 @@ Public Class EditAppointment
             End If
         End If
         fill_lines(app_edit, RecurrenceText)
-        TB_Subject.Focus()
 
         ' This is set only after fill_lines. Writing the end fields there fires their TextChanged
         ' handlers, which would clear it again, and writing the start fields with it set would
@@ -163,6 +162,8 @@ Public Class EditAppointment
         End If
 
         MyBase.Show()
+        Me.BringToFront()
+        TB_Subject.Focus()
     End Sub
     Private Sub fill_lines(ByVal app As Cal.App, Optional ByVal RecurrenceText As String = "")
         TB_Subject.Text = app.Subject
@@ -577,10 +578,10 @@ Public Class EditAppointment
     Private Sub BT_Cancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BT_Cancel.Click
         Cancel()
     End Sub
-    Private Sub CB_reminder_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Reminder.CheckStateChanged
+    Private Sub CB_reminder_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Reminder.CheckedChanged
         TB_ReminderTime.Enabled = CB_Reminder.Checked
     End Sub
-    Private Sub CB_AllDay_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_AllDay.CheckStateChanged
+    Private Sub CB_AllDay_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_AllDay.CheckedChanged
         TB_StartTime.Enabled = Not CB_AllDay.Checked
         TB_EndTime.Enabled = Not CB_AllDay.Checked
     End Sub

@@ -38,6 +38,7 @@ Partial Public Class EditElementOrSeries
         Me.mycookie = cookie
         Me.BT_ThisElement.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
     Private Sub Bt_ThisElement_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_ThisElement.Click

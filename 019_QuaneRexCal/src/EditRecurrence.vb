@@ -125,6 +125,7 @@ Public Class EditRecurrence
         Me.Focus()
         LB_Type.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
     Private Sub Bt_OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BT_OK.Click
@@ -141,7 +142,7 @@ Public Class EditRecurrence
         RaiseEvent done(Windows.Forms.DialogResult.None, app)
     End Sub
 
-    Private Sub Cb_NoEndDate_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_NoEndDate.CheckStateChanged
+    Private Sub Cb_NoEndDate_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_NoEndDate.CheckedChanged
         If IgnoreControlEvents Then Exit Sub
         If rp Is Nothing Then Exit Sub
 
@@ -149,13 +150,13 @@ Public Class EditRecurrence
     End Sub
 
     Private Sub CbWeekdays_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
-                                            Handles CB_Sa.CheckStateChanged, _
-                                                    CB_Su.CheckStateChanged, _
-                                                    CB_Th.CheckStateChanged, _
-                                                    CB_Fr.CheckStateChanged, _
-                                                    CB_Mo.CheckStateChanged, _
-                                                    CB_We.CheckStateChanged, _
-                                                    CB_Tu.CheckStateChanged
+                                            Handles CB_Sa.CheckedChanged, _
+                                                    CB_Su.CheckedChanged, _
+                                                    CB_Th.CheckedChanged, _
+                                                    CB_Fr.CheckedChanged, _
+                                                    CB_Mo.CheckedChanged, _
+                                                    CB_We.CheckedChanged, _
+                                                    CB_Tu.CheckedChanged
         If IgnoreControlEvents Then Exit Sub
 
         ' If every box is unchecked, read_DaysOfWeek returns False and rp.DaysOfWeek keeps its
@@ -370,7 +371,7 @@ Public Class EditRecurrence
         ' flags and be read back as user input.
         IgnorePatternEndChanges = True
 
-        ' Date.MaxValue stands for "no end date". Setting Checked here raises CheckStateChanged,
+        ' Date.MaxValue stands for "no end date". Setting Checked here raises CheckedChanged,
         ' and that handler is only skipped while IgnoreControlEvents is set.
         CB_NoEndDate.Checked = (rp.PatternEnd = Date.MaxValue)
 

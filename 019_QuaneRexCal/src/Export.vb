@@ -18,10 +18,9 @@ Public Class Export
         Public Date2_D As Integer = 1
 
         ''' <summary>
-        ''' Used whenever Calendar.xml supplies no filename; a relative path like this is taken from
-        ''' the process's current directory.
+        ''' Used whenever Calendar.xml supplies no filename.
         ''' </summary>
-        Public Filename As String = "Flashdisk\CALENDAR\ProntoCalendar.ics"
+        Public Filename As String = "\Flashdisk\CALENDAR\ProntoCalendar.ics"
 
         ''' <summary>
         ''' Matches the LB_Selection index: 0 all, 1 period, 2 filtered, 3 current appointment.
@@ -103,6 +102,7 @@ Public Class Export
         Call updateVisability()
         LB_Selection.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
     ''' <summary>
     ''' Shows only the file dialog and never this form. The whole calendar is gathered once a name

@@ -57,17 +57,18 @@ Public Class Filter
         Me.Focus()
         Me.CB_ShowAll.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 
-    Private Sub CB_ShowAll_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_ShowAll.CheckStateChanged
+    Private Sub CB_ShowAll_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_ShowAll.CheckedChanged
         Me.UpdateVisibility()
     End Sub
     
 
-    Private Sub CB_ShowSelectedCategories_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_ShowSpecifiedCategoriesOnly.CheckStateChanged
+    Private Sub CB_ShowSelectedCategories_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_ShowSpecifiedCategoriesOnly.CheckedChanged
         Me.UpdateVisibility()
     End Sub
-    Private Sub CB_HideSelectedCategories_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_HideSpecifiedCategories.CheckStateChanged
+    Private Sub CB_HideSelectedCategories_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_HideSpecifiedCategories.CheckedChanged
         Me.UpdateVisibility()
     End Sub
 
@@ -95,7 +96,7 @@ Public Class Filter
         Me.TB_ShownCategories.Text = p.ShownCategories
         Me.CB_HideSpecifiedCategories.Checked = p.HideSpecifiedCategories
         Me.TB_HiddenCategories.Text = p.HiddenCategories
-        ' Setting a check box to its current value raises no CheckStateChanged, so this call keeps
+        ' Setting a check box to its current value raises no CheckedChanged, so this call keeps
         ' the enabled states right in that case.
         Me.UpdateVisibility()
     End Sub

@@ -38,6 +38,7 @@ Public Class Find
         TB_SearchFor.Focus()
 
         MyBase.Show()
+        Me.BringToFront()
 
     End Sub
 

@@ -11,7 +11,7 @@ Public Class Import
     ''' </summary>
     Private Class Import_Settings
         Public ClearActualAppointmentsBefore As Boolean = False
-        Public Filename As String = "Flashdisk\CALENDAR\ProntoCalendar.ics"
+        Public Filename As String = "\Flashdisk\CALENDAR\ProntoCalendar.ics"
     End Class
 
 #Region "properties and variables"
@@ -56,6 +56,7 @@ Public Class Import
         fillcontrols()
         CB_Delete.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub
 #End Region
 

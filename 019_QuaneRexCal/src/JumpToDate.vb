@@ -37,8 +37,9 @@ Public Class JumpToDate
     Public Overloads Sub Show(ByVal InitDate As Date)
         TB_Date.Text = Pronto.DateTime.Date2Str(InitDate)
         Me.Focus()
-        TB_Date.Focus()
         MyBase.Show()
+        Me.BringToFront()
+        TB_Date.Focus()
     End Sub
 
     Private Sub SaveAndExit()

@@ -33,11 +33,12 @@ Public Class ReminderSettings
         sett = settings
         CB_Remind.Checked = settings.RemindMe
         CB_RemindWithSound.Checked = settings.RemindWithSound
-        ' Set here as well, because CheckStateChanged does not fire when Checked keeps its value.
+        ' Set here as well, because CheckedChanged does not fire when Checked keeps its value.
         CB_RemindWithSound.Enabled = CB_Remind.Checked
         Focus()
         CB_Remind.Focus()
         MyBase.Show()
+        Me.BringToFront()
     End Sub 'Show
     ' &&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&
     Private Sub BtCancel_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles BT_Cancel.Click
@@ -48,7 +49,7 @@ Public Class ReminderSettings
         SaveAndExit()
     End Sub 'BtOK_Click
     ' &&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&&
-    Private Sub CbRemind_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_Remind.CheckStateChanged
+    Private Sub CbRemind_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_Remind.CheckedChanged
         ' Disabling keeps the sound box's check, and OK still saves that value.
         CB_RemindWithSound.Enabled = CB_Remind.Checked
     End Sub 'CbRemind_CheckStateChanged

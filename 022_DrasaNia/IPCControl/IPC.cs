@@ -7,7 +7,7 @@
 //   shows), cursor pos="n" (the braille cursor in it), speak (optionally with a sys or def child: system or
 //   reading voice), read, word and character (spoken), block_* and deleted (marking, spoken), read_start
 //   and read_stop (continuous reading: asked of the service, speech stopped). Other elements are ignored.
-// - SetHasControls(true) (the web browser): the keys the control gets are sent on to the service.
+// - SetHasControls(true) (the web browser): the keys the control gets are sent on to the service; the Return key always goes on (a link at the cursor).
 using System;
 using System.IO;
 using System.IO.Pipes;
@@ -74,7 +74,7 @@ namespace IPCControl
 		protected override void OnKeyDown(KeyEventArgs e)
 		{
 			base.OnKeyDown(e);
-			if (hasControls && !e.Handled) Send("<key code=\"" + (int)e.KeyCode + "\" />");
+			if ((hasControls || e.KeyCode == Keys.Return) && !e.Handled) Send("<key code=\"" + (int)e.KeyCode + "\" />");
 		}
 
 		/// <summary>Sends one message to the service; nothing happens while not connected.</summary>

@@ -76,6 +76,8 @@ namespace DrasaNia
 
             FormReader = new FormReader(this, false);
             FormReader.ON_MenuClosed += new FormReader.ON_MenuClosedEventHandler(FormReader_ON_MenuClosed);
+            // The reader is active only once the form is; where that comes after Show returns, the menu opens then.
+            Activated += delegate { FormReader.OpenMenu(); };
         }
 
         /// <summary>

@@ -946,9 +946,9 @@ namespace DrasaNia
 				// Stopped by save_succeeded or save_failed.
 				KeepAwakeTimer.On();
 				BeepStart();
-				// Removes ? : / * " < > | and keeps backslashes, e.g. "\My Documents\a?b.txt"
+				// Removes ? : * " < > | and keeps the directory separators, e.g. "\My Documents\a?b.txt"
 				// becomes "\My Documents\ab.txt".
-				IPCSend( "save", System.Text.RegularExpressions.Regex.Replace( fullname, @"[?:/*""<>|]", "" ) );
+				IPCSend( "save", System.Text.RegularExpressions.Regex.Replace( fullname, @"[?:*""<>|]", "" ) );
 			}
 		}
 

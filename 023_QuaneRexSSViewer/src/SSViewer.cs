@@ -1435,9 +1435,9 @@ namespace QuaneRexSSViewer
 				SetStatus(Strings.SaveWaitMsg);
 				KeepAwakeTimer.On(); // stop the device from falling asleep while we are opening a file, for instance
 				BeepStart();
-				// Removes ? : / * " < > | from the chosen path. Backslashes stay, so the directory
-				// is kept.
-				SendSave(Regex.Replace(fullname, @"[?:/*""<>|]", ""));
+				// Removes ? : * " < > | from the chosen path. The directory separators stay, so the
+				// directory is kept.
+				SendSave(Regex.Replace(fullname, @"[?:*""<>|]", ""));
 			}
 		}
 

@@ -243,7 +243,7 @@ namespace QuaneRexWireless
 			this.chkReq.Size = new System.Drawing.Size(66, 20);
 			this.chkReq.TabIndex = 38;
 			this.chkReq.Text = "Requires authetication";
-			this.chkReq.CheckStateChanged += new System.EventHandler(this.chkReq_CheckStateChanged);
+			this.chkReq.CheckedChanged += new System.EventHandler(this.chkReq_CheckStateChanged);
 			// 
 			// lstAuthType
 			// 

@@ -50,7 +50,7 @@ namespace QuaneRexWireless
             this.chkToggleWireless.Size = new System.Drawing.Size(108, 20);
             this.chkToggleWireless.TabIndex = 0;
             this.chkToggleWireless.Text = "Use Wireless";
-            this.chkToggleWireless.CheckStateChanged += new System.EventHandler(this.chkToggleWireless_CheckStateChanged);
+            this.chkToggleWireless.CheckedChanged += new System.EventHandler(this.chkToggleWireless_CheckStateChanged);
             // 
             // lstAPs
             // 

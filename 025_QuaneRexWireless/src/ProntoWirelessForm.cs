@@ -798,9 +798,9 @@ namespace QuaneRexWireless
             {
                 // The handler is detached while the box is set, so that setting it from code does
                 // not call ToggleWlan and restart or stop the radio.
-                chkToggleWireless.CheckStateChanged -= new EventHandler(chkToggleWireless_CheckStateChanged);
+                chkToggleWireless.CheckedChanged -= new EventHandler(chkToggleWireless_CheckStateChanged);
                 chkToggleWireless.Checked = check;
-                chkToggleWireless.CheckStateChanged += new EventHandler(chkToggleWireless_CheckStateChanged);
+                chkToggleWireless.CheckedChanged += new EventHandler(chkToggleWireless_CheckStateChanged);
             }
         }
 

@@ -3,7 +3,8 @@
 // viewer's XML messages over the queues PDF_VIEWER_RX_Q / PDF_VIEWER_TX_Q (ServiceQueues.cs). The PDF
 // work (text, pages, links, bookmarks, passwords, reading order) is PdfPig's. The document is held as
 // lines of text; the cursor is an offset in their joined text, and each move sends the line to the
-// braille display (display, cursor) and the unit to speech (speak, word, character).
+// braille display (display, cursor) and the unit to speech (speak, word, character). The Return key on a
+// link sends the viewer its address (uri).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -21,7 +22,7 @@ using UglyToad.PdfPig.Outline;
 namespace PdfConvert
 {
 	class Line { public int Page; public int Start; public string Text; public bool ParaStart; public double Y; }
-	class Link { public int Page; public int Start; }
+	class Link { public int Page; public int Start; public int End; public string Uri; }
 	class Mark { public int Page; public int Level; public double X, Y; public string Title; public int Start; }
 
 	static class Program
@@ -110,6 +111,10 @@ namespace PdfConvert
 					Send("read_end");
 					break;
 				case "read_stop": break;
+				case "key":	// the Return key (joystick centre) on a link: its address goes to the viewer, which opens it
+					Link at = Int(e.GetAttribute("code")) == 13 ? links.FirstOrDefault(l => l.Uri != null && pos >= l.Start && pos <= l.End) : null;
+					if (at != null) Send("uri", at.Uri);
+					break;
 				default: Send("error"); break;
 			}
 			return true;
@@ -174,7 +179,7 @@ namespace PdfConvert
 					{
 						Line at = lines.Skip(first).FirstOrDefault(l => !string.IsNullOrEmpty(h.Text) && l.Text.Contains(h.Text)) ?? lines[first];
 						int s = at.Start + Math.Max(0, at.Text.IndexOf(h.Text ?? "", StringComparison.Ordinal));
-						links.Add(new Link { Page = p - 1, Start = s });
+						links.Add(new Link { Page = p - 1, Start = s, End = s + (h.Text ?? "").Length, Uri = h.Uri });
 					}
 				}
 				text = sb.ToString();

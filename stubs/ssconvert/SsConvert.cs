@@ -2,7 +2,8 @@
 // ssconvert.exe <ss mode="viewer" />, it shows itself as the window "SS Viewer Service" and speaks the
 // viewer's XML messages over the queues SS_VIEWER_RX_Q / SS_VIEWER_TX_Q (ServiceQueues.cs): open (with
 // password), get_cells (cell values with row/column titles), get_note, find, save as text, exit.
-// Reading .xls/.xlsx/.xlsm is ExcelDataReader's; cell comments are read from the .xlsx parts.
+// Reading .xls/.xlsx/.xlsm is ExcelDataReader's; cell comments are read from the .xlsx parts, or from an
+// .xls's note records (XlsNotes.cs).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -131,7 +132,7 @@ namespace SsConvert
 			if (s.RMac == 0) s.RMic = s.CMic = 0;
 		}
 
-		/// <summary>Comments of an .xlsx: workbook sheet order -> sheet part -> its comments part.</summary>
+		/// <summary>Comments of an .xlsx: workbook sheet order -> sheet part -> its comments part; of an .xls: XlsNotes.</summary>
 		static void ReadNotes(string file)
 		{
 			try
@@ -160,7 +161,12 @@ namespace SsConvert
 					}
 				}
 			}
-			catch (InvalidDataException) { }	// not a zip package (.xls, encrypted .xlsx): no comments
+			catch (InvalidDataException)	// not a zip package: an .xls keeps its comments in note records
+			{
+				var xls = XlsNotes.Read(file);
+				for (int i = 0; i < xls.Count && i < sheets.Count; i++)
+					foreach (var kv in xls[i]) sheets[i].Notes[kv.Key] = kv.Value;
+			}
 		}
 
 		static XmlDocument Load(ZipArchive zip, string name)

@@ -89,7 +89,7 @@ namespace CsTests
 		Form TurnBluetoothOn()
 		{
 			Form bt = Open("Bluetooth", "BluetoothForm");
-			p.Ui(() => Ctl<CheckBox>(bt, "chkBTOnOff").CheckState = CheckState.Checked); // as a click does
+			p.Ui(() => Ctl<CheckBox>(bt, "chkBTOnOff").Checked = true); // as the toggle key does (FormReader sets Checked)
 			Assert.NotNull(ViewerFixture.Wait(() => ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_UP ? "" : null, 20000));
 			return bt;
 		}

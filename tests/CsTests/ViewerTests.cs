@@ -177,6 +177,23 @@ namespace CsTests
 		}
 
 		[Fact]
+		public void ReturnOnALink_OffersItsAddress()
+		{
+			Form v = Open();
+			string url = "/Pronto/User/_pdfviewer.url";
+			File.Delete(url);
+			p.ClickMenu(v, "Go to", "Link", "Next Link");
+			p.WaitText(v, "PDFViewerIPC", "Visit example");
+			// The joystick centre, which Pronto's reader hands to the IPC control as the Return key.
+			p.Ui(() => { var m = Microsoft.WindowsCE.Forms.Message.Create(v.Controls["PDFViewerIPC"].Handle, 0x100, new IntPtr(13), IntPtr.Zero); Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(ref m); });
+			Assert.NotNull(ViewerFixture.Wait(() => File.Exists(url) ? File.ReadAllText(url) : null));
+			Assert.Contains("URL=http://127.0.0.1/doc", File.ReadAllText(url));
+			// The web browser took the link; it is closed again so that it doesn't hold the foreground.
+			Form browser = p.Form("WebBrowser");
+			if (browser != null) p.ClickMenu(browser, "File", "Exit");
+		}
+
+		[Fact]
 		public void Find_MovesToTheWord()
 		{
 			Form v = Open();
@@ -331,6 +348,55 @@ namespace CsTests
 			// Still at B3: the cell before it is A3.
 			p.ClickMenu(v, "Go To", "Cell", "Previous Cell");
 			Assert.Equal("Pear", Cell(v, "Pear"));
+		}
+
+		/// <summary>A binary (BIFF8) workbook in a compound file: the sheet Prices (Fruit/Price, Apple 3, Pear 5) with the
+		/// note "cheap today" on B2.</summary>
+		string XlsWorkbook(string name)
+		{
+			var ms = new MemoryStream(); var w = new BinaryWriter(ms);
+			Action<int, byte[]> rec = (t, d) => { w.Write((ushort)t); w.Write((ushort)d.Length); w.Write(d); };
+			Func<string, byte[]> str = t => new byte[] { (byte)t.Length, 0, 0 }.Concat(Encoding.ASCII.GetBytes(t)).ToArray();
+			Func<int, byte[]> bof = dt => new byte[] { 0, 6, (byte)dt, 0, 0xBB, 0x0D, 0xCC, 7, 0, 0, 0, 0, 0, 6, 0, 0 };
+			rec(0x0809, bof(5));
+			rec(0x0085, new byte[] { 42, 0, 0, 0, 0, 0, 6, 0 }.Concat(Encoding.ASCII.GetBytes("Prices")).ToArray());	// the sheet's BOF at 42
+			rec(0x000A, new byte[0]);
+			rec(0x0809, bof(0x10));
+			string[][] rows = { new[] { "Fruit", "Price" }, new[] { "Apple", "3" }, new[] { "Pear", "5" } };
+			for (int r = 0; r < 3; r++)
+				for (int c = 0; c < 2; c++) rec(0x0204, new byte[] { (byte)r, 0, (byte)c, 0, 0, 0 }.Concat(str(rows[r][c])).ToArray());
+			rec(0x005D, new byte[] { 0x15, 0, 0x12, 0, 0x19, 0, 1, 0, 0x11, 0x40 }.Concat(new byte[16]).ToArray());	// OBJ: note, id 1
+			rec(0x01B6, new byte[] { 0x12, 2, 0, 0, 0, 0, 0, 0, 0, 0, 11, 0, 16, 0, 0, 0, 0, 0 });	// TXO: 11 characters
+			rec(0x003C, new byte[] { 0 }.Concat(Encoding.ASCII.GetBytes("cheap today")).ToArray());
+			rec(0x001C, new byte[] { 1, 0, 1, 0, 0, 0, 1, 0 }.Concat(str("me")).Concat(new byte[1]).ToArray());	// NOTE on B2
+			rec(0x000A, new byte[0]);
+			byte[] wb = ms.ToArray(); Array.Resize(ref wb, 4608);	// 9 sectors, beyond the mini-stream cutoff
+			var f = new BinaryWriter(File.Create(Path.Combine(p.Dir, name)));
+			f.Write(new byte[] { 0xD0, 0xCF, 0x11, 0xE0, 0xA1, 0xB1, 0x1A, 0xE1 }); f.Write(new byte[16]);
+			foreach (ushort v in new ushort[] { 0x3E, 3, 0xFFFE, 9, 6, 0, 0, 0 }) f.Write(v);
+			foreach (int v in new[] { 0, 1, 1, 0, 4096, -2, 0, -2, 0, 0 }) f.Write(v);	// 1 FAT sector (0), directory at 1
+			for (int i = 1; i < 109; i++) f.Write(-1);
+			foreach (int v in new[] { -3, -2, 3, 4, 5, 6, 7, 8, 9, 10, -2 }) f.Write(v);	// FAT: itself, directory, workbook 2..10
+			for (int i = 11; i < 128; i++) f.Write(-1);
+			foreach (var e in new[] { Tuple.Create("Root Entry", 5, 1, -2, 0), Tuple.Create("Workbook", 2, -1, 2, 4608), Tuple.Create("", 0, -1, -1, 0), Tuple.Create("", 0, -1, -1, 0) })
+			{
+				byte[] n = Encoding.Unicode.GetBytes(e.Item1 == "" ? "" : e.Item1 + "\0"); Array.Resize(ref n, 64); f.Write(n);
+				f.Write((ushort)(e.Item1 == "" ? 0 : (e.Item1.Length + 1) * 2)); f.Write((byte)e.Item2); f.Write((byte)1);
+				f.Write(-1); f.Write(-1); f.Write(e.Item3); f.Write(new byte[36]); f.Write(e.Item4); f.Write(e.Item5); f.Write(0);
+			}
+			f.Write(wb); f.Close();
+			return Path.Combine(p.Dir, name);
+		}
+
+		[Fact]
+		public void CellComment_OfAnXlsWorkbook_IsRead()
+		{
+			Form v = Open(XlsWorkbook("notes.xls"));
+			p.ClickMenu(v, "Go To", "Cell", "Next Cell");
+			p.ClickMenu(v, "Go To", "Cell", "Down Column");
+			Assert.Equal("3", Cell(v, "3"));
+			p.ClickMenu(v, "Tools", "Read Current Cell Comment");
+			Assert.NotNull(p.Message("cheap today"));
 		}
 
 		[Fact]
