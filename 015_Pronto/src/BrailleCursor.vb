@@ -74,7 +74,7 @@ Friend Class BrailleCursor
                 CB_Blinking.Checked = Braille.BrailleSettings.Grade2Cursor_Blinking
                 TB_Interval.Text = Braille.BrailleSettings.Grade2Cursor_Interval.ToString
         End Select
-        ' The interval field is editable only while blinking is on. The CheckStateChanged handler
+        ' The interval field is editable only while blinking is on. The CheckedChanged handler
         ' keeps this in sync afterwards.
         TB_Interval.Enabled = CB_Blinking.Checked
     End Sub
@@ -177,7 +177,7 @@ Friend Class BrailleCursor
         Hide()
     End Sub
 
-    Private Sub CB_Blinking_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Blinking.CheckStateChanged
+    Private Sub CB_Blinking_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Blinking.CheckedChanged
         TB_Interval.Enabled = CB_Blinking.Checked
     End Sub
 #End Region

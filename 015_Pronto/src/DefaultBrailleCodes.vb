@@ -61,7 +61,7 @@ Public Class DefaultBrailleCodes
         End If
 
 
-        ' Changing CB_MasterswitchComputerbraille.Checked raises CheckStateChanged only when the
+        ' Changing CB_MasterswitchComputerbraille.Checked raises CheckedChanged only when the
         ' value differs, so updateVisibility is also called directly below to cover the unchanged
         ' case.
         RefreshDefaultControls()
@@ -179,7 +179,7 @@ Public Class DefaultBrailleCodes
 
     End Sub
 
-    Private Sub CB_MasterswitchComputerbraille_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_MasterswitchComputerbraille.CheckStateChanged
+    Private Sub CB_MasterswitchComputerbraille_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_MasterswitchComputerbraille.CheckedChanged
         updateVisibility()
     End Sub
 

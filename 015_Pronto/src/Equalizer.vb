@@ -39,7 +39,7 @@ Friend Class Equalizer
         MyBase.Show()
     End Sub
 
-    Private Sub CB_BassTurbo_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_BassTurbo.CheckStateChanged
+    Private Sub CB_BassTurbo_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_BassTurbo.CheckedChanged
         ' Like the boost keys, the switch takes effect at once, before OK.
         Audio.AudioSettings.BassTurboBoost = Me.CB_BassTurbo.Checked
         Pronto.Audio.SetCodec_BassTreble()

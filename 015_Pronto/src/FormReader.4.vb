@@ -217,6 +217,8 @@ Partial Public Class FormReader
             End If
         Next
         If Not focused Then control.Focus()
+        ' A control of a form not shown yet takes no focus (Mono); the form gives it the focus when shown.
+        If Not focused AndAlso Not control.Focused Then pF.ActiveControl = control
     End Sub
 
     Public Sub SetDefaultButton(ByVal button As Button)

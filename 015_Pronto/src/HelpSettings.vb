@@ -77,7 +77,7 @@ Friend Class HelpSettings
         Hide()
     End Sub
 
-    Private Sub CB_Enabled_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Enabled.CheckStateChanged
+    Private Sub CB_Enabled_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Enabled.CheckedChanged
         UpdateControlsVisibility()
     End Sub
 

@@ -88,15 +88,15 @@ Friend Class KeyboardSettings
 #End Region
 
 #Region "event control"
-    Private Sub CB_Autorepeat_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Autorepeat.CheckStateChanged
+    Private Sub CB_Autorepeat_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Autorepeat.CheckedChanged
         SetVisibility()
     End Sub
 
-    Private Sub CB_OneHand_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_OneHand.CheckStateChanged
+    Private Sub CB_OneHand_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_OneHand.CheckedChanged
         SetVisibility()
     End Sub
 
-    Private Sub CB_Autoscroll_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Autoscroll.CheckStateChanged
+    Private Sub CB_Autoscroll_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_Autoscroll.CheckedChanged
         SetVisibility()
     End Sub
 
@@ -150,7 +150,7 @@ Friend Class KeyboardSettings
         Catch ex As Exception
         End Try
 
-        ' Setting Checked to its current value raises no CheckStateChanged, so the enabled states
+        ' Setting Checked to its current value raises no CheckedChanged, so the enabled states
         ' are set here explicitly.
         SetVisibility()
     End Sub

@@ -112,7 +112,7 @@ Partial Friend Class MessageSettings
         Me.Hide()
     End Sub
 
-    Private Sub CB_timeout_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_timeout.CheckStateChanged
+    Private Sub CB_timeout_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_timeout.CheckedChanged
         UpdateControlsVisibility()
     End Sub
 

@@ -137,7 +137,7 @@ Partial Friend Class SpeakerSettings
             Audio.SpeakerTemp.SetSingleVoice(Nothing)
         End If
     End Sub
-    Private Sub CB_AutoVoiceSel_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_AutoVoiceSel.CheckStateChanged
+    Private Sub CB_AutoVoiceSel_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CB_AutoVoiceSel.CheckedChanged
         If Me.FormReader.Active And Not Me.Flag_SuppressIndexChangedEvent Then
             Me.updateVisibility()
         End If

@@ -33,7 +33,7 @@ Public Class SpeechDictionaryDetails
         Me.FormReader = New FormReader(Me, True)
         With Me.FormReader
             .LocalizeControls("MainMenu.xml", Nothing)
-            .LocalizeStrings(strings, "mainmenu.xml", "")
+            .LocalizeStrings(strings, "MainMenu.xml", "")
             .SetCancelButton(BT_Cancel)
             .SetDefaultButton(BT_OK)
         End With
