@@ -827,7 +827,11 @@ static intptr_t tts_proc(window_t *w, int msg, intptr_t wp, intptr_t lp)
     case UM_CLIENT_COMMAND:
         if (wp >= SSC_FIRST && wp < SSC_FIRST + 14) {           /* GET / SET pairs: volume .. roughness */
             int i = (int)(wp - SSC_FIRST) / 2;
-            if ((wp - SSC_FIRST) % 2) { w->params[i] = (int)lp; return 0; }
+            if ((wp - SSC_FIRST) % 2) {                         /* a changed value is logged, as a listener hears it */
+                static const char *names[] = { "volume", "rate", "pitch", "intonation", "breathiness", "head size", "roughness" };
+                if (w->params[i] != (int)lp) { char t[48]; snprintf(t, sizeof t, "speech %s %d", names[i], (int)lp); log_line("INFO", t); }
+                w->params[i] = (int)lp; return 0;
+            }
             return w->params[i];
         }
         if (wp >= SSC_FIRST + 14 && wp <= SSC_FIRST + 20)       /* HAS: volume, rate and pitch */
