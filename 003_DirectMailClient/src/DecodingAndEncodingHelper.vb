@@ -618,7 +618,7 @@ Public Class DecodingAndEncodingHelper
             fileWrite = New FileStream(fileNameWithPath, FileMode.Create)
             binaryWriter = New BinaryWriter(fileWrite, Encoding.Default)
             binaryWriter.BaseStream.Position = 0
-            binaryWriter.Write(System.Text.Encoding.Default.GetBytes(sbHeader.ToString))
+            binaryWriter.Write(System.Text.Encoding.Default.GetBytes(sbHeader.ToString.Replace(Environment.NewLine, vbCrLf)))
             binaryWriter.Flush()
             binaryWriter.Close()
             fileWrite.Close()

@@ -499,6 +499,9 @@ Public Class MailClient
             oDirectMUA = New Process
 
             oDirectMUA.StartInfo.FileName = MAILAGENT_PATH
+            ' Mono parses a command line as a shell does: there a backslash escapes the next
+            ' character, so the backslashes of a folder path are doubled.
+            If System.IO.Path.DirectorySeparatorChar = "/"c Then arguments = arguments.Replace("\", "\\")
             oDirectMUA.StartInfo.Arguments = arguments
             ' Without EnableRaisingEvents the Exited handler never fires, and then no
             ' UWM_MA_EXITED message ever ends the operation.
@@ -537,12 +540,14 @@ exitsub:
     End Sub
 
     ''' <summary>
-    ''' Runs once per started agent; the exit code is carried to WndProc unchanged.
+    ''' Runs once per started agent; the exit code is carried to WndProc.
     ''' </summary>
     Private Sub oDirectMUA_Exited(ByVal sender As Object, ByVal e As System.EventArgs) Handles oDirectMUA.Exited
         ' Exited is raised off the window thread, so the exit code is posted to this window and
         ' all end-of-operation handling runs on the window thread.
-        Dim m As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, util.UWM_MA_EXITED, New IntPtr(oDirectMUA.ExitCode), System.IntPtr.Zero)
+        ' Linux keeps only the low byte of an exit code; the agent's codes are 0 and 50001 to
+        ' 50006, whose high bits are &HC300.
+        Dim m As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(Me.Hwnd, util.UWM_MA_EXITED, New IntPtr(If(oDirectMUA.ExitCode > 0 AndAlso oDirectMUA.ExitCode < 256, oDirectMUA.ExitCode Or &HC300, oDirectMUA.ExitCode)), System.IntPtr.Zero)
         MessageWindow.PostMessage(m)
     End Sub
 #End Region

@@ -189,6 +189,7 @@ Imports ProntoLib
             Dim arrFoldersList() As String = System.IO.Directory.GetDirectories(RootDir)
 
             For Each sPath In arrFoldersList
+                sPath = RootDir & System.IO.Path.GetFileName(sPath)
                 Dim folder As PECDBDataSet.FoldersRow = PECDBHandler.Instance.PECDataSet.Folders.NewFoldersRow
 
                 ' Mid is 1-based, so Length + 1 starts just after the root prefix. With RootDir

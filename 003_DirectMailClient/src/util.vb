@@ -466,7 +466,9 @@ Public Module util
             oMainFileStream.Position = headerEndedOn
             oMainFileReader = New StreamReader(oMainFileStream, Encoding.Default)
             oTempFileStream = New FileStream(tempFileNameWithPath, FileMode.Create)
-            oTempFileWriter = New StreamWriter(oTempFileStream, Encoding.Default)
+            ' Encoding.Default without a byte-order mark (Mono's UTF-8 has one): the file must
+            ' start with its first header line.
+            oTempFileWriter = New StreamWriter(oTempFileStream, If(Encoding.Default.GetPreamble().Length > 0, New UTF8Encoding(False), Encoding.Default))
 
             'Add the header to the new file first
             oTempFileWriter.Write(initialHeader)

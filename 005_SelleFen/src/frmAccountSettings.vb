@@ -464,7 +464,7 @@ Public Class frmAccountSettings
     ''' <summary>
     ''' Unchecking clears the separate SMTP credentials, so SetAccountData cannot save stale ones.
     ''' </summary>
-    Private Sub chkDifferentUserAndPasswordForSMTP_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDifferentUserAndPasswordForSMTP.CheckStateChanged
+    Private Sub chkDifferentUserAndPasswordForSMTP_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDifferentUserAndPasswordForSMTP.CheckedChanged
         If Me.chkDifferentUserAndPasswordForSMTP.Checked = False Then
             Me.txtSMTPUserName.Text = ""
             Me.txtSMTPPassword.Text = ""
@@ -509,7 +509,7 @@ Public Class frmAccountSettings
 
         chkLeaveMessagesOnTheServer.Enabled = Not bUseIMAP
     End Sub
-    Private Sub chkUseImap_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUseImap.CheckStateChanged
+    Private Sub chkUseImap_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUseImap.CheckedChanged
         ' Each handler sets the other box to its negation, so the IMAP and POP boxes behave as a
         ' pair with exactly one checked.
         chkUsePOP.Checked = Not chkUseImap.Checked
@@ -517,13 +517,13 @@ Public Class frmAccountSettings
         SetControlsState()
 
     End Sub
-    Private Sub chkUsePOP_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUsePOP.CheckStateChanged
+    Private Sub chkUsePOP_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUsePOP.CheckedChanged
         chkUseImap.Checked = Not chkUsePOP.Checked
 
         SetControlsState()
     End Sub
 
-    Private Sub chkPOPUseSSL_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkPOPUseSSL.CheckStateChanged
+    Private Sub chkPOPUseSSL_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkPOPUseSSL.CheckedChanged
         If chkPOPUseSSL.Checked = True Then
             txtPOPPort.Text = "995"
         Else
@@ -534,7 +534,7 @@ Public Class frmAccountSettings
     ''' <summary>
     ''' Toggling Secure always overwrites the port, so a custom IMAP port is replaced by 993 or 143.
     ''' </summary>
-    Private Sub chkUseSSL_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUseSSL.CheckStateChanged
+    Private Sub chkUseSSL_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUseSSL.CheckedChanged
         If Me.chkUseSSL.Checked = True Then
             txtIMAPPort.Text = "993"
         Else
@@ -562,7 +562,7 @@ Public Class frmAccountSettings
         End If
     End Sub
 
-    Private Sub chkSMTPuseSSL_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkSMTPuseSSL.CheckStateChanged
+    Private Sub chkSMTPuseSSL_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkSMTPuseSSL.CheckedChanged
         If Me.chkSMTPuseSSL.Checked = True Then
             txtSMTPPort.Text = "465"
         Else
@@ -592,7 +592,7 @@ Public Class frmAccountSettings
     ''' <summary>
     ''' The interval label and list are usable only while periodic checking is on.
     ''' </summary>
-    Private Sub chkCheckForNewMessages_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkCheckForNewMessages.CheckStateChanged
+    Private Sub chkCheckForNewMessages_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkCheckForNewMessages.CheckedChanged
         Me.lblCheckIntervalInMinutes.Enabled = Me.chkCheckForNewMessages.Checked
         Me.lstCheckEveryNMinutes.Enabled = Me.chkCheckForNewMessages.Checked
     End Sub

@@ -50,6 +50,13 @@ Public Class frmEmail
         ' during showing does not hide this screen and open the body.
         Avoid_GotFocus = True  'Just intended to be used in btnBody_GotFocus
 
+        'Keep track of what screens are being shown
+        If frmDirectEmailClient.listofShownForms.Count = 0 OrElse frmDirectEmailClient.listofShownForms(frmDirectEmailClient.listofShownForms.Count - 1) <> Me.Name Then
+            frmDirectEmailClient.listofShownForms.Add(Me.Name)
+        End If
+        ' Shown before the focus is set: a hidden form's controls can't take the focus.
+        ShowMe()
+
         'Need to set the focus on the Subject line control (Subject: text box)
         If bForceFocusOnSubject = False Then
             If bSetFocusToSubject Then
@@ -66,12 +73,6 @@ Public Class frmEmail
         Else
             Me.tbSubject.Focus()
         End If
-
-        'Keep track of what screens are being shown
-        If frmDirectEmailClient.listofShownForms.Count = 0 OrElse frmDirectEmailClient.listofShownForms(frmDirectEmailClient.listofShownForms.Count - 1) <> Me.Name Then
-            frmDirectEmailClient.listofShownForms.Add(Me.Name)
-        End If
-        ShowMe()
 
         Avoid_GotFocus = False 'Just intended to be used in btnBody_GotFocus
     End Sub

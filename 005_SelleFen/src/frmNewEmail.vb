@@ -355,8 +355,9 @@ Imports Microsoft.WindowsCE.Forms
                 oOpenEmailInfo.bForwarded = True
         End Select
 
-        ' Every new message gets a fresh ID: 32 hex digits without hyphens, inside angle brackets.
-        oOpenEmailInfo.openEmailMessage.messageID = "<" & Guid.NewGuid.ToString("N") & ">"
+        ' Every new message gets a fresh ID: 32 hex digits without hyphens, "@" and the host name
+        ' (a Message-ID without "@" is dropped by IMAP servers), inside angle brackets.
+        oOpenEmailInfo.openEmailMessage.messageID = "<" & Guid.NewGuid.ToString("N") & "@" & System.Net.Dns.GetHostName() & ">"
         oOpenEmailInfo.isNewEmail = True
 
         ' Listeners receive the message before it is shown, either in this form or in the editor.
@@ -554,6 +555,11 @@ Imports Microsoft.WindowsCE.Forms
         ' Focus is set while avoid_GotFocus is True, so landing on Body here does not open the
         ' editor.
         avoid_GotFocus = True 'To avoid to get LostFocus during showing the screen for the first time (it caused the destruction of the subject field)
+        ' The form is shown before the focus is set: a hidden form's controls can't take the focus,
+        ' and the form would come back with its last focused control (Body) active.
+        If Not bOnlyToTestTheChanges Then
+            ShowMe()
+        End If
         If bForceFocusOnSubject = False Then
             If bSetFocusToSubject Then
                 If Me.openEmailData.openEmailMessage.attachmentsList.Count > 0 Then
@@ -569,11 +575,7 @@ Imports Microsoft.WindowsCE.Forms
         End If
 
         ' With bOnlyToTestTheChanges the fields and the message are filled, but the form stays
-        ' hidden.
-        If Not bOnlyToTestTheChanges Then
-            ShowMe()
-        End If
-        ' This is reset only after ShowMe, so focus set during showing is also suppressed.
+        ' hidden. This is reset only after ShowMe, so focus set during showing is also suppressed.
         avoid_GotFocus = False
     End Sub
 

@@ -64,7 +64,6 @@ Public Class frmSearch
         ' SelectedItem.ToString() and needs an item selected.
         If lstSearchCriteria.SelectedIndex = -1 Then lstSearchCriteria.SelectedItem = frmDirectEmailClient.localization.search_SUBJECT
         oFolder = oMailFolder
-        lstSearchCriteria.Focus()
 
         'write name of this form to the list of shown forms
         If frmDirectEmailClient.listofShownForms.Count > 0 Then
@@ -74,6 +73,8 @@ Public Class frmSearch
         End If
         frmDirectEmailClient.listofShownForms.Add(Me.Name)
         Me.Show()
+        ' Focused once shown: a hidden form's controls can't take the focus.
+        lstSearchCriteria.Focus()
     End Sub
 
     Public Sub HideMe()
