@@ -124,7 +124,7 @@ namespace CsTests
 			Assert.True(names.FindIndex(n => n.Contains(Home)) < names.FindIndex(n => n.Contains("Cafe Free")), string.Join("; ", names)); // by signal
 			Select(w, "lstAPs", "Cafe Free");
 			Click(w, "btnConnect"); // open and unencrypted: no dialog
-			Assert.NotNull(Until(() => p.Ui(() => MessageText("Cafe Free connected."))));
+			CloseMessage("Cafe Free connected."); // answered, as the user does: the box may wait for its speech to end
 			Assert.Equal("Cafe Free", ProntoLib.WLAN.Connected.SSID);
 			Select(w, "lstAPs", Home);
 			Click(w, "btnConnect");
