@@ -88,15 +88,7 @@ namespace CsTests
 		public T Ui<T>(Func<T> f) { return (T)Menu.Invoke(f); }
 		public void Ui(Action a) { Menu.Invoke(a); }
 
-		public static T Wait<T>(Func<T> get, int ms = 20000) where T : class
-		{
-			for (var sw = Stopwatch.StartNew(); sw.ElapsedMilliseconds < ms; Thread.Sleep(100))
-			{
-				T v = get();
-				if (v != null) return v;
-			}
-			return null;
-		}
+		public static T Wait<T>(Func<T> get, int ms = 20000) where T : class { return ViewerFixture.Wait(get, ms); }
 
 		public Form Form(string typeName)
 		{

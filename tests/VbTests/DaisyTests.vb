@@ -64,55 +64,18 @@ Public Class DaisyTests
     Public Sub New(ByVal start As StartFixture, ByVal books As DaisyBooks)
         Assert.True(start.Shown, "the main menu was not shown")
         Assert.Contains("Daisy Reader", start.MainMenuTexts)
-        DoUi(Sub()
-                 For Each mi As MenuItem In Pronto.Globals.ProntoMenu.Menu.MenuItems(0).MenuItems
-                     If mi.Text = "Daisy Reader" Then mi.PerformClick()
-                 Next
-             End Sub)
+        ClickMainMenu("Daisy Reader")
         app = CType(OnUi(Function() Application.OpenForms.Cast(Of Form).First(Function(f) f.GetType.FullName = "QuaneRexDaisyPlayer.DaisyReader.DaisyApp")), Form)
         WaitFor(Function() CBool(M(Player, "ServerStarted")))
     End Sub
 
 #Region "Helpers"
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    ''' <summary>A field or property of any visibility.</summary>
-    Private Shared Function M(ByVal obj As Object, ByVal name As String) As Object
-        Return OnUi(Function()
-                        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
-                        Dim t As Type = obj.GetType
-                        Do While t IsNot Nothing
-                            Dim p As PropertyInfo = t.GetProperty(name, all Or BindingFlags.DeclaredOnly)
-                            If p IsNot Nothing Then Return p.GetValue(obj)
-                            Dim f As FieldInfo = t.GetField(name, all Or BindingFlags.DeclaredOnly)
-                            If f IsNot Nothing Then Return f.GetValue(obj)
-                            t = t.BaseType
-                        Loop
-                        Throw New MissingMemberException(obj.GetType.Name, name)
-                    End Function)
-    End Function
 
     Private ReadOnly Property Player As Object
         Get
             Return M(app, "oPlayer")
         End Get
     End Property
-
-    ''' <summary>Clicks menu items of the reader or buttons of a dialog, as the user picks them.</summary>
-    Private Shared Sub Click(ByVal form As Object, ByVal ParamArray names() As String)
-        For Each name As String In names
-            Dim c As Object = M(form, name)
-            DoUi(Sub()
-                     If TypeOf c Is MenuItem Then CType(c, MenuItem).PerformClick() Else CType(c, Button).PerformClick()
-                 End Sub)
-        Next
-    End Sub
 
     Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Double = 10)
         Dim deadline As Date = Date.Now.AddSeconds(seconds)
@@ -122,19 +85,10 @@ Public Class DaisyTests
         Loop
     End Sub
 
-    ''' <summary>The SPEECH lines of the device log from the given length on.</summary>
-    Private Shared Function SpokenSince(ByVal start As Long) As List(Of String)
-        Using s As New FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            s.Position = Math.Min(start, s.Length)
-            Return New StreamReader(s).ReadToEnd.Split(ChrW(10)).Where(Function(l) l.Contains(" SPEECH ")).
-                Select(Function(l) l.Substring(l.IndexOf(" SPEECH ") + 8).Trim).ToList
-        End Using
-    End Function
-
     ''' <summary>Marks where the next action's speech starts.</summary>
     Private Sub Mark()
         Thread.Sleep(300)
-        logStart = New FileInfo(ProntoDevice.DeviceLog.Path).Length
+        logStart = LogLength()
     End Sub
 
     ''' <summary>Waits until these texts have been spoken since Mark, in this order, each one utterance.</summary>

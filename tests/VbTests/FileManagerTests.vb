@@ -20,32 +20,13 @@ Public Class FileManagerTests
     End Sub
 
 #Region "helpers"
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
-        Dim t As Type = obj.GetType()
-        Const flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p As PropertyInfo = t.GetProperty(name, flags)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return t.GetField(name, flags).GetValue(obj)
-    End Function
 
     Private Shared Function CallPrivate(ByVal obj As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
         Return obj.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(obj, args)
     End Function
 
-    Private Shared Function Ctl(ByVal frm As Object, ByVal name As String) As Control
-        Return CType(Member(frm, name), Control)
-    End Function
-
     Private Shared Sub Click(ByVal frm As Object, ByVal name As String)
-        CType(Member(frm, name), Button).PerformClick()
+        CType(M(frm, name), Button).PerformClick()
     End Sub
 
     ''' <summary>Types a new name into the file properties dialog and presses OK.</summary>
@@ -58,12 +39,7 @@ Public Class FileManagerTests
 
     ''' <summary>Polls on the UI thread (letting it run between polls) until the condition holds.</summary>
     Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal seconds As Integer = 20) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(seconds)
-        Do
-            If CBool(OnUi(Function() cond())) Then Return True
-            Threading.Thread.Sleep(100)
-        Loop While Date.Now < deadline
-        Return False
+        Return ProntoUi.WaitFor(cond, seconds)
     End Function
 
     Private Shared Function OpenForm(Of T As Form)() As T
@@ -90,7 +66,7 @@ Public Class FileManagerTests
     ''' <summary>Selects the list item with this name (a user moving the cursor onto it).</summary>
     Private Shared Sub SelectItem(ByVal fm As QuaneRexCS.FileManager, ByVal name As String)
         DoUi(Sub()
-                 Dim lb As ListBox = CType(Member(fm, "FileList"), ListBox)
+                 Dim lb As ListBox = CType(M(fm, "FileList"), ListBox)
                  For i As Integer = 0 To lb.Items.Count - 1
                      If CType(lb.Items(i), Pronto.FormReader.clsFileListBox.clsFileProps).name = name Then lb.SelectedIndex = i : Exit Sub
                  Next
@@ -99,7 +75,7 @@ Public Class FileManagerTests
     End Sub
 
     Private Shared Function ListNames(ByVal fm As QuaneRexCS.FileManager) As String
-        Dim lb As ListBox = CType(Member(fm, "FileList"), ListBox)
+        Dim lb As ListBox = CType(M(fm, "FileList"), ListBox)
         Return String.Join(",", lb.Items.Cast(Of Pronto.FormReader.clsFileListBox.clsFileProps).Select(Function(p) p.name))
     End Function
 
@@ -127,7 +103,7 @@ Public Class FileManagerTests
 
         ' new folder: the dialog creates "NewFolder", OK keeps it
         DoUi(Sub() CallPrivate(fm, "DoNewFolder"))
-        Dim nd As Form = CType(Member(fm, "frmNewDir"), Form)
+        Dim nd As Form = CType(M(fm, "frmNewDir"), Form)
         Assert.True(WaitFor(Function() Ctl(nd, "TB_Name").Text <> ""), "new folder dialog")
         DoUi(Sub() Click(nd, "BT_OK"))
         Dim newdir As String = Directory.GetDirectories(d).Single()
@@ -142,34 +118,34 @@ Public Class FileManagerTests
         Assert.Equal("first file", File.ReadAllText(Path.Combine(newdir, "one.txt")))
 
         ' rename: the name of an existing file is refused, a new one taken
-        DoUi(Sub() CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
+        DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
         SelectItem(fm, "one.txt")
         DoUi(Sub() CallPrivate(fm, "EditProperties", True))
-        Dim fp As Form = CType(Member(fm, "frmFProperties"), Form)
+        Dim fp As Form = CType(M(fm, "frmFProperties"), Form)
         Rename(fp, "two.txt")
         Assert.True(File.Exists(Path.Combine(newdir, "one.txt")), "renamed onto an existing name")
-        Assert.Contains(CStr(Member(Member(fm, "str"), "MsgFileAlreadyExists")), CStr(OnUi(Function() MessageShown())))
+        Assert.Contains(CStr(M(M(fm, "str"), "MsgFileAlreadyExists")), CStr(OnUi(Function() MessageShown())))
         Rename(fp, "renamed.txt")
         Assert.True(File.Exists(Path.Combine(newdir, "renamed.txt")), "not renamed")
 
         ' find: folder and pattern, jump to the hit
-        DoUi(Sub() CType(Member(fm, "MI_Find"), MenuItem).PerformClick())
-        Dim sr As Form = CType(Member(fm, "frmSearch"), Form)
+        DoUi(Sub() CType(M(fm, "MI_Find"), MenuItem).PerformClick())
+        Dim sr As Form = CType(M(fm, "frmSearch"), Form)
         DoUi(Sub()
                  Ctl(sr, "TB_Folder").Text = d
                  Ctl(sr, "TB_SearchPattern").Text = "ren*"
              End Sub)
-        Dim found As ListBox = CType(Member(sr, "LB_Found"), ListBox)
+        Dim found As ListBox = CType(M(sr, "LB_Found"), ListBox)
         Assert.True(WaitFor(Function() found.Items.Count = 2 AndAlso Not CBool(CallPrivate(found.Items(0), "IsString"))), "not found")
         DoUi(Sub()
                  GoTo_(fm, d)
                  found.SelectedIndex = 0
                  Click(sr, "BT_Jump")
              End Sub)
-        Assert.Equal("renamed.txt", CStr(OnUi(Function() CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).SelectedItem.name)))
+        Assert.Equal("renamed.txt", CStr(OnUi(Function() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).SelectedItem.name)))
 
         ' properties: size of the renamed file
-        DoUi(Sub() CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
+        DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
         SelectItem(fm, "renamed.txt")
         DoUi(Sub() CallPrivate(fm, "EditProperties", False))
         Assert.StartsWith("10 ", CStr(OnUi(Function() Ctl(fp, "TB_Size").Text)))
@@ -207,28 +183,28 @@ Public Class FileManagerTests
         SelectItem(fm, "src")
         Dim made As String = Path.Combine(d, "made.zip")
         DoUi(Sub() CallPrivate(fm, "frmZip_done", DialogResult.OK, made, "secret"))
-        Assert.True(WaitFor(Function() CInt(Member(Member(fm, "ZipProgress"), "State")) = 2 AndAlso File.Exists(made)), "zip did not end")
+        Assert.True(WaitFor(Function() CInt(M(M(fm, "ZipProgress"), "State")) = 2 AndAlso File.Exists(made)), "zip did not end")
         Assert.Equal(0, Run("unzip", "-P secret -o made.zip -d out", d))
         Assert.Equal("beta", File.ReadAllText(Path.Combine(d, "out", "src", "sub", "b.txt")))
 
         Assert.Equal(0, Run("zip", "-P pw -r byzip.zip src", d))
-        DoUi(Sub() CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
+        DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
         SelectItem(fm, "byzip.zip")
-        DoUi(Sub() CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).step_in())
+        DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).step_in())
         SelectItem(fm, "src")
-        DoUi(Sub() CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).step_in())
+        DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).step_in())
         Assert.Equal("sub,a.txt", CStr(OnUi(Function() ListNames(fm))))
 
         Dim dest As String = Path.Combine(d, "unzipped")
         Directory.CreateDirectory(dest)
         DoUi(Sub() CallPrivate(fm, "frmUnzip_done", Path.Combine(d, "byzip.zip"), DialogResult.OK, dest))
-        Dim pwd As Form = CType(Member(fm, "frmPassword"), Form)
+        Dim pwd As Form = CType(M(fm, "frmPassword"), Form)
         Assert.True(WaitFor(Function() pwd.Visible), "no password prompt")
         DoUi(Sub()
                  Ctl(pwd, "TB_Password").Text = "pw"
                  Click(pwd, "BT_OK")
              End Sub)
-        Assert.True(WaitFor(Function() CInt(Member(Member(fm, "ZipProgress"), "State")) = 2), "unzip did not end")
+        Assert.True(WaitFor(Function() CInt(M(M(fm, "ZipProgress"), "State")) = 2), "unzip did not end")
         Assert.Equal("beta", File.ReadAllText(Path.Combine(dest, "src", "sub", "b.txt")))
         Assert.Equal("alpha", File.ReadAllText(Path.Combine(dest, "src", "a.txt")))
     End Sub
@@ -246,7 +222,7 @@ Public Class FileManagerTests
     End Sub
 
     Private Shared Function FileList(ByVal fm As QuaneRexCS.FileManager) As Pronto.FormReader.clsFileListBox
-        Return CType(Member(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox)
+        Return CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox)
     End Function
 
     ''' <summary>
@@ -295,7 +271,7 @@ Public Class FileManagerTests
             StepInto(fm, acc.Name)
             Dim folder As String = "h021-" & Date.Now.Ticks.ToString()
             DoUi(Sub() CallPrivate(fm, "DoNewFolder"))
-            Dim nd As Form = CType(Member(fm, "frmNewDir"), Form)
+            Dim nd As Form = CType(M(fm, "frmNewDir"), Form)
             Assert.True(WaitFor(Function() nd.Visible), "new folder dialog")
             DoUi(Sub()
                      Ctl(nd, "TB_Name").Text = folder
@@ -317,7 +293,7 @@ Public Class FileManagerTests
             ' rename one
             SelectItem(fm, "one.txt")
             DoUi(Sub() CallPrivate(fm, "EditProperties", True))
-            Rename(CType(Member(fm, "frmFProperties"), Form), "renamed.txt")
+            Rename(CType(M(fm, "frmFProperties"), Form), "renamed.txt")
             Assert.True(WaitFor(Function() ListNames(fm).Contains("renamed.txt")), "renamed: " & ListNames(fm))
 
             ' download it into a local folder
@@ -372,7 +348,7 @@ Public Class FileManagerTests
 
             Threading.Thread.Sleep(2000) ' a user's pause (a share link asked at once after an upload may never end: see README)
             SelectItem(fm, "up.txt")
-            DoUi(Sub() CType(Member(fm, "MI_ShareLink"), MenuItem).PerformClick())
+            DoUi(Sub() CType(M(fm, "MI_ShareLink"), MenuItem).PerformClick())
             Assert.True(WaitFor(Function() Not Busy(), 30), "still busy")
             Dim link As String = CStr(OnUi(Function() Pronto.Tools.Clipboard.GetData(Pronto.Tools.Clipboard.ClipboardFormats.CF_UNICODETEXT)))
             Assert.StartsWith(server.BaseAddress, link)
@@ -395,7 +371,7 @@ Public Class FileManagerTests
         Threading.Thread.Sleep(1500)
         DoUi(Sub() Click(sw, "BT_Resume"))
         DoUi(Sub() Click(sw, "BT_Stop"))
-        Dim t As TimeSpan = CType(Member(sw, "LastEndTime"), TimeSpan)
+        Dim t As TimeSpan = CType(M(sw, "LastEndTime"), TimeSpan)
         Assert.InRange(t.TotalSeconds, 1.0, 2.0)
         DoUi(Sub() Click(sw, "BT_ShowStatus"))
         Assert.Contains("0:00:01", CStr(OnUi(Function() MessageShown())))
@@ -424,23 +400,23 @@ Public Class FileManagerTests
                  CallPrivate(al, "ShowMe")
                  CallPrivate(al, "ShowEditWindow", 0)
              End Sub)
-        Dim ed As Form = CType(Member(al, "frmAlarmEdit"), Form)
+        Dim ed As Form = CType(M(al, "frmAlarmEdit"), Form)
         DoUi(Sub()
                  Ctl(ed, "TB_Name").Text = "h021 alarm"
                  Ctl(ed, "TB_Time").Text = Pronto.DateTime.Time2HMStr(due)
                  For Each cb As String In {"CB_Active", "CB_Su", "CB_Mo", "CB_Tu", "CB_We", "CB_Th", "CB_Fr", "CB_Sa"}
-                     CType(Member(ed, cb), CheckBox).Checked = True
+                     CType(M(ed, cb), CheckBox).Checked = True
                  Next
                  Click(ed, "BT_OK")
              End Sub)
         Try
-            Assert.True(WaitFor(Function() CInt(Member(tm, "status")) = 0 AndAlso tm.Visible, 45), "the timer did not fire")
+            Assert.True(WaitFor(Function() CInt(M(tm, "status")) = 0 AndAlso tm.Visible, 45), "the timer did not fire")
             Assert.True(WaitFor(Function() MessageShown().Contains("h021 alarm"), 90), "the alarm did not fire")
             Answer("BtOK")
         Finally
             DoUi(Sub()
                      CallPrivate(al, "ShowEditWindow", 0)
-                     CType(Member(ed, "CB_Active"), CheckBox).Checked = False
+                     CType(M(ed, "CB_Active"), CheckBox).Checked = False
                      Click(ed, "BT_OK")
                      tm.Hide()
                      al.Hide()

@@ -80,11 +80,7 @@ Public Class IRadioTests
     Public Sub New(ByVal radio As IRadioStart)
         Me.radio = radio
         Assert.True(radio.Start.Shown, "the main menu was not shown")
-        DoUi(Sub()
-                 For Each mi As MenuItem In Pronto.Globals.ProntoMenu.Menu.MenuItems(0).MenuItems
-                     If mi.Text = "Internet Radio" Then mi.PerformClick()
-                 Next
-             End Sub)
+        ClickMainMenu("Internet Radio")
         app = CType(OnUi(Function() Application.OpenForms.Cast(Of Form).First(Function(f) f.Name = "FrmInternetRadio" AndAlso f.Visible)), Form)
         manager = CType(M(app, "formManageRadioStations"), Form)
         ' Each test starts stopped.
@@ -99,41 +95,6 @@ Public Class IRadioTests
         FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
     End Function
-
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    ''' <summary>A field or property of any visibility, or a method without arguments.</summary>
-    Private Shared Function M(ByVal obj As Object, ByVal name As String) As Object
-        Return OnUi(Function()
-                        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic
-                        Dim t As Type = obj.GetType
-                        Do While t IsNot Nothing
-                            Dim p As PropertyInfo = t.GetProperty(name, all Or BindingFlags.DeclaredOnly)
-                            If p IsNot Nothing Then Return p.GetValue(obj)
-                            Dim f As FieldInfo = t.GetField(name, all Or BindingFlags.DeclaredOnly)
-                            If f IsNot Nothing Then Return f.GetValue(obj)
-                            Dim mi As MethodInfo = t.GetMethod(name, all Or BindingFlags.DeclaredOnly, Nothing, Type.EmptyTypes, Nothing)
-                            If mi IsNot Nothing Then Return mi.Invoke(obj, Nothing)
-                            t = t.BaseType
-                        Loop
-                        Throw New MissingMemberException(obj.GetType.Name, name)
-                    End Function)
-    End Function
-
-    Private Shared Sub Click(ByVal form As Object, ByVal ParamArray names() As String)
-        For Each name As String In names
-            Dim c As Object = M(form, name)
-            DoUi(Sub()
-                     If TypeOf c Is MenuItem Then CType(c, MenuItem).PerformClick() Else CType(c, Button).PerformClick()
-                 End Sub)
-        Next
-    End Sub
 
     Private Shared Sub WaitFor(ByVal what As String, ByVal condition As Func(Of Boolean), Optional ByVal seconds As Double = 10)
         Dim deadline As Date = Date.Now.AddSeconds(seconds)
@@ -153,18 +114,6 @@ Public Class IRadioTests
 
     Private Function Stations() As ListBox
         Return CType(M(manager, "lstRadioStations"), ListBox)
-    End Function
-
-    ''' <summary>What the device log (speech, braille, sounds) got from the given length on.</summary>
-    Private Shared Function LoggedSince(ByVal start As Long) As String
-        Using s As New FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            s.Position = start
-            Return New StreamReader(s).ReadToEnd
-        End Using
-    End Function
-
-    Private Shared Function LogLength() As Long
-        Return New FileInfo(ProntoDevice.DeviceLog.Path).Length
     End Function
 
     ''' <summary>Waits for the program's message box, returns its text and presses its OK button.</summary>

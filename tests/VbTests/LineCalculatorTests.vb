@@ -33,32 +33,20 @@ Public Class LineCalculatorTests
         Return Nothing
     End Function
 
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
-        Return obj.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(obj)
-    End Function
-
     Private Sub Click(ByVal ParamArray names() As String)
         For Each name As String In names
-            DoUi(Sub() DirectCast(Member(frm, name), MenuItem).PerformClick())
+            DoUi(Sub() DirectCast(M(frm, name), MenuItem).PerformClick())
         Next
     End Sub
 
     ''' <summary>Types the line as a user does: the caret stands at its end.</summary>
     Private Property Line As String
         Get
-            Return CStr(OnUi(Function() DirectCast(Member(frm, "LineCalculatorTextBox"), TextBox).Text))
+            Return CStr(OnUi(Function() DirectCast(M(frm, "LineCalculatorTextBox"), TextBox).Text))
         End Get
         Set(ByVal value As String)
             DoUi(Sub()
-                     Dim tb As TextBox = DirectCast(Member(frm, "LineCalculatorTextBox"), TextBox)
+                     Dim tb As TextBox = DirectCast(M(frm, "LineCalculatorTextBox"), TextBox)
                      tb.Text = value
                      tb.SelectionStart = value.Length
                  End Sub)
@@ -84,7 +72,7 @@ Public Class LineCalculatorTests
     Public Sub Execute_ShowsTheErrorMessageInTheInfoBox()
         Line = "1/0"
         Click("MI_execute_calculation")
-        Assert.Equal("division by zero", OnUi(Function() DirectCast(Member(frm, "InfoTextBox"), TextBox).Text))
+        Assert.Equal("division by zero", OnUi(Function() DirectCast(M(frm, "InfoTextBox"), TextBox).Text))
     End Sub
 
     <Fact>
@@ -163,10 +151,10 @@ Public Class LineCalculatorTests
         Try
             Click("MI_settings")
             DoUi(Sub()
-                     Dim dlg As Object = Member(frm, "objfrmLineCalculatorSettings")
-                     DirectCast(Member(dlg, "PostDecimalPositionsTextBox"), TextBox).Text = "2"
-                     DirectCast(Member(dlg, "CommaInPlaceOfPointAsPostDecimalPositionCheckBox"), CheckBox).Checked = True
-                     DirectCast(Member(dlg, "OKButton"), Button).PerformClick()
+                     Dim dlg As Object = M(frm, "objfrmLineCalculatorSettings")
+                     DirectCast(M(dlg, "PostDecimalPositionsTextBox"), TextBox).Text = "2"
+                     DirectCast(M(dlg, "CommaInPlaceOfPointAsPostDecimalPositionCheckBox"), CheckBox).Checked = True
+                     DirectCast(M(dlg, "OKButton"), Button).PerformClick()
                  End Sub)
             Line = "10/3"
             Click("MI_execute_calculation")

@@ -11,73 +11,23 @@ Imports Xunit
 Public Class SettingsAudioBrailleTests
 
     Public Sub New(ByVal start As StartFixture)
-        Assert.True(start.Shown, "the main menu was not shown")
-        For i As Integer = 1 To 5
-            If Shown() = "" Then Exit For
-            ProntoDevice.DeviceKeys.RunLine("D4")
-            WaitFor(Function() Shown() = "", 2)
-        Next
-        OnUi(Function()
-                 Pronto.Globals.ProntoMenu.Activate()
-                 Return Nothing
-             End Function)
-        WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is Pronto.Globals.ProntoMenu, 5)
+        BackToMainMenu(start)
     End Sub
 
 #Region "helpers"
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub Ui(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
-        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim t As Type = If(TypeOf obj Is Type, CType(obj, Type), obj.GetType())
-        If TypeOf obj Is Type Then obj = Nothing
-        Dim p As PropertyInfo = t.GetProperty(name, all)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return t.GetField(name, all).GetValue(obj)
-    End Function
-
-    Private Shared Function Ctl(ByVal form As Object, ByVal name As String) As Control
-        Return CType(Member(form, name), Control)
-    End Function
 
     ''' <summary>Clicks a main-menu item as the menu does and returns the dialog it opens.</summary>
     Private Shared Function Open(ByVal item As String, ByVal dialog As Object) As Form
         Return CType(OnUi(Function()
-                              CType(Member(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
-                              If TypeOf dialog Is Type Then Return Member(dialog, "MyInstance")
-                              Return Member(Pronto.Globals.ProntoMenu, CStr(dialog))
+                              CType(M(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
+                              If TypeOf dialog Is Type Then Return M(dialog, "MyInstance")
+                              Return M(Pronto.Globals.ProntoMenu, CStr(dialog))
                           End Function), Form)
     End Function
 
-    Private Shared Sub Click(ByVal form As Object, ByVal button As String)
-        Ui(Sub() CType(Member(form, button), Button).PerformClick())
-    End Sub
-
     Private Shared Sub SetText(ByVal form As Object, ByVal box As String, ByVal text As String)
-        Ui(Sub() Ctl(form, box).Text = text)
+        DoUi(Sub() Ctl(form, box).Text = text)
     End Sub
-
-    Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal seconds As Integer = 10) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(seconds)
-        Do
-            If CBool(OnUi(Function() cond())) Then Return True
-            Threading.Thread.Sleep(100)
-        Loop While Date.Now < deadline
-        Return False
-    End Function
-
-    ''' <summary>The text of the message box FormReader presents, or "".</summary>
-    Private Shared Function Shown() As String
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse Not TypeOf f.pF Is Pronto.StandardDialogs.MsgBox Then Return ""
-        Return CType(Member(f.pF, "TbMessage"), TextBox).Text
-    End Function
 
     ''' <summary>A refused value: the dialog's message names the range and the dialog stays.</summary>
     Private Shared Sub AssertRefused(ByVal dlg As Form, ByVal inMessage As String)
@@ -86,24 +36,6 @@ Public Class SettingsAudioBrailleTests
         Assert.True(WaitFor(Function() Shown() = ""), "the message did not close")
         Assert.True(dlg.Visible)
     End Sub
-
-    Private Shared ReadOnly LogFile As String = If(Environment.GetEnvironmentVariable("PRONTO_DEVICE_LOG"), "/Temp/device.log")
-
-    Private Shared Function LogLength() As Long
-        Return New IO.FileInfo(LogFile).Length
-    End Function
-
-    ''' <summary>The SPEECH lines written to the device log since the given length.</summary>
-    Private Shared Function SpokenSince(ByVal length As Long) As String
-        Using f As New IO.FileStream(LogFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
-            f.Seek(length, IO.SeekOrigin.Begin)
-            Dim sb As New Text.StringBuilder
-            For Each line As String In New IO.StreamReader(f).ReadToEnd().Split(ControlChars.Lf)
-                If line.Contains(" SPEECH ") Then sb.AppendLine(line.Substring(line.IndexOf(" SPEECH ") + 8))
-            Next
-            Return sb.ToString()
-        End Using
-    End Function
 
     Private Shared Function UserFile(ByVal name As String) As String
         Pronto.clsXMLCfgFile.Flush()
@@ -120,7 +52,7 @@ Public Class SettingsAudioBrailleTests
         Dim before As Integer = voice.rate(Pronto.Audio.clsSpeaker.enSpeakerType.System)
         Try
             Click(spk, "BT_VoiceSettings")
-            Dim vs As Object = Member(spk, "VoiceSettings")
+            Dim vs As Object = M(spk, "VoiceSettings")
             SetText(vs, "TB_rate", (before + 10).ToString)
             Click(vs, "BT_OK")
             Click(spk, "BT_OK")
@@ -160,7 +92,7 @@ Public Class SettingsAudioBrailleTests
     Public Sub Equalizer_TurboAtOnceUndoneByCancel_BassBoostRangeChecked()
         Dim dlg As Form = Open("MI_Equalizer", "EqualizerSett")
         Dim turbo As Boolean = Pronto.Audio.AudioSettings.BassTurboBoost
-        Ui(Sub() CType(Ctl(dlg, "CB_BassTurbo"), CheckBox).Checked = Not turbo)
+        DoUi(Sub() CType(Ctl(dlg, "CB_BassTurbo"), CheckBox).Checked = Not turbo)
         Assert.Equal(Not turbo, Pronto.Audio.AudioSettings.BassTurboBoost)
         Click(dlg, "BT_Cancel")
         Assert.Equal(turbo, Pronto.Audio.AudioSettings.BassTurboBoost)
@@ -192,7 +124,7 @@ Public Class SettingsAudioBrailleTests
         AssertRefused(dlg, "100")
         Try
             SetText(dlg, "TB_MicVol", "70")
-            Ui(Sub() CType(Ctl(dlg, "LB_MicGain"), ListBox).SelectedIndex = 3)
+            DoUi(Sub() CType(Ctl(dlg, "LB_MicGain"), ListBox).SelectedIndex = 3)
             Click(dlg, "BT_OK")
             Assert.Equal(70, ProntoLib.SoundChip.MicrophoneVolume)
             Assert.Equal(3, CInt(ProntoLib.SoundChip.MicrophoneGain))
@@ -207,7 +139,7 @@ Public Class SettingsAudioBrailleTests
     Public Sub AutomaticHelp_SwitchedOffByKey_DisablesDelay_IsKept()
         Dim dlg As Form = Open("MI_HelpSettings", "AutoHelp")
         Dim box As CheckBox = CType(Ctl(dlg, "CB_Enabled"), CheckBox)
-        Ui(Sub() box.Checked = True)
+        DoUi(Sub() box.Checked = True)
         Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm.pF Is dlg AndAlso Pronto.FormReader.ActiveForm.ActiveControl.C Is box), "not on the check box")
         ProntoDevice.DeviceKeys.RunLine("space")
         Assert.True(WaitFor(Function() Not box.Checked AndAlso Not Ctl(dlg, "TB_DelayTime").Enabled), "delay box still on")
@@ -224,7 +156,7 @@ Public Class SettingsAudioBrailleTests
     ''' <summary>The message list shows the newest spoken message first; "last message" speaks it again.</summary>
     <Fact>
     Public Sub MessageList_NewestFirst_LastMessageSpeaksItAgain()
-        Ui(Sub() Pronto.Audio.SpeakerSystem.speak("parcel arrived", Nothing, False))
+        DoUi(Sub() Pronto.Audio.SpeakerSystem.speak("parcel arrived", Nothing, False))
         Dim dlg As Form = Open("MI_MessageList", "MsgList")
         Assert.Contains("parcel arrived", CType(Ctl(dlg, "LB_Messages"), ListBox).Items(0).ToString)
         Click(dlg, "BT_OK")
@@ -232,10 +164,10 @@ Public Class SettingsAudioBrailleTests
         Threading.Thread.Sleep(1000)
         Dim mark As Long = LogLength()
         Dim last As String = CStr(OnUi(Function()
-                                           CType(Member(Pronto.Globals.ProntoMenu, "MI_LastMessage"), MenuItem).PerformClick()
-                                           Return Member(Pronto.MessageList.GetMessages()(0), "txt")
+                                           CType(M(Pronto.Globals.ProntoMenu, "MI_LastMessage"), MenuItem).PerformClick()
+                                           Return M(Pronto.MessageList.GetMessages()(0), "txt")
                                        End Function))
-        Assert.True(WaitFor(Function() SpokenSince(mark).Contains(last.Trim)), "the last message was not spoken again: " & last)
+        Assert.True(WaitFor(Function() String.Join(vbLf, SpokenSince(mark)).Contains(last.Trim)), "the last message was not spoken again: " & last)
     End Sub
 
     ''' <summary>"Focused element" speaks the selected menu item again.</summary>
@@ -243,8 +175,8 @@ Public Class SettingsAudioBrailleTests
     Public Sub FocusedElement_SpeaksSelectedMenuItem()
         Dim item As String = CStr(OnUi(Function() Pronto.FormReader.SelectedMenuItem.Text.Replace("&", "")))
         Dim mark As Long = LogLength()
-        Ui(Sub() CType(Member(Pronto.Globals.ProntoMenu, "MI_FocusedElement"), MenuItem).PerformClick())
-        Assert.True(WaitFor(Function() SpokenSince(mark).Contains(item)), "the menu item " & item & " was not spoken")
+        DoUi(Sub() CType(M(Pronto.Globals.ProntoMenu, "MI_FocusedElement"), MenuItem).PerformClick())
+        Assert.True(WaitFor(Function() String.Join(vbLf, SpokenSince(mark)).Contains(item)), "the menu item " & item & " was not spoken")
     End Sub
 
     ''' <summary>
@@ -255,19 +187,19 @@ Public Class SettingsAudioBrailleTests
     Public Sub SpeechDictionary_AddedEntryIsSpoken_DeletedIsGone()
         Dim dlg As Form = Open("MI_SpeechDictionary", "SpeechDictionary")
         Click(dlg, "BT_Add")
-        Dim details As Object = Member(dlg, "DictDetailsDialog")
+        Dim details As Object = M(dlg, "DictDetailsDialog")
         SetText(details, "TB_Word", "qzx")
         SetText(details, "TB_Correction", "quixotic")
         Click(details, "BT_OK")
         Dim mark As Long = LogLength()
-        Ui(Sub() Pronto.Audio.SpeakerSystem.speak("so qzx", Nothing, False))
-        Assert.True(WaitFor(Function() SpokenSince(mark).Contains("so quixotic")), "the entry was not applied")
+        DoUi(Sub() Pronto.Audio.SpeakerSystem.speak("so qzx", Nothing, False))
+        Assert.True(WaitFor(Function() String.Join(vbLf, SpokenSince(mark)).Contains("so quixotic")), "the entry was not applied")
         Click(dlg, "BT_OK")
         Dim file As String = Pronto.SpeechParser.SimpleParser.GetParser(Pronto.Config.DeviceLanguage).ParserName & ".xml"
         Assert.Contains("quixotic", UserFile(file))
 
         dlg = Open("MI_SpeechDictionary", "SpeechDictionary")
-        Ui(Sub()
+        DoUi(Sub()
                Dim lb As ListBox = CType(Ctl(dlg, "LB_Dictionary"), ListBox)
                For Each entry As Object In lb.Items
                    If entry.ToString.StartsWith("qzx") Then lb.SelectedItem = entry
@@ -293,7 +225,7 @@ Public Class SettingsAudioBrailleTests
         AssertRefused(dlg, "101")
         Try
             SetText(dlg, "TB_LeftMargin", "0")
-            Ui(Sub() CType(Ctl(dlg, "CB_WholeWordsOnMessages"), CheckBox).Checked = Not whole)
+            DoUi(Sub() CType(Ctl(dlg, "CB_WholeWordsOnMessages"), CheckBox).Checked = Not whole)
             Click(dlg, "BT_OK")
             Assert.Equal(Not whole, Pronto.Braille.BrailleSettings.WholeWordsOnMessages)
             Assert.Contains("<WholeWordsOnMessages>" & (Not whole).ToString.ToLower, UserFile("Pronto.xml"))
@@ -308,7 +240,7 @@ Public Class SettingsAudioBrailleTests
     Public Sub ReadCursor_BlinkingOff_DisablesInterval_IsKept()
         Dim dlg As Form = Open("MI_BrlCursorRead", "BrlCursor")
         Dim blink As CheckBox = CType(Ctl(dlg, "CB_Blinking"), CheckBox)
-        Ui(Sub() blink.Checked = False)
+        DoUi(Sub() blink.Checked = False)
         Assert.False(Ctl(dlg, "TB_Interval").Enabled)
         Try
             Click(dlg, "BT_OK")
@@ -325,7 +257,7 @@ Public Class SettingsAudioBrailleTests
     Public Sub FavouriteCodes_AddedIsKept_DeletedIsGone()
         Dim dlg As Form = Open("MI_BrlFavCodes", "BrlFavs")
         SetText(dlg, "TB_Name", "office")
-        Ui(Sub()
+        DoUi(Sub()
                CType(Ctl(dlg, "LB_ReadingCode"), ListBox).SelectedIndex = 0
                CType(Ctl(dlg, "LB_WritingCode"), ListBox).SelectedIndex = 0
                CType(Ctl(dlg, "BT_Add"), Button).PerformClick()
@@ -333,7 +265,7 @@ Public Class SettingsAudioBrailleTests
            End Sub)
         Assert.Contains("office", UserFile("BrailleCodes.xml"))
         dlg = Open("MI_BrlFavCodes", "BrlFavs")
-        Ui(Sub()
+        DoUi(Sub()
                Dim lb As ListBox = CType(Ctl(dlg, "LB_Favourites"), ListBox)
                For Each f As Object In lb.Items
                    If f.ToString.Contains("office") Then lb.SelectedItem = f
@@ -360,7 +292,7 @@ Public Class SettingsAudioBrailleTests
             Assert.Contains(other, UserFile("BrailleCodes.xml"))
         Finally
             dlg = Open("MI_BrlDefaultCodes", "BrlDefaults")
-            Ui(Sub() lb.SelectedIndex = was)
+            DoUi(Sub() lb.SelectedIndex = was)
             Click(dlg, "BT_OK")
         End Try
     End Sub
@@ -372,13 +304,13 @@ Public Class SettingsAudioBrailleTests
         IO.File.Copy(dir & "europa.u2b", dir & "spare.u2b", True)
         Try
             Dim dlg As Form = Open("MI_BrlStandardTables", "BrlTables")
-            Ui(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "spare.u2b")
+            DoUi(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "spare.u2b")
             Click(dlg, "BT_OK")
             Assert.Equal("spare.u2b", Pronto.Braille.BrailleSettings.BrailleTableU2B)
             Assert.Contains("<BrailleTableU2B>spare.u2b", UserFile("Pronto.xml"))
         Finally
             Dim dlg As Form = Open("MI_BrlStandardTables", "BrlTables")
-            Ui(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "europa.u2b")
+            DoUi(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "europa.u2b")
             Click(dlg, "BT_OK")
             IO.File.Delete(dir & "spare.u2b")
         End Try
@@ -390,18 +322,18 @@ Public Class SettingsAudioBrailleTests
     Public Sub Dots78AndComputerBrailleSwitch_KeptAndCounterpartEnabled()
         Dim menu As Object = Pronto.Globals.ProntoMenu
         Try
-            Ui(Sub() CType(Member(menu, "MI_HideDots7and8"), MenuItem).PerformClick())
+            DoUi(Sub() CType(M(menu, "MI_HideDots7and8"), MenuItem).PerformClick())
             Assert.True(Pronto.Braille.BrailleSettings.SixDotsOnly)
-            Assert.True(CType(Member(menu, "MI_ShowDots7and8"), MenuItem).Enabled)
+            Assert.True(CType(M(menu, "MI_ShowDots7and8"), MenuItem).Enabled)
             Assert.Contains("<SixDotsOnly>true", UserFile("Pronto.xml"))
-            Ui(Sub() CType(Member(menu, "MI_MasterswitchCB_On"), MenuItem).PerformClick())
+            DoUi(Sub() CType(M(menu, "MI_MasterswitchCB_On"), MenuItem).PerformClick())
             Assert.True(Pronto.Braille.BrailleSettings.MasterswitchComputerbraille)
-            Assert.True(CType(Member(menu, "MI_MasterswitchCB_Off"), MenuItem).Enabled)
+            Assert.True(CType(M(menu, "MI_MasterswitchCB_Off"), MenuItem).Enabled)
             Assert.Contains("<MasterswitchComputerbraille>true", UserFile("Pronto.xml"))
         Finally
-            Ui(Sub()
-                   CType(Member(menu, "MI_ShowDots7and8"), MenuItem).PerformClick()
-                   CType(Member(menu, "MI_MasterswitchCB_Off"), MenuItem).PerformClick()
+            DoUi(Sub()
+                   CType(M(menu, "MI_ShowDots7and8"), MenuItem).PerformClick()
+                   CType(M(menu, "MI_MasterswitchCB_Off"), MenuItem).PerformClick()
                End Sub)
         End Try
         Assert.False(Pronto.Braille.BrailleSettings.SixDotsOnly)
@@ -416,13 +348,13 @@ Public Class SettingsAudioBrailleTests
         Dim dlg As Form = Open("MI_MenuPresentation", "MenPresentation")
         Dim was As Boolean = Pronto.MenuPresentation.MenuPresentation_Settings.ShowScDisp
         Try
-            Ui(Sub() CType(Ctl(dlg, "CB_ShowScDisp"), CheckBox).Checked = Not was)
+            DoUi(Sub() CType(Ctl(dlg, "CB_ShowScDisp"), CheckBox).Checked = Not was)
             Click(dlg, "BT_OK")
             Assert.Equal(Not was, Pronto.MenuPresentation.MenuPresentation_Settings.ShowScDisp)
             Assert.Contains("<ShowScDisp>" & (Not was).ToString.ToLower, UserFile("Pronto.xml"))
         Finally
             dlg = Open("MI_MenuPresentation", "MenPresentation")
-            Ui(Sub() CType(Ctl(dlg, "CB_ShowScDisp"), CheckBox).Checked = was)
+            DoUi(Sub() CType(Ctl(dlg, "CB_ShowScDisp"), CheckBox).Checked = was)
             Click(dlg, "BT_OK")
         End Try
     End Sub
@@ -432,17 +364,17 @@ Public Class SettingsAudioBrailleTests
     Public Sub Accelerators_SpeakOff_MenuSpeaksNone()
         Dim dlg As Form = Open("MI_Accelerators", "Accelerators")
         Try
-            Ui(Sub() CType(Ctl(dlg, "CB_SpAccel"), CheckBox).Checked = False)
+            DoUi(Sub() CType(Ctl(dlg, "CB_SpAccel"), CheckBox).Checked = False)
             Click(dlg, "BT_OK")
             Assert.Contains("<SpeakAccelerator>false", UserFile("Pronto.xml"))
             Dim mark As Long = LogLength()
             ProntoDevice.DeviceKeys.RunLine("joystick down")
             ProntoDevice.DeviceKeys.RunLine("joystick up")
-            Assert.True(WaitFor(Function() SpokenSince(mark).Split(ControlChars.Lf).Length > 2), "the menu said nothing")
-            Assert.DoesNotContain("accelerator", SpokenSince(mark))
+            Assert.True(WaitFor(Function() SpokenSince(mark).Count >= 2), "the menu said nothing")
+            Assert.DoesNotContain("accelerator", String.Join(vbLf, SpokenSince(mark)))
         Finally
             dlg = Open("MI_Accelerators", "Accelerators")
-            Ui(Sub() CType(Ctl(dlg, "CB_SpAccel"), CheckBox).Checked = True)
+            DoUi(Sub() CType(Ctl(dlg, "CB_SpAccel"), CheckBox).Checked = True)
             Click(dlg, "BT_OK")
         End Try
     End Sub
@@ -455,7 +387,7 @@ Public Class SettingsAudioBrailleTests
         Dim before As String = sett.current.Braille
         Try
             Click(dlg, "BT_Braille")
-            Dim sort As Object = Member(dlg, "SortItems")
+            Dim sort As Object = M(dlg, "SortItems")
             ' As a user, the editor is used once it is active and its list has the focus.
             Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm.pF Is sort AndAlso Ctl(sort, "LB_Items").Focused), "template editor not active")
             Dim hidden As String = CStr(OnUi(Function()
@@ -464,7 +396,7 @@ Public Class SettingsAudioBrailleTests
                                                  For Each it As Pronto.StandardDialogs.SelectAndSortItems.PresentationItem In lb.Items
                                                      If it.IsVisible AndAlso Not it.IsMandatory AndAlso name = "" Then name = it.Name : lb.SelectedItem = it
                                                  Next
-                                                 CType(Member(sort, "MI_Hide"), MenuItem).PerformClick()
+                                                 CType(M(sort, "MI_Hide"), MenuItem).PerformClick()
                                                  CType(Ctl(sort, "BT_OK"), Button).PerformClick()
                                                  Return name
                                              End Function))
@@ -483,7 +415,7 @@ Public Class SettingsAudioBrailleTests
     Public Sub Password_ShowClear_IsKept()
         Dim dlg As Form = Open("MI_Password", "PasswordSettings")
         Try
-            Ui(Sub() CType(Ctl(dlg, "CB_ShowPW"), CheckBox).Checked = True)
+            DoUi(Sub() CType(Ctl(dlg, "CB_ShowPW"), CheckBox).Checked = True)
             Click(dlg, "BT_OK")
             Assert.True(Pronto.Password.Settings.ShowPassword)
             Assert.Contains("<ShowPassword>true", UserFile("Pronto.xml"))
@@ -498,9 +430,9 @@ Public Class SettingsAudioBrailleTests
     Public Sub Messages_TimeoutRangeChecked_KeptWithPresentation()
         Dim dlg As Form = Open("MI_Messages", "MessageSett")
         Dim cb As CheckBox = CType(Ctl(dlg, "CB_timeout"), CheckBox)
-        Ui(Sub() cb.Checked = False)
+        DoUi(Sub() cb.Checked = False)
         Assert.False(Ctl(dlg, "TB_Timeout").Enabled)
-        Ui(Sub() cb.Checked = True)
+        DoUi(Sub() cb.Checked = True)
         SetText(dlg, "TB_Timeout", "500")
         Click(dlg, "BT_OK")
         AssertRefused(dlg, "1000")
@@ -525,9 +457,9 @@ Public Class SettingsAudioBrailleTests
     Public Sub Keyboard_Autorepeat_DelayChecked_LayoutSwitched()
         Dim dlg As Form = Open("MI_Keyboard", "KbdSettings")
         Dim repeat As CheckBox = CType(Ctl(dlg, "CB_Autorepeat"), CheckBox)
-        Ui(Sub() repeat.Checked = False)
+        DoUi(Sub() repeat.Checked = False)
         Assert.False(Ctl(dlg, "TB_AutoRepeatInitialDelay").Enabled)
-        Ui(Sub() repeat.Checked = True)
+        DoUi(Sub() repeat.Checked = True)
         Assert.True(Ctl(dlg, "TB_AutoRepeatInitialDelay").Enabled)
         SetText(dlg, "TB_AutoRepeatInitialDelay", "100")
         Click(dlg, "BT_OK")
@@ -535,7 +467,7 @@ Public Class SettingsAudioBrailleTests
         Dim layout As String = Pronto.Keyboard.settings.Layout
         Try
             SetText(dlg, "TB_AutoRepeatInitialDelay", "500")
-            Ui(Sub() CType(Ctl(dlg, "LB_KeyboardLayout"), ListBox).SelectedIndex = CType(Ctl(dlg, "LB_KeyboardLayout"), ListBox).FindStringExact("US"))
+            DoUi(Sub() CType(Ctl(dlg, "LB_KeyboardLayout"), ListBox).SelectedIndex = CType(Ctl(dlg, "LB_KeyboardLayout"), ListBox).FindStringExact("US"))
             Click(dlg, "BT_OK")
             Assert.Equal("US", ProntoLib.Keyboard.Layouts.CurrentLayout.Name)
             Assert.Equal(500, ProntoLib.Keyboard.AutorepeatInitialDelay)
@@ -555,22 +487,22 @@ Public Class SettingsAudioBrailleTests
     <Fact>
     Public Sub OneHand_TwoChordsMakeOneCell_KeyFunctionIsKept()
         Dim kbd As Form = Open("MI_Keyboard", "KbdSettings")
-        Ui(Sub() CType(Ctl(kbd, "CB_OneHand"), CheckBox).Checked = True)
+        DoUi(Sub() CType(Ctl(kbd, "CB_OneHand"), CheckBox).Checked = True)
         Click(kbd, "BT_OK")
         Assert.True(Pronto.Keyboard.settings.OneHandMode)
         Dim b1 As Integer = Pronto.KeyboardOneHand.settings.B1
         Try
             kbd = Open("MI_Keyboard", "KbdSettings")
             Click(kbd, "BT_OneHandSettings")
-            Dim dlg As Form = CType(Member(kbd, "frmKbdOneHand"), Form)
+            Dim dlg As Form = CType(M(kbd, "frmKbdOneHand"), Form)
             Dim macros As Control = Ctl(dlg, "TB_Macros")
-            Ui(Sub() macros.Focus())
+            DoUi(Sub() macros.Focus())
             Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm.pF Is dlg AndAlso Pronto.FormReader.ActiveForm.ActiveControl.C Is macros), "not in the macros box")
             ProntoDevice.DeviceKeys.RunLine("dots 1")
             ProntoDevice.DeviceKeys.RunLine("dots 1")
             Assert.True(WaitFor(Function() macros.Text = "c"), "two chords gave '" & macros.Text & "'")
             SetText(dlg, "TB_Macros", "")
-            Ui(Sub()
+            DoUi(Sub()
                    CType(Ctl(dlg, "LB_Key"), ListBox).SelectedIndex = 0
                    CType(Ctl(dlg, "LB_Function"), ListBox).SelectedIndex = Pronto.KeyboardOneHand.KeyFunctions.B25
                End Sub)

@@ -11,57 +11,13 @@ Imports Xunit
 Public Class SettingsDeviceTests
 
     Public Sub New(ByVal start As StartFixture)
-        Assert.True(start.Shown, "the main menu was not shown")
-        For i As Integer = 1 To 5
-            If Shown() = "" Then Exit For
-            ProntoDevice.DeviceKeys.RunLine("D4")
-            WaitFor(Function() Shown() = "", 2)
-        Next
-        OnUi(Function()
-                 Pronto.Globals.ProntoMenu.Activate()
-                 Return Nothing
-             End Function)
-        WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is Pronto.Globals.ProntoMenu, 5)
+        BackToMainMenu(start)
     End Sub
-
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
-        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p As PropertyInfo = obj.GetType().GetProperty(name, all)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return obj.GetType().GetField(name, all).GetValue(obj)
-    End Function
-
-    Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal seconds As Integer = 10) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(seconds)
-        Do
-            If CBool(OnUi(Function() cond())) Then Return True
-            Threading.Thread.Sleep(100)
-        Loop While Date.Now < deadline
-        Return False
-    End Function
-
-    ''' <summary>The text of the message box FormReader presents, or "".</summary>
-    Private Shared Function Shown() As String
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse Not TypeOf f.pF Is Pronto.StandardDialogs.MsgBox Then Return ""
-        Return CType(Member(f.pF, "TbMessage"), TextBox).Text
-    End Function
-
-    ''' <summary>The control FormReader presents in the active form.</summary>
-    Private Shared Function Focused() As Control
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse f.ActiveControl Is Nothing Then Return Nothing
-        Return f.ActiveControl.C
-    End Function
 
     ''' <summary>Clicks a main-menu item as the menu does and waits until the dialog it opens is active.</summary>
     Private Shared Function Open(ByVal item As String) As Form
         OnUi(Function()
-                 CType(Member(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
+                 CType(M(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
                  Return Nothing
              End Function)
         Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF IsNot Pronto.Globals.ProntoMenu AndAlso Focused() IsNot Nothing), item & ": no dialog")
@@ -95,7 +51,7 @@ Public Class SettingsDeviceTests
         Try
             Dim dlg As Form = Open("MI_Memory")
             Assert.IsType(Of Pronto.RAM)(dlg)
-            Dim list As ListBox = CType(Member(dlg, "LB_processes"), ListBox)
+            Dim list As ListBox = CType(M(dlg, "LB_processes"), ListBox)
             Dim names As List(Of String) = CType(OnUi(Function() list.Items.Cast(Of Object).Select(Function(p) p.ToString().ToLower).ToList()), List(Of String))
             Assert.True(names.Count > 1, "no processes listed")
             Dim mine As Integer = names.FindIndex(Function(n) n.StartsWith(me_ & " (0x"))
@@ -108,9 +64,9 @@ Public Class SettingsDeviceTests
                 WaitFor(Function() list.SelectedIndex <> at, 2)
             Next
             Assert.Equal(mine, OnUi(Function() list.SelectedIndex))
-            Dim slot As Double = CDbl(OnUi(Function() MB(CType(Member(dlg, "TB_DLLs"), TextBox).Text) + MB(CType(Member(dlg, "TB_Heap"), TextBox).Text) +
-                                                      MB(CType(Member(dlg, "TB_virtual_free"), TextBox).Text) +
-                                                      MB(CType(Member(dlg, "TB_virtual_free"), TextBox).Text.Split("+"c)(1).Trim())))
+            Dim slot As Double = CDbl(OnUi(Function() MB(CType(M(dlg, "TB_DLLs"), TextBox).Text) + MB(CType(M(dlg, "TB_Heap"), TextBox).Text) +
+                                                      MB(CType(M(dlg, "TB_virtual_free"), TextBox).Text) +
+                                                      MB(CType(M(dlg, "TB_virtual_free"), TextBox).Text.Split("+"c)(1).Trim())))
             Assert.InRange(slot, 31.97, 32.03)
             Assert.InRange(Pronto.Tools.Memory.FreeRamInKb, 30000, 32768)
             ProntoDevice.DeviceKeys.RunLine("lspace")
@@ -127,26 +83,26 @@ Public Class SettingsDeviceTests
     ''' </summary>
     <Fact>
     Public Sub BatteryCalibration_CalibrationAndLearningRunTheirSteps_ResultKept()
-        Assert.True(CBool(OnUi(Function() CType(Member(Pronto.Globals.ProntoMenu, "MI_CalBat"), MenuItem).Enabled)), "calibrate battery is disabled")
+        Assert.True(CBool(OnUi(Function() CType(M(Pronto.Globals.ProntoMenu, "MI_CalBat"), MenuItem).Enabled)), "calibrate battery is disabled")
         Dim dlg As Form = Open("MI_CalBat")
-        Dim str As Object = Member(dlg, "str")
-        Dim info As TextBox = CType(Member(dlg, "TB_Info"), TextBox)
+        Dim str As Object = M(dlg, "str")
+        Dim info As TextBox = CType(M(dlg, "TB_Info"), TextBox)
         ' The dialog follows the device only while it is active: a low-battery warning is closed.
         Dim says = Function(what As String) As Boolean
                        Dim deadline As Date = Date.Now.AddSeconds(20)
                        Do
                            If CStr(OnUi(Function() Shown())) <> "" Then ProntoDevice.DeviceKeys.RunLine("D4")
-                           If WaitFor(Function() info.Text = CStr(Member(str, what)), 1) Then Return True
+                           If WaitFor(Function() info.Text = CStr(M(str, what)), 1) Then Return True
                        Loop While Date.Now < deadline
                        Return False
                    End Function
         Try
             Assert.True(says("ReadyForCalibration"), info.Text)
-            FocusOn(CType(Member(dlg, "BT_StartCal"), Control))
+            FocusOn(CType(M(dlg, "BT_StartCal"), Control))
             ProntoDevice.DeviceKeys.RunLine("space")
             Assert.True(says("CalibrationInProgress"), info.Text)
             Assert.True(says("ReadyForLearning"), info.Text)
-            FocusOn(CType(Member(dlg, "BT_StartAccLearning"), Control))
+            FocusOn(CType(M(dlg, "BT_StartAccLearning"), Control))
             ProntoDevice.DeviceKeys.RunLine("space")
             Assert.True(says("RemoveACPower"), info.Text)
             ProntoDevice.DeviceKeys.RunLine("ac off")

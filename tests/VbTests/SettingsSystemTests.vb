@@ -12,36 +12,14 @@ Imports Xunit
 Public Class SettingsSystemTests
 
     Public Sub New(ByVal start As StartFixture)
-        Assert.True(start.Shown, "the main menu was not shown")
-        For i As Integer = 1 To 5
-            If Shown() = "" Then Exit For
-            ProntoDevice.DeviceKeys.RunLine("D4")
-            WaitFor(Function() Shown() = "", 2)
-        Next
-        OnUi(Function()
-                 Pronto.Globals.ProntoMenu.Activate()
-                 Return Nothing
-             End Function)
-        WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is Pronto.Globals.ProntoMenu, 5)
+        BackToMainMenu(start)
     End Sub
-
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
-        Dim t As Type = obj.GetType()
-        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p As PropertyInfo = t.GetProperty(name, all)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return t.GetField(name, all).GetValue(obj)
-    End Function
 
     ''' <summary>Clicks a main-menu item as the menu does and waits until its dialog is active.</summary>
     Private Shared Function Open(ByVal item As String, ByVal dialog As String) As Form
         Dim f As Form = CType(OnUi(Function()
-                                       CType(Member(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
-                                       Return If(dialog Is Nothing, Nothing, Member(Pronto.Globals.ProntoMenu, dialog))
+                                       CType(M(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
+                                       Return If(dialog Is Nothing, Nothing, M(Pronto.Globals.ProntoMenu, dialog))
                                    End Function), Form)
         If f Is Nothing Then
             Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF IsNot Pronto.Globals.ProntoMenu), item & ": no dialog")
@@ -49,22 +27,6 @@ Public Class SettingsSystemTests
         End If
         Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is f AndAlso Focused() IsNot Nothing), item & ": dialog not active")
         Return f
-    End Function
-
-    Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal seconds As Integer = 10) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(seconds)
-        Do
-            If CBool(OnUi(Function() cond())) Then Return True
-            Threading.Thread.Sleep(100)
-        Loop While Date.Now < deadline
-        Return False
-    End Function
-
-    ''' <summary>The text of the message box FormReader presents, or "".</summary>
-    Private Shared Function Shown() As String
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse Not TypeOf f.pF Is Pronto.StandardDialogs.MsgBox Then Return ""
-        Return CType(Member(f.pF, "TbMessage"), TextBox).Text
     End Function
 
     ''' <summary>Presses device keys and returns the message they bring up; D4 closes it.</summary>
@@ -79,13 +41,6 @@ Public Class SettingsSystemTests
 
     Private Shared Function Number(ByVal text As String) As Double
         Return Double.Parse(Regex.Match(text, "-?[0-9]+(\.[0-9]+)?").Value, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
-    ''' <summary>The control FormReader presents in the active form.</summary>
-    Private Shared Function Focused() As Control
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse f.ActiveControl Is Nothing Then Return Nothing
-        Return f.ActiveControl.C
     End Function
 
     Private Shared Sub Press(ByVal keys As String, ByVal until As Func(Of Boolean), ByVal what As String)
@@ -105,7 +60,7 @@ Public Class SettingsSystemTests
         Dim hadZoneFile As Boolean = IO.File.Exists(zoneFile)
         Dim oldSetting As String = Pronto.DateTime.Settings.TimeZone
         Dim dlg As Form = Open("MI_DateTime", "ClkSettings")
-        Dim list As ListBox = CType(Member(dlg, "LB_TimeZone"), ListBox)
+        Dim list As ListBox = CType(M(dlg, "LB_TimeZone"), ListBox)
         Try
             For i As Integer = 1 To 3
                 ProntoDevice.DeviceKeys.RunLine("D3")
@@ -132,13 +87,13 @@ Public Class SettingsSystemTests
             dlg = Open("MI_DateTime", "ClkSettings")
             Assert.Equal(zone.StandardName, CStr(OnUi(Function() CType(list.SelectedItem, ProntoLib.TimeZoneInformation).StandardName)))
             OnUi(Function()
-                     CType(Member(dlg, "TB_Time"), TextBox).Text = "25:99"
-                     CType(Member(dlg, "BT_OK"), Button).PerformClick()
+                     CType(M(dlg, "TB_Time"), TextBox).Text = "25:99"
+                     CType(M(dlg, "BT_OK"), Button).PerformClick()
                      Return Nothing
                  End Function)
             Assert.True(WaitFor(Function() Shown() = Pronto.Strings.DateTime.Msg_CouldntSetDateTime), "a bad time was not refused")
             ProntoDevice.DeviceKeys.RunLine("D4")
-            Assert.True(WaitFor(Function() Shown() = "" AndAlso Focused() Is Member(dlg, "TB_Time")), "the message did not close")
+            Assert.True(WaitFor(Function() Shown() = "" AndAlso Focused() Is M(dlg, "TB_Time")), "the message did not close")
             Assert.True(dlg.Visible)
             Press("D4", Function() Not dlg.Visible, "Cancel did not close the dialog")
         Finally
@@ -162,17 +117,17 @@ Public Class SettingsSystemTests
     Public Sub DateTimePatterns_RefuseTimeWithoutHours_ShortPatternUsedByS4()
         Dim clock As Form = Open("MI_DateTime", "ClkSettings")
         OnUi(Function()
-                 CType(Member(clock, "BT_DateTimePattern"), Button).PerformClick()
+                 CType(M(clock, "BT_DateTimePattern"), Button).PerformClick()
                  Return Nothing
              End Function)
-        Dim dlg As Form = CType(Member(clock, "DateTimePattern"), Form)
+        Dim dlg As Form = CType(M(clock, "DateTimePattern"), Form)
         Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is dlg AndAlso Focused() IsNot Nothing), "patterns not shown")
         Dim old As String = Pronto.DateTime.Settings.ShortTimePattern
-        Dim tb As TextBox = CType(Member(dlg, "TB_ShortTimePattern"), TextBox)
+        Dim tb As TextBox = CType(M(dlg, "TB_ShortTimePattern"), TextBox)
         Try
             OnUi(Function()
                      tb.Text = "mm:ss"
-                     CType(Member(dlg, "BT_OK"), Button).PerformClick()
+                     CType(M(dlg, "BT_OK"), Button).PerformClick()
                      Return Nothing
                  End Function)
             Assert.True(WaitFor(Function() Shown() = Pronto.Strings.DateTime.Msg_InvalidTimePattern), "a pattern without hours was not refused")
@@ -206,11 +161,11 @@ Public Class SettingsSystemTests
     <Fact>
     Public Sub Battery_ShowsDeviceValues_KeepsLogSetting_S3x2TellsCharge()
         Dim dlg As Form = Open("MI_Battery", "BattSettings")
-        Assert.Equal(Pronto.ProntoLib2.PowerManagement.BatteryCharge.ToString, CType(Member(dlg, "TB_Charge"), TextBox).Text)
-        Assert.Equal(Pronto.ProntoLib2.PowerManagement.BatteryVoltage.ToString(Pronto.Strings.MyCultureInfo), CType(Member(dlg, "TB_Voltage"), TextBox).Text)
+        Assert.Equal(Pronto.ProntoLib2.PowerManagement.BatteryCharge.ToString, CType(M(dlg, "TB_Charge"), TextBox).Text)
+        Assert.Equal(Pronto.ProntoLib2.PowerManagement.BatteryVoltage.ToString(Pronto.Strings.MyCultureInfo), CType(M(dlg, "TB_Voltage"), TextBox).Text)
         Dim log As String = "/Storage Card/acculog.txt"
         If IO.File.Exists(log) Then IO.File.Delete(log)
-        Dim box As CheckBox = CType(Member(dlg, "CB_WriteLogfile"), CheckBox)
+        Dim box As CheckBox = CType(M(dlg, "CB_WriteLogfile"), CheckBox)
         Try
             For i As Integer = 1 To 8
                 If CBool(OnUi(Function() Focused() Is box)) Then Exit For
@@ -241,7 +196,7 @@ Public Class SettingsSystemTests
     <Fact>
     Public Sub Altimeter_CalibratedAltitude_IsReportedByS1x3()
         Dim dlg As Form = Open("MI_CalAlti", "CalAltimeter")
-        Dim tb As TextBox = CType(Member(dlg, "TB_Altitude"), TextBox)
+        Dim tb As TextBox = CType(M(dlg, "TB_Altitude"), TextBox)
         Assert.True(WaitFor(Function() tb.Text <> ""), "the current altitude was not shown")
         OnUi(Function()
                  tb.Text = "250.0"
@@ -262,7 +217,7 @@ Public Class SettingsSystemTests
         Dim old As Integer = Pronto.Ambient.settings.AltitudeForBarometer
         Try
             Dim dlg As Form = Open("MI_CalBaro", "CalBarometer")
-            Dim tb As TextBox = CType(Member(dlg, "TB_Altitude"), TextBox)
+            Dim tb As TextBox = CType(M(dlg, "TB_Altitude"), TextBox)
             OnUi(Function()
                      tb.Text = "0.0"
                      Return Nothing
@@ -294,8 +249,8 @@ Public Class SettingsSystemTests
         Dim file As String = "/Pronto/User/compass_calibration.xml"
         Dim started As Date = Date.Now.AddSeconds(-1)
         Dim dlg As Form = Open("MI_CalCompass", "CalCompass")
-        Dim stopButton As Button = CType(Member(dlg, "BT_Stop"), Button)
-        Dim ok As Button = CType(Member(dlg, "BT_OK"), Button)
+        Dim stopButton As Button = CType(M(dlg, "BT_Stop"), Button)
+        Dim ok As Button = CType(M(dlg, "BT_OK"), Button)
         Press("space", Function() stopButton.Enabled AndAlso Focused() Is stopButton, "start did not begin the calibration")
         Threading.Thread.Sleep(1000)
         Press("space", Function() ok.Enabled AndAlso Focused() Is ok, "stop did not end the calibration")
@@ -354,14 +309,14 @@ Public Class SettingsSystemTests
                      Return Nothing
                  End Function)
             OnUi(Function()
-                     CType(Member(Pronto.Globals.ProntoMenu, "MI_DebugAlarms"), MenuItem).PerformClick()
+                     CType(M(Pronto.Globals.ProntoMenu, "MI_DebugAlarms"), MenuItem).PerformClick()
                      Return Nothing
                  End Function)
             Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of Pronto.frmAlarmDebugWindow).Any()), "no alarm window")
             dlg = CType(OnUi(Function() Application.OpenForms.OfType(Of Pronto.frmAlarmDebugWindow).First()), Form)
-            Dim list As ListBox = CType(Member(dlg, "ListBox1"), ListBox)
+            Dim list As ListBox = CType(M(dlg, "ListBox1"), ListBox)
             Assert.True(WaitFor(Function() list.Items.Contains("at " & t.ToString)), "the alarm is not listed")
-            Assert.Equal(t.ToLongTimeString, CStr(OnUi(Function() CType(Member(dlg, "TextBox4"), TextBox).Text)))
+            Assert.Equal(t.ToLongTimeString, CStr(OnUi(Function() CType(M(dlg, "TextBox4"), TextBox).Text)))
         Finally
             OnUi(Function()
                      If dlg IsNot Nothing Then dlg.Close()
@@ -375,9 +330,9 @@ Public Class SettingsSystemTests
     <Fact>
     Public Sub About_ShowsVersionsOfSoftwareAndDevice()
         Dim dlg As Form = Open("MI_AboutPronto", "VersionInfo")
-        Assert.Equal(ProntoLib.DeviceInfo.FirmwareVersion.ToString, CType(Member(dlg, "TB_PIC"), TextBox).Text)
-        Assert.Equal(Pronto.Config.DeviceID, CType(Member(dlg, "TB_UID"), TextBox).Text)
-        Assert.Equal(Pronto.Config.SoftwarePackageVersion, CType(Member(dlg, "TB_Notetaker"), TextBox).Text)
+        Assert.Equal(ProntoLib.DeviceInfo.FirmwareVersion.ToString, CType(M(dlg, "TB_PIC"), TextBox).Text)
+        Assert.Equal(Pronto.Config.DeviceID, CType(M(dlg, "TB_UID"), TextBox).Text)
+        Assert.Equal(Pronto.Config.SoftwarePackageVersion, CType(M(dlg, "TB_Notetaker"), TextBox).Text)
         Press("D4", Function() Not dlg.Visible, "D4 did not close About")
     End Sub
 
@@ -395,32 +350,20 @@ Public Class SettingsSystemTests
              End Function)
     End Sub
 
-    Private Structure MsgQueueOptions
-        Public dwSize, dwFlags, dwMaxMessages, cbMaxMessage, bReadAccess As Integer
-    End Structure
-    Private Declare Function CreateMsgQueue Lib "coredll" (ByVal name As String, ByRef options As MsgQueueOptions) As IntPtr
-    Private Declare Function ReadMsgQueue Lib "coredll" (ByVal q As IntPtr, ByVal buffer() As Byte, ByVal size As Integer, ByRef read As Integer, ByVal timeout As Integer, ByRef flags As Integer) As Boolean
-
     ''' <summary>
     ''' A system message: "NET_LOGIN:..." texts sent to the OS message window fill and show the
     ''' network login; OK sends user, password, domain and the result into the queue named.
     ''' </summary>
     <Fact>
     Public Sub SystemMessage_NetLogin_AnswersThroughQueue()
-        Dim wnd As IntPtr = Microsoft.WindowsCE.Forms.MessageWindow.FindWindow("ProntoOSMsgWnd")
-        Assert.NotEqual(IntPtr.Zero, wnd)
         Dim opts As New MsgQueueOptions With {.dwSize = 20, .cbMaxMessage = 5000, .bReadAccess = 1}
         Dim q As IntPtr = CreateMsgQueue("H5bNetLogin", opts)
-        For Each text As String In {"init", "NET_LOGIN:INIT,H5bNetLogin", "NET_LOGIN:USER,bob", "NET_LOGIN:FLAGS,0", "NET_LOGIN:SHOW"}
-            Dim p As IntPtr = Runtime.InteropServices.Marshal.StringToHGlobalUni(text)
-            Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(Microsoft.WindowsCE.Forms.Message.Create(wnd, Pronto.OSUI.OSMsgWnd.WM_SETTEXT, IntPtr.Zero, p))
-            Runtime.InteropServices.Marshal.FreeHGlobal(p)
-        Next
+        SendToOSMsgWnd("init", "NET_LOGIN:INIT,H5bNetLogin", "NET_LOGIN:USER,bob", "NET_LOGIN:FLAGS,0", "NET_LOGIN:SHOW")
         Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso TypeOf Pronto.FormReader.ActiveForm.pF Is Pronto.NetLogin AndAlso Focused() IsNot Nothing), "no network login")
         Dim dlg As Form = Pronto.FormReader.ActiveForm.pF
-        Assert.Equal("bob", CType(Member(dlg, "TextBoxUsername"), TextBox).Text)
+        Assert.Equal("bob", CType(M(dlg, "TextBoxUsername"), TextBox).Text)
         OnUi(Function()
-                 CType(Member(dlg, "TextBoxPassword"), TextBox).Text = "secret"
+                 CType(M(dlg, "TextBoxPassword"), TextBox).Text = "secret"
                  Return Nothing
              End Function)
         Press("lspace", Function() Not dlg.Visible, "OK did not close the login")
@@ -454,7 +397,7 @@ Public Class SettingsSystemTests
                  End Function)
             Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso TypeOf Pronto.FormReader.ActiveForm.pF Is Pronto.StandardDialogs.InputBox AndAlso Focused() IsNot Nothing), "no input box")
             Dim dlg As Form = Pronto.FormReader.ActiveForm.pF
-            Dim tb As TextBox = CType(Member(dlg, "TB_Input"), TextBox)
+            Dim tb As TextBox = CType(M(dlg, "TB_Input"), TextBox)
             Press("D3", Function() Focused() Is tb, "D3 did not reach the input")
             If round = "type" Then
                 Press("dots 1 2", Function() tb.Text = "b", "b was not typed")
@@ -476,7 +419,7 @@ Public Class SettingsSystemTests
     <Fact>
     Public Sub BrailleDisplayMode_KeySimDelay_IsKept()
         Dim dlg As Form = Open("MI_BrailleDisplayMode", Nothing)
-        Dim button As Button = CType(Member(dlg, "BT_KeySimProps"), Button)
+        Dim button As Button = CType(M(dlg, "BT_KeySimProps"), Button)
         For i As Integer = 1 To 6
             If CBool(OnUi(Function() Focused() Is button)) Then Exit For
             ProntoDevice.DeviceKeys.RunLine("joystick down")
@@ -484,7 +427,7 @@ Public Class SettingsSystemTests
         Next
         Press("space", Function() TypeOf Pronto.FormReader.ActiveForm.pF Is Pronto.BDMkeySim AndAlso Focused() IsNot Nothing, "no key simulation settings")
         Dim sim As Form = Pronto.FormReader.ActiveForm.pF
-        Dim delays As ListBox = CType(Member(sim, "LB_BrlSimDelay"), ListBox)
+        Dim delays As ListBox = CType(M(sim, "LB_BrlSimDelay"), ListBox)
         For i As Integer = 1 To 6
             If CBool(OnUi(Function() Focused() Is delays)) Then Exit For
             ProntoDevice.DeviceKeys.RunLine("joystick down")
@@ -505,7 +448,7 @@ Public Class SettingsSystemTests
     ''' </summary>
     <Fact>
     Public Sub HelpMenu_ItemOffersItsFile_EditorOpensIt()
-        Dim item As MenuItem = CType(OnUi(Function() CType(Member(Pronto.Globals.ProntoMenu, "MenuHelp"), MenuItem).MenuItems(0)), MenuItem)
+        Dim item As MenuItem = CType(OnUi(Function() CType(M(Pronto.Globals.ProntoMenu, "MenuHelp"), MenuItem).MenuItems(0)), MenuItem)
         Assert.True(item.Enabled)
         Assert.Equal("S-keys", item.Text)
         OnUi(Function()
@@ -513,7 +456,7 @@ Public Class SettingsSystemTests
                  Return Nothing
              End Function)
         Assert.True(WaitFor(Function() Pronto.Editor.MyInstance IsNot Nothing AndAlso Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is Pronto.Editor.MyInstance, 20), "the Editor did not open")
-        Dim name As String = CStr(OnUi(Function() CType(Member(Pronto.Editor.MyInstance, "FParam"), Pronto.clsFParam).fullname))
+        Dim name As String = CStr(OnUi(Function() CType(M(Pronto.Editor.MyInstance, "FParam"), Pronto.clsFParam).fullname))
         Assert.EndsWith("\Help\SKeys.txt", name)
         OnUi(Function()
                  Pronto.Editor.MyInstance.Hide()
@@ -532,14 +475,14 @@ Public Class SettingsSystemTests
         Dim file As String = "/Pronto/Localize/1033/MainMenu.xml"
         Dim saved() As Byte = IO.File.ReadAllBytes(file)
         Dim dlg As Form = Open("MI_AboutPronto", "VersionInfo")
-        Dim tb As Control = CType(Member(dlg, "TB_Notetaker"), Control)
+        Dim tb As Control = CType(M(dlg, "TB_Notetaker"), Control)
         Try
             flag.SetValue(Nothing, True)
             Assert.Same(tb, OnUi(Function() Focused()))
             Press("lspace dots 2 6", Function() Shown() = Pronto.Strings.General.Msg_NoHelpAvailable AndAlso Focused() IsNot Nothing, "no help box")
             Press("lspace dots 2 6", Function() TypeOf Pronto.FormReader.ActiveForm.pF Is Pronto.EditLocalize AndAlso Focused() IsNot Nothing, "help in the help box did not open the editor")
             Dim editor As Form = Pronto.FormReader.ActiveForm.pF
-            Dim help As TextBox = CType(Member(editor, "TB_help"), TextBox)
+            Dim help As TextBox = CType(M(editor, "TB_help"), TextBox)
             For i As Integer = 1 To 8
                 If CBool(OnUi(Function() Focused() Is help)) Then Exit For
                 ProntoDevice.DeviceKeys.RunLine("D3")
@@ -615,7 +558,7 @@ Public Class SettingsSystemTests
             Press("lspace dots 2 6", Function() Shown() <> "" AndAlso Focused() IsNot Nothing, "no help box")
             Press("lspace dots 2 6", Function() TypeOf Pronto.FormReader.ActiveForm.pF Is Pronto.EditLocalize AndAlso Focused() IsNot Nothing, "help in the help box did not open the editor")
             Dim editor As Form = Pronto.FormReader.ActiveForm.pF
-            Dim stringsButton As Button = CType(Member(editor, "BT_Strings"), Button)
+            Dim stringsButton As Button = CType(M(editor, "BT_Strings"), Button)
             For i As Integer = 1 To 12
                 If CBool(OnUi(Function() Focused() Is stringsButton)) Then Exit For
                 ProntoDevice.DeviceKeys.RunLine("D3")
@@ -623,9 +566,9 @@ Public Class SettingsSystemTests
             Next
             Press("space", Function() TypeOf Pronto.FormReader.ActiveForm.pF Is Pronto.LocalizeStrings AndAlso Focused() IsNot Nothing, "the strings were not listed")
             Dim strs As Form = Pronto.FormReader.ActiveForm.pF
-            Dim entry As ListBox = CType(Member(strs, "LB_Strings"), ListBox)
+            Dim entry As ListBox = CType(M(strs, "LB_Strings"), ListBox)
             Assert.Equal("CompassAdjusted", CStr(OnUi(Function() entry.SelectedItem.ToString())))
-            Dim text As TextBox = CType(Member(strs, "TB_Text"), TextBox)
+            Dim text As TextBox = CType(M(strs, "TB_Text"), TextBox)
             For i As Integer = 1 To 6
                 If CBool(OnUi(Function() Focused() Is text)) Then Exit For
                 ProntoDevice.DeviceKeys.RunLine("joystick down")

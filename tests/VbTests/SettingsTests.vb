@@ -10,62 +10,15 @@ Imports Xunit
 Public Class SettingsTests
 
     Public Sub New(ByVal start As StartFixture)
-        Assert.True(start.Shown, "the main menu was not shown")
-        ' Each test starts from the main menu, as after S3: messages left open are cancelled (D4) and
-        ' the menu is brought to the front over the screens of other tests.
-        For i As Integer = 1 To 5
-            If Shown() = "" Then Exit For
-            ProntoDevice.DeviceKeys.RunLine("D4")
-            WaitFor(Function() Shown() = "", 2)
-        Next
-        OnUi(Function()
-                 Pronto.Globals.ProntoMenu.Activate()
-                 Return Nothing
-             End Function)
-        WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is Pronto.Globals.ProntoMenu, 5)
+        BackToMainMenu(start)
     End Sub
-
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Function Member(ByVal obj As Object, ByVal name As String) As Object
-        Dim t As Type = obj.GetType()
-        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
-        Dim p As PropertyInfo = t.GetProperty(name, all)
-        If p IsNot Nothing Then Return p.GetValue(obj)
-        Return t.GetField(name, all).GetValue(obj)
-    End Function
 
     ''' <summary>Clicks a main-menu item as the menu does (its MI_*_Click handler opens the dialog).</summary>
     Private Shared Function Open(ByVal item As String, ByVal dialog As String) As Form
         Return CType(OnUi(Function()
-                              CType(Member(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
-                              Return Member(Pronto.Globals.ProntoMenu, dialog)
+                              CType(M(Pronto.Globals.ProntoMenu, item), MenuItem).PerformClick()
+                              Return M(Pronto.Globals.ProntoMenu, dialog)
                           End Function), Form)
-    End Function
-
-    Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal seconds As Integer = 10) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(seconds)
-        Do
-            If CBool(OnUi(Function() cond())) Then Return True
-            Threading.Thread.Sleep(100)
-        Loop While Date.Now < deadline
-        Return False
-    End Function
-
-    ''' <summary>The text of the message box FormReader presents, or "".</summary>
-    Private Shared Function Shown() As String
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse Not TypeOf f.pF Is Pronto.StandardDialogs.MsgBox Then Return ""
-        Return CType(Member(f.pF, "TbMessage"), TextBox).Text
-    End Function
-
-    ''' <summary>The control FormReader presents in the active form.</summary>
-    Private Shared Function Focused() As Control
-        Dim f As Pronto.FormReader = Pronto.FormReader.ActiveForm
-        If f Is Nothing OrElse f.ActiveControl Is Nothing Then Return Nothing
-        Return f.ActiveControl.C
     End Function
 
     ''' <summary>
@@ -80,7 +33,7 @@ Public Class SettingsTests
         Dim first As Control = CType(OnUi(Function() Focused()), Control)
         ProntoDevice.DeviceKeys.RunLine("D3")
         Assert.True(WaitFor(Function() Focused() IsNot first AndAlso Focused() IsNot Nothing), "D3 did not move the focus")
-        Dim box As CheckBox = CType(Member(dlg, "CB_EnableAutoSuspend"), CheckBox)
+        Dim box As CheckBox = CType(M(dlg, "CB_EnableAutoSuspend"), CheckBox)
         Dim was As Boolean = box.Checked
         ProntoDevice.DeviceKeys.RunLine("lspace dots 1 5")
         Assert.True(WaitFor(Function() box.Checked <> was AndAlso Focused() Is box), "the accelerator 'e' did not toggle its check box")
@@ -95,7 +48,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub Dialog_PcEscapeInList_ClosesDialog()
         OnUi(Function()
-                 CType(Member(Pronto.Globals.ProntoMenu, "MI_SystemVoice"), MenuItem).PerformClick()
+                 CType(M(Pronto.Globals.ProntoMenu, "MI_SystemVoice"), MenuItem).PerformClick()
                  Return Nothing
              End Function)
         Dim dlg As Form = Pronto.Globals.ProntoMenu.SpeakerSettings
@@ -131,23 +84,23 @@ Public Class SettingsTests
                                             a.Update()
                                             Dim f As New Pronto.OutlookDatabaseSettings
                                             f.Show()
-                                            CType(Member(f, "BtSaveToFlashdisk"), Button).PerformClick()
+                                            CType(M(f, "BtSaveToFlashdisk"), Button).PerformClick()
                                             Return f
                                         End Function), Form)
-        Dim str As Object = Member(screen, "str")
-        Assert.True(WaitFor(Function() Shown().Contains(CStr(Member(str, "Msg_DatabaseSaved"))), 30), "the database was not saved")
+        Dim str As Object = M(screen, "str")
+        Assert.True(WaitFor(Function() Shown().Contains(CStr(M(str, "Msg_DatabaseSaved"))), 30), "the database was not saved")
         Assert.True(IO.File.Exists(file))
 
         ' "load from flash disk" asks first; left space answers with the default button, OK.
         OnUi(Function()
                  s.Contacts.Items.Clear()
                  s.Appointments.Items.Clear()
-                 CType(Member(screen, "BtLoadFromFlashdisk"), Button).PerformClick()
+                 CType(M(screen, "BtLoadFromFlashdisk"), Button).PerformClick()
                  Return Nothing
              End Function)
-        Assert.True(WaitFor(Function() Shown().Contains(CStr(Member(str, "Msg_DisconnectPC"))) AndAlso Focused() IsNot Nothing), "no question before loading")
+        Assert.True(WaitFor(Function() Shown().Contains(CStr(M(str, "Msg_DisconnectPC"))) AndAlso Focused() IsNot Nothing), "no question before loading")
         ProntoDevice.DeviceKeys.RunLine("lspace")
-        Assert.True(WaitFor(Function() Shown().Contains(CStr(Member(str, "Msg_DatabaseLoaded"))) AndAlso Focused() IsNot Nothing, 30), "the database was not loaded")
+        Assert.True(WaitFor(Function() Shown().Contains(CStr(M(str, "Msg_DatabaseLoaded"))) AndAlso Focused() IsNot Nothing, 30), "the database was not loaded")
         ProntoDevice.DeviceKeys.RunLine("D4")
         Assert.Equal(1, s.Contacts.Items.Count)
         Assert.Equal(1, s.Appointments.Items.Count)
@@ -169,8 +122,8 @@ Public Class SettingsTests
     <Fact>
     Public Sub AutoSuspend_RefusesOutOfRange_KeepsValidMinutes()
         Dim dlg As Form = Open("MI_AutoSuspend", "SuspSettings")
-        Dim tb As TextBox = CType(Member(dlg, "TB_AutoSuspend"), TextBox)
-        Dim ok As Button = CType(Member(dlg, "BT_OK"), Button)
+        Dim tb As TextBox = CType(M(dlg, "TB_AutoSuspend"), TextBox)
+        Dim ok As Button = CType(M(dlg, "BT_OK"), Button)
         Dim before As Integer = Pronto.Power.PowerSettings.AutoPowerOffMinutes
         OnUi(Function()
                  tb.Text = "1001"
@@ -212,12 +165,6 @@ Public Class SettingsTests
         Assert.True(WaitFor(Function() Pronto.Audio.clsSpeaker.common.mute = muted), "D25 did not switch speech back")
     End Sub
 
-    Private Structure MsgQueueOptions
-        Public dwSize, dwFlags, dwMaxMessages, cbMaxMessage, bReadAccess As Integer
-    End Structure
-    Private Declare Function CreateMsgQueue Lib "coredll" (ByVal name As String, ByRef options As MsgQueueOptions) As IntPtr
-    Private Declare Function ReadMsgQueue Lib "coredll" (ByVal q As IntPtr, ByVal buffer() As Byte, ByVal size As Integer, ByRef read As Integer, ByVal timeout As Integer, ByRef flags As Integer) As Boolean
-
     ''' <summary>
     ''' A system message: the OS message window "ProntoOSMsgWnd" gets "CERTMSG:..." as its text,
     ''' asks the certificate question, and sends the answer ("ok" for the default button) into the
@@ -225,16 +172,9 @@ Public Class SettingsTests
     ''' </summary>
     <Fact>
     Public Sub SystemMessage_CertificateQuestion_AnswersThroughQueue()
-        Dim wnd As IntPtr = Microsoft.WindowsCE.Forms.MessageWindow.FindWindow("ProntoOSMsgWnd")
-        Assert.NotEqual(IntPtr.Zero, wnd)
         Dim opts As New MsgQueueOptions With {.dwSize = 20, .cbMaxMessage = 5000, .bReadAccess = 1}
         Dim q As IntPtr = CreateMsgQueue("H005CertAnswer", opts)
-        For Each text As String In {"init", "CERTMSG:H005CertAnswer,ERROR_INTERNET_INVALID_CA"}
-            Dim p As IntPtr = Runtime.InteropServices.Marshal.StringToHGlobalUni(text)
-            Dim m As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(wnd, Pronto.OSUI.OSMsgWnd.WM_SETTEXT, IntPtr.Zero, p)
-            Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(m)
-            Runtime.InteropServices.Marshal.FreeHGlobal(p)
-        Next
+        SendToOSMsgWnd("init", "CERTMSG:H005CertAnswer,ERROR_INTERNET_INVALID_CA")
         Assert.True(WaitFor(Function() Shown().Contains(New Pronto.OSUI.OSUI_Strings().error_internet_invalid_ca) AndAlso Focused() IsNot Nothing), "no certificate question")
         ProntoDevice.DeviceKeys.RunLine("lspace")
         Dim buf(99) As Byte, read As Integer, flags As Integer

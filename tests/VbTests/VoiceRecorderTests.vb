@@ -39,29 +39,8 @@ Public Class VoiceRecorderTests
 #Region "Helpers"
     ''' <summary>The main-menu item: shows the recorder with its folder read anew, and plays the last file.</summary>
     Private Shared Sub OpenFromMenu()
-        DoUi(Sub()
-                 For Each mi As MenuItem In Pronto.Globals.ProntoMenu.Menu.MenuItems(0).MenuItems
-                     If mi.Text = "Voicerecorder" Then mi.PerformClick()
-                 Next
-             End Sub)
+        ClickMainMenu("Voicerecorder")
     End Sub
-
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    ''' <summary>A field or property of any visibility.</summary>
-    Private Shared Function M(ByVal obj As Object, ByVal name As String) As Object
-        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
-        Return OnUi(Function()
-                        Dim p As PropertyInfo = obj.GetType.GetProperty(name, all)
-                        Return If(p IsNot Nothing, p.GetValue(obj), obj.GetType.GetField(name, all).GetValue(obj))
-                    End Function)
-    End Function
 
     Private Sub SetSetting(ByVal name As String, ByVal value As Object)
         Dim settings As Object = M(app, "oSet")
@@ -103,17 +82,6 @@ Public Class VoiceRecorderTests
         Assert.Equal("recording", Status())
         WaitFor(Function() Status() = "free")
     End Sub
-
-    Private Shared Function LogLength() As Long
-        Return New FileInfo(ProntoDevice.DeviceLog.Path).Length
-    End Function
-
-    Private Shared Function LoggedSince(ByVal start As Long) As String
-        Using s As New FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            s.Position = start
-            Return New StreamReader(s).ReadToEnd
-        End Using
-    End Function
 
     ''' <summary>A new, empty voice folder holding the given 1 s WAV files.</summary>
     Private Shared Sub NewFolder(ByVal ParamArray names() As String)

@@ -19,14 +19,6 @@ Public Class WebServerTranslatorTests
         Assert.True(start.Shown, "the main menu was not shown")
     End Sub
 
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
     Private Shared Sub WaitFor(ByVal what As String, ByVal condition As Func(Of Boolean))
         Dim deadline As Date = Date.Now.AddSeconds(30)
         Do Until condition()

@@ -60,11 +60,7 @@ Public Class ZenveTroTests
     Public Sub New(ByVal start As StartFixture, ByVal media As ZenveTroMedia)
         Assert.True(start.Shown, "the main menu was not shown")
         Assert.Contains("Media Player", start.MainMenuTexts)
-        DoUi(Sub()
-                 For Each mi As MenuItem In Pronto.Globals.ProntoMenu.Menu.MenuItems(0).MenuItems
-                     If mi.Text = "Media Player" Then mi.PerformClick()
-                 Next
-             End Sub)
+        ClickMainMenu("Media Player")
         app = CType(OnUi(Function() Application.OpenForms.Cast(Of Form).First(Function(f) f.GetType.FullName = "ZenveTro.Mp3Player.Mp3App")), Form)
         ' Each test starts stopped, with an empty playlist and default options.
         If Status() <> "free" Then Click(app, "miStop") : WaitFor(Function() Status() = "free")
@@ -73,40 +69,6 @@ Public Class ZenveTroTests
     End Sub
 
 #Region "Helpers"
-    Private Shared Function OnUi(ByVal f As Func(Of Object)) As Object
-        Return Pronto.Globals.ProntoMenu.Invoke(f)
-    End Function
-
-    Private Shared Sub DoUi(ByVal a As Action)
-        Pronto.Globals.ProntoMenu.Invoke(a)
-    End Sub
-
-    ''' <summary>A field or property of any visibility, or a method without arguments.</summary>
-    Private Shared Function M(ByVal obj As Object, ByVal name As String) As Object
-        Return OnUi(Function()
-                        Const all As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
-                        Dim t As Type = obj.GetType
-                        Do While t IsNot Nothing
-                            Dim p As PropertyInfo = t.GetProperty(name, all Or BindingFlags.DeclaredOnly)
-                            If p IsNot Nothing Then Return p.GetValue(obj)
-                            Dim f As FieldInfo = t.GetField(name, all Or BindingFlags.DeclaredOnly)
-                            If f IsNot Nothing Then Return f.GetValue(obj)
-                            Dim mi As MethodInfo = t.GetMethod(name, all Or BindingFlags.DeclaredOnly, Nothing, Type.EmptyTypes, Nothing)
-                            If mi IsNot Nothing Then Return mi.Invoke(obj, Nothing)
-                            t = t.BaseType
-                        Loop
-                        Throw New MissingMemberException(obj.GetType.Name, name)
-                    End Function)
-    End Function
-
-    Private Shared Sub Click(ByVal form As Object, ByVal ParamArray names() As String)
-        For Each name As String In names
-            Dim c As Object = M(form, name)
-            DoUi(Sub()
-                     If TypeOf c Is MenuItem Then CType(c, MenuItem).PerformClick() Else CType(c, Button).PerformClick()
-                 End Sub)
-        Next
-    End Sub
 
     Private Shared Sub SetText(ByVal form As Object, ByVal name As String, ByVal text As String)
         Dim c As Control = CType(M(form, name), Control)
@@ -185,14 +147,6 @@ Public Class ZenveTroTests
         WaitFor(Function() Status() = "playing")
     End Sub
 
-    ''' <summary>What the device log (speech, braille) got from the given length on.</summary>
-    Private Shared Function SpokenSince(ByVal start As Long) As String
-        Using s As New FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            s.Position = start
-            Return New StreamReader(s).ReadToEnd
-        End Using
-    End Function
-
     Private Shared Function UserData(ByVal section As String, ByVal key As String) As String
         Dim x As XDocument = XDocument.Load("/Pronto/User/MediaPlayer.xml")
         Return x.Root.Element(section)?.Element(key)?.Value
@@ -208,7 +162,7 @@ Public Class ZenveTroTests
         Click(app, "miPlayPause")
         WaitFor(Function() Status() = "paused")
         ' The state change is spoken.
-        WaitFor(Function() SpokenSince(logStart).Contains(" SPEECH Paused"))
+        WaitFor(Function() LoggedSince(logStart).Contains(" SPEECH Paused"))
         Dim held As Integer = CInt(Song("Position"))
         Thread.Sleep(1500)
         Assert.Equal(held, CInt(Song("Position")))
