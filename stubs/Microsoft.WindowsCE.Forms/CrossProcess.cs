@@ -54,6 +54,7 @@ namespace Microsoft.WindowsCE.Forms
         static int[] Owner(IntPtr hwnd)
         {
             string file = Path.Combine(folder, hwnd.ToInt64().ToString());
+            if (!File.Exists(file)) return null; // no claim: the usual answer, polled often, without an exception
             try
             {
                 string[] f = File.ReadAllText(file).Split(new[] { ' ', '\n' }, StringSplitOptions.RemoveEmptyEntries);
