@@ -56,12 +56,15 @@ Public Class VoiceRecorderTests
 
     ''' <summary>
     ''' Presses a button (BtYes, BtNO, BtOK) of the message box on screen once it has the focus, as a
-    ''' user does, and waits until the form under it has it back: a box that loses the focus is cancelled.
+    ''' user does, and waits until the form under it has it back and the box has taken its own
+    ''' deactivation (Mono's IsActive), which the display sends later: a box that loses the focus is
+    ''' cancelled, and the box is shared, so a late one would cancel the next box.
     ''' </summary>
     Private Sub Answer(ByVal button As String, ByVal back As Form)
         WaitFor(Function() TypeOf Form.ActiveForm Is Pronto.StandardDialogs.MsgBox)
-        Click(OnUi(Function() Form.ActiveForm), button)
-        WaitFor(Function() Form.ActiveForm Is back)
+        Dim box As Object = OnUi(Function() Form.ActiveForm)
+        Click(box, button)
+        WaitFor(Function() Form.ActiveForm Is back AndAlso Not CBool(M(box, "IsActive")))
     End Sub
 
     Private Sub WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Double = 10)
