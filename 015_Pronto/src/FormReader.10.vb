@@ -500,6 +500,7 @@ Partial Public Class FormReader
             End If
 
             If FTP_Err = enFTPerror.Success Then
+                FTP_Nav_ready = False
                 Select Case cmd
                     Case enFTPCmd.open
                         FTP_mainCmd = FTP_cmdData.enCmd.step_in
@@ -519,12 +520,12 @@ Partial Public Class FormReader
                         FTP_SelectItem = vi.name()
                         FTP_account.Refresh(AddressOf FTP_Nav_Callback, FTP_Err)
                 End Select
+                If FTP_Err <> enFTPerror.Success Then FTP_Nav_ready = True
             End If
-            ' FTP_Nav_ready is cleared only when a request was actually started. The status box
-            ' polls FTP_Nav_Poll until FTP_Nav_Callback or the third interrupt sets the flag
-            ' again, and then calls FTP_Finished.
+            ' FTP_Nav_ready is cleared before the request, whose answer may come at once on its own
+            ' thread, and set again when it could not start. The status box polls FTP_Nav_Poll until
+            ' FTP_Nav_Callback or the third interrupt sets the flag again, and then calls FTP_Finished.
             If FTP_Err = enFTPerror.Success Then
-                FTP_Nav_ready = False
                 StandardDialogs.StatusBox.ShowInterruptable(Strings.FilelistboxControl.FTP_ConnectingToServer, Strings.FilelistboxControl.FTP_ConnectingToServer, Nothing, vi,
                    AddressOf FTP_Nav_InterruptWork, AddressOf FTP_Nav_Poll, AddressOf FTP_Finished, 0, 1000, 50)
             Else

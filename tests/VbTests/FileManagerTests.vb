@@ -346,7 +346,6 @@ Public Class FileManagerTests
             Assert.Equal("to the cloud", File.ReadAllText(Path.Combine(served, "Books", "up.txt")))
             Answer("BtOK", "upload finished")
 
-            Threading.Thread.Sleep(2000) ' a user's pause (a share link asked at once after an upload may never end: see README)
             SelectItem(fm, "up.txt")
             DoUi(Sub() CType(M(fm, "MI_ShareLink"), MenuItem).PerformClick())
             Assert.True(WaitFor(Function() Not Busy(), 30), "still busy")

@@ -368,9 +368,11 @@ Public Class SettingsAudioBrailleTests
             Click(dlg, "BT_OK")
             Assert.Contains("<SpeakAccelerator>false", UserFile("Pronto.xml"))
             Dim mark As Long = LogLength()
+            ' Each key after the menu has answered the one before, as a user listens.
             ProntoDevice.DeviceKeys.RunLine("joystick down")
+            Assert.True(WaitFor(Function() SpokenSince(mark).Count >= 1), "the menu said nothing")
             ProntoDevice.DeviceKeys.RunLine("joystick up")
-            Assert.True(WaitFor(Function() SpokenSince(mark).Count >= 2), "the menu said nothing")
+            Assert.True(WaitFor(Function() SpokenSince(mark).Count >= 2), "the menu said nothing more")
             Assert.DoesNotContain("accelerator", String.Join(vbLf, SpokenSince(mark)))
         Finally
             dlg = Open("MI_Accelerators", "Accelerators")

@@ -783,6 +783,7 @@ Public Class FTP
 
 
         Public Sub StepIn(fnCallback As FTP_Account.fnCallback, ByRef err As Int32)
+            account.SetCallback(fnCallback)
             If entry Is Nothing Then
                 err = account.JumpToRoot()
             ElseIf entry.IsFolder Then
@@ -802,8 +803,8 @@ Public Class FTP
             Else
                 err = 100
             End If
-            If err = 0 Then
-                account.SetCallback(fnCallback)
+            If err <> 0 Then
+                account.SetCallback(Nothing)
             End If
         End Sub
 
