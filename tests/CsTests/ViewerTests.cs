@@ -164,6 +164,9 @@ namespace CsTests
 			p.SetText(g = p.Form("GotoPage"), "PageTextBox", "3");
 			p.Press(g, "OkButton");
 			Assert.NotNull(p.Message("this document has 2 pages"));
+			// As the user: OK, which brings the dialog back for another number, then Cancel.
+			p.Ui(() => Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MsgBox" && f.Visible).SelectMany(f => f.Controls.OfType<Button>()).First(b => b.Visible && b.Text == "OK").PerformClick());
+			p.Press(p.Form("GotoPage"), "CancelButton");
 		}
 
 		[Fact]
@@ -186,8 +189,9 @@ namespace CsTests
 			p.WaitText(v, "PDFViewerIPC", "Visit example");
 			// The joystick centre, which Pronto's reader hands to the IPC control as the Return key.
 			p.Ui(() => { var m = Microsoft.WindowsCE.Forms.Message.Create(v.Controls["PDFViewerIPC"].Handle, 0x100, new IntPtr(13), IntPtr.Zero); Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(ref m); });
-			Assert.NotNull(ViewerFixture.Wait(() => File.Exists(url) ? File.ReadAllText(url) : null));
-			Assert.Contains("URL=http://127.0.0.1/doc", File.ReadAllText(url));
+			// Read once written: the file is there a moment before its text.
+			string written = ViewerFixture.Wait(() => File.Exists(url) && File.ReadAllText(url).Contains("URL=") ? File.ReadAllText(url) : null);
+			Assert.Contains("URL=http://127.0.0.1/doc", written ?? "");
 			// The web browser took the link; it is closed again so that it doesn't hold the foreground.
 			Form browser = p.Form("WebBrowser");
 			if (browser != null) p.ClickMenu(browser, "File", "Exit");
