@@ -234,7 +234,8 @@ Public Class DaisyTests
         Click(app, "miFind")
         Dim direction As ListBox = CType(M(M(app, "oFind"), "lsDirection"), ListBox)
         DoUi(Sub() direction.SelectedIndex = 1)
-        Answer("oFind", "tbFind", "chapter")
+        ' "one" stands only before the spring, so the match doesn't hang on how far the book played before Stop.
+        Answer("oFind", "tbFind", "one")
         Spoken("Found", "Chapter One", "Play", "Chapter One")
         Mark()
         Click(app, "miPlayStop")
