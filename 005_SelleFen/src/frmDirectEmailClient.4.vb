@@ -206,7 +206,7 @@ Partial Public Class frmDirectEmailClient
 
                 End If
             Else
-                Call StandardDialogs.MsgBox.Show(sBRL, sSPC, StandardDialogs.MsgBox.enButtons.OK, StandardDialogs.MsgBox.enDefaultBt.BtOK)
+                Call StandardDialogs.MsgBox.Show(sBRL, sSPC)
             End If
 
         Else

@@ -249,7 +249,7 @@ Partial Public Class frmDirectEmailClient
 
                 StopBrailleBusy()
 
-                MsgBox.Show(localization.msg_OperationFailed, localization.msg_OperationFailed, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+                MsgBox.Show(localization.msg_OperationFailed, localization.msg_OperationFailed)
 
                 ' Cleared on failure as well, so a later dialog callback cannot save this message
                 ' without a new Save a copy command.
@@ -263,7 +263,7 @@ Partial Public Class frmDirectEmailClient
         Else
 
             message = localization.msg_OperationFailed + localization.msg_NotEnoughAvailableSpaceOnTheStorageMedia
-            MsgBox.Show(message, message, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+            MsgBox.Show(message, message)
 
         End If
 
@@ -276,7 +276,7 @@ Partial Public Class frmDirectEmailClient
 
     Private Sub ShowNoAccountDefinedMessage()
 
-        MsgBox.Show(localization.msg_OperationFailed + " " + localization.msg_NoAccountsDefined, localization.msg_OperationFailed + " " + localization.msg_NoAccountsDefined, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+        MsgBox.Show(localization.msg_OperationFailed + " " + localization.msg_NoAccountsDefined, localization.msg_OperationFailed + " " + localization.msg_NoAccountsDefined)
 
     End Sub
 
@@ -753,7 +753,7 @@ Partial Public Class frmDirectEmailClient
 
             End If
 
-            MsgBox.Show(message, message, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+            MsgBox.Show(message, message)
 
         Else
 
@@ -770,7 +770,7 @@ Partial Public Class frmDirectEmailClient
 
             End If
 
-            MsgBox.Show(message, message, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+            MsgBox.Show(message, message)
 
         End If
 
@@ -980,7 +980,7 @@ Partial Public Class frmDirectEmailClient
         Else
 
             ' Folders that fail IsFolderValidForDeleteRename are never deleted from here.
-            MsgBox.Show(ls.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, ls.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+            MsgBox.Show(ls.msg_YouAreNotAllowedToRenameOrDeleteThisFolder, ls.msg_YouAreNotAllowedToRenameOrDeleteThisFolder)
 
 
         End If
@@ -1008,7 +1008,7 @@ Partial Public Class frmDirectEmailClient
 
         If Me.oMailClient.folders.DeleteFolder(oFolder, Me.oMailClient) = False Then
 
-            MsgBox.Show(localization.msg_UnableToDeleteFolder, localization.msg_UnableToDeleteFolder, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+            MsgBox.Show(localization.msg_UnableToDeleteFolder, localization.msg_UnableToDeleteFolder)
 
         Else
 

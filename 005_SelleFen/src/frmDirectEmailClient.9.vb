@@ -212,7 +212,7 @@ Partial Public Class frmDirectEmailClient
 
         If IMAPfolders Is Nothing OrElse IMAPfolders.Count = 0 Then
             Dim sErrorMessage As String = String.Format("{0} {1}: {2} {3}", oAccount.sAccountName, localization.msg_Account.Trim, localization.msg_OperationNotPermitted.Trim, localization.msg_NoIMAPFoldersAvailableForThisAccount.Trim)
-            MsgBox.Show(sErrorMessage, sErrorMessage, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK)
+            MsgBox.Show(sErrorMessage, sErrorMessage)
         Else
             ' With fewer than four IMAP folders, the default mailboxes are created rather than
             ' offering the folder picker.

@@ -536,6 +536,10 @@ Partial Public Class MsgBox
         InitObject()
         MsgBoxObject.init(msg, msg, buttons, defaultbutton, callback_fn, 0, False, False)
     End Sub
+    ''' <summary>A message answered with OK, its braille and speech texts given (as the e-mail client shows its messages).</summary>
+    Public Shared Sub Show(ByVal msg As String, ByVal SpeechMsg As String)
+        Show(msg, SpeechMsg, enButtons.OK, enDefaultBt.BtOK)
+    End Sub
     ''' <summary>
     ''' Text fallback order: help for the issuing keyboard, then AutoSpeech for both braille and
     ''' speech, then the no-help text. IsHelp lets the Help key answer Yes.
