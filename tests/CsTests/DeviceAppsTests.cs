@@ -77,7 +77,7 @@ namespace CsTests
 		void CloseMessage(string part, string answer = "OK")
 		{
 			Assert.NotNull(Until(() => p.Ui(() => MessageText(part))));
-			p.Ui(() => Application.OpenForms.Cast<Form>().Where(m => m.GetType().Name == "MsgBox" && m.Visible).SelectMany(m => m.Controls.OfType<Button>()).First(c => c.Visible && c.Text == answer).PerformClick());
+			p.Answer(answer);
 		}
 
 		static void BluetoothUp(ViewerFixture p)

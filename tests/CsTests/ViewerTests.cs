@@ -70,6 +70,12 @@ namespace CsTests
 			return Wait(() => { string t = Ui(() => f.Controls[control].Text); return t.Contains(part) ? t : null; }) ?? Ui(() => f.Controls[control].Text);
 		}
 
+		/// <summary>Presses the button with this text on the message box Pronto shows.</summary>
+		public void Answer(string button)
+		{
+			Ui(() => Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MsgBox" && f.Visible).SelectMany(f => f.Controls.OfType<Button>()).First(b => b.Visible && b.Text == button).PerformClick());
+		}
+
 		/// <summary>The text of the message box Pronto shows, once it contains part.</summary>
 		public string Message(string part)
 		{
@@ -165,7 +171,7 @@ namespace CsTests
 			p.Press(g, "OkButton");
 			Assert.NotNull(p.Message("this document has 2 pages"));
 			// As the user: OK, which brings the dialog back for another number, then Cancel.
-			p.Ui(() => Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MsgBox" && f.Visible).SelectMany(f => f.Controls.OfType<Button>()).First(b => b.Visible && b.Text == "OK").PerformClick());
+			p.Answer("OK");
 			p.Press(p.Form("GotoPage"), "CancelButton");
 		}
 
