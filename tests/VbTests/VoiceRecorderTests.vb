@@ -47,13 +47,6 @@ Public Class VoiceRecorderTests
         DoUi(Sub() settings.GetType.GetField(name).SetValue(settings, value))
     End Sub
 
-    Private Shared Sub Click(ByVal form As Object, ByVal name As String)
-        Dim c As Object = M(form, name)
-        DoUi(Sub()
-                 If TypeOf c Is MenuItem Then CType(c, MenuItem).PerformClick() Else CType(c, Button).PerformClick()
-             End Sub)
-    End Sub
-
     ''' <summary>
     ''' Presses a button (BtYes, BtNO, BtOK) of the message box on screen once it has the focus, as a
     ''' user does, and waits until the form under it has it back and the box has taken its own

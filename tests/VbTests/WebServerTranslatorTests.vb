@@ -35,10 +35,6 @@ Public Class WebServerTranslatorTests
         Return CStr(OnUi(Function() Ctl(frm, name).Text))
     End Function
 
-    Private Shared Sub Click(ByVal frm As Form, ByVal name As String)
-        DoUi(Sub() DirectCast(Ctl(frm, name), Button).PerformClick())
-    End Sub
-
     Private Shared Function FindItem(ByVal items As Menu.MenuItemCollection, ByVal text As String) As MenuItem
         For Each mi As MenuItem In items
             If mi.Text = text Then Return mi
