@@ -6,6 +6,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
 using System.Threading;
 
@@ -235,11 +236,18 @@ namespace ProntoDevice
             return true;
         }
 
-        /// <summary>Fills a TIME_ZONE_INFORMATION (172 bytes): the zone the program set, else this machine's.</summary>
+        /// <summary>
+        /// Fills a TIME_ZONE_INFORMATION (172 bytes): the zone the program set, else this machine's as
+        /// one of the system's listed zones (the same zone, else the first with its offsets this year).
+        /// </summary>
         public static int GetTimeZoneInformation(byte[] tzi)
         {
             if (Native.GetTimeZone(tzi)) return 1;
             TimeZoneInfo z = TimeZoneInfo.Local;
+            DateTime jan = new DateTime(Utc().Year, 1, 1), jul = new DateTime(Utc().Year, 7, 1);
+            z = TimeZoneInfo.GetSystemTimeZones().FirstOrDefault(t => t.Id == z.Id)
+                ?? TimeZoneInfo.GetSystemTimeZones().FirstOrDefault(t => t.BaseUtcOffset == z.BaseUtcOffset
+                    && t.GetUtcOffset(jan) == z.GetUtcOffset(jan) && t.GetUtcOffset(jul) == z.GetUtcOffset(jul)) ?? z;
             Array.Clear(tzi, 0, tzi.Length);
             BitConverter.GetBytes(-(int)z.BaseUtcOffset.TotalMinutes).CopyTo(tzi, 0);
             byte[] name = System.Text.Encoding.Unicode.GetBytes(z.StandardName ?? z.Id);
