@@ -297,22 +297,21 @@ Public Class SettingsAudioBrailleTests
         End Try
     End Sub
 
-    ''' <summary>Braille tables: the list shows the tables in \Pronto\Braille; the chosen one is switched to and kept.</summary>
+    ''' <summary>Braille tables: the list shows the tables in \Pronto\Braille, the shipped US table among them; the chosen one is switched to and kept.</summary>
     <Fact>
     Public Sub BrailleTables_ChosenOutputTable_IsUsedAndKept()
-        Dim dir As String = Pronto.Strings.Pathes.Braille & "\"
-        IO.File.Copy(dir & "europa.u2b", dir & "spare.u2b", True)
         Try
             Dim dlg As Form = Open("MI_BrlStandardTables", "BrlTables")
-            DoUi(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "spare.u2b")
+            DoUi(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "us.u2b")
             Click(dlg, "BT_OK")
-            Assert.Equal("spare.u2b", Pronto.Braille.BrailleSettings.BrailleTableU2B)
-            Assert.Contains("<BrailleTableU2B>spare.u2b", UserFile("Pronto.xml"))
+            Assert.Equal("us.u2b", Pronto.Braille.BrailleSettings.BrailleTableU2B)
+            ' US computer braille writes "_" as dots 4 5 6 (europa adds dot 7).
+            Assert.Equal(CByte(&H38), Pronto.Braille.Tables.char_to_dots("_"c))
+            Assert.Contains("<BrailleTableU2B>us.u2b", UserFile("Pronto.xml"))
         Finally
             Dim dlg As Form = Open("MI_BrlStandardTables", "BrlTables")
             DoUi(Sub() CType(Ctl(dlg, "LB_OutputTable"), ListBox).SelectedItem = "europa.u2b")
             Click(dlg, "BT_OK")
-            IO.File.Delete(dir & "spare.u2b")
         End Try
         Assert.Equal("europa.u2b", Pronto.Braille.BrailleSettings.BrailleTableU2B)
     End Sub

@@ -42,6 +42,22 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>
+    ''' LookupWord (007's main-menu item): the shipped LookupWords.xml gives its lookup, and OK offers
+    ''' the typed word's text file on the flash disk, which the Editor opens.
+    ''' </summary>
+    <Fact>
+    Public Sub LookupWord_ListsTheLookup_OkOpensTheWordsFile()
+        IO.File.WriteAllText("/Flashdisk/lookupcat.txt", "A cat.")
+        ClickMainMenu("LookupWord")
+        Dim dlg As Form = CType(M(GetType(Pronto.StandardDialogs.LookupWord), "MyObject"), Form)
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is dlg), "LookupWord not active")
+        Assert.Equal("Flash disk", CStr(OnUi(Function() CType(Ctl(dlg, "LB_Target"), ListBox).SelectedItem)))
+        DoUi(Sub() Ctl(dlg, "TbWord").Text = "lookupcat")
+        Click(dlg, "BtOK")
+        Assert.True(WaitFor(Function() CType(M(Pronto.Editor.MyInstance, "FParam"), Pronto.clsFParam).fullname.EndsWith("lookupcat.txt")), "the word's file was not opened")
+    End Sub
+
+    ''' <summary>
     ''' PC keyboard: Escape in a dialog whose focus is in a list (the system voice settings) presses
     ''' Cancel; a control character is no jump character for the list.
     ''' </summary>

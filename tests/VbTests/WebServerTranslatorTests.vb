@@ -108,9 +108,11 @@ Public Class WebServerTranslatorTests
     <Fact>
     Public Sub Translator_TranslatesTheOfferedTextThroughTheService()
         Using service As New TranslatorService.TranslatorServer(FreePort())
-            Dim frm As Form = OfferToNewTranslator(service, "QuaneRex_Translator:de-fr:Hund und Katze")
+            Dim frm As Form = OfferToNewTranslator(service, "QuaneRex_Translator:de-en:Hund und Katze")
             Click(frm, "btnTranslate")
-            WaitFor("TranslateFromTo", Function() Text(frm, "txtOutput") = "chien et chat")
+            WaitFor("TranslateFromTo", Function() Text(frm, "txtOutput") = "dog and cat")
+            ' English (its braille table, us.u2b, is installed) is offered as input too
+            Assert.Contains("English", CType(OnUi(Function() DirectCast(Ctl(frm, "lstInputLang"), ListBox).Items.Cast(Of Object).Select(Function(l) l.ToString()).ToList()), List(Of String)))
             ' "auto": the service finds the input language (TranslateTo)
             Offer(frm, "QuaneRex_Translator:auto-de:chat et chien")
             Assert.False(CBool(OnUi(Function() Ctl(frm, "lstInputLang").Enabled)))
