@@ -49,9 +49,10 @@ Public Class SettingsSystemTests
     End Sub
 
     ''' <summary>
-    ''' Date and time: a zone picked in the list (D3 to the list, joystick right to the next zone
-    ''' with another offset, left space for OK) moves the local clock by the difference of the
-    ''' offsets and is kept in Pronto.xml; a time that does not parse is refused.
+    ''' Date and time: it opens with the current zone selected; a zone picked in the list (D3 to the
+    ''' list, joystick right to the next zone with another offset, left space for OK) moves the local
+    ''' clock by the difference of the offsets and is kept in Pronto.xml; a time that does not parse
+    ''' is refused.
     ''' </summary>
     <Fact>
     Public Sub DateAndTime_ZoneFromList_MovesLocalClock_BadTimeRefused()
@@ -67,6 +68,8 @@ Public Class SettingsSystemTests
                 If WaitFor(Function() Focused() Is list, 2) Then Exit For
             Next
             Assert.Same(list, OnUi(Function() Focused()))
+            ' The current zone is the one selected (the device reports it as a listed zone).
+            Assert.Equal(oldZone.StandardName, CStr(OnUi(Function() CType(list.SelectedItem, ProntoLib.TimeZoneInformation)?.StandardName)))
             Dim before As TimeSpan = ProntoLib.Clock.LocalTime - Date.UtcNow
             Dim oldBias As Integer = ProntoLib.Clock.TimeZone.Bias
             For i As Integer = 1 To 60
