@@ -3,7 +3,9 @@
 // copy_v2, upload, download and /2/sharing/create_shared_link_with_settings) over plain HTTP on
 // 127.0.0.1, keeping the account's files in a local folder, and serves the share links it makes.
 // Point the program at it with the environment setting DROPBOX_API_V2=http://127.0.0.1:<port>.
-// Usage: DropboxService.exe <port> <folder> <access token>
+// Like the device's Dropbox sign-in, it can write the account's key file for its token
+// (\Pronto\User\ProntoDropbox_<name>.pkey), from which the program lists the account.
+// Usage: DropboxService.exe <port> <folder> <access token> [--keyfile <file> [<account name>]]
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -27,13 +29,15 @@ namespace DropboxService
 
         public static int Main(string[] args)
         {
-            if (args.Length != 3)
+            if (!(args.Length == 3 || (args.Length >= 5 && args.Length <= 6 && args[3] == "--keyfile")))
             {
-                Console.Error.WriteLine("usage: DropboxService.exe <port> <folder> <access token>");
+                Console.Error.WriteLine("usage: DropboxService.exe <port> <folder> <access token> [--keyfile <file> [<account name>]]");
                 return 2;
             }
             using (var server = new DropboxServer(int.Parse(args[0]), args[1], args[2]))
             {
+                if (args.Length > 3)
+                    server.WriteKeyFile(args[4], args.Length > 5 ? args[5] : "Dropbox");
                 Console.WriteLine("Dropbox stand-in on " + server.BaseAddress);
                 Thread.Sleep(Timeout.Infinite);
             }
@@ -55,6 +59,25 @@ namespace DropboxService
         }
 
         public string BaseAddress { get { return baseAddress; } }
+
+        /// <summary>
+        /// Writes the key file the sign-in step gives for this token, as Pronto's Tools/FTP.vb
+        /// (clsDBK_data.CreateAccount) reads it: the account name, CR LF, then Base64 of a 16-byte IV
+        /// and the AES-CBC text "VALID_KEYFILE", app key, app secret and token, one a line; the AES
+        /// key is the MD5 of the file format's password that code names.
+        /// </summary>
+        public void WriteKeyFile(string path, string accountName)
+        {
+            byte[] plain = Encoding.UTF8.GetBytes(string.Join("\r\n", "VALID_KEYFILE", "dropbox-stand-in", "dropbox-stand-in", token));
+            using (var md5 = System.Security.Cryptography.MD5.Create())
+            using (var aes = new System.Security.Cryptography.RijndaelManaged())
+            {
+                aes.Key = md5.ComputeHash(Encoding.UTF8.GetBytes("YOUR_KEYFILE_PASSWORD"));
+                aes.GenerateIV();
+                byte[] cipher = aes.CreateEncryptor().TransformFinalBlock(plain, 0, plain.Length);
+                File.WriteAllText(path, accountName + "\r\n" + Convert.ToBase64String(aes.IV.Concat(cipher).ToArray()));
+            }
+        }
 
         public void Dispose()
         {

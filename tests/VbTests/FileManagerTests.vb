@@ -225,18 +225,6 @@ Public Class FileManagerTests
         Return CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox)
     End Function
 
-    ''' <summary>
-    ''' Opens an account as stepping into its root item does. Dropbox accounts are listed only from
-    ''' their key files (ProntoDropbox_*.pkey, which stay as the code reads them), so the test opens
-    ''' its account item directly.
-    ''' </summary>
-    Private Shared Sub OpenAccount(ByVal fm As QuaneRexCS.FileManager, ByVal acc As Pronto.Tools.FTP.FTP_Account)
-        Dim fl As Pronto.FormReader.clsFileListBox = FileList(fm)
-        Dim open As Object = [Enum].Parse(fl.GetType().GetNestedType("enFTPCmd", BindingFlags.NonPublic Or BindingFlags.Public), "open")
-        DoUi(Sub() CallPrivate(fl, "FTP_DoNavigate", New Pronto.Tools.FTP.VirtualItem(acc, Nothing), open))
-        Assert.True(WaitFor(Function() Not Busy()), "still busy")
-    End Sub
-
     ''' <summary>Steps into the selected item (account or folder) and waits for the transfer status box to close.</summary>
     Private Shared Sub StepInto(ByVal fm As QuaneRexCS.FileManager, ByVal name As String)
         SelectItem(fm, name)
@@ -321,8 +309,9 @@ Public Class FileManagerTests
     End Sub
 
     ''' <summary>
-    ''' A Dropbox account against the stand-in (stubs/DropboxService): browse, upload a file and get
-    ''' its folder's share link, which lands on the clipboard.
+    ''' A Dropbox account against the stand-in (stubs/DropboxService), listed from the key file the
+    ''' stand-in writes (its --keyfile option): browse, upload a file and get its share link, which
+    ''' lands on the clipboard.
     ''' </summary>
     <Fact>
     Public Sub Dropbox_BrowseUploadShareLink()
@@ -331,13 +320,15 @@ Public Class FileManagerTests
         Directory.CreateDirectory(Path.Combine(served, "Books"))
         File.WriteAllText(Path.Combine(d, "up.txt"), "to the cloud")
         Dim port As Integer = New Random().Next(20000, 40000)
+        Dim keyfile As String = "/Pronto/User/ProntoDropbox_h021.pkey"
         Using server As New DropboxService.DropboxServer(port, served, "test-token")
             Environment.SetEnvironmentVariable("DROPBOX_API_V2", server.BaseAddress)
+            server.WriteKeyFile(keyfile, "h021 dropbox")
             Dim fm As QuaneRexCS.FileManager = ShowFileManager(d)
-            Dim acc As New Pronto.Tools.FTP.FTP_Account With {.Name = "h021 dropbox", .Server = "dropbox", .User = "test-token", .Password = ""}
             SelectItem(fm, "up.txt")
             DoUi(Sub() CallPrivate(fm, "DoCopy"))
-            OpenAccount(fm, acc)
+            GoTo_(fm, "\")
+            StepInto(fm, "h021 dropbox")
             Assert.Equal("Books", CStr(OnUi(Function() ListNames(fm))))
             StepInto(fm, "Books")
             DoUi(Sub() CallPrivate(fm, "DoPaste"))
@@ -351,6 +342,7 @@ Public Class FileManagerTests
             Assert.True(WaitFor(Function() Not Busy(), 30), "still busy")
             Dim link As String = CStr(OnUi(Function() Pronto.Tools.Clipboard.GetData(Pronto.Tools.Clipboard.ClipboardFormats.CF_UNICODETEXT)))
             Assert.StartsWith(server.BaseAddress, link)
+            File.Delete(keyfile)
         End Using
     End Sub
 
