@@ -234,7 +234,8 @@ Partial Public Class FormReader
 
             ElseIf p Is Nothing AndAlso Not currentParent Is Nothing AndAlso currentParent.isVirtualItem Then
 
-                If Me.currentParent.vi.IsRoot Then
+                ' An empty account root is the server's root entry, which has no parent to step to.
+                If Me.currentParent.vi.IsRoot OrElse Me.currentParent.vi.GetEntry.IsRoot Then
                     st = Me.currentParent.vi.accountName
                     Me.fill_filelist("", True)
                     filelist_selectName(IO.Path.GetFileName(st))
@@ -248,10 +249,10 @@ Partial Public Class FormReader
 
                 ' Example: "\sd card\books\" gives DI_actualpath "\sd card\books", index 8, act
                 ' "books" and actualpath "\sd card\". A path without "\" leaves "", which becomes
-                ' root.
-                index = DI_actualpath.LastIndexOf("\")
+                ' root. A FullName under Mono separates with "/", which counts as "\" here.
+                index = DI_actualpath.LastIndexOfAny("\/".ToCharArray)
                 act = DI_actualpath.Substring(index + 1)
-                actualpath = DI_actualpath.Substring(0, index + 1)
+                actualpath = DI_actualpath.Substring(0, index + 1).Replace("/", "\")
 
                 If actualpath = "" Then
                     actualpath = "\"

@@ -159,6 +159,25 @@ Public Class FileManagerTests
         Assert.Empty(Directory.GetFileSystemEntries(newdir))
     End Sub
 
+    ''' <summary>Joystick left: one folder up, where the folder just left is selected.</summary>
+    Private Shared Sub UpOneLevel(ByVal fm As QuaneRexCS.FileManager, ByVal left As String)
+        DoUi(Sub() CallPrivate(FileList(fm), "up_one_level"))
+        Assert.True(WaitFor(Function() Not Busy()), "still busy")
+        Assert.Equal(left, CStr(OnUi(Function() FileList(fm).SelectedItem?.name)))
+    End Sub
+
+    ''' <summary>Joystick left from a folder opened in the list lands on that folder, twice over.</summary>
+    <Fact>
+    Public Sub FolderUp_LandsOnTheFolderLeft()
+        Dim d As String = FreshFolder("up")
+        Directory.CreateDirectory(Path.Combine(d, "work", "Letters"))
+        Dim fm As QuaneRexCS.FileManager = ShowFileManager(d)
+        StepInto(fm, "work")
+        StepInto(fm, "Letters")
+        UpOneLevel(fm, "Letters")
+        UpOneLevel(fm, "work")
+    End Sub
+
     Private Shared Function Run(ByVal exe As String, ByVal args As String, ByVal dir As String) As Integer
         Dim psi As New ProcessStartInfo(exe, args) With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
@@ -266,6 +285,9 @@ Public Class FileManagerTests
                      Click(nd, "BT_OK")
                  End Sub)
             Assert.True(WaitFor(Function() ListNames(fm).Contains(folder)), "no new folder: " & ListNames(fm))
+            ' joystick left from the new, empty folder goes back to the account's list, on the folder
+            StepInto(fm, folder)
+            UpOneLevel(fm, folder)
 
             ' upload: copy the local files, paste in the remote folder, confirm
             GoTo_(fm, d)
@@ -310,14 +332,13 @@ Public Class FileManagerTests
 
     ''' <summary>
     ''' A Dropbox account against the stand-in (stubs/DropboxService), listed from the key file the
-    ''' stand-in writes (its --keyfile option): browse, upload a file and get its share link, which
-    ''' lands on the clipboard.
+    ''' stand-in writes (its --keyfile option): joystick left leaves its empty folder for the
+    ''' accounts; then browse, upload a file and get its share link, which lands on the clipboard.
     ''' </summary>
     <Fact>
     Public Sub Dropbox_BrowseUploadShareLink()
         Dim d As String = FreshFolder("dropbox")
         Dim served As String = FreshFolder("dropbox-served")
-        Directory.CreateDirectory(Path.Combine(served, "Books"))
         File.WriteAllText(Path.Combine(d, "up.txt"), "to the cloud")
         Dim port As Integer = New Random().Next(20000, 40000)
         Dim keyfile As String = "/Pronto/User/ProntoDropbox_h021.pkey"
@@ -328,6 +349,10 @@ Public Class FileManagerTests
             SelectItem(fm, "up.txt")
             DoUi(Sub() CallPrivate(fm, "DoCopy"))
             GoTo_(fm, "\")
+            StepInto(fm, "h021 dropbox") ' empty: joystick left goes back to the accounts, on this one
+            UpOneLevel(fm, "h021 dropbox")
+            Directory.CreateDirectory(Path.Combine(served, "Books"))
+            DoUi(Sub() CType(M(fm, "MI_Refresh"), MenuItem).PerformClick()) ' connects anew
             StepInto(fm, "h021 dropbox")
             Assert.Equal("Books", CStr(OnUi(Function() ListNames(fm))))
             StepInto(fm, "Books")
