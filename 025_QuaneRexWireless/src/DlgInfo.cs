@@ -154,7 +154,7 @@ namespace QuaneRexWireless
             }
             this.network = network;
 
-            // An update can show the dialog again after OK has hidden it.
+            // The Info button's call (ignoreActive) shows the hidden dialog.
             if (!this.Visible)
             {
                 Show();
@@ -281,6 +281,9 @@ namespace QuaneRexWireless
             }
 
             Hide();
+            // Inactive at once: Mono raises Deactivate later, after the answer of the scan started
+            // above, which would otherwise show the dialog again.
+            isActive = false;
             // The next time the dialog is shown, it starts on the first row.
             this.selectedIndex = -1;
             // This marks the list for focus on the next update.

@@ -368,6 +368,7 @@ namespace QuaneRexWireless
         void dlgInfo_OKPressed()
         {
             lastSpokenString = String.Empty;
+            SetPresentListOfAPs(true);
             ManualScan();
             SetFocusOnListOrScanButton();
         }
