@@ -19,8 +19,8 @@ namespace CsTests
 	{
 		readonly ViewerFixture p;
 		const string Pronto18 = "00A0960C0D01", Vario = "00A0960C0D02", OfficePc = "001A7DDA7113";
-		// a network (name and address) that no earlier run stored as preferred
-		static readonly string Home = "Home " + Environment.TickCount % 100000, HomeMac = "0011" + (Environment.TickCount & 0x7FFFFFFF).ToString("X8");
+		// networks (addresses, and Home's name) that no earlier run stored as preferred: wireless on connects a preferred one
+		static readonly string Home = "Home " + Environment.TickCount % 100000, HomeMac = "0011" + (Environment.TickCount & 0x7FFFFFFF).ToString("X8"), CafeMac = "0022" + HomeMac.Substring(4);
 
 		public DeviceAppsTests(ViewerFixture p)
 		{
@@ -29,7 +29,7 @@ namespace CsTests
 			File.WriteAllText(bt, Pronto18 + " 1344 1111 Pronto 18 port=7431\n" + Vario + " 10092800 1111 Vario Ultra port=7432\n" + OfficePc + " 5898764 4321 Office PC\n");
 			Environment.SetEnvironmentVariable("PRONTO_BT_DEVICES", bt);
 			string wlan = Path.Combine(p.Dir, "WlanNetworks.txt");
-			File.WriteAllText(wlan, Home + "|" + HomeMac + "|WPA2PSK|AESEnabled|-48|6|home-secret\nCafe Free|0011223344AA|Open|WEPDisabled|-62|11|\n");
+			File.WriteAllText(wlan, Home + "|" + HomeMac + "|WPA2PSK|AESEnabled|-48|6|home-secret\nCafe Free|" + CafeMac + "|Open|WEPDisabled|-62|11|\n");
 			Environment.SetEnvironmentVariable("PRONTO_WLAN_NETWORKS", wlan);
 		}
 
@@ -132,6 +132,34 @@ namespace CsTests
 			p.Ui(() => Ctl<TextBox>(d, "txtKey").Text = "wrong-key");
 			Click(d, "btnOK");
 			CloseMessage("Bad encryption key for network " + Home, "no");
+		}
+
+		[Fact]
+		public void Wireless_InfoShowsTheNetwork_AndOkGoesBackToTheList()
+		{
+			Form w = Open("Wireless configurator", "ProntoWirelessForm");
+			p.Ui(() => Ctl<CheckBox>(w, "chkToggleWireless").CheckState = CheckState.Checked);
+			for (int i = 0; i < 2; i++) // opened again, it shows the network again and closes again
+			{
+				Select(w, "lstAPs", "Cafe Free");
+				p.Ui(() => { Button info = Ctl<Button>(w, "btnInfo"); info.Focus(); info.PerformClick(); });
+				Form d = p.Form("DlgInfo");
+				Assert.NotNull(WaitItem(d, "lstNetInfo", "SSID: Cafe Free"));
+				long start = new FileInfo(ProntoDevice.DeviceLog.Path).Length;
+				Click(d, "btnOK");
+				Assert.NotNull(Until(() => LogSince(start).Contains("SPEECH list Available Networks") ? "" : null));
+				Assert.False(p.Ui(() => d.Visible));
+			}
+		}
+
+		/// <summary>What the device log got from the given length on.</summary>
+		static string LogSince(long start)
+		{
+			using (var s = new FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+			{
+				s.Seek(start, SeekOrigin.Begin);
+				return new StreamReader(s).ReadToEnd();
+			}
 		}
 
 		[Fact]
