@@ -276,7 +276,7 @@ Public Class Speaker
     End Sub
 
     <DllImport("coredll", EntryPoint:="SendMessageTimeout", CharSet:=CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)> _
-    Private Shared Function SendTextMessageTimeout(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lParam As String, ByVal fuFlags As Integer, ByVal uTimeout As Integer, ByRef lpdwResult As Integer) As Integer
+    Private Shared Function SendTextMessageTimeout(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As String, ByVal fuFlags As Integer, ByVal uTimeout As Integer, ByRef lpdwResult As Integer) As Integer
     End Function
 
     <DllImport("coredll", EntryPoint:="GetEventData", CharSet:=CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)> _
