@@ -19,6 +19,8 @@ Public Class Loader
         ' This must be done once at loader start
         System.Net.ServicePointManager.CertificatePolicy = New TrustAllPolicy()
         System.Net.ServicePointManager.Expect100Continue = True
+        ' ANSI text (Encoding.Default) is the device's code page, Windows-1252; Mono on Linux would take UTF-8.
+        GetType(Encoding).GetField("defaultEncoding", System.Reflection.BindingFlags.Static Or System.Reflection.BindingFlags.NonPublic).SetValue(Nothing, Encoding.GetEncoding(1252))
 
         debugsci.write("RunPronto...")
 

@@ -295,14 +295,14 @@ namespace ProntoDevice
             catch (Exception) { return new byte[8]; }
         }
 
-        /// <summary>BRAILLE_DATA: 40 dot bytes (bit 0 = dot 1 ... bit 7 = dot 8), then 40 ANSI characters of text.</summary>
+        /// <summary>BRAILLE_DATA: 40 dot bytes (bit 0 = dot 1 ... bit 7 = dot 8), then 40 bytes of text as the runtime marshals ANSI (UTF-8 under Mono).</summary>
         static void ShowBraille(byte[] data)
         {
             if (data.Length < Cells) return;
             var sb = new StringBuilder(Cells);
             for (int i = 0; i < Cells; i++) sb.Append((char)(0x2800 + data[i]));
             string cells = sb.ToString().TrimEnd('\u2800');
-            string text = data.Length > Cells ? Encoding.Default.GetString(data, Cells, data.Length - Cells).Split('\0')[0] : "";
+            string text = data.Length > Cells ? Encoding.UTF8.GetString(data, Cells, data.Length - Cells).Split('\0')[0] : "";
             // The cursor blinks with dots 7 and 8; a line is written when anything else changes.
             var key = new StringBuilder();
             for (int i = 0; i < Cells; i++) key.Append((char)(data[i] & 0x3F));

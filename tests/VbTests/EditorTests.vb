@@ -70,13 +70,15 @@ Public Class EditorTests
         Return t
     End Function
 
+    '''<summary>UTF-8, ANSI (Windows-1252 without a byte-order mark, as on the device) and RTF are saved and read back.</summary>
     <Fact>
-    Public Sub SaveAsUtf8AndRtf_ReopenGivesTheSameText()
+    Public Sub SaveAsUtf8AnsiAndRtf_ReopenGivesTheSameText()
         Assert.NotNull(Ed)
         Dim text As String = "The house is in the city." & vbCrLf & "Grüße {aus} C:\Temp"
         Dim box As clsRichEdit_SR = NewFile("h006_files.txt", text)
         Assert.Equal(text.Replace(vbLf, ""), ForegroundText())
         For Each f In {New With {.name = "/Temp/h006.utf8.txt", .type = enEditorFileType.UTF8},
+                       New With {.name = "/Temp/h006.ansi.txt", .type = enEditorFileType.AnsiText},
                        New With {.name = "/Temp/h006.rtf", .type = enEditorFileType.RTF}}
             Dim err As Integer = -1
             Ui(Sub() err = box.save_file(f.name, New clsEditorFileType(f.type), FParam().BRFsettings, False, ""))
@@ -87,6 +89,7 @@ Public Class EditorTests
             Assert.Equal(text.Replace(vbLf, ""), ForegroundText())
         Next
         Assert.Equal(text, IO.File.ReadAllText("/Temp/h006.utf8.txt"))
+        Assert.Equal(System.Text.Encoding.GetEncoding(1252).GetBytes(text), IO.File.ReadAllBytes("/Temp/h006.ansi.txt"))
     End Sub
 
     '''<summary>BRF is written through the braille translator as ASCII braille and comes back as braille cells.</summary>
