@@ -55,7 +55,9 @@ Public Class ProntoTimer
     End Sub
 
     Private Sub ReadDuration()
-        Duration = TimeSpan.FromSeconds(sett.duration)
+        ' The typed duration; under one second (an empty box too) the saved one, as in BtOK_Click.
+        Duration = TimeSpanFn.DHMSstr2ts(TB_Duration.Text)
+        If Duration.TotalSeconds < 1 Then Duration = TimeSpan.FromSeconds(sett.duration)
     End Sub
 
     ''' <summary>

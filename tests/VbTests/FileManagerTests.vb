@@ -396,19 +396,20 @@ Public Class FileManagerTests
     End Sub
 
     ''' <summary>
-    ''' A one-second timer and an alarm set for the next minute (through AlarmEdit) both fire
-    ''' through AlarmManager and the clock: the timer form shows the end, the alarm shows its message.
+    ''' A two-second timer typed and started without OK, and an alarm set for the next minute
+    ''' (through AlarmEdit) both fire through AlarmManager and the clock: the timer form shows the
+    ''' end and rings, the alarm shows its message.
     ''' </summary>
     <Fact>
     Public Sub TimerAndAlarm_Fire()
         Dim tm As Form = TimerForm("TheTimer")
+        Dim log As Long = LogLength()
         DoUi(Sub()
                  CallPrivate(tm, "ShowMe")
-                 Ctl(tm, "TB_Duration").Text = "0:00:01"
-                 Click(tm, "BT_OK")
-                 CallPrivate(tm, "ShowMe")
+                 Ctl(tm, "TB_Duration").Text = "0:0:2"
                  Click(tm, "BT_Start")
              End Sub)
+        Assert.Equal(TimeSpan.FromSeconds(2), CType(M(tm, "Duration"), TimeSpan))
 
         Dim al As Form = TimerForm("TheAlarms")
         Dim due As Date = Date.Now.AddMinutes(1)
@@ -427,6 +428,7 @@ Public Class FileManagerTests
              End Sub)
         Try
             Assert.True(WaitFor(Function() CInt(M(tm, "status")) = 0 AndAlso tm.Visible, 45), "the timer did not fire")
+            Assert.True(WaitFor(Function() LoggedSince(log).Contains("timalarm.wav")), "the timer did not ring")
             Assert.True(WaitFor(Function() MessageShown().Contains("h021 alarm"), 90), "the alarm did not fire")
             Answer("BtOK")
         Finally
