@@ -94,7 +94,6 @@ Partial Class Export
         Me.TB_Filename.Location = New System.Drawing.Point(4, 163)
         Me.TB_Filename.Name = "TB_Filename"
         Me.TB_Filename.NonLiteraryContext = True
-        Me.TB_Filename.ReadOnly = True
         Me.TB_Filename.Size = New System.Drawing.Size(225, 23)
         Me.TB_Filename.TabIndex = 10
         '

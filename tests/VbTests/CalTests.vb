@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Xunit
 Imports QuaneRexCal
 Imports QuaneRexCal.Cal
@@ -29,7 +30,7 @@ Public Class CalTests
     ''' Mondays 9:00 from 4.3.2030, the 11.3. moved to 14:00, the 18.3. deleted (as Calendar's
     ''' edit-this-element and delete-this-element do it), and a single appointment on 5.3. 10:00.
     ''' </summary>
-    Private Shared Function Sample() As List(Of App)
+    Friend Shared Function Sample() As List(Of App)
         Dim one As App = NewApp("dentist", New Date(2030, 3, 5, 10, 0, 0), 30)
         one.Location = "town"
         one.ReminderSet = True
@@ -53,7 +54,7 @@ Public Class CalTests
         Return New List(Of App) From {one, ser}
     End Function
 
-    Private Shared Sub Load(ByVal apps As List(Of App))
+    Friend Shared Sub Load(ByVal apps As List(Of App))
         Cal.Apps = apps
         Cal.MyTimezones = New List(Of myTimeZone)
         Cal.MyFilter.ShowAll = True
@@ -66,7 +67,7 @@ Public Class CalTests
     ''' <summary>
     ''' Walks forward from the day, as "next appointment" does, and lists what is shown.
     ''' </summary>
-    Private Shared Function Walk(ByVal from As Date, ByVal n As Integer, Optional ByVal find As clsFindParam = Nothing) As List(Of String)
+    Friend Shared Function Walk(ByVal from As Date, ByVal n As Integer, Optional ByVal find As clsFindParam = Nothing) As List(Of String)
         Dim l As New List(Of String)
         C_JumpTo(from)
         If C_ShownOcc IsNot Nothing AndAlso find Is Nothing Then l.Add(Item())
@@ -241,5 +242,62 @@ Public Class CalTests
         Assert.Equal(1, DeleteApps(GetOldRApps(New Date(2030, 3, 26), Cal.MyFilter)))
         Assert.Equal("open", Cal.Apps(0).Subject)
         Assert.Equal(1, Cal.Apps.Count)
+    End Sub
+End Class
+
+''' <summary>
+''' The running calendar's export and import dialogs (019), opened from its File menu: the sample
+''' exported as .xml under a name typed into the export dialog, then imported into the emptied
+''' calendar.
+''' </summary>
+<Collection("Pronto started")>
+Public Class CalDialogTests
+
+    Public Sub New(ByVal start As StartFixture)
+        Assert.True(start.Shown, "the main menu was not shown")
+    End Sub
+
+    ''' <summary>Presses the button of the message box once it asks this.</summary>
+    Private Shared Sub Answer(ByVal asking As String, ByVal button As String)
+        Assert.True(WaitFor(Function() Shown().StartsWith(asking)), "not asked: " & asking & "; shown: " & Shown())
+        Click(Pronto.FormReader.ActiveForm.pF, button)
+    End Sub
+
+    <Fact>
+    Public Sub ExportXml_ImportsIntoEmptiedCalendar()
+        Const file As String = "/Flashdisk/CALENDAR/h019.xml"
+        IO.File.Delete(file)
+        ClickMainMenu("Calendar k+B9B7B8")
+        Dim cal As Object = OnUi(Function() Application.OpenForms.OfType(Of Calendar).First)
+        DoUi(Sub() CalTests.Load(CalTests.Sample()))
+        Dim before As Object = OnUi(Function() CalTests.Walk(New Date(2030, 3, 1), 8))
+        Dim log As Long = LogLength()
+        Click(cal, "MI_Export")
+        Dim exp As Object = M(cal, "frmExport")
+        Dim name As TextBox = CType(Ctl(exp, "TB_Filename"), TextBox)
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm.pF Is exp), "the export dialog is not active")
+        DoUi(Sub()
+                 name.Text = "/Flashdisk/CALENDAR/h019.ics"
+                 name.Focus()
+                 name.SelectionStart = name.Text.Length
+             End Sub)
+        ' The user types .xml over .ics: three backspaces (dot 7), x, m, l.
+        For Each chord As String In {"dots 7", "dots 7", "dots 7", "dots 1 3 4 6", "dots 1 3 4", "dots 1 2 3"}
+            ProntoDevice.DeviceKeys.RunLine(chord)
+        Next
+        Assert.True(WaitFor(Function() name.Text = file), "the typed name is not in the box")
+        Click(exp, "BT_OK")
+        Answer("Export 1 appointments and 1 series", "BtYes")
+        Assert.True(WaitFor(Function() LoggedSince(log).Contains("1 appointments and 1 series exported")), "not exported")
+
+        Click(cal, "MI_Import")
+        Dim imp As Object = M(cal, "frmImport")
+        DoUi(Sub()
+                 CType(M(imp, "CB_Delete"), CheckBox).Checked = True
+                 Ctl(imp, "TB_File").Text = file
+             End Sub)
+        Click(imp, "BT_OK")
+        Answer("Delete 1 appointments", "BtYes")
+        Assert.Equal(before, OnUi(Function() CalTests.Walk(New Date(2030, 3, 1), 8)))
     End Sub
 End Class
