@@ -132,33 +132,36 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>
-    ''' Auto-suspend: a time outside 1..1000 minutes is refused with a message and the dialog stays;
-    ''' a valid time is kept (Power.PowerSettings, saved to Pronto.xml) and the dialog closes.
+    ''' Auto-suspend by keys: 1500 minutes typed and OK are refused with a spoken message, though a
+    ''' box was left shown behind the menu (the refusal's box comes to the front); OK returns to the
+    ''' dialog, and 25 minutes typed then are kept (Power.PowerSettings) and close it.
     ''' </summary>
     <Fact>
     Public Sub AutoSuspend_RefusesOutOfRange_KeepsValidMinutes()
+        ProntoDevice.DeviceKeys.RunLine("S4")
+        Assert.True(WaitFor(Function() Shown() <> ""), "S4 showed no time")
+        DoUi(Sub() Pronto.Globals.ProntoMenu.Activate())
+        Dim before As Integer = Pronto.Power.PowerSettings.AutoPowerOffMinutes
+        Pronto.Power.PowerSettings.AutoPowerOffEnabled = True
         Dim dlg As Form = Open("MI_AutoSuspend", "SuspSettings")
         Dim tb As TextBox = CType(M(dlg, "TB_AutoSuspend"), TextBox)
-        Dim ok As Button = CType(M(dlg, "BT_OK"), Button)
-        Dim before As Integer = Pronto.Power.PowerSettings.AutoPowerOffMinutes
-        OnUi(Function()
-                 tb.Text = "1001"
-                 ok.PerformClick()
-                 Return Nothing
-             End Function)
-        Assert.True(WaitFor(Function() Shown().Contains("1000") AndAlso Focused() IsNot Nothing), "no message for 1001 minutes")
-        ProntoDevice.DeviceKeys.RunLine("D4")
-        Assert.True(WaitFor(Function() Shown() = ""), "the message did not close")
-        Assert.Equal(before, Pronto.Power.PowerSettings.AutoPowerOffMinutes)
-        Assert.True(dlg.Visible)
         Try
-            OnUi(Function()
-                     tb.Text = "25"
-                     ok.PerformClick()
-                     Return Nothing
-                 End Function)
+            Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is dlg), "dialog not active")
+            ProntoDevice.DeviceKeys.RunLine("D3")
+            Assert.True(WaitFor(Function() Focused() Is tb), "D3 did not reach the minutes")
+            Dim start As Long = LogLength()
+            For Each key As String In {"dots 2", "dots 2 6", "dots 3 5 6", "dots 3 5 6", "joystick center"}
+                ProntoDevice.DeviceKeys.RunLine(key)
+            Next
+            Assert.True(WaitFor(Function() SpokenSince(start).Any(Function(s) s.Contains("1 to 1000"))), "the refusal of 1500 was not spoken")
+            ProntoDevice.DeviceKeys.RunLine("lspace")
+            Assert.True(WaitFor(Function() Focused() Is tb), "OK did not return to the dialog")
+            Assert.Equal(before, Pronto.Power.PowerSettings.AutoPowerOffMinutes)
+            For Each key As String In {"dots 2 3", "dots 2 6", "joystick center"}
+                ProntoDevice.DeviceKeys.RunLine(key)
+            Next
+            Assert.True(WaitFor(Function() Not dlg.Visible), "25 minutes did not close the dialog")
             Assert.Equal(25, Pronto.Power.PowerSettings.AutoPowerOffMinutes)
-            Assert.False(dlg.Visible)
         Finally
             Pronto.Power.PowerSettings.AutoPowerOffMinutes = before
         End Try

@@ -186,7 +186,9 @@ Partial Public Class MsgBox
         End If
 
         MyBase.Show()
-        Me.Focus()
+        ' Activate, not Focus: under Mono a box that is still shown (deactivated, not hidden) or
+        ' opened over a dialog stays behind it unless it is brought to the front.
+        Me.Activate()
         TbMessage.Focus()
         ' Queued callbacks run only after the new content is set and shown, so they see the new
         ' box as the current one.
