@@ -135,6 +135,7 @@ Partial Public Class FormReader
         RemoveHandler pF.Deactivate, AddressOf MyDeactivate
         RemoveHandler pF.Closed, AddressOf MyClosed
         RemoveHandler pF.GotFocus, AddressOf MyGotFocus
+        RemoveHandler pF.VisibleChanged, AddressOf MyVisibleChanged
         pF = Nothing
         _ActiveControl = Nothing
         Me.Controls = Nothing

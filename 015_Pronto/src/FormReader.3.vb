@@ -13,6 +13,7 @@ Partial Public Class FormReader
         AddHandler pF.Deactivate, AddressOf MyDeactivate
         AddHandler pF.Closed, AddressOf MyClosed
         AddHandler pF.GotFocus, AddressOf MyGotFocus
+        AddHandler pF.VisibleChanged, AddressOf MyVisibleChanged
 
         ' Only direct children of the form are wrapped, and a control is matched by its exact
         ' class name. A subclass of TextBox, for example, is not wrapped.

@@ -218,7 +218,22 @@ Partial Public Class FormReader
         Next
         If Not focused Then control.Focus()
         ' A control of a form not shown yet takes no focus (Mono); the form gives it the focus when shown.
-        If Not focused AndAlso Not control.Focused Then pF.ActiveControl = control
+        InitialControl = If(focused, btn, control)
+    End Sub
+
+    Private InitialControl As Control
+    ''' <summary>
+    ''' Under Mono a control of a hidden form takes no focus, so a dialog's Focus before its Show is
+    ''' lost, and a form shown again keeps the control that had the focus last, even one now hidden
+    ''' or a button. A form that is shown starts on the control given to SetInitialFocus, else on its
+    ''' first control; a Focus after the Show still moves it.
+    ''' </summary>
+    Private Sub MyVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If Not pF.Visible Then Exit Sub
+        If InitialControl IsNot Nothing AndAlso InitialControl.CanFocus Then pF.ActiveControl = InitialControl : Exit Sub
+        For Each ctl As clsControl In Controls
+            If ctl.CanFocus Then pF.ActiveControl = ctl.C : Exit Sub
+        Next
     End Sub
 
     Public Sub SetDefaultButton(ByVal button As Button)

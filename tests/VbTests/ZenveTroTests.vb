@@ -210,6 +210,8 @@ Public Class ZenveTroTests
         WaitFor(Function() CInt(Song("Position")) <= 1)
         Dim jump As Form = CType(M(app, "oJumpDlg"), Form)
         Click(app, "miJumpToPerc")
+        Dim percent As Control = Ctl(jump, "Percent"), seconds As Control = Ctl(jump, "Seconds")
+        WaitFor(Function() Focused() Is percent)
         SetText(jump, "Percent", "50")
         Click(jump, "btnOK")
         WaitFor(Function() CInt(Song("Position")) >= 3)
@@ -217,6 +219,8 @@ Public Class ZenveTroTests
         Click(app, "miPlayPause")
         WaitFor(Function() Status() = "paused")
         Click(app, "miJumpToTime")
+        ' The reused dialog opens on its first shown field: the seconds, for a song of 6 s.
+        WaitFor(Function() Focused() Is seconds)
         SetText(jump, "Hours", "99") : SetText(jump, "Minutes", "99") : SetText(jump, "Seconds", "99")
         Click(jump, "btnOK")
         Assert.Equal("Please insert a valid value", StatusLine())
