@@ -183,9 +183,10 @@ Partial Public Class StatusBox
             Btcancel.Enabled = True
             Btcancel.Visible = True
         End If
+        ' Shown before the focus is set: a hidden form's controls can't take the focus.
+        MyBase.Show()
         Me.Focus()
         TbMessage.Focus()
-        MyBase.Show()
 
         Status = enStatus.wait_before_starting_DoWork
         If d.wait_time > 0 Then
