@@ -930,6 +930,8 @@ Imports Microsoft.WindowsCE.Forms
         End If
         frmDirectEmailClient.listofShownForms.Add(Me.Name)
         Me.Show()
+        ' Show alone leaves a form that is already shown behind the Editor.
+        Me.BringToFront()
     End Sub
 
     Public Sub HideMe()
