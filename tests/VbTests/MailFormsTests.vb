@@ -39,4 +39,87 @@ Public Class MailFormsTests
         Assert.True(added)
         Assert.Equal("one", account.oPOPSettings.sPOPPass)
     End Sub
+
+    Private Shared client As Form
+
+    ''' <summary>
+    ''' Opens the client (005) from the main menu item "Email Client", the POP and SMTP account in its
+    ''' settings file, and chooses Receive as soon as the folder list is there; waits for
+    ''' "N messages received" and for the receive's status box to end.
+    ''' </summary>
+    Private Sub Receive()
+        BackToMainMenu(start)
+        If client Is Nothing Then
+            Dim settings As New Settings With {.Accounts = New Accounts}
+            settings.Accounts.Items.Add(MailFixture.NewPopAccount())
+            settings.Save(DirectMailClient.util.EC_ACCOUNTS_DATA_AND_SETTINGS_FILE_WITH_PATH)
+        End If
+        ClickMainMenu("Email Client")
+        client = CType(OnUi(Function() Application.OpenForms.Cast(Of Form).First(Function(f) f.Name = "frmDirectEmailClient")), Form)
+        ' a new storage card is taken for the mail (Yes)
+        If WaitFor(Function() Shown().Contains("Storage Card"), 3) Then ProntoDevice.DeviceKeys.RunLine("joystick center")
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is client AndAlso CType(Ctl(client, "lstFolders"), ListBox).Items.Count > 0, 30), "the folder list did not come")
+        Dim log As Long = LogLength()
+        Click(client, "miReceive")
+        Assert.True(WaitFor(Function() Shown().Contains(" messages received"), 60), "the receive did not end: " & String.Join(" | ", SpokenSince(log)))
+        Assert.True(WaitFor(Function() CBool(M(GetType(Pronto.StandardDialogs.StatusBox), "IsFree")), 5), "the status box stayed")
+        ProntoDevice.DeviceKeys.RunLine("joystick center")
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is client))
+    End Sub
+
+    Private Shared Function Inbox() As DirectMailClient.MailFolder
+        Return CType(M(client, "oMailClient"), DirectMailClient.MailClient).folders.Inbox
+    End Function
+
+    <Fact>
+    Public Sub Receive_ChosenAtOnceAfterOpening_EndsWithTheMessagesListed()
+        Assert.True(start.Shown, "the main menu was not shown")
+        Dim subject As String = "pop " & Guid.NewGuid.ToString("N")
+        MailFixture.Deliver(MailFixture.Eml(subject, "Hello by POP"))
+        Receive()
+        Dim m As DirectMailClient.MailMessage = CType(OnUi(Function() Inbox().messages.FirstOrDefault(Function(x) x.subject = subject)), DirectMailClient.MailMessage)
+        Assert.NotNull(m)
+        Assert.NotNull(DirectMailClient.PECDBHandler.Instance.GetLocalEmailMessageFromUID(m.messageID))
+    End Sub
+
+    ''' <summary>Forward of a received message with an attachment; the header is brought back over the
+    ''' Editor (which the forward shows) by Header, To is filled and the forward is sent.</summary>
+    <Fact>
+    Public Sub Forward_HeaderOverTheEditor_SendsQuotedTextAndAttachment()
+        Assert.True(start.Shown, "the main menu was not shown")
+        Dim subject As String = "forward " & Guid.NewGuid.ToString("N")
+        MailFixture.Deliver(MailFixture.EmlWithAttachment(subject, "<" & Guid.NewGuid.ToString("N") & "@example.org>"))
+        Receive()
+        Dim header As Form = CType(M(client, "formNewEmail"), Form)
+        Dim active As Func(Of Boolean) = Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is header
+        MailFixture.PressingEvaluationNotice(
+            Sub()
+                DoUi(Sub() Inbox().CurrentMailMessage = Inbox().messages.First(Function(x) x.subject = subject))
+                Click(client, "miForward")
+                Assert.True(WaitFor(active, 60), "the forward's header did not come")
+            End Sub)
+        DoUi(Sub() Pronto.Editor.API.GetForegroundFile().Show())
+        Assert.True(WaitFor(Function() Not active(), 5), "the Editor did not come to the front")
+        Click(client, "mi_email_Header")
+        Assert.True(WaitFor(active, 5), "Header did not bring the header form to the front")
+        Assert.Equal("", Ctl(header, "txtTo").Text)
+        ' typed into To, then on to Send
+        DoUi(Sub()
+                 Ctl(header, "txtTo").Focus()
+                 Ctl(header, "txtTo").Text = "mailtest@mail.test"
+                 Ctl(header, "btnSend").Focus()
+             End Sub)
+        ' the notice is answered until the forward is encoded (in the Outbox, or in Sent Items once sent)
+        Dim root As String = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath
+        MailFixture.PressingEvaluationNotice(
+            Sub()
+                Click(header, "btnSend")
+                Assert.True(WaitFor(Function() {"Outbox", "Sent Items"}.Any(Function(d) IO.Directory.GetFiles(root & d).Any(Function(f) IO.File.ReadAllText(f).Contains("Subject: FW:" & subject))), 60), "the forward was not encoded")
+            End Sub)
+        Assert.True(WaitFor(Function() Shown().Contains("1 Messages were sent"), 60), "the forward was not sent: " & Shown())
+        ProntoDevice.DeviceKeys.RunLine("joystick center")
+        Dim sent As String = {"new", "cur"}.SelectMany(Function(d) IO.Directory.GetFiles("/var/lib/mail-test/mailtest/Maildir/" & d)).Select(Function(f) IO.File.ReadAllText(f)).Single(Function(t) t.Contains("Subject: FW:" & subject))
+        Assert.Contains("----- Forwarded Text -----", sent)
+        Assert.Contains("filename=""note.txt""", sent)
+    End Sub
 End Class
