@@ -111,13 +111,15 @@ Public Class MailFormsTests
              End Sub)
         ' the notice is answered until the forward is encoded (in the Outbox, or in Sent Items once sent)
         Dim root As String = DirectMailClient.EmailClientAppSettings.Instance.RootDirectoryPath
+        Dim log As Long = LogLength()
         MailFixture.PressingEvaluationNotice(
             Sub()
                 Click(header, "btnSend")
                 Assert.True(WaitFor(Function() {"Outbox", "Sent Items"}.Any(Function(d) IO.Directory.GetFiles(root & d).Any(Function(f) IO.File.ReadAllText(f).Contains("Subject: FW:" & subject))), 60), "the forward was not encoded")
             End Sub)
-        Assert.True(WaitFor(Function() Shown().Contains("1 Messages were sent"), 60), "the forward was not sent: " & Shown())
-        ProntoDevice.DeviceKeys.RunLine("joystick center")
+        ' read from the speech: the notice's presser may already have answered the box
+        Assert.True(WaitFor(Function() SpokenSince(log).Any(Function(t) t.Contains("1 Messages were sent")), 60), "the forward was not sent: " & String.Join(" | ", SpokenSince(log)))
+        If WaitFor(Function() Shown().Contains("1 Messages were sent"), 1) Then ProntoDevice.DeviceKeys.RunLine("joystick center")
         Dim sent As String = {"new", "cur"}.SelectMany(Function(d) IO.Directory.GetFiles("/var/lib/mail-test/mailtest/Maildir/" & d)).Select(Function(f) IO.File.ReadAllText(f)).Single(Function(t) t.Contains("Subject: FW:" & subject))
         Assert.Contains("----- Forwarded Text -----", sent)
         Assert.Contains("filename=""note.txt""", sent)
