@@ -49,7 +49,7 @@ Public Class Calendar
         Public Msg_Delete_APP_AppointmentsAnd_SER_SeriesOlderThan_DATE_ As String = "Delete _APP_ appointments and _SER_ series older than _DATE_?"
         Public Msg_Export_APP_AppointmentsAnd_SER_SeriesToFile_FILE_ As String = "Export _APP_ appointments and _SER_ series to file _FILE_?"
         Public Msg_OverwriteFile_FILE_With_APP_AppointmentsAnd_SER_Series As String = "Overwrite file _FILE_ with _APP_ appointments and _SER_ series?"
-        Public Msg_Delete_DAPP_AppsAnd_DSER_SerAndImport_IAPP_AppsAnd_ISER_Ser As String = "Delete _DAPP_ appointments and _DSER_series and import _IAPP_ appointments and _ISER_ series?"
+        Public Msg_Delete_DAPP_AppsAnd_DSER_SerAndImport_IAPP_AppsAnd_ISER_Ser As String = "Delete _DAPP_ appointments and _DSER_ series and import _IAPP_ appointments and _ISER_ series?"
         Public Msg_Import_IAPP_AppsAnd_ISER_Ser As String = "Import _IAPP_ appointments and _ISER_ series?"
         Public Msg_Importing As String = "importing..."
         Public Msg_Exporting As String = "exporting..."

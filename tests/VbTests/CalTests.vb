@@ -297,7 +297,7 @@ Public Class CalDialogTests
                  Ctl(imp, "TB_File").Text = file
              End Sub)
         Click(imp, "BT_OK")
-        Answer("Delete 1 appointments", "BtYes")
+        Answer("Delete 1 appointments and 1 series and import", "BtYes")
         Assert.Equal(before, OnUi(Function() CalTests.Walk(New Date(2030, 3, 1), 8)))
     End Sub
 End Class
