@@ -294,6 +294,8 @@ namespace ProntoDevice
                 if (at.Year < 1601) return true;
                 TimeSpan due = at - Local();
                 if (due < TimeSpan.Zero) due = TimeSpan.Zero;
+                // A Timer waits at most 0xFFFFFFFE ms (49 days); a later alarm wakes early, and the caller re-arms it.
+                if (due.TotalMilliseconds > 0xFFFFFFFE) due = TimeSpan.FromMilliseconds(0xFFFFFFFE);
                 alarmTimer = new Timer(_ => Native.SignalNamed(name), null, due, Timeout.InfiniteTimeSpan);
             }
             return true;

@@ -298,6 +298,7 @@ Public Class CalDialogTests
              End Sub)
         Click(imp, "BT_OK")
         Answer("Delete 1 appointments and 1 series and import", "BtYes")
+        Assert.True(WaitFor(Function() LoggedSince(log).Contains("1 appointments and 1 series imported")), "not imported")
         Assert.Equal(before, OnUi(Function() CalTests.Walk(New Date(2030, 3, 1), 8)))
     End Sub
 End Class
