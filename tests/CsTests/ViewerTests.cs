@@ -248,12 +248,15 @@ namespace CsTests
 			File.Delete(enc);
 			// qpdf (Debian package qpdf) encrypts the test document with the user password "secret".
 			Process.Start("qpdf", "--encrypt secret owner 256 -- " + pdf + " " + enc).WaitForExit();
-			Open(enc);
+			Form v = Open(enc);
 			Form pw = p.Form("Password");
 			Assert.NotNull(pw);
 			p.SetText(pw, "PasswordTextBox", "wrong");
 			p.Press(pw, "OkButton");
 			Assert.NotNull(p.Message("Password is incorrect"));
+			// Answered, the message hides the viewer (left open, the next box would hide it under the next test).
+			p.Answer("OK");
+			Assert.NotNull(ViewerFixture.Wait(() => p.Ui(() => v.Visible ? null : "hidden")));
 		}
 	}
 
