@@ -292,9 +292,11 @@ Partial Public Class frmDirectEmailClient
   Private Sub SetApplicationActiveStatus(ByVal bActive As Boolean)
     bMainFormIsActive = bActive
 
-    ' Forms are restored only when the main form becomes active, not when it is deactivated.
+    ' Forms are restored, and a status message stored while inactive is shown, only when the main
+    ' form becomes active, not when it is deactivated.
     If bMainFormIsActive Then
       RestoreFormsState()
+      ShowLastMessage()
     End If
 
   End Sub
