@@ -244,9 +244,11 @@ namespace ProntoDevice
         {
             if (Native.GetTimeZone(tzi)) return 1;
             TimeZoneInfo z = TimeZoneInfo.Local;
-            DateTime jan = new DateTime(Utc().Year, 1, 1), jul = new DateTime(Utc().Year, 7, 1);
-            z = TimeZoneInfo.GetSystemTimeZones().FirstOrDefault(t => t.Id == z.Id)
-                ?? TimeZoneInfo.GetSystemTimeZones().FirstOrDefault(t => t.BaseUtcOffset == z.BaseUtcOffset
+            int year = Utc().Year;
+            DateTime jan = new DateTime(year, 1, 1), jul = new DateTime(year, 7, 1);
+            var zones = TimeZoneInfo.GetSystemTimeZones();
+            z = zones.FirstOrDefault(t => t.Id == z.Id)
+                ?? zones.FirstOrDefault(t => t.BaseUtcOffset == z.BaseUtcOffset
                     && t.GetUtcOffset(jan) == z.GetUtcOffset(jan) && t.GetUtcOffset(jul) == z.GetUtcOffset(jul)) ?? z;
             Array.Clear(tzi, 0, tzi.Length);
             BitConverter.GetBytes(-(int)z.BaseUtcOffset.TotalMinutes).CopyTo(tzi, 0);
