@@ -117,7 +117,7 @@ namespace WebBrowserService
 					break;
 				case "go_back": GoHistory(-1); break;
 				case "go_forward": GoHistory(1); break;
-				case "refresh": if (P != null) Load(P.Url, "GET", null, false); break;
+				case "refresh": if (P != null) Load(P.Url, "GET", null, false, true); break;
 				case "replace_html": ReplaceHtml(e); break;
 				case "exit": return false;
 				case "next_char": Move(P != null && P.Pos + 1 < P.Text.Length ? P.Pos + 1 : -1, "character"); break;

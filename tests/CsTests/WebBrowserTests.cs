@@ -174,6 +174,20 @@ namespace CsTests
 		}
 
 		[Fact]
+		public void Refresh_ThenBack_GoesToThePageBefore()
+		{
+			Form b = p.Open(WebFixture.Root + "index.html", "Welcome");
+			p.ClickMenu(b, "Go To", "Link", "Next Link");
+			p.WaitText(b, "second page");
+			p.Enter();
+			Assert.Equal("Second heading", p.WaitText(b, "Second heading"));
+			// The refreshed page takes the place of the old one in the history.
+			p.ClickMenu(b, "View", "Refresh");
+			p.ClickMenu(b, "Go To", "Page", "Back a Page");
+			Assert.Equal("Go to the second page now.", p.WaitText(b, "second page"));
+		}
+
+		[Fact]
 		public void FillAndSubmitForm_ShowsTheServersAnswer()
 		{
 			Form b = p.Open(WebFixture.Root + "form.html", "Name");
