@@ -32,6 +32,8 @@ namespace ZendaVan
       FormReader = new Pronto.FormReader(this, false);
       FormReader.ON_MenuItemChanged += new Pronto.FormReader.ON_MenuItemChangedEventHandler(FormReader_ON_MenuItemChanged);
       FormReader.ON_MenuClosed += new Pronto.FormReader.ON_MenuClosedEventHandler(FormReader_ON_MenuClosed);
+      // The reader is active only once the form is; where that comes after Show returns, the menu opens then.
+      Activated += delegate { FormReader.OpenMenu(); };
     }
 
     private void FormReader_ON_MenuItemChanged(MenuItem mi)

@@ -62,6 +62,8 @@ namespace ZendaVan
 			formReader = new Pronto.FormReader( this, false );
 			formReader.ON_MenuItemChanged += new Pronto.FormReader.ON_MenuItemChangedEventHandler( formReader_ON_MenuItemChanged );
 			formReader.ON_MenuClosed += new Pronto.FormReader.ON_MenuClosedEventHandler( formReader_ON_MenuClosed );
+			// The reader is active only once the form is; where that comes after Show returns, the menu opens then.
+			Activated += delegate { formReader.OpenMenu(); };
 			}
 
 		private void formReader_ON_MenuItemChanged( MenuItem mi )
