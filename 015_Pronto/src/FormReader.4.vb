@@ -222,17 +222,25 @@ Partial Public Class FormReader
     End Sub
 
     Private InitialControl As Control
+    Private WasShown As Boolean
     ''' <summary>
     ''' Under Mono a control of a hidden form takes no focus, so a dialog's Focus before its Show is
     ''' lost, and a form shown again keeps the control that had the focus last, even one now hidden
-    ''' or a button. A form that is shown starts on the control given to SetInitialFocus, else on its
-    ''' first control; a Focus after the Show still moves it.
+    ''' or a button. A form that is shown starts on the control given to SetInitialFocus or focused
+    ''' by its Load, else on its first control; where that is a read-only box, which only shows
+    ''' information, on its first control in tab order, as Windows Forms starts a form. A Focus after
+    ''' the Show still moves it.
     ''' </summary>
     Private Sub MyVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
         If Not pF.Visible Then Exit Sub
+        ' Only at the first show is the active control one the form chose (in its Load).
+        If Not WasShown AndAlso pF.ActiveControl IsNot Nothing Then InitialControl = pF.ActiveControl
+        WasShown = True
         If InitialControl IsNot Nothing AndAlso InitialControl.CanFocus Then pF.ActiveControl = InitialControl : Exit Sub
         For Each ctl As clsControl In Controls
-            If ctl.CanFocus Then pF.ActiveControl = ctl.C : Exit Sub
+            If Not ctl.CanFocus Then Continue For
+            If TypeOf ctl.C Is TextBox AndAlso DirectCast(ctl.C, TextBox).ReadOnly AndAlso pF.SelectNextControl(Nothing, True, True, True, False) Then Exit Sub
+            pF.ActiveControl = ctl.C : Exit Sub
         Next
     End Sub
 

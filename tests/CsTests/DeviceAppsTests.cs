@@ -173,6 +173,7 @@ namespace CsTests
 			try
 			{
 				Form m = Open("Braille monitor", "FormBrailleMonitor");
+				Assert.Equal("ListBoxPairedDevices", p.Ui(() => m.ActiveControl.Name)); // its Load focuses the list
 				Click(m, "ButtonRefresh");
 				Assert.NotNull(WaitItem(m, "ListBoxPairedDevices", Vario));
 				Assert.Equal(new[] { "Pronto 18", Vario }, p.Ui(() => Ctl<ListBox>(m, "ListBoxPairedDevices").Items.Cast<object>().Select(o => o.ToString()).ToArray()));
@@ -205,6 +206,7 @@ namespace CsTests
 		{
 			BluetoothUp(p);
 			Form b = Open("Braille Display Mode", "BrlApp");
+			Assert.Equal("btStart", p.Ui(() => b.ActiveControl.Name)); // first in tab order, not the read-only Info box above it
 			Click(b, "btStart");
 			CloseMessage("No channels are connected.");
 			ProntoDevice.DeviceEvents.Run("bdm connect usb");
