@@ -278,6 +278,7 @@ namespace DrasaNia
 
 				// show viewer
 				Show();
+				BringToFront();
 
 				// if no file was opened show open file dialog
 				if ( Filename.Length == 0 )

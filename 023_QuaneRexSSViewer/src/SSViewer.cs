@@ -396,6 +396,7 @@ namespace QuaneRexSSViewer
 				{
 					SendCheckForComments();
 					this.Show();
+					this.BringToFront();
 
 					if (openedFromMenu)
 					{

@@ -1308,6 +1308,7 @@ namespace ZendaVan
 			else
 			{
 				Show();
+				BringToFront();
 
 				if (openedFromMenu)
 				{

@@ -1,6 +1,7 @@
 // Tests of 022_DrasaNia (PDF viewer) and 023_QuaneRexSSViewer (spreadsheet viewer): the program is started
 // as Notetaker does (Pronto.Loader.RunPronto, against the program installed in /Pronto), a document made
 // here is offered to the apps (AppManager.OfferFile), and the viewer is driven through its menus and dialogs.
+// MainMenuAppTests reach the viewers and 024_ZendaVan's web browser by keys through the main menu.
 // Its helper services (stubs/pdfconvert, stubs/ssconvert) run as their own processes.
 using System;
 using System.Collections.Generic;
@@ -9,6 +10,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
 using Xunit;
@@ -86,8 +88,8 @@ namespace CsTests
 		public void Dispose()
 		{
 			if (Menu == null) return;
-			// File / Exit of each viewer also ends its helper service.
-			foreach (Form v in Ui(() => Application.OpenForms.Cast<Form>().Where(f => f.Name.EndsWith("Viewer")).ToList()))
+			// File / Exit of each viewer (and of the browser) also ends its helper service.
+			foreach (Form v in Ui(() => Application.OpenForms.Cast<Form>().Where(f => f.Name.EndsWith("Viewer") || f.Name == "WebBrowser").ToList()))
 				ClickMenu(v, "File", "Exit");
 			Thread.Sleep(500);
 			Menu.BeginInvoke(new MethodInvoker(Application.ExitThread));
@@ -112,7 +114,7 @@ namespace CsTests
 		}
 
 		/// <summary>Two pages, a bookmark to page 2 and a link on page 1, in Helvetica.</summary>
-		static string TwoPagePdf()
+		internal static string TwoPagePdf()
 		{
 			string c1 = "BT /F1 12 Tf 20 160 Td (First page line one.) Tj 0 -20 Td (Second line here.) Tj 0 -20 Td (Visit example site) Tj ET";
 			string c2 = "BT /F1 12 Tf 20 160 Td (Page two has the needle word.) Tj ET";
@@ -268,7 +270,7 @@ namespace CsTests
 		public SpreadsheetViewerTests(ViewerFixture p) { this.p = p; }
 
 		/// <summary>A workbook with the sheets Prices (Fruit/Price, Apple 3, Pear 5) and Stock (Item/Count, Plum 12).</summary>
-		string Workbook(string name)
+		internal string Workbook(string name)
 		{
 			string file = Path.Combine(p.Dir, name);
 			File.Delete(file);
@@ -422,6 +424,56 @@ namespace CsTests
 				.Invoke(v, new object[] { Pronto.StandardDialogs.SaveAsDlg.enButton.BtSave, txt.Replace('/', '\\') }));
 			Assert.NotNull(p.Message("saved"));
 			Assert.Equal("Fruit,Price\r\nApple,3\r\nPear,5\r\n\r\nItem,Count\r\nPlum,12\r\n", File.ReadAllText(txt));
+		}
+	}
+
+	[Collection("Viewers")]
+	public class MainMenuAppTests
+	{
+		readonly ViewerFixture p;
+
+		public MainMenuAppTests(ViewerFixture p) { this.p = p; }
+
+		/// <summary>Appends the keys (lines split at |) to the device's key script; once all are pressed, returns the first
+		/// speech after the key answerTo.</summary>
+		static string Keys(string keys, string answerTo)
+		{
+			long mark = new FileInfo(ProntoDevice.DeviceLog.Path).Length;
+			File.AppendAllText(Environment.GetEnvironmentVariable("PRONTO_KEYS") ?? "/Temp/keys.txt", keys.Replace("|", "\n") + "\n");
+			return ViewerFixture.Wait(() =>
+			{
+				using (var s = new FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+				{
+					s.Seek(mark, SeekOrigin.Begin);
+					string log = new StreamReader(s).ReadToEnd();
+					var m = Regex.Match(log, " KEY " + answerTo + "\n(?:.*\n)*?.* SPEECH (.*)\n");
+					return m.Success && Regex.Matches(log, " KEY ").Count == keys.Split('|').Count(k => !k.StartsWith("wait")) ? m.Groups[1].Value.Trim() : null;
+				}
+			}, 40000);
+		}
+
+		/// <summary>Chosen again from the main menu after S3 long, the PDF viewer, the spreadsheet viewer and the web browser
+		/// come to the front and answer keys.</summary>
+		[Fact]
+		public void ChosenAgainFromTheMainMenu_TheAppComesToTheFront()
+		{
+			foreach (Form f in p.Ui(() => Application.OpenForms.Cast<Form>().Where(f => f.Visible && f.Name.EndsWith("Viewer")).ToList()))
+				p.ClickMenu(f, "File", "Exit");
+			string pdf = Path.Combine(p.Dir, "menu.pdf");
+			File.WriteAllText(pdf, PdfViewerTests.TwoPagePdf(), Encoding.ASCII);
+			// S3 long, then the main menu's first item (lspace dots 1 2 3 7) and down to the app's place in it.
+			Func<int, string> choose = n => "S3 long|wait 1500|lspace dots 1 2 3 7|joystick down x" + n + "|wait 500|joystick center|wait 3000|";
+			foreach (var v in new[] { Tuple.Create(13, pdf, "PDFViewer"), Tuple.Create(15, new SpreadsheetViewerTests(p).Workbook("menu.xlsx"), "SSViewer") })
+			{
+				// No document: the open dialog reads its next entry (the main menu would read its next item); then it is cancelled.
+				Assert.Matches("^(folder|file) ", Keys(choose(v.Item1) + choose(v.Item1) + "joystick down|wait 1000|lspace dots 7 8", "joystick down"));
+				ViewerFixture.Wait(() => p.Ui(() => Application.OpenForms.Cast<Form>().Any(f => f.Name == "OpenFileDialog" && f.Visible)) ? null : "");
+				// A document: its "open" message is answered, then the viewer's menu opens (the main menu would read its item) and closes.
+				p.Offer(v.Item2, v.Item3);
+				Assert.Equal("Menu.", Keys("wait 2000|" + choose(v.Item1) + "joystick center|wait 1000|lspace dots 3 5|wait 1000|lspace dots 3 5", "lspace dots 3 5"));
+			}
+			// The browser with its home page (one it cannot reach: its own page says so).
+			Assert.Equal("Menu.", Keys(choose(17) + choose(17) + "lspace dots 3 5|wait 1000|lspace dots 3 5", "lspace dots 3 5"));
 		}
 	}
 }

@@ -83,6 +83,7 @@ Public Class OpenFileDlg
             FormReader.SpeechOut(Me.L_Path.Text.Replace("&", "") & " " & FL_ifc.actualpath.Replace("\"c, " "c))
         End If
         MyBase.Show()
+        Me.BringToFront()
         Me.Focus()
         Me.LB_Files.Focus()
         SetButtons()
