@@ -49,8 +49,8 @@ namespace ZendaVan
     }
 
     /// <summary>
-    /// Hides the base Show so the menu opens right away; a call through a Form reference skips
-    /// this.
+    /// Hides the base Show so the menu opens right away where the form is already active; else, and
+    /// for a call through a Form reference, the form's Activated opens it.
     /// </summary>
     public new void Show()
     {
