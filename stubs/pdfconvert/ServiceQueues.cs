@@ -42,15 +42,23 @@ static class ServiceQueues
 					catch (Exception e) { Console.Error.WriteLine(e); Send("<error />"); }
 				}
 				// Gone for FindWindow at once, so a viewer shown again right away starts a new service.
-				if (!running) File.Delete(window);
+				if (!running) Unpublish(window, pid);
 				if (fromViewer.IsConnected) fromViewer.Disconnect();
 				if (toViewer.IsConnected) toViewer.Disconnect();
 			}
 		}
 		finally
 		{
-			File.Delete(window);
+			Unpublish(window, pid);
 		}
+	}
+
+	/// <summary>Removes the window's file while it is still this service's: a new service may already have
+	/// published its own (the viewer starts one as soon as this one's is gone).</summary>
+	static void Unpublish(string window, int pid)
+	{
+		try { if (File.ReadAllText(window).StartsWith(pid + " ")) File.Delete(window); }
+		catch (IOException) { }
 	}
 
 	static bool Running(string window)
