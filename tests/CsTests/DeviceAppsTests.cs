@@ -153,7 +153,7 @@ namespace CsTests
 		}
 
 		/// <summary>What the device log got from the given length on.</summary>
-		static string LogSince(long start)
+		internal static string LogSince(long start)
 		{
 			using (var s = new FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 			{

@@ -442,13 +442,9 @@ namespace CsTests
 			File.AppendAllText(Environment.GetEnvironmentVariable("PRONTO_KEYS") ?? "/Temp/keys.txt", keys.Replace("|", "\n") + "\n");
 			return ViewerFixture.Wait(() =>
 			{
-				using (var s = new FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
-				{
-					s.Seek(mark, SeekOrigin.Begin);
-					string log = new StreamReader(s).ReadToEnd();
-					var m = Regex.Match(log, " KEY " + answerTo + "\n(?:.*\n)*?.* SPEECH (.*)\n");
-					return m.Success && Regex.Matches(log, " KEY ").Count == keys.Split('|').Count(k => !k.StartsWith("wait")) ? m.Groups[1].Value.Trim() : null;
-				}
+				string log = DeviceAppsTests.LogSince(mark);
+				var m = Regex.Match(log, " KEY " + answerTo + "\n(?:.*\n)*?.* SPEECH (.*)\n");
+				return m.Success && Regex.Matches(log, " KEY ").Count == keys.Split('|').Count(k => !k.StartsWith("wait")) ? m.Groups[1].Value.Trim() : null;
 			}, 40000);
 		}
 

@@ -162,19 +162,7 @@ namespace CsTests
 		}
 
 		[Fact]
-		public void FollowLink_ThenBack()
-		{
-			Form b = p.Open(WebFixture.Root + "index.html", "Welcome");
-			p.ClickMenu(b, "Go To", "Link", "Next Link");
-			p.WaitText(b, "second page");
-			p.Enter();
-			Assert.Equal("Second heading", p.WaitText(b, "Second heading"));
-			p.ClickMenu(b, "Go To", "Page", "Back a Page");
-			Assert.Equal("Go to the second page now.", p.WaitText(b, "second page"));
-		}
-
-		[Fact]
-		public void Refresh_ThenBack_GoesToThePageBefore()
+		public void FollowLink_RefreshThenBack_GoesToThePageBefore()
 		{
 			Form b = p.Open(WebFixture.Root + "index.html", "Welcome");
 			p.ClickMenu(b, "Go To", "Link", "Next Link");

@@ -154,16 +154,6 @@ namespace CsTests
 			Ui(() => { var l = (ListBox)viewer.Controls["WebFeedsList"]; l.SelectedItem = l.Items.Cast<object>().First(o => o.ToString().StartsWith(title)); });
 		}
 
-		/// <summary>What the device log got from the given length on.</summary>
-		public static string LogSince(long start)
-		{
-			using (var s = new FileStream(ProntoDevice.DeviceLog.Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite | FileShare.Delete))
-			{
-				s.Seek(start, SeekOrigin.Begin);
-				return new StreamReader(s).ReadToEnd();
-			}
-		}
-
 		public void Press(Form f, string button) { Ui(() => ((Button)f.Controls[button]).PerformClick()); }
 		public string Text(Form f, string control) { return Ui(() => f.Controls[control].Text); }
 
@@ -220,7 +210,7 @@ namespace CsTests
 			Form b = p.Open("a.html", "Page A");
 			long start = new FileInfo(ProntoDevice.DeviceLog.Path).Length;
 			p.ClickMenu(b, "View", "History", "Order Visited Today");
-			Assert.NotNull(WebFeedHistoryFixture.Wait(() => WebFeedHistoryFixture.LogSince(start).Contains("SPEECH History Menu") ? "" : null));
+			Assert.NotNull(WebFeedHistoryFixture.Wait(() => DeviceAppsTests.LogSince(start).Contains("SPEECH History Menu") ? "" : null));
 			// No menu key: into the list, up to its last entry (the page visited last), chosen.
 			int before = p.Served("/a.html");
 			File.AppendAllText(Environment.GetEnvironmentVariable("PRONTO_KEYS") ?? "/Temp/keys.txt", "joystick right\njoystick up\njoystick center\n");
