@@ -1,6 +1,6 @@
 // Stand-in for the PTO1: driver's braille display mode (the note-taker acting as a braille display
 // for a host on USB or one of four Bluetooth channels): status (connected channels, current channel),
-// start on a channel, stop, focus channel, the Bluetooth device map (channel <-> host address) and the
+// start on a channel (reported a moment later), stop, focus channel, the Bluetooth device map (channel <-> host address) and the
 // keys sent to the host (written to the log). Hosts connecting and disconnecting, and the STOP+keys
 // custom shortcut, come from script lines (see DeviceEvents): each change reaches ProntoLib as a
 // driver event (EVID_BRL_EMU).
@@ -55,8 +55,14 @@ namespace ProntoDevice
             int ch = BitConverter.ToInt32(setup, 12);
             if (ch != USB && ch != BT1 && ch != BT2 && ch != BT3 && ch != BT4) return false;
             lock (sync) { if (current != None) return false; current = ch; }
-            DeviceLog.Write("INFO", "braille display mode started on " + ChannelName(ch));
-            Raise(STARTED, ch, 0);
+            // The driver reports STARTED from its own thread once the host link is up, after the caller has gone on.
+            System.Threading.ThreadPool.QueueUserWorkItem(delegate
+            {
+                System.Threading.Thread.Sleep(300);
+                lock (sync) { if (current != ch) return; }
+                DeviceLog.Write("INFO", "braille display mode started on " + ChannelName(ch));
+                Raise(STARTED, ch, 0);
+            });
             return true;
         }
 

@@ -227,6 +227,11 @@ namespace CsTests
 			ProntoDevice.DeviceEvents.Run("bdm disconnect usb");
 			Assert.NotNull(Until(() => p.Ui(() => MessageText("Braille display mode stopped."))));
 			Assert.NotNull(ViewerFixture.Wait(() => p.Ui(() => b.Visible) ? null : ""));
+			p.Ui(() => ProntoLib.Bluetooth.Off()); // B4+S2 turns it on, then starts on the host's channel and says so
+			Assert.NotNull(ViewerFixture.Wait(() => ProntoLib.Bluetooth.State == ProntoLib.Bluetooth.BT_STATE.STACK_DOWN ? "" : null));
+			long start = new FileInfo(ProntoDevice.DeviceLog.Path).Length;
+			ProntoDevice.DeviceKeys.RunLine("dots 4 S2");
+			Assert.NotNull(Until(() => LogSince(start).Contains("SPEECH Braille display mode started on") ? "" : null));
 			ProntoDevice.DeviceEvents.Run("bdm disconnect " + Vario);
 		}
 	}
