@@ -168,7 +168,8 @@ namespace Evvelio.Net.Mail.Imap
             int count = 0;
             while (count < length)
             {
-                this.FillBuffer();
+                if (this.buffer.Size == 0 && !this.FillBuffer())
+                    throw new IOException("Connection closed before all data was received.");
                 int readSize = Math.Min(length - count, this.buffer.Size);
                 count += this.buffer.Get(buffer, count, readSize);
             }
@@ -245,7 +246,7 @@ namespace Evvelio.Net.Mail.Imap
 			while (!found1stLF)
 			{
 				if ( buffer.Size == 0 && !FillBuffer() )
-					Thread.Sleep( 100 );
+					throw new IOException("Connection closed before a full line was received.");
 				else
 				{
 					char c = ( char )buffer.Get();
