@@ -130,9 +130,9 @@ namespace Evvelio.Net.Mail.Imap
             }
 
             response.AssertEndOfList();
-            // Body is only set when BODY was fetched; FilterAttachements reads part.IsAttachement
-            // without a null check.
-            FilterAttachements(Body);
+            // Body is only set when BODY was fetched.
+            if (Body != null)
+                FilterAttachements(Body);
         }
 
         #endregion
