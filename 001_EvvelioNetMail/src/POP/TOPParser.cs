@@ -94,8 +94,8 @@ namespace Evvelio.Net.Mail.POP
                         }
                         else if (dataString == ".\r\n")
                         {
-                            // The held CRLF is appended before parsing; TrimHeaderData relies on
-                            // this exact tail.
+                            // The held CRLF is appended before parsing; TrimHeaderData strips
+                            // the trailing CRLFs.
                             responseData.Append(auxData1);
                             ParseHeaderData(responseData.ToString());
                             endOfResponse = 2;
@@ -156,12 +156,11 @@ namespace Evvelio.Net.Mail.POP
         }
 
         /// <summary>
-        /// Cuts the last five characters, then everything from the final CRLF on; input shorter
-        /// than five characters throws, which ParseHeaderData swallows.
+        /// Strips the trailing CRLFs so that the last header line is kept whole.
         /// </summary>
         private string TrimHeaderData(string data)
         {
-            data=data.Substring(0, data.Length - 5);
+            data = data.TrimEnd(crlf) + "\r\n";
             int index = data.LastIndexOf("\r\n");
             if (index >= 0)
                 data=data.Substring(0, index);
@@ -209,7 +208,7 @@ namespace Evvelio.Net.Mail.POP
                         case ("in-reply-to"):
                             MessageInfo.InReplyTo = ParseAddressesString(m.Groups["value"].Value);
                             break;
-                        case ("replyto"):
+                        case ("reply-to"):
                             MessageInfo.ReplyTo = ParseAddressesString(m.Groups["value"].Value);
                             break;
                         case ("sender"):
