@@ -61,10 +61,11 @@ namespace Evvelio.Net.Storage.Dropbox {
 			// get the initial listing for the root directory
 			HttpWebRequest httpRequest = metadata.GetAllDataRequestFrom("");
 			this.request.PostAsync(Operation.Connect, httpRequest, delegate(Operation op, DropboxRequestResult result, object meta) {
-				// The state goes back to Connected before the result is checked, so it is reset
-				// even when the request failed.
+				// The state goes to Connected before the result is checked; a failed request
+				// returns it to Idle.
 				this.State = StorageProviderState.Connected;
 				if(!result.Succeeded()) {
+					this.State = StorageProviderState.Idle;
 					FireError(op, result, meta);
 					return;
 				}
