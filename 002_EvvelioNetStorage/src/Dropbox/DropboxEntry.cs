@@ -60,9 +60,9 @@ namespace Evvelio.Net.Storage.Dropbox
                 string itemType = metadata[".tag"] as string;
                 IsFolder = itemType.Equals("folder");
                 Path = metadata["path_display"] as string;
-                // A missing size converts to 0, so folders get 0. A size beyond Int32 throws
-                // OverflowException.
-                Size = Convert.ToInt32(metadata["size"]);
+                // A missing size converts to 0, so folders get 0. A size beyond Int32 is read
+                // as a 64-bit value.
+                Size = Convert.ToInt64(metadata["size"]);
                 Date = ParseDate(metadata["client_modified"] as string);
                 Root = string.IsNullOrEmpty(root) ? "" : root;
             }
@@ -97,7 +97,7 @@ namespace Evvelio.Net.Storage.Dropbox
             Path = metadata["path"] as string;
             Root = metadata["root"] as string;
 
-            Size = Convert.ToInt32(metadata["bytes"]);
+            Size = Convert.ToInt64(metadata["bytes"]);
             Date = ParseDate(metadata["modified"] as string);
 
             if (IsFolder)
