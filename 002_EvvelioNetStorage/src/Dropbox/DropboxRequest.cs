@@ -156,6 +156,17 @@ namespace Evvelio.Net.Storage.Dropbox
                         doneCallback(Operation.Download, DropboxRequestResult.Error(-1, false, ex.Message), null);
                     }
                 }
+                catch (UnauthorizedAccessException ex)
+                {
+                    if (control.InvokeRequired)
+                    {
+                        control.Invoke(new Action(() => doneCallback(Operation.Download, DropboxRequestResult.Error(-1, false, ex.Message), null)));
+                    }
+                    else
+                    {
+                        doneCallback(Operation.Download, DropboxRequestResult.Error(-1, false, ex.Message), null);
+                    }
+                }
             }, request);
         }
 
@@ -232,13 +243,50 @@ namespace Evvelio.Net.Storage.Dropbox
                 }
                 catch (WebException ex)
                 {
-                    ProcessWebException(Operation.Upload, ex, doneCallback);
+                    if (oc.Cancel)
+                    {
+                        ProcessUploadCanceled(doneCallback);
+                    }
+                    else
+                    {
+                        ProcessWebException(Operation.Upload, ex, doneCallback);
+                    }
                 }
                 catch (IOException ex)
                 {
-                    ProcessIOException(Operation.Upload, ex, doneCallback);
+                    if (oc.Cancel)
+                    {
+                        ProcessUploadCanceled(doneCallback);
+                    }
+                    else
+                    {
+                        ProcessIOException(Operation.Upload, ex, doneCallback);
+                    }
+                }
+                catch (UnauthorizedAccessException ex)
+                {
+                    if (control.InvokeRequired)
+                    {
+                        control.Invoke(new Action(() => doneCallback(Operation.Upload, DropboxRequestResult.Error(0, false, ex.Message), null)));
+                    }
+                    else
+                    {
+                        doneCallback(Operation.Upload, DropboxRequestResult.Error(0, false, ex.Message), null);
+                    }
                 }
             }, request);
+        }
+
+        private void ProcessUploadCanceled(Action<Operation, DropboxRequestResult, object> doneCallback)
+        {
+            if (control.InvokeRequired)
+            {
+                control.Invoke(new Action(() => doneCallback(Operation.Upload, DropboxRequestResult.Canceled("upload canceled by user"), null)));
+            }
+            else
+            {
+                doneCallback(Operation.Upload, DropboxRequestResult.Canceled("upload canceled by user"), null);
+            }
         }
 
         /// <summary>
@@ -293,13 +341,13 @@ namespace Evvelio.Net.Storage.Dropbox
         }
 
         /// <summary>
-        /// The body is read as ASCII and decoded as JSON on both paths; for errors the decoded JSON
+        /// The body is read as UTF-8 and decoded as JSON on both paths; for errors the decoded JSON
         /// is handed on as the callback data.
         /// </summary>
         private void ProcessResponseData(Operation operation, HttpWebResponse response, Action<Operation, DropboxRequestResult, object> doneCallback)
         {
             string data = "";
-            using (var reader = new StreamReader(response.GetResponseStream(), Encoding.ASCII))
+            using (var reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))
             {
                 data = reader.ReadToEnd();
                 reader.Close();
