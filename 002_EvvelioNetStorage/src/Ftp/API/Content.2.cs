@@ -48,11 +48,12 @@ namespace Evvelio.Net.Storage.Ftp.API
                 return FtpResult.Error("Could not retrieve file", response);
             }
 
+            FileStream fs = null;
             try
             {
                 byte[] buf = new byte[16 * 1024];
                 // FileMode.Create overwrites any existing local file.
-                FileStream fs = new FileStream(localPath, FileMode.Create);
+                fs = new FileStream(localPath, FileMode.Create);
                 long total = 0;
 
                 // Stops on cancel or when Receive returns zero, which signals end of data.
@@ -88,6 +89,11 @@ namespace Evvelio.Net.Storage.Ftp.API
                 try
                 {
                     dataConnection.Close();
+                }
+                catch (Exception) { }
+                try
+                {
+                    if (fs != null) fs.Close();
                 }
                 catch (Exception) { }
                 return FtpResult.Error(e.Message);
