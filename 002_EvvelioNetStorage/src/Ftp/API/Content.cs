@@ -80,14 +80,14 @@ namespace Evvelio.Net.Storage.Ftp.API {
 				// server sends its completion reply only after the data stream ends.
 				dataConnection.Close();
 				FtpResponse _response = connection.ReadResponse();
-				// A cancel overrides any server reply; a timed-out reply is an error only when the
-				// user did not cancel.
+				// A cancel overrides any server reply; a reply that is not a completion is an error
+				// only when the user did not cancel.
 				if (_response == null)
 					result = FtpResult.Error("Error downloading ");
 				else
 					if (!cancel_)
 						result = FtpResult.CanceledByUser("Download Canceled by user");
-				else if(_response.Type== FtpResponse.FtpResponseType.Timeout)
+				else if(!FtpResponse.IsCompletedOK(_response))
 					result = FtpResult.Error("Error Downloading", _response); 
 				return result;
 			}, doneCallback, progressCallback);
@@ -118,9 +118,10 @@ namespace Evvelio.Net.Storage.Ftp.API {
 								result = FtpResult.Error("Error uploading", response);
 							dataConnection.Close();
 							FtpResponse _response = connection.ReadResponse();
-							// This replaces any error set above, so a failed transfer still
-							// reports OK if the server's final reply is a success.
-							result = FtpResponse.IsCompletedOK(_response) ? FtpResult.OK : FtpResult.Error("Error Uploading: ", _response);
+							// Any error set above is kept; otherwise the server's final reply
+							// decides the result.
+							if (result.Succeeded())
+								result = FtpResponse.IsCompletedOK(_response) ? FtpResult.OK : FtpResult.Error("Error Uploading: ", _response);
 						}
 						fs.Close();
 						// A cancel overrides every other result, including OK.
