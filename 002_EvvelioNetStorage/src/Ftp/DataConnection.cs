@@ -114,7 +114,7 @@ namespace Evvelio.Net.Storage.Ftp {
 					try {
 						if(Socket.Available > 0) {
 							byte[] buffer = new byte[Socket.Available];
-							int bytesReceived = Socket.Receive(buffer, Socket.Available, SocketFlags.None);
+							int bytesReceived = Socket.Receive(buffer, buffer.Length, SocketFlags.None);
 							if(bytesReceived > 0) {
 								responseBytes.AddRange(buffer);
 								continue;
