@@ -218,8 +218,8 @@ namespace Evvelio.Net.Storage.Ftp
                                                         FireError(operation, result.ErrorMessage, API.FtpError.GetError(result.FTPErrorCode));
                                                         return;
                                                     }
-                                                    // Replaces the current folder contents with just the
-                                                    // entries that were listed.
+                                                    // SetContents adds the listed entries to the current
+                                                    // folder contents; the other children stay.
                                                     CurrentFolder.SetContents(cookie as List<Entry>);
                                                     FireOperationComplete(operation, CurrentFolder);
                                                     
@@ -393,7 +393,7 @@ namespace Evvelio.Net.Storage.Ftp
         public override void UploadFile(string localPath)
         {
             base.UploadFile(localPath);
-            if (StringTools.ContainsUnicodeCharacter(localPath) &&
+            if (StringTools.ContainsUnicodeCharacter(Path.GetFileName(localPath)) &&
                 !connection.Encoding.Equals(Encoding.UTF8) )
             {
                 throw new InvalidOperationException("the file name contains characters that are not suppoted by the target");
