@@ -133,7 +133,7 @@ namespace Evvelio.Net.Storage.Ftp
                 if (match.Groups["dir"].Success)
                 {
                     // In DOS listings a folder shows <DIR> where a file shows its size.
-                    entry.IsFolder = (match.Groups["dir"].Value == "<DIR>");
+                    entry.IsFolder = (match.Groups["dir"].Value == "<DIR>") || (match.Groups["dir"].Value == "d");
                 }
 
                 if (match.Groups["size"].Success)
@@ -236,9 +236,9 @@ namespace Evvelio.Net.Storage.Ftp
             entry.Permissions = match.Groups["perm"].Value;
             entry.Owner = match.Groups["owner"].Value;
             entry.Group = match.Groups["group"].Value;
-            // A link count above 32767 or a size of 2 GB or more throws OverflowException.
+            // A link count above 32767 throws OverflowException.
             entry.HardLinks = Int16.Parse(match.Groups["links"].Value);
-            entry.Size = int.Parse(match.Groups["size"].Value);
+            entry.Size = Int64.Parse(match.Groups["size"].Value);
             
             // The size listed for a folder is discarded.
             if (entry.IsFolder)
@@ -306,8 +306,8 @@ namespace Evvelio.Net.Storage.Ftp
 
         /// <summary>
         /// Builds the text for the invariant-culture "yyyy MMM d" format. ("2009", "sep", "26")
-        /// gives 26 Sep 2009. With an empty year, this year is used and " HH:mm" is appended, e.g.
-        /// " 15:40".
+        /// gives 26 Sep 2009. With an empty year, this year is used. With an hour, " HH:mm" is
+        /// appended, e.g. " 15:40".
         /// </summary>
         private static DateTime ParseDateTime(string year, string month, string day, string hour, string minutes)
         {
@@ -316,7 +316,7 @@ namespace Evvelio.Net.Storage.Ftp
 
             StringBuilder dateFormatBuilder = new StringBuilder("yyyy MMM d");
 
-            if (String.IsNullOrEmpty(year))
+            if (!String.IsNullOrEmpty(hour))
             {
                 dateBuilder.AppendFormat(" {0}:{1}", hour, minutes);
                 dateFormatBuilder.Append(" HH:mm");
