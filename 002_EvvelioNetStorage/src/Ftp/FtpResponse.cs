@@ -190,13 +190,12 @@ namespace Evvelio.Net.Storage.Ftp
         private int ExtractID(string line, out bool lastLine)
         {
             lastLine = false;
-            // This also overwrites Id, even for intermediate lines with a different code; a line
-            // shorter than 4 chars throws.
-            Id = Int32.Parse(line.Substring(0, 3));
+            // A line shorter than 4 chars throws.
+            int id = Int32.Parse(line.Substring(0, 3));
             if (line[3] == ' ')
                 lastLine = true;
 
-            return Id;
+            return id;
         }
 
         public string Contains(string str)
