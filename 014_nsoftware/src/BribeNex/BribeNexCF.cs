@@ -505,7 +505,7 @@ namespace nsoftware.BribeNex
 				{
 				// The host is converted to the engine string type on the way in. The getter
 				// returns obj.fi() directly as a String.
-				obj.t((String)(ipw61s.e(value)));
+				obj.t(ipw61s.e(value));
 				}
 				catch (ipw61bn oe)
 				{
