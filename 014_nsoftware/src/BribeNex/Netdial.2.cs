@@ -82,6 +82,9 @@ namespace nsoftware.BribeNex {
     /// and a 60 second Timeout.
     /// </summary>
     public Netdial(System.ComponentModel.IContainer container, string initstr) {
+      if (container != null) {
+        container.Add(this);
+      }
       string _key = initstr;
       try {
         obj = new ipw61bv(this, this);
