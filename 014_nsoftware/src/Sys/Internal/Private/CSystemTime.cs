@@ -14,10 +14,11 @@ namespace nsoftware.Sys.Internal.Private {
 		#region Methods
 
 		/// <summary>
-		/// Every field of the DateTime is passed to SetSystemTime unchanged, with no conversion;
-		/// the Kind of the value is not consulted.
+		/// A local DateTime is converted to UTC before its fields are passed to SetSystemTime;
+		/// a UTC or Unspecified value is taken as UTC already.
 		/// </summary>
 		public static void SetSystemTime(DateTime local) {
+		if (local.Kind == DateTimeKind.Local) local = local.ToUniversalTime();
 		ipw61a systemTime = new ipw61a();
 		systemTime.a = (ushort)local.Year;
 		systemTime.b = (ushort)local.Month;
