@@ -897,13 +897,13 @@ namespace nsoftware.Sys.Internal.Private
     {
         /// <summary>
         /// Offsets: host name at 0, domain name at 132, current DNS pointer at 264, DNS list head
-        /// at 304, node type at 344 and scope ID at 348. The three flags follow at 608, 612 and
-        /// 616, for a size of 620.
+        /// at 268, node type at 308 and scope ID at 312. The three flags follow at 572, 576 and
+        /// 580, for a size of 584.
         /// </summary>
         public static int posHostName = 0;
         public static int posDomainName = posHostName + MAX_HOSTNAME_LEN + 4;
         public static int posCurrentDnsServer = posDomainName + MAX_DOMAIN_NAME_LEN + 4;
-        public static int posDnsServerList = posCurrentDnsServer + IP_ADDR_STRING.size;
+        public static int posDnsServerList = posCurrentDnsServer + 4;
         public static int posNodeType = posDnsServerList + IP_ADDR_STRING.size;
         public static int posScopeId = posNodeType + 4;
         public static int posEnableRouting = posScopeId + MAX_SCOPE_ID_LEN + 4;
@@ -1047,11 +1047,11 @@ namespace nsoftware.Sys.Internal.Private
     public class IP_ADAPTER_INDEX_MAP : IPHlpApiStructBase
     {
         /// <summary>
-        /// Index at 0 and name at 4, giving a size of 4 + 128 = 132.
+        /// Index at 0 and a wide-character name at 4, giving a size of 4 + 256 = 260.
         /// </summary>
         public static int posIndex = 0;
         public static int posName = posIndex + 4;
-        public static int size = posName + MAX_ADAPTER_NAME;
+        public static int size = posName + MAX_ADAPTER_NAME * 2;
 
         /// <summary>
         /// The size in bytes of the structure pointed to by this pointer.
@@ -1102,7 +1102,7 @@ namespace nsoftware.Sys.Internal.Private
         public static int posNumAdapters = 0;
         public static int posAdapter = posNumAdapters + 4;
         /// <summary>
-        /// Sized for one map entry, 4 + 132 = 136. More adapters need a larger buffer, and
+        /// Sized for one map entry, 4 + 260 = 264. More adapters need a larger buffer, and
         /// GetInterfaceInfo reports how large.
         /// </summary>
         public static int size = posAdapter + IP_ADAPTER_INDEX_MAP.size;
@@ -1160,8 +1160,8 @@ namespace nsoftware.Sys.Internal.Private
                     if (index >= _ipInterfaceInfo.NumAdapters)
                         throw new Exception("IP_ADAPTER_INDEX_MAP index out of range.");
                     IntPtr ptr = _ipInterfaceInfo.ptr;
-                    // Entries follow the 4-byte count back to back. Index 2 lands at 4 + 2 × 132 =
-                    // 268 bytes into the buffer.
+                    // Entries follow the 4-byte count back to back. Index 2 lands at 4 + 2 × 260 =
+                    // 524 bytes into the buffer.
                     ptr = new IntPtr(ptr.ToInt32() + posAdapter + index * IP_ADAPTER_INDEX_MAP.size);
                     // The map points into the parent's buffer and owns nothing. It is valid only
                     // while that buffer is.
@@ -1435,14 +1435,19 @@ namespace nsoftware.Sys.Internal.Private
                 // Matched against the interface index. If nothing matches, the method returns
                 // having done nothing.
                 IP_ADAPTER_INDEX_MAP map = interfaceList.Adapter[i];
-                if (map.Index == deviceIndex)
+                int mapIndex = map.Index;
+                IntPtr mapPtr = map.ptr;
+                // The map borrows the list's memory, so its pointer is cleared before the
+                // finalizer can see it.
+                map.ptr = IntPtr.Zero;
+                if (mapIndex == deviceIndex)
                 {
-                    // The map converts implicitly to its pointer, which is the address the native
-                    // call receives.
+                    // The entry's pointer is the address the native call receives.
                     if (release)
-                        ret = CIPHlpAPI.IpReleaseAddress(interfaceList.Adapter[i]);
+                        ret = CIPHlpAPI.IpReleaseAddress(mapPtr);
                     else
-                        ret = CIPHlpAPI.IpRenewAddress(interfaceList.Adapter[i]);
+                        ret = CIPHlpAPI.IpRenewAddress(mapPtr);
+                    GC.KeepAlive(interfaceList);
                     
                     if (ret != (int)API_ReturnCodes.ERROR_SUCCESS)
                         throw new CSystemException(ret);
@@ -1503,7 +1508,7 @@ namespace nsoftware.Sys.Internal.Private
         public static NetworkParameters GetNetworkParams()
         {
             FIXED_INFO fixedInfo = new FIXED_INFO();
-            // Starts with the managed size of FIXED_INFO, which is 620 bytes.
+            // Starts with the managed size of FIXED_INFO, which is 584 bytes.
             int size = FIXED_INFO.size;
             int ret = 0;
             if ((ret = CIPHlpAPI.GetNetworkParams(fixedInfo, ref size)) != 0)
