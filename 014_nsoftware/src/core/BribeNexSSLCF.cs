@@ -293,9 +293,9 @@ namespace nsoftware.core
 						// Waits until a1 sets a status for this hop, or until c2() turns false.
 						while( hopStatus[hopCount] == 0 && base.c2() )
 						{
-							// sendTime is in seconds, but the limit is timeout * 1000. For
-							// example, a timeout of 10 waits 10000 seconds, not 10.
-							if( Seconds() > (sendTime + (timeout * 1000)) )
+							// sendTime and the limit are both in seconds. For example, a timeout
+							// of 10 waits 10 seconds.
+							if( Seconds() > (sendTime + timeout) )
 							{
 								hopTimes[hopCount] = (int)(Seconds() - sendTime);
 								// Status 4 marks a timeout. The other values come from a1: 1 is an
@@ -358,11 +358,13 @@ namespace nsoftware.core
 		{
 			// Adds one placeholder name per hop, in order, so that hostNames[i] exists before
 			// OnResolved writes to it.
-			hostNames.Add( "" );
-			// Hops with no address, such as timeouts, are never sent for resolving, so no callback
-			// counts them.
+			lock( hostNames ) hostNames.Add( "" );
+			// Hops with no address, such as timeouts, are never sent for resolving, so they are
+			// counted here instead.
 			if( resolveNames && address != string.Empty )
 				resolveResults[sortIndex - 1] = Dns.BeginResolve( address, resolveCallback, sortIndex );
+			else if( resolveNames )
+				Interlocked.Increment( ref resolvedCount );
 			kz( sortIndex, address, ping );
 		}
 
@@ -391,9 +393,6 @@ namespace nsoftware.core
 			// Results are stored under the current hop by default. When nl is false, the hop index
 			// is taken from the packet instead, so late replies land in their own slot.
 			int _index = hopCount;
-			
-			hopAddresses[_index] = description;
-			hopTimes[_index] = (int)(Seconds() - sendTime);
 			
 			switch( iRet )
 			{
@@ -468,6 +467,9 @@ namespace nsoftware.core
 					return;
 			}
 
+			hopAddresses[_index] = description;
+			hopTimes[_index] = (int)(Seconds() - sendTime);
+
 			// Wakes the thread waiting on s in b1 so it can read the new status.
 			j2cs.ipw61g.b(s);
 		}
@@ -501,7 +503,7 @@ namespace nsoftware.core
 			// AsyncState holds the hop number starting at 1. It is counted even when the result is
 			// stale, so the wait in b1 can end.
 			int i = (int) ar.AsyncState - 1;
-			resolvedCount++;
+			Interlocked.Increment( ref resolvedCount );
 
 			// Handles only the result still registered for this slot. A result for a slot that a
 			// later run has replaced is counted but ignored.
@@ -510,11 +512,11 @@ namespace nsoftware.core
 				try
 				{
 					IPHostEntry se = Dns.EndResolve(ar);
-					hostNames[i] = se.HostName;
+					lock( hostNames ) hostNames[i] = se.HostName;
 				}
 				catch( Exception ex ) 
 				{
-					hostNames[i] = "Address could not be resolved. " + ex.Message;
+					lock( hostNames ) hostNames[i] = "Address could not be resolved. " + ex.Message;
 				}
 
 				k0( i+1, 0, (String)hostNames[i] );
@@ -567,6 +569,7 @@ namespace nsoftware.core
 		internal ipw61e8 k;
 		internal FileMode c = FileMode.Truncate;
 		internal bool e = true;
+		ArrayList writers = new ArrayList();
 
 		internal ipw61ed( string traceArgs  )
 		{
@@ -663,7 +666,7 @@ namespace nsoftware.core
 				//
 				Stream traceFile = new FileStream(fileName, c, FileAccess.Write);
 				if( i != null )
-					i.c();
+					writers.Add( i );
 				i = new ipw61c2( traceFile );
 			}
 			return new ipw61ea( realSocket, i );
@@ -672,6 +675,15 @@ namespace nsoftware.core
 
 		public void Dispose()
 		{
+			foreach( ipw61c2 w in writers )
+			{
+				try
+				{
+					w.c();
+				}
+				catch
+				{;}
+			}
 			try
 			{
 				i.c();
@@ -1126,6 +1138,8 @@ namespace nsoftware.core
 				while( result==null )
 				{
 					int cb = socket.Receive(buffer);
+					if( cb == 0 )
+						throw new Exception( "Connection closed by the trace server." );
 					String[] il = Encoding.ASCII.GetString( buffer, 0, cb ).Split( "\r\n".ToCharArray() );
 					foreach( String device in il )
 					{
@@ -1261,7 +1275,7 @@ namespace nsoftware.core
 				String[] fields = line.Split(separator);
 				String method = ipw61aj.c("Method", fields);
 				if( method.Equals("Connect") || method.Equals("BeginConnect") )
-					if( ipw61aj.c("Exception", fields) != null )
+					if( ipw61aj.c("Exception", fields) != null && !"null".Equals( ipw61aj.c("Exception", fields) ) )
 					{
 						// One failed connect in a trace is tolerated. A second one stops the
 						// reading, and the records read so far are returned.
