@@ -189,6 +189,7 @@ internal class Helpers
                    // of whitespace. If it meets CR or LF first, the line is already broken there
                    // and nothing is inserted.
                    int foldAt = System.Math.Max(output.LastIndexOf(SpaceBytes), output.LastIndexOf(TabBytes));
+                   if (foldAt <= output.LastIndexOf(CrLfBytes)) return(lineLength);
                    for (int i = foldAt - 1; i > 0; --i)
                    {
                            byte current = output.ByteAt(i);
@@ -311,6 +312,7 @@ internal class Helpers
                    }
                    catch (Exception)
                    {
+                           throw;
                    }
            }
    }
@@ -750,7 +752,7 @@ internal class Helpers
            while (i < length)
            {
                    result[length - (i++) - 1] = (byte) (value & 0xff);
-                   value >>= 4;
+                   value >>= 8;
            }
            return(result);
    }
