@@ -31,7 +31,7 @@ namespace nsoftware.core {
 				int j = value.j("\"") + 1;
 				int k = value.h("\"");
 				// An opening quote with no closing one keeps the text up to the end.
-				if ((j > 0) && (k < 0)) {
+				if ((j > 0) && (k < j)) {
 					k = value.s();
 				}
 				if (j < 0) {
