@@ -1153,16 +1153,13 @@ namespace nsoftware.core
                 try
                 {
                     // Byte 9 is the first digit of the status code in "HTTP/1.x NNN"; 50 is '2'
-                    // and 52 is '4'. Any other class returns quietly and the connection stays
-                    // pending.
+                    // and 52 is '4'. Any other class also fails the connection with error 118.
                     if (this.statusLine[9] == 50)
                     {
                         this.completeConnection();
                     }
                     else
                     {
-                        if (this.statusLine[9] != 52)
-                            return;
                         throw new ipw61cr(118, nsoftware.core.j2cs.ipw61s.l(nsoftware.core.j2cs.ipw61s.l(nsoftware.core.j2cs.ipw61s.e("Firewall error. "), ipw61b2.i(this.statusLine)), nsoftware.core.j2cs.ipw61s.e(".")));
                     }
                 }
@@ -1712,6 +1709,7 @@ namespace nsoftware.core
                 // setting is restored afterwards.
                 this.r.cj(false);
                 this.r.iq(this.eol, this.maxLineLength, this.r.ea());
+                this.r.cg(this.lineMode);
                 this.a0(null);
                 this.r.cj(this.acceptData);
             }
