@@ -42,13 +42,12 @@ namespace nsoftware.core
         }
 
         /// <summary>
-        /// Returns TickCount divided by 10000. TickCount counts milliseconds, so one unit here is
-        /// 10 seconds, e.g. a tick count of 1234567 gives 123. The division is integer, so elapsed
-        /// values derived from this are coarse.
+        /// Returns TickCount, which counts milliseconds, so elapsed values derived from this are
+        /// in milliseconds.
         /// </summary>
         private long CurrentTicks()
         {
-            long ticks = Environment.TickCount / 10000L;
+            long ticks = Environment.TickCount;
             return ticks;
         }
 
@@ -69,12 +68,12 @@ namespace nsoftware.core
         }
 
         /// <summary>
-        /// Sizes below 8 are raised to 8 because the payload must hold the 4-byte id and the 4
-        /// bytes that follow it; e.g. 3 becomes 8.
+        /// Sizes below 16 are raised to 16 because the payload, packetSize minus 4 bytes, must hold
+        /// the 4-byte id and the 8-byte send time that follows it; e.g. 3 becomes 16.
         /// </summary>
         internal void cu(int value)
         {
-            this.packetSize = value < 8 ? 8 : value;
+            this.packetSize = value < 16 ? 16 : value;
         }
 
         internal void cv(int value)
@@ -377,7 +376,7 @@ namespace nsoftware.core
             }
 
             // At this point roundTrip holds the send time set in b0, so this turns it into an
-            // elapsed value in the same coarse units, e.g. sent at 100 and received at 103 gives
+            // elapsed value in milliseconds, e.g. sent at 100 and received at 103 gives
             // 3.
             this.roundTrip = (int) (this.CurrentTicks() - this.roundTrip);
             // The reported time uses the low 4 bytes of the send time carried in the reply, or 0
