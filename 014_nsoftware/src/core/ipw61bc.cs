@@ -328,6 +328,7 @@ internal class ipw61bc : ipw61r {
 
 			}
 			finally {
+				ipw61dv closeError=null;
 				if (outputFile!=null) {
 					try {
 						outputFile.w();
@@ -335,7 +336,7 @@ internal class ipw61bc : ipw61r {
 					catch (IOException) {
 						// A failure while closing the output file is reported, because buffered
 						// data may not have been written.
-						throw new ipw61dv(128);
+						closeError=new ipw61dv(128);
 					}
 
 				}
@@ -355,6 +356,7 @@ internal class ipw61bc : ipw61r {
 					// The busy flag is cleared even on failure; any error stored from the receive
 					// side is raised here.
 					operation=0;
+					if (closeError!=null) throw closeError;
 					if (a!=null) throw a;
 				}
 				finally {
@@ -420,7 +422,7 @@ internal class ipw61bc : ipw61r {
 			// Each wait covers timeout seconds; after that the same packet is sent again, up to
 			// retryCount times.
 			long deadline=ipw61v.a()+timeout*1000;
-			while (!responseReceived&&retries>0) {
+			while (!responseReceived&&retries>=0) {
 				if (a!=null) throw a;
 				ipw61g.d(s);
 				try {
@@ -431,7 +433,7 @@ internal class ipw61bc : ipw61r {
 				}
 
 				if (ipw61v.a()>=deadline) {
-					bw(sendBuffer,0,sendLength);
+					if (retries>0) bw(sendBuffer,0,sendLength);
 					deadline=ipw61v.a()+timeout*1000;
 					retries--;
 				}
