@@ -54,8 +54,9 @@ namespace nsoftware.core
             // Inserts ".DATA" plus a counter before the last dot of the first name, so each data
             // channel gets a distinct name. The counter on the session is bumped as part of the
             // same expression, so the first data channel gets ".DATA1". A first name with no dot
-            // would make LastIndexOf return -1 and Insert throw.
-            stringBuilder.Append(temp.Insert(temp.LastIndexOf('.'), ".DATA" + (((ipw61a9)owner).r.oa.oy = ((ipw61a9)owner).r.oa.oy + 1)));
+            // gets the suffix at its end.
+            int dot = temp.LastIndexOf('.');
+            stringBuilder.Append(temp.Insert(dot < 0 ? temp.Length : dot, ".DATA" + (((ipw61a9)owner).r.oa.oy = ((ipw61a9)owner).r.oa.oy + 1)));
             for (int i2 = 1; i2 < names.Length; i2++)
             {
                 stringBuilder.Append(";").Append(names[i2]);
