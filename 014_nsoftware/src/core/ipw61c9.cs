@@ -851,6 +851,8 @@ internal class ipw61c9 : ipw61bw
 
     for(int loop_index_=0;loop_index_<oids_.g();loop_index_++)
     {
+      if(loop_index_>0)
+        sb_.a(' '); //Space
       cb_.dy((byte[])ctrls_.b(loop_index_));
       cb_.cx(4);
 
@@ -1187,11 +1189,10 @@ internal class ipw61c9 : ipw61bw
         
         int messageId_=messageBER_.am(0);
         // With the option on, a message that does not match the pending request, or arrives after
-        // it has finished, makes the method return without decoding anything or compacting the
-        // buffer.
+        // it has finished, is skipped and the next buffered message is read.
         if (ignoreUnidentifiedPackets && ((ipw61b6)this).b != null)
           if (((ipw61b6)this).b.a != messageId_ || ((ipw61b6)this).b.b)
-            return;
+            continue;
 
         ipw61d9 response_ber_= messageBER_.ar(1);
 
@@ -1270,13 +1271,13 @@ internal class ipw61c9 : ipw61bw
             resultDescription=ct(resultCode);
 
           try {
-            ah=messageBER_.aq(2);
+            ah=response_ber_.aq(3);
           } catch(ipw61bn ) {
             ah=ipw61bp.b;
           }
 
           try {
-            ai=messageBER_.aq(3);
+            ai=response_ber_.aq(4);
           } catch(ipw61bn ) {
             ai=ipw61bp.b;
           }
