@@ -422,7 +422,7 @@ namespace nsoftware.core {
     }
 
     /// <summary>
-    /// An empty string disposes oa but leaves the reference set.
+    /// An empty string disposes oa and clears the reference.
     /// </summary>
     internal void b2(String settings) {
       {
@@ -430,8 +430,10 @@ namespace nsoftware.core {
           if (settings.Length != 0)
             oa = new ipw61ed(settings);
 
-        } else if (settings.Length == 0)
+        } else if (settings.Length == 0) {
           oa.Dispose();
+          oa = null;
+        }
       }
     }
 
@@ -796,7 +798,7 @@ namespace nsoftware.core {
         ac = false;
         // When maxChunkSize has grown past the buffer, the buffer is enlarged to maxChunkSize + 1
         // so that a full chunk fits beside the reserved empty slot.
-        if (buffer.Length + 1 < maxChunkSize) {
+        if (buffer.Length < maxChunkSize + 1) {
           byte[] grown = new byte[maxChunkSize + 1];
           if (readPos <= writePos) {
             Array.Copy(buffer, readPos, grown, readPos, writePos - readPos);
