@@ -57,7 +57,7 @@ namespace nsoftware.core
 				{
 					try
 					{
-						base.nf.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.MulticastLoopback, value);
+						base.nf.SetSocketOption(SocketOptionLevel.IP, SocketOptionName.MulticastLoopback, value);
 					}
 					catch (Exception ex)
 					{
