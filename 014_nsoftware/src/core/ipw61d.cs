@@ -149,16 +149,16 @@ internal byte[] IV;
             byte[] output;
 
 
-            // Only a length that is not a whole number of blocks is padded; with Padding None such
-            // input is rejected instead.
-            if (count % inputBlockSize != 0)
+            // PKCS7 always pads; otherwise only a length that is not a whole number of blocks is
+            // padded, and with Padding None such input is rejected instead.
+            if (count % inputBlockSize != 0 || keyInfo.Padding == PaddingMode.PKCS7)
             {
                 if (keyInfo.Padding == PaddingMode.None)
                     throw new Exception("Length is not a multiple of InputBlockSize and Padding is set to None.");
 
-                // Pads up to the next block boundary; input already a multiple of the block size
-                // gets no padding at all. With block size 8 and count 13, padLength is 3 and the
-                // output is 16 bytes.
+                // Pads up to the next block boundary; with PKCS7, input already a multiple of the
+                // block size gets a whole block of padding. With block size 8 and count 13,
+                // padLength is 3 and the output is 16 bytes.
                 int padLength = inputBlockSize - count % inputBlockSize;
                 output = new byte[count + padLength];
 
