@@ -1195,7 +1195,7 @@ namespace nsoftware.core
                         {
                             throw new ipw61d7(143);
                         }
-                        if (this.currentAction != 2 && this.currentAction != 5 && this.currentAction != 4 && this.currentAction != 8 && this.currentAction != 9)
+                        if (this.currentAction != 2 && this.currentAction != 5 && this.currentAction != 12 && this.currentAction != 13 && this.currentAction != 4 && this.currentAction != 8 && this.currentAction != 9)
                         {
                             return;
                         }
