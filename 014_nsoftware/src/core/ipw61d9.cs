@@ -445,6 +445,7 @@ namespace nsoftware.core
             }
             else
             {
+                indefinite = false;
                 length = first;
             }
         }
@@ -552,12 +553,12 @@ namespace nsoftware.core
 
         internal void ay(bool value, int valueTag)
         {
-            e(value ? 255 : 0, valueTag);
+            e(value ? -1 : 0, valueTag);
         }
 
         internal void ad(bool value)
         {
-            e(value ? 255 : 0, 1);
+            e(value ? -1 : 0, 1);
         }
 
         internal void ai(int value)
