@@ -172,10 +172,11 @@ internal class ipw61da : ipw61bw {
 		int index;
 		byte[] rest;
 		byte current;
-		// Each call resets the pending data, but state carries over between calls, so a command
-		// split across two reads keeps its progress.
-		dataLength=dataStart=0;
-		pending=null;
+		// Each call resets the pending data unless a subnegotiation is still open; state carries
+		// over between calls, so a command split across two reads keeps its progress.
+		dataLength=0;
+		dataStart=(state==3) ? -2 : 0;
+		if (state!=3 && state!=4) pending=null;
 		receiveBuffer=data;
 		for (index=0; index<data.Length; index++) {
 			// Once data mode is on, everything from dataStart onward is passed through raw without
@@ -209,6 +210,8 @@ internal class ipw61da : ipw61bw {
 						// Data received before a command is delivered first, so the order of data
 						// and commands is kept.
 						flushPending();
+						dataStart=index-1;
+						dataLength=0;
 						if (current==DO) state=5;
 						else if (current==DONT) state=6;
 						else if (current==WILL) state=7;
@@ -261,6 +264,8 @@ internal class ipw61da : ipw61bw {
 					if (current==IAC) {
 						appendPending(1);
 						pending[pending.Length-1]=IAC;
+						dataStart=index-1;
+						dataLength=0;
 						state=3;
 					}
 					else if (current==SE) {
@@ -286,8 +291,13 @@ internal class ipw61da : ipw61bw {
 
 		}
 
-		// Data still counted at the end of the buffer is delivered now.
-		flushPending();
+		// Plain data still counted at the end of the buffer is delivered now; a partial
+		// subnegotiation is kept in pending until the next buffer.
+		if (state==3 || state==4) {
+			if (state==3) dataStart+=2;
+			appendPending(0);
+		}
+		else flushPending();
 	}
 
 	public virtual void cv(int command)
