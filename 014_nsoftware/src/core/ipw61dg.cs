@@ -235,9 +235,20 @@ namespace nsoftware.core
 
         this.c8(this.ee());
       }
-      else if (this.e3() == 0)
+      else
       {
-        this.dj(2);
+        int count = this.e3();
+        if (!(count >= 2 && this.dh(1).g("1.3.6.1.2.1.1.3.0") && this.dh(2).g("1.3.6.1.6.3.1.1.4.1.0")))
+        {
+          this.dj(count + 2);
+          for (int index = count - 1; index >= 0; --index)
+          {
+            ag[index + 2] = ag[index];
+            ah[index + 2] = ah[index];
+            ai[index + 2] = ai[index];
+          }
+        }
+
         this.hm(1, 67);
         this.h8(1, nsoftware.core.j2cs.ipw61s.e("1.3.6.1.2.1.1.3.0"));
         this.h5(1, ipw61b2.t(nsoftware.core.j2cs.ipw61s.e("" + this.ee())));
