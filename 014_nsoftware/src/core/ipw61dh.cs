@@ -51,6 +51,7 @@ namespace nsoftware.core
         /// Counted in 100 ms ticks; 30 ticks give up waiting after about three seconds.
         /// </summary>
         private int timerTicks = 0;
+        private readonly object timerLock = new object();
 
         internal ipw61dh(ipw61ak source, bool strict) : base((object)null)
         {
@@ -280,14 +281,28 @@ namespace nsoftware.core
 
         private void OnTimer(object state)
         {
-            timerTicks++;
-            // Stops waiting after 30 ticks, or when the sent tail is at least as long as the
-            // expected tail.
-            if (timerTicks == 30 || partialSent.Length >= partialExpected.Length)
+            bool ended = false;
+            lock (timerLock)
             {
-                timer.Dispose();
-                timer = null;
-                timerTicks = 0;
+                if (timer == null)
+                {
+                    return;
+                }
+                timerTicks++;
+                // Stops waiting after 30 ticks, or when the sent tail is at least as long as the
+                // expected tail.
+                if (timerTicks == 30 || partialSent.Length >= partialExpected.Length)
+                {
+                    timer.Dispose();
+                    timer = null;
+                    timerTicks = 0;
+                    ended = true;
+                }
+            }
+            // Retried outside the lock: a completed read calls back into the owner, which takes
+            // its own lock, while a send holds that lock and takes this one.
+            if (ended)
+            {
                 ProcessPendingReads();
             }
         }
@@ -396,16 +411,19 @@ namespace nsoftware.core
                     break;
                 }
             }
-            if (timer != null)
+            lock (timerLock)
             {
-                OnTimer(null);
+                if (timer != null)
+                {
+                    OnTimer(null);
+                }
+                else if (partialSent.Length < partialExpected.Length)
+                {
+                    // Waits in 100 ms steps for the rest of a line that is sent shorter than expected.
+                    timer = new Timer(new TimerCallback(OnTimer), null, 100, 100);
+                }
+                ProcessPendingReads();
             }
-            else if (partialSent.Length < partialExpected.Length)
-            {
-                // Waits in 100 ms steps for the rest of a line that is sent shorter than expected.
-                timer = new Timer(new TimerCallback(OnTimer), null, 100, 100);
-            }
-            ProcessPendingReads();
             // Counts only the bytes of lines taken for comparison. This can be less than size.
             return offset - start;
         }
@@ -449,6 +467,7 @@ namespace nsoftware.core
             // While the timer waits for a partial line, the request is queued with the reads.
             if (timer == null)
             {
+                request.b = request.c = true;
                 callback(request);
             }
             else
