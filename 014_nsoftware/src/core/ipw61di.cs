@@ -25,9 +25,8 @@ internal class ipw61di {
 
 	internal ipw61s a()
 	 {
-		// Each call starts right after the previous separator; a separator longer than one
-		// character leaves its other characters at the start of the next line.
-		start=end+1;
+		// Each call starts right after the previous separator.
+		start=next();
 		ipw61s line;
 		if (start<text.s()) {
 			end=text.n(ipw61s.c(separator),start);
@@ -44,9 +43,15 @@ internal class ipw61di {
 	 {
 		ipw61s rest;
 		// Returns the text after the last line read, or an empty string.
-		if ((end+1)<text.s()) rest=ipw61s.e(text.o(end+1));
+		if (next()<text.s()) rest=ipw61s.e(text.o(next()));
 		else rest=ipw61s.e("");
 		return rest;
+	}
+
+	private int next()
+	 {
+		if (end<0) return 0;
+		return end+(separator.s()>0 ? separator.s() : 1);
 	}
 
 	internal ipw61di(ipw61s value, ipw61s lineBreak) { 
