@@ -16,10 +16,14 @@ namespace nsoftware.core
         private AsyncCallback remoteResolveCallback;
         private AsyncCallback receiveCallback;
         /// <summary>
-        /// Incremented on every host change. Callbacks carrying an older id are ignored, so a slow
+        /// Incremented on every remote host change. Callbacks carrying an older id are ignored, so a slow
         /// DNS reply cannot overwrite a newer address.
         /// </summary>
         private int dnsRequestId;
+        /// <summary>
+        /// Incremented on every local host change, with the same purpose as dnsRequestId.
+        /// </summary>
+        private int localDnsRequestId;
 
         protected IPAddress localAddress;
 
@@ -574,7 +578,7 @@ namespace nsoftware.core
                 {
                     try
                     {
-                        udpSocket.SetSocketOption(SocketOptionLevel.IP, SocketOptionName.DontRoute, val);
+                        udpSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.DontRoute, val);
                     }
                     catch (Exception e)
                     {
@@ -596,7 +600,7 @@ namespace nsoftware.core
             {
                 try
                 {
-                    dontRoute = (bool)(udpSocket.GetSocketOption(SocketOptionLevel.IP, SocketOptionName.DontRoute));
+                    dontRoute = ((int)udpSocket.GetSocketOption(SocketOptionLevel.Socket, SocketOptionName.DontRoute)) != 0;
                 }
                 catch (Exception e)
                 {
@@ -688,7 +692,7 @@ namespace nsoftware.core
             {
                 if (connected)
                     throw new ipw61ds(107);
-                dnsRequestId++;
+                localDnsRequestId++;
                 localAddress = null;
                 localEndPoint = null;
                 localHost = ((val != null) ? val : "");
@@ -703,7 +707,7 @@ namespace nsoftware.core
                 {
                 }
                 e6();
-                Dns.BeginResolve(localHost, localResolveCallback, dnsRequestId);
+                Dns.BeginResolve(localHost, localResolveCallback, localDnsRequestId);
                 while (localAddress == null)
                 {
                     x(100);
@@ -724,7 +728,7 @@ namespace nsoftware.core
             ipw61g.d(s);
             try
             {
-                if (!dnsRequestId.Equals(result.AsyncState))
+                if (!localDnsRequestId.Equals(result.AsyncState))
                     return;
                 try
                 {
@@ -926,9 +930,9 @@ namespace nsoftware.core
             {
                 try
                 {
-                    receiveEndPoint = new IPEndPoint(IPAddress.Any, 0);
+                    EndPoint rep = new IPEndPoint(IPAddress.Any, 0);
                     udpSocket.BeginReceiveFrom(message, 0, maxPacketSize, SocketFlags.None,
-                      ref receiveEndPoint, receiveCallback, udpSocket);
+                      ref rep, receiveCallback, udpSocket);
                     rd = true;
                 }
                 catch (Exception e)
@@ -955,7 +959,9 @@ namespace nsoftware.core
                 {
                     // Receive errors are swallowed and the receive is rearmed. The socket check
                     // after delivery stops rearming on a socket that c7 closed.
-                    int length = udpSocket.EndReceiveFrom(ar, ref receiveEndPoint);
+                    EndPoint from = new IPEndPoint(IPAddress.Any, 0);
+                    int length = udpSocket.EndReceiveFrom(ar, ref from);
+                    receiveEndPoint = from;
                     while (!acceptData)
                     {
                         ipw61g.a(s, 100);
