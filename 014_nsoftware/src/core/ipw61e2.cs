@@ -361,17 +361,25 @@ namespace nsoftware.core {
 	}
 
 	/// <summary>
-	/// The adapter list is reloaded so the lease data reflects the release, but currentAdapter
-	/// still refers to the object read before it.
+	/// The adapter list is reloaded so the lease data reflects the release, and currentAdapter
+	/// is taken again from the reloaded list at the same index.
 	/// </summary>
 	public void es() {
 		nsoftware.Sys.Internal.Private.CIPHlpAPI.DHCPRelease(d8());
 		adapters = nsoftware.Sys.Internal.Private.CIPHlpAPI.GetAdapterInfo();
+		ReselectAdapter();
+	}
+
+	private void ReselectAdapter() {
+		if(adapters != null && adapterIndex >= 1 && adapterIndex <= adapters.Length) {
+			currentAdapter = adapters[adapterIndex - 1];
+		}
 	}
 
 	public void ef() {
 		nsoftware.Sys.Internal.Private.CIPHlpAPI.DHCPRenew(d8());
 		adapters = nsoftware.Sys.Internal.Private.CIPHlpAPI.GetAdapterInfo();
+		ReselectAdapter();
 	}
 
 	public string b3(string address) {
