@@ -250,6 +250,7 @@ namespace nsoftware.core
             // Per-response state must start clean, or the byte counts and partial lines of the
             // previous response would leak into this one.
             bodyLength = 0;
+            atLineStart = true;
             lineBuffer.y();
             ipw61g.d(base.s);
             try
@@ -273,9 +274,10 @@ namespace nsoftware.core
 
         private void ResetArticle()
         {
-            // Clears every article field, including the search parameters and raw command, so that
-            // values parsed from one article are never mixed with the next.
-            from = replyTo = wc = wd = subject = newsgroups = references = organization = otherHeaders = base.h = rawCommand = searchHeader = searchPattern = searchRange = headerName = ipw61s.e("");
+            // Clears every article field, including the raw command, so that values parsed from
+            // one article are never mixed with the next. The search parameters are kept;
+            // action 10 (ResetHeaders) clears them as well.
+            from = replyTo = wc = wd = subject = newsgroups = references = organization = otherHeaders = base.h = rawCommand = headerName = ipw61s.e("");
             articleHeaders = null;
             articleText = null;
         }
@@ -605,6 +607,7 @@ namespace nsoftware.core
                                 break;
                             case 10:
                                 ResetArticle();
+                                searchHeader = searchPattern = searchRange = ipw61s.e("");
                                 break;
                             case 9:
                                 PostArticle();
