@@ -206,9 +206,8 @@ namespace nsoftware.core
 		{
 
 			// For ranges wider than 200 ports, start up to 299 ports in, so repeated connections
-			// do not all try the same low ports first; the offset can reach or pass the range end,
-			// leaving no port to try.
-			int startOffset = (passivePortRangeEnd > passivePortRangeStart + 200) ? (int) (nsoftware.core.j2cs.ipw61v.a() % 300L) : 0;
+			// do not all try the same low ports first; the offset always stays before the range end.
+			int startOffset = (passivePortRangeEnd > passivePortRangeStart + 200) ? (int) (nsoftware.core.j2cs.ipw61v.a() % System.Math.Min(300L, (long) (passivePortRangeEnd - passivePortRangeStart))) : 0;
 
 			for (int attempt = passivePortRangeStart + startOffset; attempt < passivePortRangeEnd; attempt++) { 
 				du(attempt);
