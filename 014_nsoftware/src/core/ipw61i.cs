@@ -519,8 +519,7 @@ namespace nsoftware.core {
                 this.hl(index, 2);
                 this.ic(index, nsoftware.core.j2cs.ipw61s.e("application/octet-stream"));
                 try {
-                    nsoftware.core.j2cs.ipw61s extension = nsoftware.core.j2cs.ipw61s
-                        .e(fileName.o(fileName.w('.')));
+                    string extension = fileName.o(fileName.w('.') + 1);
                     nsoftware.core.j2cs.ipw61s[] entry;
                     if ((entry = (nsoftware.core.j2cs.ipw61s[])extensionTypes[extension]) != null) {
                         this.partFields[index][1] = entry[0];
