@@ -31,17 +31,19 @@ namespace nsoftware.core.j2cs
         }
         /// <summary>
         /// Returns the per-thread nesting counts for syncRoot, creating the table and a zero entry
-        /// for the current thread if missing. The caller must already hold the monitor, because
-        /// threadTables itself is not locked.
+        /// for the current thread if missing. The caller must already hold the monitor; threadTables
+        /// is shared across monitors and is locked on itself.
         /// </summary>
         private static Hashtable getThreadTable(object syncRoot) {
             Hashtable myThreadTable;
             System.Threading.Thread curThread = System.Threading.Thread.CurrentThread;
-            if (threadTables.ContainsKey(syncRoot)) {
-                myThreadTable = (Hashtable)(threadTables[syncRoot]);
-            } else {
-                myThreadTable = new Hashtable();
-                threadTables.Add(syncRoot, myThreadTable);
+            lock (threadTables) {
+                if (threadTables.ContainsKey(syncRoot)) {
+                    myThreadTable = (Hashtable)(threadTables[syncRoot]);
+                } else {
+                    myThreadTable = new Hashtable();
+                    threadTables.Add(syncRoot, myThreadTable);
+                }
             }
             if (!myThreadTable.Contains(curThread)) myThreadTable.Add(curThread, (int)0);
             return myThreadTable;
@@ -71,7 +73,7 @@ namespace nsoftware.core.j2cs
             // the last thread listed, otherwise just this thread's entry. The table does not grow
             // with threads that have finished.
             if (threadCount == 0) {
-                if (myThreadTable.Count == 1) threadTables.Remove(syncRoot);
+                if (myThreadTable.Count == 1) { lock (threadTables) threadTables.Remove(syncRoot); }
                 else myThreadTable.Remove(System.Threading.Thread.CurrentThread);
                 System.Threading.Monitor.Exit(syncRoot);
             }
@@ -302,9 +304,9 @@ namespace nsoftware.core.j2cs
         }
         internal static ipw61t createTempFile(string prefix, string suffix)
         {
-            // The name comes only from clock ticks mod 100003, so two calls close together can
-            // produce the same file. prefix and suffix are not used.
-            ipw61t result = new ipw61t(System.IO.Path.GetTempPath() + (DateTime.Now.Ticks % 100003L) + ".tmp");
+            // The name comes from a new GUID, so each call produces a distinct file. prefix and
+            // suffix are not used.
+            ipw61t result = new ipw61t(System.IO.Path.GetTempPath() + Guid.NewGuid().ToString("N") + ".tmp");
             return result;
         }
         internal static ipw61t c(string dir)
@@ -459,7 +461,7 @@ namespace nsoftware.core.j2cs
             buf.Append('[');
             for (int i = 0; i < vect.Count; i++) {
                 if (i > 0) buf.Append(", ");
-                buf.Append(vect[i].ToString());
+                buf.Append(vect[i] == null ? "null" : vect[i].ToString());
             }
             buf.Append(']');
             return buf.ToString();
