@@ -53,6 +53,7 @@ class ipw61a {
 	internal int[]  an  = new int[256];
 	internal byte[][]                 ao = new byte[256][];
 	internal int                    aq = 0;
+	internal bool senderMatches = true;   // sender is the target of the outstanding request
         
 	internal ipw61a(ipw61dg owner) {
 		s = owner;
@@ -479,12 +480,17 @@ class ipw61a {
 				matches &= zj.Length == 0 || s.yx.Length == 0 || ipw61j.i(zj, s.yx);
 				matches &= s.ys.Length == 0 || ipw61j.i(zh, s.ys);
 			}
+			senderMatches = matches;
 		}
 	}
 	internal void f() {
 		// Only responses and reports, not traps, are matched against the outstanding request while
-		// s.ab is non-zero. For v3 the message id must match as well.
+		// s.ab is non-zero. They must come from the request's target, and for v3 the message id
+		// must match as well.
 		if(s.ab != 0 && aj != 167 && aj != 164) { // and not trap
+			if(!senderMatches) { // sender doesn't match
+				throw new ipw61an(320);
+			}
 			if(ak == 3 && zd != s.ad) { // message ids don't match
 				throw new ipw61an(320);
 			}
@@ -701,9 +707,9 @@ class ipw61a {
 			}
 			// Any failure is kept in @as. m() still runs, so the owner is told and may reply.
 			b(error);
-			// Bit 4 of msgFlags is the reportable flag. Only then does a failure become u = 3 and
-			// ask for a report.
-			if( (zg & 4) != 0) {
+			// Bit 4 of msgFlags is the reportable flag. A failure becomes u = 3 when it is set, or
+			// when no engine or time result is pending, so the packet is not dispatched.
+			if( (zg & 4) != 0 || u == 0) {
 				u = 3;
 			}
 		}
