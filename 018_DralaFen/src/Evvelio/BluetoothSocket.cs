@@ -68,6 +68,11 @@ namespace DralaFen.Evvelio
         }
         protected virtual void Dispose(bool disposing)
         {
+            if (BTSock != IntPtr.Zero)
+            {
+                Close();
+                BTSock = IntPtr.Zero;
+            }
             if (disposing)
             {
                 ReceivedData = null;
