@@ -121,13 +121,13 @@ namespace DrasaNia
         }
 
         /// <summary>
-        /// Returns only the text before the first space: "abc def" gives "abc", and an empty box
+        /// Returns the whole entry, spaces included: "abc def" gives "abc def", and an empty box
         /// gives "".
         /// </summary>
         public string GetPassword()
         {
             string pw = PasswordTextBox.Text;
-            return pw.Split(' ')[0];
+            return pw;
         }
 
         #region Events
