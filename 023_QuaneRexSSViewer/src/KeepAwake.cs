@@ -46,7 +46,7 @@ namespace QuaneRexSSViewer
 			// Clamping to zero keeps extra Off calls from leaving a negative count.
 			if (Count <= 0)
 			{
-				if (DoneEvent != null)
+				if (DoneEvent != null && KeepAwakeThread != null)
 					DoneEvent.Set ();
 		
 				if (KeepAwakeThread != null)
