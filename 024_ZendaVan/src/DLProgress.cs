@@ -207,9 +207,9 @@ namespace ZendaVan
 					if (OnRequestResume != null)
 						OnRequestResume();
 
-					// The timer stops after an automatic resume and only starts again on the next
-					// Show.
-					ProgressTimer.Enabled = false;
+					// The timer keeps running after an automatic resume so progress requests
+					// and stall detection continue.
+					ProgressTimer.Enabled = true;
 				}
 			}
 			else
