@@ -294,16 +294,19 @@ namespace ZendaVan
                         {
                             int code = 0;
                             pos += 2;
-                            for (; char.IsDigit(html[pos]); pos++)
+                            bool hex = pos < html.Length && (html[pos] == 'x' || html[pos] == 'X');
+                            if (hex)
+                                pos++;
+                            for (; pos < html.Length && (hex ? Uri.IsHexDigit(html[pos]) : char.IsDigit(html[pos])); pos++)
                             {
-                                code *= 10;
-                                code += html[pos] - '0';
+                                code *= hex ? 16 : 10;
+                                code += hex ? Uri.FromHex(html[pos]) : html[pos] - '0';
                             }
                             char ch = (char)code;
                             if (ch == '\u00A0')
                                 ch = ' ';
                             textBuilder.Append(ch);
-                            if (html[pos] != ';')
+                            if (pos >= html.Length || html[pos] != ';')
                                 pos--;
                             break;
                         }
