@@ -245,7 +245,8 @@ namespace ZendaVan
 			this.BrowserSettings.HomePage = this.HomePageTextBox.Text=="" ? "(blank)" : this.HomePageTextBox.Text;
 			// Convert.ToInt32 throws FormatException on non-numeric text and returns 0 for null;
 			// numeric entry limits typing but not an empty field.
-			this.BrowserSettings.TextBlockMinimum = Convert.ToInt32 (this.TextBlockSizeTextBox.Text);
+			if (this.TextBlockSizeTextBox.Text.Trim() != "")
+				this.BrowserSettings.TextBlockMinimum = Convert.ToInt32 (this.TextBlockSizeTextBox.Text);
 			this.BrowserSettings.ShowLinksOnNewLine = this.LinksOnNewLineCheckBox.Checked;
 			this.BrowserSettings.LoadImages = this.LoadImagesCheckBox.Checked;
 			this.BrowserSettings.IgnoreCertErrors = this.IgnoreCertErrorsCheckBox.Checked;
