@@ -25,6 +25,7 @@ namespace ZendaVan
         string CurrentTitle = null;
         string CurrentAudioUrl = null;
         Dictionary<string, MP3Player.MP3Technology> _streamOverrides = null;
+        List<string> _asxVisited = new List<string>();
 
         public Streaming(WebBrowser wb)
         {
@@ -338,6 +339,7 @@ namespace ZendaVan
 
         string GetUrlFromASX(string filedata, out string title)
         {
+            _asxVisited.Clear();
             return GetUrlFromASX(filedata, out title, null);
         }
 
@@ -438,8 +440,8 @@ namespace ZendaVan
             if (!string.IsNullOrEmpty(url))
             {
                 // A ref that is neither mms nor ".asf" is downloaded and parsed again as ASX.
-                // lastUrl stops a ref that points to itself; a longer cycle is not detected.
-                if (string.IsNullOrEmpty(lastUrl) || lastUrl != url)
+                // lastUrl stops a ref that points to itself; refs already followed are not followed again.
+                if ((string.IsNullOrEmpty(lastUrl) || lastUrl != url) && !_asxVisited.Contains(url))
                 {
                     if (!url.StartsWith("mms://"))
                     {
@@ -449,6 +451,7 @@ namespace ZendaVan
                             string ext = Path.GetExtension(split[0]);
                             if (string.IsNullOrEmpty(ext) || ext.ToLower() != ".asf")  //if not .asf load as xml
                             {
+                                _asxVisited.Add(url);
                                 string data2 = DownloadPlaylist(url, true);
                                 string url2 = GetUrlFromASX(data2, out title, url);
                                 if (!string.IsNullOrEmpty(url2))
