@@ -2828,7 +2828,7 @@ namespace ZendaVan
 
 		private void menuItemSavePage_Click(object sender, System.EventArgs e)
 		{
-			SaveAs.Show(Path.GetFileName(CurrentWebPageTitle));
+			SaveAs.Show(CurrentWebPageTitle == null ? null : System.Text.RegularExpressions.Regex.Replace(CurrentWebPageTitle, "[\\x00-\\x1f\\\\/?:*\"<>|]", ""));
 		}
 
 		private void SaveAs_done(SaveAsDlg.enButton result, string fullname)
