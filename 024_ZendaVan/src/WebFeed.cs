@@ -168,9 +168,9 @@ namespace ZendaVan
 
                     System.Text.RegularExpressions.Regex re;
                     System.Text.RegularExpressions.Match ma;
-                    System.Text.Encoding encoding = System.Text.Encoding.Default;
-                    // Takes the charset from the Content-Type header; when it is missing or names
-                    // an unknown encoding, the system default encoding is used instead.
+                    System.Text.Encoding encoding = System.Text.Encoding.UTF8;
+                    // Takes the charset from the Content-Type header; when it is missing UTF-8 is
+                    // used, and when it names an unknown encoding the system default is used instead.
                     re = new System.Text.RegularExpressions.Regex(".*charset=([^ ;]+)");
                     ma = re.Match(response.ContentType);
                     if (ma.Success && ma.Groups.Count > 1)
