@@ -121,16 +121,22 @@ namespace ZendaVan
                                 // timeout or reset reloads only expired ones.
                                 if (milliSecsTilExpired <= 0 || iSignalIndex == (int)ThreadEvents.RefreshEvent)
                                 {
-                                    WebFeed thisFeed = new WebFeed();
-
-                                    if (thisFeed.Load(Channel.FeedUrl) == true)
+                                    try
                                     {
-                                        if (this._DB.Add(thisFeed, false) == true) bUpdatesOccurred = true;
+                                        WebFeed thisFeed = new WebFeed();
 
-                                        // After a good load the channel is next due after its Ttl,
-                                        // e.g. 30 minutes gives 1800000 ms.
-                                        milliSecsTilExpired = WebFeedCatcher.MinsToMilliSecs(Channel.Ttl);
+                                        if (thisFeed.Load(Channel.FeedUrl) == true)
+                                        {
+                                            if (this._DB.Add(thisFeed, false) == true) bUpdatesOccurred = true;
 
+                                            // After a good load the channel is next due after its Ttl,
+                                            // e.g. 30 minutes gives 1800000 ms.
+                                            milliSecsTilExpired = WebFeedCatcher.MinsToMilliSecs(Channel.Ttl);
+
+                                        }
+                                    }
+                                    catch (Exception)
+                                    {
                                     }
                                 }
 
@@ -155,8 +161,12 @@ namespace ZendaVan
                             if (bUpdatesOccurred == true && this.OnUpdated != null)
                             {
                                 // The handler runs on the UI thread, and this thread waits for it
-                                // before closing the database.
+                                // before closing the database, unless closing is signalled.
                                 IAsyncResult res = this.BeginInvoke(OnUpdated);
+                                while (!res.IsCompleted)
+                                {
+                                    if (this._Events[(int)ThreadEvents.ClosingEvent].WaitOne(100, false)) return;
+                                }
                                 this.EndInvoke(res);
                             }
 
@@ -164,7 +174,7 @@ namespace ZendaVan
                     }
                     catch (Exception)
                     {
-
+                        sleepTime = WebFeedCatcher.MinCheckTime;
                     }
                     finally
                     {
