@@ -155,7 +155,7 @@ namespace ZendaVan
 			this.TextBoxData.Name = "TextBoxData";
 			this.TextBoxData.Size = new System.Drawing.Size(163, 23);
 			this.TextBoxData.TabIndex = 1;
-			this.TextBoxData.Text = "textBox1";
+			this.TextBoxData.Text = "";
 			this.TextBoxData.UseReadingVoiceForLabel = true;
 			// 
 			// OkButton
