@@ -1148,6 +1148,7 @@ namespace QuaneRexWireless
                 rescanIndex = 0;
                 StartTimer(TIMERS_ENUM.ITMER_RESCAN);
                 ManualScan();
+                tmrReScan.Enabled = true;
             });
         }
 
@@ -1226,6 +1227,7 @@ namespace QuaneRexWireless
                     }
                     catch
                     {
+                        SetShowConnectingDialog(false);
                         StopBusyState();
                         StringBuilder errMsg = new StringBuilder();
                         errMsg.Append(String.Format(appStrings.AUTHENTICATION_ERROR_FOR_NETWORK, usedNetwork.SSID));
@@ -1780,6 +1782,7 @@ namespace QuaneRexWireless
 
             rescanIndex++;
             ManualScan();
+            tmrReScan.Enabled = true;
         }
         
         /// <summary>
