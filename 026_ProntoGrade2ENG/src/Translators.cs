@@ -638,7 +638,7 @@ namespace ProntoGrade2_ENG
 				}
 				if ((index > 0) && (word[index] == nsign))
 				{
-					if (PriorToAnumberSign.IndexOf(word[index - 1]) > 0)
+					if (PriorToAnumberSign.IndexOf(word[index - 1]) != -1)
 					{
 						findNumber = true;
 					}
