@@ -96,6 +96,7 @@ namespace nsoftware.BribeNex
 		/// </summary>
 		public Udpport(System.ComponentModel.IContainer container, String initstr)
 		{
+			if (container != null) container.Add(this);
 			String config_initstr = initstr;
 			try
 			{

@@ -32,6 +32,7 @@ public class Filemailer : Component, ipw61b1 {
 	/// given.
 	/// </summary>
 	public Filemailer(IContainer container, String initstr) {
+		if (container != null) container.Add(this);
 		String rtstr = initstr;
 		try {
 			// The inner object must exist before the indexer is built, because the indexer keeps a

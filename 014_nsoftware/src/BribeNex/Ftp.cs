@@ -29,6 +29,7 @@ public class Ftp : Component, ipw61u {
   /// All other constructors chain here. A null container and a null init string are both allowed.
   /// </summary>
   public Ftp(IContainer container, string initstr) {
+  if (container != null) container.Add(this);
   string str = initstr;
 
   // Seeds properties through the same obj calls their setters use: Account, firewall

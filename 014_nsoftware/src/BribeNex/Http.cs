@@ -131,6 +131,7 @@ namespace nsoftware.BribeNex {
 		public Http(String initstr) : this((IContainer) null, initstr){}
 
 		public Http(IContainer container, String initstr) {
+			if (container != null) container.Add(this);
 			String arg = initstr;
 			try {
 				// The indexers wrap the same obj, so they must be created after it. The calls that

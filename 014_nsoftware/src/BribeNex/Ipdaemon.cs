@@ -635,6 +635,7 @@ namespace nsoftware.BribeNex {
 		public Ipdaemon(IContainer container) : this(container, null) {}
 		public Ipdaemon(string initstr) : this((IContainer) null, initstr) {}
 		public Ipdaemon(IContainer container, string initstr) {
+			if (container != null) container.Add(this);
 			string initString;
 
 			initString = initstr;

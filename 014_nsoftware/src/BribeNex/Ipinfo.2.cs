@@ -59,6 +59,7 @@ namespace nsoftware.BribeNex {
 		/// it.
 		/// </summary>
 		public Ipinfo(IContainer container, string initstr) {
+			if (container != null) container.Add(this);
 			// A null init string is passed on as an empty string, so the call below always
 			// receives a non-null value.
 			string unlicensedMessage = initstr;

@@ -83,6 +83,7 @@ namespace nsoftware.BribeNex {
 		/// accepted.
 		/// </summary>
 		public Ldap(System.ComponentModel.IContainer container, string initstr) {
+			if (container != null) container.Add(this);
 			System.String useInitstr = initstr;
 			
 

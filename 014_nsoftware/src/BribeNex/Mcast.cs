@@ -119,6 +119,7 @@ namespace nsoftware.BribeNex
         /// </summary>
         public Mcast(IContainer container, String initstr)
         {
+			if (container != null) container.Add(this);
 			String x = initstr;
 
             try

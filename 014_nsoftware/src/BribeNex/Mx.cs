@@ -100,6 +100,7 @@ namespace nsoftware.BribeNex {
         /// this body.
         /// </summary>
         public Mx(IContainer container, string initstr) {
+            if (container != null) container.Add(this);
             String tempstr;
             tempstr = initstr;
             // Errors from the inner object while it is created or while the timeout is applied are

@@ -138,6 +138,7 @@ namespace nsoftware.BribeNex {
         /// obj null.
         /// </summary>
         public Netclock(IContainer container, string initstr) {
+            if (container != null) container.Add(this);
             String tempstr;
             tempstr = initstr;
             try {

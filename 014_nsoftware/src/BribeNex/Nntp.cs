@@ -85,6 +85,7 @@ namespace nsoftware.BribeNex {
       
       public Nntp(System.ComponentModel.IContainer container, string initstr)
       {
+         if (container != null) container.Add(this);
          string ini = initstr;
          try {
             // Wires this instance in both constructor slots, so the engine reports back through

@@ -140,6 +140,7 @@ namespace nsoftware.BribeNex {
 	/// with a container for licensing and the runtime license key specified.
 	/// </summary>
 		public Pop(IContainer container, String initstr) {
+			if (container != null) container.Add(this);
 	
 			// A null key is replaced by an empty string before registration, so the registration
 			// call never receives null.

@@ -75,6 +75,7 @@ namespace nsoftware.BribeNex {
         /// and the runtime state agree.
         /// </summary>
         public Ping(System.ComponentModel.IContainer container, string initstr) {
+            if (container != null) container.Add(this);
             string _ipwInitString = initstr;
             try {
                 /* * obj                    */

@@ -75,6 +75,7 @@ return retVal; }    }
     /// All other constructors funnel here; a null container or init string is accepted.
     /// </summary>
     public Rcp(IContainer container, string initstr) {
+      if (container != null) container.Add(this);
       try {
         // The component passes itself twice so the engine can both own it and call back through
         // the event interface methods below.

@@ -107,6 +107,7 @@ namespace nsoftware.BribeNex {
 		/// </summary>
 		public Rexec(System.ComponentModel.IContainer container, string initstr)
 		{
+			if (container != null) container.Add(this);
 			string istr = initstr;
 			// Seeds the starting property values. An ipw61bn thrown here is swallowed, so
 			// construction still completes; any seeding calls after the one that threw are then

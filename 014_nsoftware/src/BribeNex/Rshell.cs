@@ -74,6 +74,7 @@ namespace nsoftware.BribeNex {
         /// The other constructors all end up here, passing null for any argument they do not take.
         /// </summary>
         public Rshell(IContainer container, string initstr) {
+            if (container != null) container.Add(this);
             String origType = initstr;
 
             try {

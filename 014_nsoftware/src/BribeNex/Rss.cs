@@ -77,6 +77,7 @@ namespace nsoftware.BribeNex {
 		public Rss(System.ComponentModel.IContainer container) : this(container, null) {}
 		public Rss(string initstr) : this(null, initstr) {}
 		public Rss(System.ComponentModel.IContainer container, string initstr) {
+			if (container != null) container.Add(this);
 
 			String strInitString = initstr;
 

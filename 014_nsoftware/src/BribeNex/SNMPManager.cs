@@ -960,6 +960,7 @@ public class Snmpmgr : Component, ipw61y  {
   /// 60-second timeout.
   /// </summary>
   public Snmpmgr(System.ComponentModel.IContainer container, string initstr) {
+    if (container != null) container.Add(this);
     string t_initstr = initstr;
     try  {
       obj = new ipw61ae(this, this);

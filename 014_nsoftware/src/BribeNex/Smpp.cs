@@ -63,6 +63,7 @@ namespace nsoftware.BribeNex {
         public Smpp(string initstr) : this(null,initstr) { }
 
 		public Smpp(System.ComponentModel.IContainer container, string initstr) {
+			if (container != null) container.Add(this);
 			string s = initstr;
 
             try {

@@ -81,6 +81,7 @@ namespace nsoftware.BribeNex {
     /// Creates a new SMTP component.
     /// </summary>
     public Smtp(System.ComponentModel.IContainer container, String initstr) {
+      if (container != null) container.Add(this);
       String initTemp = initstr;
       try {
         // The engine receives this component twice, and the event callbacks below come back

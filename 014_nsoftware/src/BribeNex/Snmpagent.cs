@@ -100,6 +100,7 @@ namespace nsoftware.BribeNex
         /// </summary>
         public Snmpagent(System.ComponentModel.IContainer container, string initstr)
         {
+            if (container != null) container.Add(this);
             string oemkey = initstr;
 
             try

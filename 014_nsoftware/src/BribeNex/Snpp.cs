@@ -160,6 +160,7 @@ public class Snpp : System.ComponentModel.Component, nsoftware.core.ipw61ab {
 	/// All four constructors end here; a null container and a null initstr are both accepted.
 	/// </summary>
 	public Snpp(System.ComponentModel.IContainer container, string initstr) {
+		if (container != null) container.Add(this);
 		string runtimeLicense = initstr;
 
 		try {

@@ -97,6 +97,7 @@ namespace nsoftware.BribeNex {
 		/// <summary>Initializes a new instance of the Soap control with the specified container.</summary>
 		/// <param name="container">An IContainer that represents the container for the Soap.</param>
 		public Soap(IContainer container, String initstr) {
+			if (container != null) container.Add(this);
 			String LicInfo = initstr;
 
 			try {

@@ -82,6 +82,7 @@ namespace nsoftware.BribeNex{
     /// <param name='container'>An IContainer that will contain this instance.</param>
     /// <param name='initstr'>An initialization string in the form: "PropertyName1=Value1;PropertyName2=Value2;..."</param>
     public Syslog(IContainer container, string initstr){
+      if (container != null) container.Add(this);
       // A null initialization string is replaced by an empty one before being passed on.
       string ist = initstr;
 

@@ -103,6 +103,7 @@ public class Telnet :  System.ComponentModel.Component
 	/// </summary>
 	public Telnet(System.ComponentModel.IContainer container, String initstr)
 	{
+		if (container != null) container.Add(this);
 		String strInitString = initstr;
 
 		try {

@@ -67,6 +67,7 @@ internal nsoftware.core.ipw61bc obj = null;
 	/// this body.
 	/// </summary>
 	public Tftp(System.ComponentModel.IContainer container, String initstr) {
+		if (container != null) container.Add(this);
 		String j2cs_is = initstr;
 		try {
 			// The core object is created before any setter runs, since every property below

@@ -285,6 +285,7 @@ namespace nsoftware.BribeNex
     }
     
     public Webdav(System.ComponentModel.IContainer container, string initstr) {
+      if (container != null) container.Add(this);
       string __initstr = initstr;
       try {
         // The core object receives this instance twice, and Webdav implements ipw61ey, whose

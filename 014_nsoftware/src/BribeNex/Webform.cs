@@ -57,6 +57,7 @@ public Webform(string initstr)
 /// thrown partway is swallowed and the fields after it keep whatever ipw61ce set by default.
 /// </summary>
 public Webform(IContainer container, string initstr) {
+      if (container != null) container.Add(this);
       string strInitStr = initstr;
       try {
         // The component passes itself twice, so the same instance serves both roles ipw61ce takes;

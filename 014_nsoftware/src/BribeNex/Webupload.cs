@@ -80,6 +80,7 @@ namespace nsoftware.BribeNex {
 
 		[System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Usage", "CA2214:DoNotCallOverridableMethodsInConstructors")]
 		public Webupload(System.ComponentModel.IContainer container, String initstr) {
+			if (container != null) container.Add(this);
 			// Kept as a separate copy so the license check below sees the caller's string even if
 			// the setup block fails.
 			string controlKey = initstr;

@@ -89,6 +89,7 @@ namespace nsoftware.BribeNex {
     /// This constructor is used by the Form designer.
     /// </summary>
     public Whois(System.ComponentModel.IContainer container, string initstr) {
+      if (container != null) container.Add(this);
       // Builds the engine first and then applies the defaults. They match the DefaultValue
       // attributes on the properties, so those attributes and these calls must be changed
       // together. LocalHost is not set here.

@@ -71,6 +71,7 @@ namespace nsoftware.BribeNex {
     public Imap(string initstr) : this(null, initstr) {}
 
     public Imap(IContainer container, string initstr) {
+      if (container != null) container.Add(this);
       String rfc = initstr;
       try {
         // obj has to exist before the indexers are built, because each one captures it in its
