@@ -195,6 +195,71 @@ namespace CsTests
         }
 
         [Fact]
+        public void MimeTakesAnAttachedFilesTypeFromItsExtension()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "nsoftware-" + Guid.NewGuid().ToString("N") + ".jpg");
+            File.WriteAllBytes(file, AttachmentBytes);
+            try
+            {
+                Mime mime = new Mime(Key);
+                mime.PartCount = 1;
+                mime.PartDecodedFile[0] = file;
+                Assert.Equal("image/jpg", mime.PartContentType[0]);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        // Connects an Ipport to a local server that sends the given bytes, and returns the
+        // chunks of its DataIn events.
+        private static List<string> IpportReceives(byte[] sent, int expectedChunks, Action<Ipport> setUp)
+        {
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            var server = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var client = listener.AcceptTcpClient())
+                {
+                    client.GetStream().Write(sent, 0, sent.Length);
+                    // Holds the connection open until the client closes it.
+                    client.GetStream().ReadTimeout = 5000;
+                    try { client.GetStream().Read(new byte[1], 0, 1); } catch (IOException) { }
+                }
+            });
+            var chunks = new List<string>();
+            using (Ipport port = new Ipport(Key))
+            {
+                port.OnDataIn += (s, e) => chunks.Add(Encoding.ASCII.GetString(e.TextB));
+                setUp(port);
+                port.Timeout = 10;
+                port.Connect("127.0.0.1", ((System.Net.IPEndPoint)listener.LocalEndpoint).Port);
+                Stopwatch watch = Stopwatch.StartNew();
+                while (chunks.Count < expectedChunks && watch.ElapsedMilliseconds < 5000)
+                    port.DoEvents();
+            }
+            listener.Stop();
+            server.Wait();
+            return chunks;
+        }
+
+        [Fact]
+        public void IpportSplitsLinesInSingleLineModeSetBeforeConnect()
+        {
+            List<string> lines = IpportReceives(Encoding.ASCII.GetBytes("one\r\ntwo\r\n"), 2, port => port.SingleLineMode = true);
+            Assert.Equal(new[] { "one", "two" }, lines);
+        }
+
+        [Fact]
+        public void IpportDeliversALineAsLongAsMaxLineLength()
+        {
+            byte[] sent = Encoding.ASCII.GetBytes(new string('x', 3000) + "\n");
+            List<string> chunks = IpportReceives(sent, 2, port => { port.EOL = "\n"; port.Config("MaxLineLength=2049"); });
+            Assert.Equal(new[] { 2049, 951 }, chunks.Select(c => c.Length));
+        }
+
+        [Fact]
         public void HtmlmailerTurnsHtmlIntoReadableText()
         {
             Htmlmailer mailer = new Htmlmailer(Key);
