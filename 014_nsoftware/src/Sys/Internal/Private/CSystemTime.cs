@@ -17,17 +17,17 @@ namespace nsoftware.Sys.Internal.Private {
 		/// A local DateTime is converted to UTC before its fields are passed to SetSystemTime;
 		/// a UTC or Unspecified value is taken as UTC already.
 		/// </summary>
-		public static void SetSystemTime(DateTime local) {
-		if (local.Kind == DateTimeKind.Local) local = local.ToUniversalTime();
+		public static void SetSystemTime(DateTime time) {
+		if (time.Kind == DateTimeKind.Local) time = time.ToUniversalTime();
 		ipw61a systemTime = new ipw61a();
-		systemTime.a = (ushort)local.Year;
-		systemTime.b = (ushort)local.Month;
-		systemTime.c = (ushort)(ItemDataType)local.DayOfWeek;
-		systemTime.d = (ushort)local.Day;
-		systemTime.e = (ushort)local.Hour;
-		systemTime.f = (ushort)local.Minute;
-		systemTime.g = (ushort)local.Second;
-		systemTime.h = (ushort)local.Millisecond;
+		systemTime.a = (ushort)time.Year;
+		systemTime.b = (ushort)time.Month;
+		systemTime.c = (ushort)(ItemDataType)time.DayOfWeek;
+		systemTime.d = (ushort)time.Day;
+		systemTime.e = (ushort)time.Hour;
+		systemTime.f = (ushort)time.Minute;
+		systemTime.g = (ushort)time.Second;
+		systemTime.h = (ushort)time.Millisecond;
 		// Failure is reported through the platform's last error code.
 		if (!SetSystemTime(ref systemTime)) {
 		    throw new CSystemException(CSystem.GetLastError());
