@@ -1152,8 +1152,8 @@ namespace nsoftware.core
             {
                 try
                 {
-                    // Byte 9 is the first digit of the status code in "HTTP/1.x NNN"; 50 is '2'
-                    // and 52 is '4'. Any other class also fails the connection with error 118.
+                    // Byte 9 is the first digit of the status code in "HTTP/1.x NNN"; 50 is '2'.
+                    // Any other class fails the connection with error 118.
                     if (this.statusLine[9] == 50)
                     {
                         this.completeConnection();
