@@ -1,5 +1,5 @@
 // Tests of 014_nsoftware (nsoftware.BribeNex): Mime decode and encode, Netcode quoted-printable
-// and base64, Htmlmailer HTML to text, and the runtime-key check.
+// and base64, Htmlmailer HTML to text, Ipport line framing, and the runtime-key check.
 //
 // Every component's constructor runs the runtime-key check, which refuses the placeholder key
 // the mail client passes and shows its evaluation notice as a modal MessageBox. The fixture
