@@ -197,6 +197,34 @@ namespace CsTests
 		}
 
 		[Fact]
+		public void TextFieldWithoutText_OpensEmpty()
+		{
+			Form b = p.Open(WebFixture.Root + "form.html", "Name");
+			// The service's message for a field that holds no text: it has no text element.
+			p.Ui(() => b.GetType().GetMethod("OnRxedMsg", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+				.Invoke(b, new object[] { "<textbox cursor=\"0\"><label>Name</label></textbox>" }));
+			Form t = p.Form("TextBox");
+			string text = p.Ui(() => t.Controls["TextBoxData"].Text);
+			p.Ui(() => ((Button)t.Controls["CancelButton"]).PerformClick());
+			Assert.Equal("", text);
+		}
+
+		[Fact]
+		public void SettingsWithTextBlockSizeEmptied_KeepTheSize()
+		{
+			Form b = p.Open(WebFixture.Root + "second.html", "Second heading");
+			p.ClickMenu(b, "View", "Settings");
+			Form s = p.Form("Settings");
+			string size = p.Ui(() => s.Controls["TextBlockSizeTextBox"].Text);
+			p.Ui(() => s.Controls["TextBlockSizeTextBox"].Text = "");
+			p.Ui(() => ((Button)s.Controls["OKButton"]).PerformClick());
+			p.ClickMenu(b, "View", "Settings");
+			s = p.Form("Settings");
+			Assert.Equal(size, p.Ui(() => s.Controls["TextBlockSizeTextBox"].Text));
+			p.Ui(() => ((Button)s.Controls["CancelButton"]).PerformClick());
+		}
+
+		[Fact]
 		public void AddFavorite_ThenOpenItFromTheMenu()
 		{
 			Form b = p.Open(WebFixture.Root + "second.html", "Second heading");
