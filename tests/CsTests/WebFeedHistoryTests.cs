@@ -29,6 +29,10 @@ namespace CsTests
 			"<item><title>Item two</title><link>/item2.html</link><description>Second item</description><guid>i2</guid><pubDate>Mon, 14 Dec 2026 10:00:00 GMT</pubDate></item>" +
 			"</channel></rss>";
 
+		static readonly string RefsFeed = "<?xml version=\"1.0\"?><rss version=\"2.0\"><channel><title>Refs feed</title><link>/a.html</link>" +
+			"<description>One item</description><item><title>Cafe</title><link>/item1.html</link><description>Caf&amp;#xE9; number &amp;#65</description>" +
+			"<guid>r1</guid></item></channel></rss>";
+
 		/// <summary>How many entries the Atom feed (/atom.xml) has now: the newest come first.</summary>
 		public volatile int AtomEntries = 1;
 
@@ -71,6 +75,7 @@ namespace CsTests
 				try { c = http.GetContext(); } catch (Exception) { return; }
 				string path = c.Request.Url.AbsolutePath, body, type = "text/html; charset=utf-8";
 				if (path == "/feed.xml") { body = Feed; type = "application/rss+xml; charset=utf-8"; }
+				else if (path == "/refs.xml") { body = RefsFeed; type = "application/rss+xml; charset=utf-8"; }
 				else if (path == "/atom.xml") { body = Atom(); type = "application/atom+xml"; }
 				else if (path == "/a.html") body = Page("Page A", "<link rel=\"alternate\" type=\"application/rss+xml\" title=\"Test feed\" href=\"/feed.xml\">");
 				else if (path == "/b.html") body = Page("Page B");
@@ -277,6 +282,28 @@ namespace CsTests
 			p.Press(subs, "RefreshButton");
 			Thread.Sleep(2000);
 			Assert.Contains("Atom feed (0/1)", p.ListItems(subs, "WebFeedsList"));
+		}
+
+		[Fact]
+		public void FeedItemWithCharacterReferences_ShowsTheirCharacters()
+		{
+			Form b = p.Open("b.html", "Page B");
+			p.ClickMenu(b, "Tools", "Web Feeds", "Add Subscription");
+			Form add = p.Form("WebFeedAdd");
+			p.Ui(() => add.Controls["FeedUrlTextBox"].Text = p.Site + "refs.xml");
+			p.Press(add, "OkButton");
+			Assert.NotNull(p.Message("Subscribed to Refs feed"));
+
+			p.ClickMenu(b, "Tools", "Web Feeds", "View Subscriptions");
+			Form subs = p.Form("WebFeedDBViewer");
+			p.SelectFeed(subs, "Refs feed");
+			p.Press(subs, "ViewButton");
+			Form item = WebFeedHistoryFixture.Wait(() => p.Ui(() => Application.OpenForms.Cast<Form>()
+				.FirstOrDefault(f => f.GetType().Name == "WebFeedItemViewer" && f.Visible && f.Controls["TitleTextBox"].Text == "Cafe")));
+			Assert.NotNull(item);
+			// A hexadecimal reference, and a decimal one that ends the text without its semicolon.
+			Assert.Equal("Caf\u00E9 number A", p.Text(item, "DescTextBox"));
+			p.Press(item, "BackButton");
 		}
 	}
 }
