@@ -143,9 +143,9 @@ namespace ZendaVan
                 cmd.ExecuteNonQuery();
                 cmd.Dispose();
             }
-            catch (Exception e)
+            catch (Exception)
             {
-                return e == null;
+                return false;
             }
 
             return true;
