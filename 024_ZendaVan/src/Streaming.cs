@@ -535,9 +535,8 @@ namespace ZendaVan
                     }
                 }
             }
-            catch (Exception e)
+            catch (Exception)
             {
-                string msg = e.Message;
             }
             finally
             {
@@ -579,9 +578,8 @@ namespace ZendaVan
                         }
                     }
                 }
-                catch (Exception e)
+                catch (Exception)
                 {
-                    string msg = e.Message;
                 }
             }
 
