@@ -95,9 +95,9 @@ namespace ZendaVan
       {
         hitCount = Convert.ToInt32(recordsRD[HistoryDB.FieldHitCount].ToString());
         hitCount++;
-        string updataeExpr = "";
-        updataeExpr += HistoryDB.FieldHitCount + " = '" + hitCount.ToString() + "'";
-        UpdateRecords(HistoryDB.Table, HistoryDB.FieldURL + " = '" + EscapeSql(url) + "'", updataeExpr);
+        string updateExpr = "";
+        updateExpr += HistoryDB.FieldHitCount + " = '" + hitCount.ToString() + "'";
+        UpdateRecords(HistoryDB.Table, HistoryDB.FieldURL + " = '" + EscapeSql(url) + "'", updateExpr);
         Exec("UPDATE " + Table + " SET " + FieldVisited + " = @p0 WHERE " + FieldURL + " = @p1", DateTime.Now, url);
       }
       else
