@@ -10,7 +10,7 @@ namespace ZendaVan
 
         private static double MinsToMilliSecs(int mins)
         {
-            return (double)((mins * 60) * 1000);
+            return (mins * 60) * 1000;
         }
 
         private static double MinCheckTime
