@@ -352,8 +352,6 @@ namespace ZendaVan
             XmlElement element = null;
             try
             {
-                element = null;
-
                 XmlDocument xml = new XmlDocument();
                 xml.XmlResolver = null;
                 xml.LoadXml(filedata);
