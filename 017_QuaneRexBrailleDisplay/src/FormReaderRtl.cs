@@ -1,5 +1,5 @@
 // FormReader.RTLize, which SwitchForm calls on the texts it shows and speaks, is defined nowhere
-// (issue 17): written here from its callers as an extension of Pronto.FormReader.
+// else: written here from its callers as an extension of Pronto.FormReader.
 using System.Globalization;
 using Pronto;
 
