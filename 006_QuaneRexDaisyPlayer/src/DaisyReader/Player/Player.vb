@@ -637,7 +637,7 @@ Namespace DaisyReader.Player
         Dim ptrCDS As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(GetType(Win32.COPYDATASTRUCT)))
         Marshal.StructureToPtr(cds, ptrCDS, False)
         Dim result As Integer = 0
-        SendSrvMsg(&H4A, result, Hwnd.ToInt32, ptrCDS.ToInt64)
+        SendSrvMsg(Win32.WM_COPYDATA, result, Hwnd.ToInt32, ptrCDS.ToInt64)
         foundText = result <> 0
         ' Both unmanaged blocks can be freed here because SendMessage returns only after the
         ' server has handled the data.
@@ -745,7 +745,7 @@ Namespace DaisyReader.Player
                 If spData Is Nothing Then Exit Sub
                 RaiseEvent TTSTalk(spData)
                 Exit Sub
-            Case &H4A   ' WM_COPYDATA message
+            Case Win32.WM_COPYDATA
                 sData = CType(Marshal.PtrToStructure(m.LParam, GetType(Win32.COPYDATASTRUCT)), Win32.COPYDATASTRUCT)
                 Select Case sData.dwData
                     ' Each speech text gets a new id. The id is returned to the server as the
