@@ -586,7 +586,7 @@ Partial Public Class FormReader
                 ' If the stored remark holds a different number of "|"-separated items than the
                 ' list has, it is reset to the current items. Example: items a, b, c but a stored
                 ' "x|y" gives the remark "a|b|c".
-                If pseudocount And Not (Ctrl.LocData.remark.Split(CType("|", Char)).GetLength(0) = MyListBox.Items.Count) Then
+                If pseudocount And Not (Ctrl.LocData.remark.Split("|"c).GetLength(0) = MyListBox.Items.Count) Then
                     Ctrl.LocData.remark = ItemsStr
                 End If
 
