@@ -95,13 +95,13 @@ Public Class MailClient
                 RaiseEvent LOCALConversionError()
             Case util.UWM_MC_CONVERSION_PROGRESS
                 RaiseEvent LOCALConversionProgress(CType(m.WParam, Int32), CType(m.LParam, Int32))
-            Case 74
+            Case util.WM_COPYDATA
                 ' LParam points to a COPYDATASTRUCT. WParam 1 means its lpData holds an
                 ' IMAPFolderInfoStruct used to update folder counts.
                 Dim oMessageInfo As Object = Marshal.PtrToStructure(m.LParam, GetType(util.COPYDATASTRUCT))
                 Dim copyStruct As util.COPYDATASTRUCT = CType(oMessageInfo, util.COPYDATASTRUCT)
                 Select Case CType(m.WParam, Int32)
-                    Case 1
+                    Case util.eMyMailClient.Pronto
                         Dim infoStruct As Object = Marshal.PtrToStructure(copyStruct.lpData, GetType(util.IMAPFolderInfoStruct))
                         Dim ImapFolderInfo As util.IMAPFolderInfoStruct = CType(infoStruct, util.IMAPFolderInfoStruct)
                         Me.folders.UpdateIMAPFolderCount(ImapFolderInfo, Me)
