@@ -153,6 +153,7 @@ namespace nsoftware.BribeNex{
         public Dns(string initstr) : this(null, initstr) {}
 
         public Dns(IContainer container, string initstr) {
+            if (container != null) container.Add(this);
             string path = initstr;
             try {
                 // The component passes itself twice, so ipw61n can raise events back through the

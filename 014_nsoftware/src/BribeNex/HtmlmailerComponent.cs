@@ -312,6 +312,7 @@ namespace nsoftware.BribeNex {
     /// before registration runs.
     /// </summary>
     public Htmlmailer(System.ComponentModel.IContainer container, string initstr) {
+			if (container != null) container.Add(this);
 			string mInitstr = initstr;
 			try {
 				//base instance creation

@@ -205,6 +205,7 @@ namespace nsoftware.BribeNex {
         /// however the component is created, including through a designer container.
         /// </summary>
         public Icmpport(IContainer container, string initstr) {
+	if (container != null) container.Add(this);
 
             // A null initstr is never passed on; the branch below substitutes an empty string, so
             // the registration call always receives a non-null value.

@@ -427,10 +427,11 @@ namespace nsoftware.BribeNex
 		}
 
         /// <summary>
-        /// The container argument is never used in this body.
+        /// Adds itself to the container when one is given.
         /// </summary>
         public Mime(IContainer container, String initstr)
         {
+			if (container != null) container.Add(this);
 			String x = initstr;
 
             try

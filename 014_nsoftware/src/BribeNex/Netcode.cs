@@ -132,6 +132,7 @@ namespace nsoftware.BribeNex {
         /// the property it sets, or the designer will serialize the wrong defaults.
         /// </summary>
         public Netcode(IContainer container, string initstr) {
+            if (container != null) container.Add(this);
             String tempstr;
             tempstr = initstr;
             try {

@@ -54,6 +54,7 @@ internal nsoftware.core.ipw61c6 obj = null;
 	/// All public constructors end here; the container argument is not stored.
 	/// </summary>
 	public Traceroute(System.ComponentModel.IContainer container, String initstr) {
+		if (container != null) container.Add(this);
 		String j2cs_is = initstr;
 		try {
 			obj = new nsoftware.core.ipw61c6(this, this);

@@ -77,6 +77,7 @@ public Xmlp(String initstr) : this((System.ComponentModel.IContainer)null, inits
 ///   The Xmlp component provides an XML pull parsing interface.
 /// </summary>
 public Xmlp(System.ComponentModel.IContainer container, String initstr) {
+	if (container != null) container.Add(this);
 
 
   // If creating obj or any setup call throws ipw61bn, the exception is dropped and construction

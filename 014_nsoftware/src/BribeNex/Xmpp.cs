@@ -54,6 +54,7 @@ public Xmpp(String initstr) : this((System.ComponentModel.IContainer) null, init
 /// so line 77 or 79 always receives a non-null string.
 /// </summary>
 public Xmpp(System.ComponentModel.IContainer container, String initstr) {
+  if (container != null) container.Add(this);
   String internalKey = initstr;
   // If any step in this block throws ipw61bn, the remaining steps are skipped and construction
   // still completes without reporting the error. The indexers created after the failing step then

@@ -48,6 +48,7 @@ public class Ipport : System.ComponentModel.Component, nsoftware.core.ipw61du {
 	}
 	public Ipport(string initstr) : this((System.ComponentModel.IContainer)null, initstr) {}
 	public Ipport(System.ComponentModel.IContainer container, string initstr) {
+		if (container != null) container.Add(this);
 		String _initstr = initstr;
 		try {
 			obj = new nsoftware.core.ipw61a9(this, this);
