@@ -217,6 +217,50 @@ namespace CsTests
         }
 
         [Fact]
+        public void PopHeadersKeepReplyToAndTheLastHeaderLine()
+        {
+            string id = EvvelioNetMailFixture.NewId();
+            string file = Path.Combine(fx.Folder, "replyto.eml");
+            File.WriteAllText(file, "From: Tester <tester@example.org>\r\nReply-To: Answers <answers@example.org>\r\nSubject: Headers\r\n" +
+                "Message-ID: " + id + "\r\nX-Last: kept\r\n\r\nbody\r\n");
+            fx.Send(file, ServerInfo.SecurityMode.Ssl, EvvelioNetMailFixture.SmtpsPort);
+
+            POPClient pop = fx.Pop();
+            pop.GetMaildropData();
+            int n = Enumerable.Range(1, pop.MessageCount).First(i => pop.GetMessageHeaders(i).MessageID == id);
+            POPMessageInfo headers = pop.GetMessageHeaders(n);
+            Assert.Equal(new[] { "Answers <answers@example.org>" }, headers.ReplyTo);
+            Assert.EndsWith("\r\nX-Last: kept", headers.Message);
+            pop.DeleteMessage(n);
+            pop.Logout();
+            pop.Disconnect();
+        }
+
+        [Fact]
+        public void ImapConnectFailsAtOnceWhenTheServerClosesMidLine()
+        {
+            var listener = new System.Net.Sockets.TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            var server = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var client = listener.AcceptTcpClient())
+                {
+                    var stream = client.GetStream();
+                    byte[] greeting = System.Text.Encoding.ASCII.GetBytes("* OK ready\r\n* CAPABILITY IMAP4rev1");
+                    stream.Write(greeting, 0, greeting.Length);
+                    stream.Read(new byte[256], 0, 256);   // the CAPABILITY command
+                }
+            });
+            ImapClient imap = new ImapClient(true);
+            imap.Host = new ServerInfo { Host = EvvelioNetMailFixture.Server, Port = ((IPEndPoint)listener.LocalEndpoint).Port };
+            var connect = System.Threading.Tasks.Task.Run(() => imap.Connect());
+            Assert.True(System.Threading.Tasks.Task.WaitAny(new[] { connect }, TimeSpan.FromSeconds(10)) == 0, "Connect still waits after the server closed");
+            Assert.IsType<ImapException>(connect.Exception.InnerException);
+            server.Wait();
+            listener.Stop();
+        }
+
+        [Fact]
         public void MailboxesAreCreatedListedSubscribedRenamedAndDeleted()
         {
             string tag = Guid.NewGuid().ToString("N").Substring(0, 8);
