@@ -125,6 +125,47 @@ namespace CsTests
         }
 
         [Fact]
+        public void Ftp_listing_lines_give_folders_recent_hours_and_large_sizes()
+        {
+            Type ftpEntry = typeof(IStorageProvider).Assembly.GetType("Evvelio.Net.Storage.Ftp.FtpEntry");
+            Func<string, Entry> unix = line => (Entry)ftpEntry.GetMethod("FromUnixLine").Invoke(null, new object[] { line, "/" });
+            Func<string, Entry> windows = line => (Entry)ftpEntry.GetMethod("FromWindowsLine").Invoke(null, new object[] { line, "/", false });
+
+            DateTime recent = DateTime.Now.AddHours(-2);
+            recent = new DateTime(recent.Year, recent.Month, recent.Day, recent.Hour, recent.Minute, 0);
+            Entry file = unix("-rw-r--r--   1 user group 3221225472 " + recent.ToString("MMM d HH:mm", CultureInfo.InvariantCulture) + " big.iso");
+            Assert.Equal(recent, file.Date);
+            Assert.Equal(3221225472L, file.Size);
+
+            Assert.True(windows("drwxr-xr-x   1 owner    group               0 Sep 26 15:40 folder").IsFolder);
+            Assert.False(windows("-rwxr-xr-x   1 owner    group             128 Sep 26 15:40 file.txt").IsFolder);
+        }
+
+        [Fact]
+        public void Dropbox_refused_token_leaves_it_idle_and_a_file_over_2_GB_is_listed()
+        {
+            string account = TempFolder();
+            using (var big = File.Create(Path.Combine(account, "big.iso")))
+                big.SetLength(3L << 30);
+
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+            listener.Stop();
+            using (var server = new DropboxService.DropboxServer(port, account, "test-token"))
+            {
+                Environment.SetEnvironmentVariable("DROPBOX_API_V2", server.BaseAddress);
+                var dropbox = StorageProviderFactory.GetProvider(StorageProviderType.Dropbox);
+                Assert.IsType<OperationErrorEventArgs>(Await(dropbox, () => dropbox.Connect(StorageProviderCredentialsFactory.GetDropboxCredentials("key", "secret", "wrong", CultureInfo.InvariantCulture))));
+                Assert.Equal(StorageProviderState.Idle, dropbox.State);
+
+                Run(dropbox, () => dropbox.Connect(StorageProviderCredentialsFactory.GetDropboxCredentials("key", "secret", "test-token", CultureInfo.InvariantCulture)));
+                Assert.Equal(3L << 30, Child(dropbox.CurrentFolder, "big.iso").Size);
+            }
+            Directory.Delete(account, true);
+        }
+
+        [Fact]
         public void Dropbox_browse_upload_and_share_link()
         {
             string account = TempFolder(), local = TempFolder();
