@@ -142,11 +142,12 @@ namespace CsTests
         }
 
         [Fact]
-        public void Dropbox_refused_token_leaves_it_idle_and_a_file_over_2_GB_is_listed()
+        public void Dropbox_refused_token_leaves_it_idle_and_large_and_accented_files_are_listed()
         {
             string account = TempFolder();
             using (var big = File.Create(Path.Combine(account, "big.iso")))
                 big.SetLength(3L << 30);
+            File.WriteAllText(Path.Combine(account, "Grüße.txt"), "hallo");
 
             var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
@@ -161,6 +162,7 @@ namespace CsTests
 
                 Run(dropbox, () => dropbox.Connect(StorageProviderCredentialsFactory.GetDropboxCredentials("key", "secret", "test-token", CultureInfo.InvariantCulture)));
                 Assert.Equal(3L << 30, Child(dropbox.CurrentFolder, "big.iso").Size);
+                Assert.Equal("/Grüße.txt", Child(dropbox.CurrentFolder, "Grüße.txt").Path);
             }
             Directory.Delete(account, true);
         }
