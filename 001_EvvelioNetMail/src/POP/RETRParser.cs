@@ -39,7 +39,7 @@ namespace Evvelio.Net.Mail.POP
 
         private int offset;
 
-        private byte[] auxData1;
+        private byte[] heldBlankLine;
 
         private byte[] buffer;
 
@@ -105,7 +105,7 @@ namespace Evvelio.Net.Mail.POP
                 case(0):{
                         if(chars.Length == 2 && chars[0] == 0x0d && chars[1] == 0x0a)
                         {
-                            auxData1 = chars;
+                            heldBlankLine = chars;
                             endOfResponse = 1;
                         }
                         else if(chars.Length == 3 && chars[0] == 0x2e && chars[1] == 0x0d && chars[2] == 0x0a)
@@ -113,7 +113,7 @@ namespace Evvelio.Net.Mail.POP
                             endOfResponse = 2;
                             // The held CRLF, or null if none is held, is written with state
                             // already 2, which flushes the buffer.
-                            WriteToStream(auxData1);
+                            WriteToStream(heldBlankLine);
                             stream.Flush();
                             return true;
                         }
@@ -131,21 +131,21 @@ namespace Evvelio.Net.Mail.POP
                         if(chars.Length == 3 && chars[0] == 0x2e && chars[1] == 0x0d && chars[2] == 0x0a)
                         {
                             endOfResponse = 2;
-                            WriteToStream(auxData1);
+                            WriteToStream(heldBlankLine);
                             stream.Flush();
                             return true;
                         }
                         else if(chars.Length == 2 && chars[0] == 0x0d && chars[1] == 0x0a)
                         {
                             endOfResponse = 1;
-                            WriteToStream(auxData1);
-                            auxData1 = chars;
+                            WriteToStream(heldBlankLine);
+                            heldBlankLine = chars;
                         }
                         else
                         {
                             endOfResponse = 0;
-                            WriteToStream(auxData1);
-                            auxData1 = null;
+                            WriteToStream(heldBlankLine);
+                            heldBlankLine = null;
                             WriteToStream(chars);
                         }
 

@@ -22,9 +22,9 @@ namespace Evvelio.Net.Mail.POP
         /// </summary>
         private bool isMLResponse;
         private bool incompleteSubject;
-        private string auxData1;
+        private string heldBlankLine;
         /// <summary>
-        /// 0 = reading lines, 1 = a bare CRLF line is held in auxData1, 2 = terminating "." seen
+        /// 0 = reading lines, 1 = a bare CRLF line is held in heldBlankLine, 2 = terminating "." seen
         /// and headers parsed.
         /// </summary>
         private int endOfResponse;
@@ -89,14 +89,14 @@ namespace Evvelio.Net.Mail.POP
                     {
                         if(dataString == "\r\n")
                         {
-                            auxData1 = dataString;
+                            heldBlankLine = dataString;
                             endOfResponse = 1;
                         }
                         else if (dataString == ".\r\n")
                         {
                             // The held CRLF is appended before parsing; TrimHeaderData strips
                             // the trailing CRLFs.
-                            responseData.Append(auxData1);
+                            responseData.Append(heldBlankLine);
                             ParseHeaderData(responseData.ToString());
                             endOfResponse = 2;
                             return true;
@@ -109,7 +109,7 @@ namespace Evvelio.Net.Mail.POP
                     {
                         if(dataString == ".\r\n")
                         {
-                            responseData.Append(auxData1);
+                            responseData.Append(heldBlankLine);
                             ParseHeaderData(responseData.ToString());
                             endOfResponse = 2;
                             return true;
@@ -119,14 +119,14 @@ namespace Evvelio.Net.Mail.POP
                             // Consecutive blank lines: flush the previous one and hold the new
                             // one.
                             endOfResponse = 1;
-                            responseData.Append(auxData1);
-                            auxData1 = dataString;
+                            responseData.Append(heldBlankLine);
+                            heldBlankLine = dataString;
                         }
                         else
                         {
                             endOfResponse = 0;
-                            responseData.Append(auxData1);
-                            auxData1 = null;
+                            responseData.Append(heldBlankLine);
+                            heldBlankLine = null;
                             responseData.Append(dataString);
                         }
                         break;
