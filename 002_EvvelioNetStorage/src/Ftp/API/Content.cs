@@ -21,9 +21,8 @@ namespace Evvelio.Net.Storage.Ftp.API {
 
 				FtpResult result;
 				DataConnection dataConnection;
-				// Inverted flag: true means not canceled, and it is set to false only when
-				// oc.Cancel is seen.
-				bool cancel_ = true;
+				// Set to false only when oc.Cancel is seen.
+				bool notCanceled = true;
 				// The data connection is opened before RETR is sent, so the transfer socket exists
 				// when the server answers 150 or 125.
 				result = connection.OpenDataConnection(out dataConnection);
@@ -44,7 +43,7 @@ namespace Evvelio.Net.Storage.Ftp.API {
 								// fire notification
 								prog(bytesReceived);
 								if (oc.Cancel) {// check for operation canceled
-									cancel_ = false;
+									notCanceled = false;
 									break;
 								}
 								n = dataConnection.Read(buffer, 0, buffer.Length);
@@ -85,7 +84,7 @@ namespace Evvelio.Net.Storage.Ftp.API {
 				if (_response == null)
 					result = FtpResult.Error("Error downloading ");
 				else
-					if (!cancel_)
+					if (!notCanceled)
 						result = FtpResult.CanceledByUser("Download Canceled by user");
 				else if(!FtpResponse.IsCompletedOK(_response))
 					result = FtpResult.Error("Error Downloading", _response); 
@@ -96,7 +95,7 @@ namespace Evvelio.Net.Storage.Ftp.API {
 		public void BeginUpload(Connection connection, string localFilePath, Action<FtpResult, Object> doneCallback, Action<long> progressCallback, OperationControl oc) {
 			FtpCommand.BeginExecute(control, null, delegate(Action<long> prog) {
 				FtpResult result;
-				bool cancel_ = true;
+				bool notCanceled = true;
 				try {
 					// FileShare.None keeps the file locked against other writers while it uploads;
 					// a missing file raises an IOException caught below.
@@ -109,7 +108,7 @@ namespace Evvelio.Net.Storage.Ftp.API {
 							FtpResponse response = connection.SendCommand("STOR " + Path.GetFileName(localFilePath));
 							if (response.Id == 150 || response.Id == 125) {
 								try {
-									cancel_ = SendFile(fs, dataConnection, connection, prog, oc);
+									notCanceled = SendFile(fs, dataConnection, connection, prog, oc);
 								} catch (Exception e) {
 									result = FtpResult.Error("Error uploading: " + e.Message);
 								}
@@ -125,7 +124,7 @@ namespace Evvelio.Net.Storage.Ftp.API {
 						}
 						fs.Close();
 						// A cancel overrides every other result, including OK.
-						if(!cancel_)
+						if(!notCanceled)
 							result = FtpResult.CanceledByUser("Uploading canceled by user");
 					}
 				} catch (IOException e) { 
@@ -141,12 +140,12 @@ namespace Evvelio.Net.Storage.Ftp.API {
 		bool SendFile(System.IO.FileStream fs, DataConnection dataConnection, Connection connection ,Action<long> prog, OperationControl oc) {
 			long bytesSent = 0;
 			int n = 0;
-			bool cancel_ = true;
+			bool notCanceled = true;
 			int lastNoop = Environment.TickCount;
 			do {
 				prog(bytesSent);
 				if (oc.Cancel) {
-					cancel_ = false;
+					notCanceled = false;
 					break;
 				}
 				n = fs.Read(buffer, 0, buffer.Length);
@@ -163,7 +162,7 @@ namespace Evvelio.Net.Storage.Ftp.API {
 				
 
 			} while (n > 0);
-			return cancel_;
+			return notCanceled;
 		}
 		#endregion
 	}
