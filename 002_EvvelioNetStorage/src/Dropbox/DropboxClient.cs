@@ -215,12 +215,12 @@ namespace Evvelio.Net.Storage.Dropbox {
 					FireError(op, result, meta);
 					return;
 				}
-				DropboxEntry folder = new DropboxEntry(meta as Hashtable, culture);
+				DropboxEntry newEntry = new DropboxEntry(meta as Hashtable, culture);
 				Entry parent = entry.Parent;
 				parent.RemoveChild(entry);
 				// The new entry is added to entry.Parent after entry was removed, so this relies
 				// on RemoveChild leaving entry.Parent in place.
-				entry.Parent.AddChild(folder);
+				entry.Parent.AddChild(newEntry);
 				FireOperationComplete(Operation.MoveEntry);
 			});
 		}
@@ -262,8 +262,8 @@ namespace Evvelio.Net.Storage.Dropbox {
 					return;
 				}
 				// create the new dropbox entry from the metadata
-				DropboxEntry folder = new DropboxEntry(meta as Hashtable, culture);
-				destination.AddChild(folder);
+				DropboxEntry newEntry = new DropboxEntry(meta as Hashtable, culture);
+				destination.AddChild(newEntry);
 				FireOperationComplete(Operation.CopyEntry, destination);
 			});
 		}
@@ -282,10 +282,10 @@ namespace Evvelio.Net.Storage.Dropbox {
 					FireError(op, result, meta);
 					return;
 				}
-				DropboxEntry folder = new DropboxEntry(meta as Hashtable, culture);
+				DropboxEntry newEntry = new DropboxEntry(meta as Hashtable, culture);
 				Entry parent = source.Parent;
 				parent.RemoveChild(source);
-				destination.AddChild(folder);
+				destination.AddChild(newEntry);
 				FireOperationComplete(Operation.MoveEntry, destination);
 			});
 		}
