@@ -217,10 +217,10 @@ namespace Evvelio.Net.Storage.Ftp {
 					byte b = this.internalBuffer.Dequeue();
 					responseBytes.Add(b);
 
-					if(b == UTF8Encoding.UTF8.GetBytes("\r")[0])
+					if(b == '\r')
 						hasTerminator = true;
 					else {
-						if(b == UTF8Encoding.UTF8.GetBytes("\n")[0])
+						if(b == '\n')
 							if(hasTerminator)
 								break;
 						hasTerminator = false;
