@@ -771,9 +771,9 @@ Public Class FTP
             Return ""
         End Function
 
-        Public Function Size() As Int32
+        Public Function Size() As Long
             If entry Is Nothing Then Return 0
-            Return Convert.ToInt32(entry.Size)
+            Return entry.Size
         End Function
 
         Public Sub New(account As FTP_Account, entry As Entry)
