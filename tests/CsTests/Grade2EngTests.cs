@@ -41,6 +41,26 @@ public class Grade2EngTests
     }
 
     [Fact]
+    public void Spelling_ADigitAfterAHyphenAndTheNumberSign_GivesTheNumber()
+    {
+        // The shipped spelling tables are empty; for this case ⠁ is "1" as a number and "a" as a letter.
+        string table = Pronto.Strings.Pathes.SpeechParser(1033) + "\\English.btb", shipped = System.IO.File.ReadAllText(table);
+        try
+        {
+            System.IO.File.WriteAllText(table, "[Grade 2]\n0x2801=a\n[USA Numeric]\n0x2801=1\n");
+            var codes = (System.Collections.Generic.List<Pronto.BrailleCoding.BrailleCodeObject>)
+                Translators.GetType().GetMethod("GetTranslators").Invoke(Translators, null);
+            var g2 = codes.Single(c => c.ToString() == "USA English contracted braille");
+            // "pre-1990": the hyphen is the first cell that may stand before a number sign.
+            Assert.Equal("1", g2.SpellBraille("⠏⠗⠑⠤⠼⠁⠊⠊⠚", g2.BrlCuID, 5).content);
+        }
+        finally
+        {
+            System.IO.File.WriteAllText(table, shipped);
+        }
+    }
+
+    [Fact]
     public void GetTranslators_ListsContractedBraille_WhenItsSelfTestPasses()
     {
         // GetTranslators adds it only when "The" contracts to the capital sign and the one-cell "the".
