@@ -260,6 +260,20 @@ namespace CsTests
 			p.Answer("OK");
 			Assert.NotNull(ViewerFixture.Wait(() => p.Ui(() => v.Visible ? null : "hidden")));
 		}
+
+		[Fact]
+		public void PasswordWithASpace_OpensTheDocument()
+		{
+			string enc = Path.Combine(p.Dir, "spaced.pdf");
+			File.Delete(enc);
+			Process.Start("qpdf", "--encrypt \"open sesame\" owner 256 -- " + pdf + " " + enc).WaitForExit();
+			Form v = Open(enc);
+			Form pw = p.Form("Password");
+			Assert.NotNull(pw);
+			p.SetText(pw, "PasswordTextBox", "open sesame");
+			p.Press(pw, "OkButton");
+			Assert.Equal("First page line one.", p.WaitText(v, "PDFViewerIPC", "First page"));
+		}
 	}
 
 	[Collection("Viewers")]
