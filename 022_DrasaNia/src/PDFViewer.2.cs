@@ -180,7 +180,7 @@ namespace DrasaNia
 			{
 				// Last one signalled
 				// Send stop message
-				if (DoneEvent != null)
+				if (DoneEvent != null && KeepAwakeThread != null)
 					DoneEvent.Set();
 				// Wait for the thread to finish
 				if (KeepAwakeThread != null)
