@@ -176,14 +176,14 @@ namespace DralaFen
                     if (reader.Name == "BTD")
                     {
                         reader.MoveToAttribute("name");
-                        if (reader.Value.ToString() != string.Empty)
+                        if (reader.Value != string.Empty)
                         {
                             // A named entry is listed only if its name starts with "Pronto" or
                             // "Vario", ignoring case.
-                            if ((reader.Value.ToString().StartsWith("Pronto", StringComparison.InvariantCultureIgnoreCase)) || (reader.Value.ToString().StartsWith("Vario", StringComparison.InvariantCultureIgnoreCase)))
+                            if ((reader.Value.StartsWith("Pronto", StringComparison.InvariantCultureIgnoreCase)) || (reader.Value.StartsWith("Vario", StringComparison.InvariantCultureIgnoreCase)))
                             {
                                 BTDevice device = new BTDevice();
-                                device.Name = reader.Value.ToString();
+                                device.Name = reader.Value;
                                 reader.MoveToAttribute("addr");
                                 // addr is parsed as hexadecimal; for example, "A1B2" gives 41394.
                                 device.Address = ulong.Parse(reader.Value, NumberStyles.HexNumber);
@@ -196,11 +196,11 @@ namespace DralaFen
                             // one of these two values. Its address string then serves as its
                             // display name.
                             reader.MoveToAttribute("cod");
-                            if (reader.Value.ToString() == "10092800" || reader.Value.ToString() == "1344")
+                            if (reader.Value == "10092800" || reader.Value == "1344")
                             {
                                 BTDevice device = new BTDevice();
                                 reader.MoveToAttribute("addr");
-                                device.Name = reader.Value.ToString();
+                                device.Name = reader.Value;
                                 device.Address = ulong.Parse(reader.Value, NumberStyles.HexNumber);
                                 ListBoxPairedDevices.Items.Add(device);
                             }
