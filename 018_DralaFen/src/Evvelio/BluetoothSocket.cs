@@ -27,7 +27,7 @@ namespace DralaFen.Evvelio
         public BluetoothSocket()
         {
             BTSock = CreateBTSocket();
-            ReceivedData = new byte[1024];
+            ReceivedData = new byte[Constants.MAX_RECEIVED_BUFFER_LENGTH];
         }
 
         public bool Connect(ulong RemoteAddress)
