@@ -1089,7 +1089,7 @@ namespace QuaneRexSSViewer
 			while (c > 0)
 			{
 				int base26 = (c - 1) % 26;
-				char[] digit = {((char)(((int)'A')+base26))};
+				char[] digit = {(char)('A'+base26)};
 				sbBrl.Insert(0, digit);
 				sbSpk.Insert(0, digit[0].ToString() + " ");
 				c = (c - 1) / 26;

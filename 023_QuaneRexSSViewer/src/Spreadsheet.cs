@@ -289,7 +289,7 @@ namespace QuaneRexSSViewer
 			for(;c > 0; c = (c - 1) / 26)  // column letter conversion
 			{
 				int rem = (c - 1) % 26;
-				ch[0] = (char)((int)'A'+rem);
+				ch[0] = (char)('A'+rem);
 				sb.Insert(0, ch);
 			}
 
