@@ -94,18 +94,18 @@ namespace DrasaNia
 		/// </summary>
 		public string GetUrl()
 		{
-			String all, url = null;
+			String line, url = null;
 
 			try
 			{
 				StreamReader sr = new StreamReader(Filename);
-				while ((all = sr.ReadLine()) != null)
+				while ((line = sr.ReadLine()) != null)
 				{
 					// Only the first line starting with the case-sensitive "URL=" is used; the
 					// rest of the file is ignored.
-					if (all.StartsWith(UrlMark, StringComparison.Ordinal))
+					if (line.StartsWith(UrlMark, StringComparison.Ordinal))
 					{
-						url = all.Substring(UrlMark.Length);
+						url = line.Substring(UrlMark.Length);
 						break;
 					}
 				}
