@@ -579,8 +579,7 @@ namespace QuaneRexSSViewer
 				return;
 			}
 
-			string filename = fn;
-			filename = Pronto.Strings.Pathes.filename(filename);
+			string filename = Pronto.Strings.Pathes.filename(fn);
 			string msg = s.Replace(fileParameter, filename);
 
 			StandardDialogs.MsgBox.ShowMessage(msg, StandardDialogs.MsgBox.enMessageType.hint);
