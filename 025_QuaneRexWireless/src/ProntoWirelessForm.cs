@@ -712,7 +712,7 @@ namespace QuaneRexWireless
                 {
                     // A candidate with zero signal quality has already been popped but is not
                     // tried. The next candidate waits for a later call.
-                    if ((int)candidate.SignalQuality != 0)
+                    if (candidate.SignalQuality != WLAN.StrengthType.NoSignal)
                     {
                         log.WriteLine("NET NAME: " + candidate.SSID);
 
@@ -1373,11 +1373,11 @@ namespace QuaneRexWireless
                 Network curNet = WLAN.Connected;
 
                 // The && parts bind tighter than ||, so this reads (A) || (B). A: the current
-                // network reports a quality of zero or below. B: its quality is under 3 while the
-                // top of the stack is a different AP with quality 3 or more. For example, current
-                // 2 and top 4 triggers a roam; current 2 and top 2 does not.
-                if (curNet != null && (int)curNet.SignalQuality <= 0
-                    || curNet != null && (int)curNet.SignalQuality < 3 && autoConnectStack.Peek() != null && autoConnectStack.Peek().Mac != curNet.Mac && (int)autoConnectStack.Peek().SignalQuality >= 3)
+                // network reports no signal. B: its quality is under Good while the top of the
+                // stack is a different AP with quality Good or better. For example, current Low and
+                // top VeryGood triggers a roam; current Low and top Low does not.
+                if (curNet != null && curNet.SignalQuality <= WLAN.StrengthType.NoSignal
+                    || curNet != null && curNet.SignalQuality < WLAN.StrengthType.Good && autoConnectStack.Peek() != null && autoConnectStack.Peek().Mac != curNet.Mac && autoConnectStack.Peek().SignalQuality >= WLAN.StrengthType.Good)
                 {
                     WLAN.Disconnect(curNet);
                     // After the drop, the 1 s auto-connect timer calls AutomaticConnect, which
