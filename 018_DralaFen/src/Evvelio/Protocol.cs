@@ -39,7 +39,7 @@ namespace DralaFen.Evvelio
                     {
                         if (CellCountReceived != null)
                         {
-                            CellCountReceived((Int32)it.Data[0]);
+                            CellCountReceived(it.Data[0]);
                         }
                         return;
                     }
