@@ -708,9 +708,7 @@ namespace ProntoGrade2_ENG
 
 				unt[i] = (char)ai;
 			}
-			string result = new string(unt);
-
-			return result;
+			return new string(unt);
 		}
 
 		char[] UnicodeBrlToASCIIbrl;
@@ -765,8 +763,7 @@ namespace ProntoGrade2_ENG
 					ch = (char)(ai & ~0x20);
 				asciiString[i] = ch;
 			}
-			string result = new string(asciiString);
-			return result;
+			return new string(asciiString);
 
 		}
 
