@@ -796,11 +796,11 @@ namespace DrasaNia
 			UrlFile url = new UrlFile( filename );
 			if ( url.PutUrl( uri ) )
 			{
-				bool filedConsumed = false;
+				bool fileConsumed = false;
 				// Another application must claim the .url file; if none does, the user gets an
 				// error naming the link.
-				Pronto.AppManager.OfferFile( filename, null, ref filedConsumed );
-				if ( filedConsumed == false )
+				Pronto.AppManager.OfferFile( filename, null, ref fileConsumed );
+				if ( fileConsumed == false )
 				{
 					string msg = Strings.FailedToOpenURIMsg.Replace( "_X_", uri );
 					MsgBox.Show( msg, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, null );
