@@ -1,6 +1,5 @@
 using System;
 using System.Security;
-using ItemDataType = System.UInt32;
 
 
 using nsoftware.core;
@@ -212,7 +211,7 @@ internal abstract class DecryptingTransform
 
             // Decryption accepts only whole blocks, so a ciphertext whose length is not a multiple
             // of the block size is rejected here rather than truncated.
-            if (count % ((ItemDataType)inputBlockSize) != 0)
+            if (count % ((uint)inputBlockSize) != 0)
                 throw new Exception("Length must be a multiple of InputBlockSize.");
 
 
@@ -344,14 +343,14 @@ internal abstract class HashFunction: ipw61b4, IDisposable
     internal partial class Sha1HashFunction
         : HashFunction
     {
-        private ItemDataType[] state = new ItemDataType[20];
+        private uint[] state = new uint[20];
 	private int bufferLength=0;
 
 	//64-byte message block buffer
 	private byte[] buffer=new byte[64];
 	//message length in bits, high and low words
-	private ItemDataType lengthHigh=0;
-	private ItemDataType lengthLow=0;
+	private uint lengthHigh=0;
+	private uint lengthLow=0;
 	private bool finalized=false;
 
 	//set when the message length counter overflows
@@ -471,7 +470,7 @@ internal abstract class HashFunction: ipw61b4, IDisposable
 		}
 	}
 
-	private static ItemDataType[] roundConstants = new ItemDataType[4] {
+	private static uint[] roundConstants = new uint[4] {
 		0x5A827999, 0x6ED9EBA1, 0x8F1BBCDC, 0xCA62C1D6
 	};
     }
@@ -480,10 +479,10 @@ internal abstract class HashFunction: ipw61b4, IDisposable
         : HashFunction
     {
         //the state (buffer) of the MD5 object, 4 * 32 bits
-	private ItemDataType[] state = new ItemDataType[4];
+	private uint[] state = new uint[4];
 
 	//number of bits hashed, least significant word first
-	private ItemDataType[] bitCount = new ItemDataType[2];
+	private uint[] bitCount = new uint[2];
 
 	//64-byte buffer for the transform method
 	private byte[] buffer = new byte[64];
@@ -515,14 +514,14 @@ internal abstract class HashFunction: ipw61b4, IDisposable
 		int index = (int)((bitCount[0] >> 3) & (64 - 1));
 
 		//update the number of bits
-		bitCount[0] += (ItemDataType)(count << 3);
+		bitCount[0] += (uint)(count << 3);
 		// An unsigned sum smaller than what was added means the low word wrapped, so one is
 		// carried into the high word.
-		if (bitCount[0] < (ItemDataType)(count << 3))
+		if (bitCount[0] < (uint)(count << 3))
 			bitCount[1]++;  // overflow to msb
 
 		// Adds the bits of count << 3 that do not fit in the low 32 bits.
-		bitCount[1] += (ItemDataType)(count >> 29);
+		bitCount[1] += (uint)(count >> 29);
 
 		//transform as many times as possible
 		int partLength = 64 - index;
@@ -558,10 +557,10 @@ internal abstract class HashFunction: ipw61b4, IDisposable
 		byte[] lengthBytes = Encode(bitCount);
 
 		//the number of bytes mod 64
-		ItemDataType index = ((bitCount[0] >> 3) & (64 - 1));
+		uint index = ((bitCount[0] >> 3) & (64 - 1));
 
 		//pad up to 56 bytes mod 64
-		ItemDataType padLength;
+		uint padLength;
 		// Pads to 56 bytes modulo 64 so that the 8-byte length ends a block; from index 56 or
 		// above, padding runs into the next block, e.g. index 60 needs 60 bytes.
 		if (index < 56) {
@@ -589,10 +588,10 @@ internal abstract class HashFunction: ipw61b4, IDisposable
         //convert the int array to a byte array, least significant byte first
         byte[] Encode (uint[] words)
         {
-            ItemDataType length = (ItemDataType)(words.Length * 4);
+            uint length = (uint)(words.Length * 4);
             byte[] bytes = new byte[length];
 
-            ItemDataType word = 0, pos = 0;
+            uint word = 0, pos = 0;
             while (pos < length)
             {
                 //store LSB first
@@ -613,8 +612,8 @@ internal abstract class HashFunction: ipw61b4, IDisposable
 	private void Transform(byte[] block)
     {
 	// Every step writes the working copy; the state words change only at the end of the block.
-	ItemDataType h0 = state[0], h1 = state[1], h2 = state[2], h3 = state[3];
-        ItemDataType[] x = Decode(block);
+	uint h0 = state[0], h1 = state[1], h2 = state[2], h3 = state[3];
+        uint[] x = Decode(block);
 
 	//first round
 	h0 = h1 + RotateLeft(h0 + ((h1 & h2) | (~h1 & h3)) + x[ 0] + 0xd76aa478, 7);
@@ -695,22 +694,22 @@ internal abstract class HashFunction: ipw61b4, IDisposable
 	state[3] += h3;
 	}
 
-	private static ItemDataType RotateLeft(ItemDataType value, int bits)
+	private static uint RotateLeft(uint value, int bits)
 	{
 		// Shift counts used here are between 4 and 23, so neither shift is 0 or 32.
 		return (value << bits) | (value >> (32 - bits));
 	}
 
-	ItemDataType[] Decode(byte[] block)
+	uint[] Decode(byte[] block)
         {
         int wordCount = block.Length / 4;
-        ItemDataType[] words = new ItemDataType[wordCount];
+        uint[] words = new uint[wordCount];
 
 		int pos = 0;
 		for (int i = 0; i < wordCount; i++)
 		{
             //convert byte array into int array, least significant byte first
-			words[i] = ((ItemDataType)block[pos++]) | (((ItemDataType)block[pos++]) << 8) | (((ItemDataType)block[pos++]) << 16) | (((ItemDataType)block[pos++]) << 24);
+			words[i] = ((uint)block[pos++]) | (((uint)block[pos++]) << 8) | (((uint)block[pos++]) << 16) | (((uint)block[pos++]) << 24);
 		}
 
 		return words;

@@ -2,7 +2,6 @@ using System;
 using System.Runtime.InteropServices;
 using System.Security;
 using nsoftware.Sys.Internal.Private;
-using ItemDataType = System.Int32;
 
 
 namespace nsoftware.Sys.Internal.Private {
@@ -22,7 +21,7 @@ namespace nsoftware.Sys.Internal.Private {
 		ipw61a systemTime = new ipw61a();
 		systemTime.a = (ushort)time.Year;
 		systemTime.b = (ushort)time.Month;
-		systemTime.c = (ushort)(ItemDataType)time.DayOfWeek;
+		systemTime.c = (ushort)time.DayOfWeek;
 		systemTime.d = (ushort)time.Day;
 		systemTime.e = (ushort)time.Hour;
 		systemTime.f = (ushort)time.Minute;
