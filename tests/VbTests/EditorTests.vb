@@ -232,7 +232,7 @@ Public Class EditorTests
         Assert.True(first >= 0 AndAlso first < second AndAlso second < third, log)
         Assert.Contains(" BRAILLE ⡞⠓⠊⠗⠙⠀⠑⠝⠙⠎", log)
     End Sub
-    ''' <summary>Grade 2 in the Editor (issue 7): contract the whole file with the English translator and decontract it back.</summary>
+    ''' <summary>Grade 2 in the Editor: contract the whole file with the English translator and decontract it back.</summary>
     <Fact>
     Public Sub Grade2_ContractAndDecontractWholeFile()
         NewFile("h006_g2.txt", "The house is in the city.")
@@ -353,7 +353,7 @@ Public Class EditorTests
         Assert.Equal("\Flashdisk\h006_b.txt", FParam().fullname)
         Assert.Equal("B", ForegroundText())
     End Sub
-    ''' <summary>Typing contracted (issue 7): a word typed in contracted braille goes through Grade2Input and is written in print.</summary>
+    ''' <summary>Typing contracted: a word typed in contracted braille goes through Grade2Input and is written in print.</summary>
     <Fact>
     Public Sub TypeContracted_WordIsWrittenInPrint()
         NewFile("h006_g2type.txt", "The ")
