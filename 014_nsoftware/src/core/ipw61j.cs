@@ -1,7 +1,7 @@
 namespace nsoftware.core {
     /// <summary>
     /// The growable byte buffer, under the short name the library calls it by. Every member hands
-    /// on to ByteBuffer (core/ByteBuffer.2.cs), the same class under its readable name.
+    /// on to ByteBuffer (core/ByteBuffer.cs), the same class under its readable name.
     /// </summary>
     internal class ipw61j : ByteBuffer {
         internal ipw61j a(byte value) { Append(value); return this; }
