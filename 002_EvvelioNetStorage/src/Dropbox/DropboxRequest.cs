@@ -145,18 +145,7 @@ namespace Evvelio.Net.Storage.Dropbox
                         ProcessWebException(Operation.Download, ex, doneCallback);
                     }
                 }
-                catch (IOException ex)
-                {
-                    if (control.InvokeRequired)
-                    {
-                        control.Invoke(new Action(() => doneCallback(Operation.Download, DropboxRequestResult.Error(-1, false, ex.Message), null)));
-                    }
-                    else
-                    {
-                        doneCallback(Operation.Download, DropboxRequestResult.Error(-1, false, ex.Message), null);
-                    }
-                }
-                catch (UnauthorizedAccessException ex)
+                catch (Exception ex) when (ex is IOException || ex is UnauthorizedAccessException)
                 {
                     if (control.InvokeRequired)
                     {
@@ -231,14 +220,7 @@ namespace Evvelio.Net.Storage.Dropbox
                     }
                     else
                     {
-                        if (control.InvokeRequired)
-                        {
-                            control.Invoke(new Action(() => doneCallback(Operation.Upload, DropboxRequestResult.Canceled("upload canceled by user"), null)));
-                        }
-                        else
-                        {
-                            doneCallback(Operation.Upload, DropboxRequestResult.Canceled("upload canceled by user"), null);
-                        }
+                        ProcessUploadCanceled(doneCallback);
                     }
                 }
                 catch (WebException ex)
