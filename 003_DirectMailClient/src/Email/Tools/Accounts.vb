@@ -103,10 +103,11 @@ Public Class Accounts
 		If String.IsNullOrEmpty(sAccountEmailAddress) Then Return Nothing
 		If oAccs.Count > 0 Then
 			For Each account As Account In oAccs
-				' Matches when the given text contains the account address, so a "Name <address>"
-				' string also matches, and the first hit wins. An account with an empty address
-				' matches any text.
-				If sAccountEmailAddress.IndexOf(account.sEmailAddress) > -1 Then Return account
+				' Matches when the given text is the account address or contains it in angle brackets,
+				' so a "Name <address>" string also matches, and the first hit wins. An account with an
+				' empty address matches nothing.
+				If String.IsNullOrEmpty(account.sEmailAddress) Then Continue For
+				If sAccountEmailAddress = account.sEmailAddress OrElse sAccountEmailAddress.IndexOf("<" & account.sEmailAddress & ">") > -1 Then Return account
 			Next
 		End If
 		Return Nothing
