@@ -69,8 +69,11 @@ Namespace Email.Tools
             Return False
         End Try
         Dim xml As XmlSerializer = New XmlSerializer(GetType(Settings))
-        xml.Serialize(stream, Me)
-        stream.Close()
+        Try
+            xml.Serialize(stream, Me)
+        Finally
+            stream.Close()
+        End Try
         Return True
     End Function
 
@@ -85,7 +88,7 @@ Namespace Email.Tools
         Dim stream As Stream = Nothing
         Try
             ' A missing or locked file, or one that fails to deserialize, yields default Settings.
-            stream = File.Open(sXmlFile, FileMode.Open, FileAccess.ReadWrite)
+            stream = File.Open(sXmlFile, FileMode.Open, FileAccess.Read)
 
         Catch e As IOException
             Return settings
