@@ -32,8 +32,11 @@ Public Class EmailClientAppSettings
         End Try
         Dim s As New XmlSerializer(GetType(EmailClientAppSettings))
 
-        s.Serialize(fStream, Me)
-        fStream.Close()
+        Try
+            s.Serialize(fStream, Me)
+        Finally
+            fStream.Close()
+        End Try
         Return True
     End Function
 
@@ -43,7 +46,7 @@ Public Class EmailClientAppSettings
         Dim b As Boolean = File.Exists(util.EC_APP_SETTINGS_FILE_NAME_WITH_PATH)
         If b = True Then
             Try
-                fStream = File.Open(util.EC_APP_SETTINGS_FILE_NAME_WITH_PATH, FileMode.Open, FileAccess.ReadWrite)
+                fStream = File.Open(util.EC_APP_SETTINGS_FILE_NAME_WITH_PATH, FileMode.Open, FileAccess.Read)
             Catch ioe As IOException
                 ' When the file cannot be opened, defaults are returned and the file is left as
                 ' is.
