@@ -27,8 +27,11 @@ Public Class ImapFoldersXML
         End Try
 
         Dim xmlSerializer As New XmlSerializer(GetType(ImapFoldersXML))
-        xmlSerializer.Serialize(xmlStream, Me)
-        xmlStream.Close()
+        Try
+            xmlSerializer.Serialize(xmlStream, Me)
+        Finally
+            xmlStream.Close()
+        End Try
         Return True
     End Function
 
@@ -40,7 +43,7 @@ Public Class ImapFoldersXML
         Dim oImapFolderInfo As New ImapFoldersXML
         Dim xmlStream As Stream = Nothing
         Try
-            xmlStream = File.Open(sXmlFile, FileMode.Open, FileAccess.ReadWrite)
+            xmlStream = File.Open(sXmlFile, FileMode.Open, FileAccess.Read)
         Catch ex As IOException
             Return oImapFolderInfo
         End Try
@@ -90,8 +93,11 @@ Public Class ImapMessagesInFolderXML
         End Try
 
         Dim xmlSerializer As New XmlSerializer(GetType(ImapMessagesInFolderXML))
-        xmlSerializer.Serialize(xmlStream, Me)
-        xmlStream.Close()
+        Try
+            xmlSerializer.Serialize(xmlStream, Me)
+        Finally
+            xmlStream.Close()
+        End Try
         Return True
     End Function
 
@@ -102,7 +108,7 @@ Public Class ImapMessagesInFolderXML
         Dim oImapMessagesInfo As New ImapMessagesInFolderXML
         Dim xmlStream As Stream = Nothing
         Try
-            xmlStream = File.Open(sXmlFile, FileMode.Open, FileAccess.ReadWrite)
+            xmlStream = File.Open(sXmlFile, FileMode.Open, FileAccess.Read)
         Catch ex As IOException
             Return oImapMessagesInfo
         End Try
