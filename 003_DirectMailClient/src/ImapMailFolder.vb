@@ -10,10 +10,12 @@ Public Class ImapMailFolder
     Inherits MailFolder
 
     ''' <summary>
-    ''' Only the account UID is kept here. The queue methods below use it to look up the owning
-    ''' account.
+    ''' The folder name, alias and account UID are kept here. The queue methods below use the UID
+    ''' to look up the owning account.
     ''' </summary>
     Public Sub New(ByVal RootDir As String, ByVal FolderName As String, ByVal AliasName As String, ByVal sAccUID As String, ByVal sAccEmailAddress As String)
+        MyBase.name = FolderName
+        MyBase.aliasName = AliasName
         MyBase.accountUID = sAccUID
     End Sub
 
