@@ -199,9 +199,10 @@ Public Class LegacyMailMessage
     ''' is found. Any error is swallowed and the body is left as it was.
     ''' </summary>
     Public Sub ReadBody(ByVal Folderpath As String)
+        Dim oXmlTextReader As XmlTextReader = Nothing
         Try
             Dim TempFileName As String = (Folderpath & "\" & sMessageFileName)
-            Dim oXmlTextReader As New XmlTextReader(TempFileName)
+            oXmlTextReader = New XmlTextReader(TempFileName)
             ' With no resolver, external entities and DTDs named in the file are not fetched.
             oXmlTextReader.XmlResolver = Nothing
             While oXmlTextReader.Read()
@@ -211,8 +212,9 @@ Public Class LegacyMailMessage
                     Exit While
                 End If
             End While
-            oXmlTextReader.Close()
         Catch ex As Exception
+        Finally
+            If oXmlTextReader IsNot Nothing Then oXmlTextReader.Close()
         End Try
     End Sub
 
@@ -228,6 +230,8 @@ Public Class LegacyMailMessage
         Try
             sFileStream = File.Open(FileName, FileMode.Open, FileAccess.ReadWrite)
         Catch ex As IOException
+            Return oMsg
+        Catch ex As UnauthorizedAccessException
             Return oMsg
         End Try
 
@@ -256,12 +260,12 @@ Public Class LegacyMailMessage
     ''' <param name="EmailAddressesStrings">Array of MailAddresses objects to examined filed (ex: oMessage.sMessageTo.Split(";"))</param>
     ''' <returns>Returns string array</returns>
     Public Function GetPersonsNamesFromEmailAddressesFields(ByVal EmailAddressesStrings() As String) As String()
-        ' For "Name <addr>", the text before the space that precedes "<" is returned, giving
+        ' For "Name <addr>", the text before "<" without trailing spaces is returned, giving
         ' "Name". Entries without "<", or starting with it, are returned unchanged.
         Dim slist As New List(Of String)
         For Each sString As String In EmailAddressesStrings
             If sString.IndexOf("<") > 0 Then
-                slist.Add(sString.Substring(0, sString.IndexOf("<") - 1))
+                slist.Add(sString.Substring(0, sString.IndexOf("<")).TrimEnd())
             Else
                 slist.Add(sString)
             End If
