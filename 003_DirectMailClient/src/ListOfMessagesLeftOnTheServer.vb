@@ -31,8 +31,8 @@ Public Class ListOfMessagesLeftOnServer
 		Dim iStream As IO.Stream = Nothing
 		Try
 			' A missing file raises FileNotFoundException, an IOException, so the result is
-			' Nothing. Other exceptions, such as access denied, reach the caller.
-			iStream = System.IO.File.Open(fileNameWithPath, IO.FileMode.Open, IO.FileAccess.ReadWrite)
+			' Nothing. The file is opened for reading only, so a read-only file is read.
+			iStream = System.IO.File.Open(fileNameWithPath, IO.FileMode.Open, IO.FileAccess.Read)
 		Catch exx As IO.IOException
 			If iStream IsNot Nothing Then iStream.Close()
 			Return Nothing
@@ -59,11 +59,14 @@ Public Class ListOfMessagesLeftOnServer
 			Return False
 		End Try
 
-		Dim xmlSerial As New System.Xml.Serialization.XmlSerializer(GetType(ListOfMessagesLeftOnServer))
+		Try
+			Dim xmlSerial As New System.Xml.Serialization.XmlSerializer(GetType(ListOfMessagesLeftOnServer))
 
-		' Errors raised while serializing are not caught here and reach the caller.
-		xmlSerial.Serialize(iStream, Me)
-		iStream.Close()
+			' Errors raised while serializing are not caught here and reach the caller.
+			xmlSerial.Serialize(iStream, Me)
+		Finally
+			iStream.Close()
+		End Try
 		Return True
 	End Function
 
