@@ -7,7 +7,7 @@ Public Class MailAttachments
 
     ''' <summary>
     ''' Returns Nothing when the file is missing, cannot be opened, or does not deserialize to a
-    ''' MailAttachments list. The file is opened for write as well as read.
+    ''' MailAttachments list. The file is opened for read only.
     ''' </summary>
     Public Shared Function AttachmentsListFromFile(ByVal attachmentsListFileWithPath As String) As MailAttachments
         ' Reads an XML file into a MailAttachments object.
@@ -17,7 +17,7 @@ Public Class MailAttachments
             If Not (File.Exists(attachmentsListFileWithPath)) Then
                 Return Nothing
             End If
-            strm = File.Open(attachmentsListFileWithPath, FileMode.Open, FileAccess.ReadWrite)
+            strm = File.Open(attachmentsListFileWithPath, FileMode.Open, FileAccess.Read)
         Catch ex As System.IO.IOException
             Return Nothing
         End Try
@@ -48,8 +48,11 @@ Public Class MailAttachments
         ' Construct an XmlSerializer for the MailAttachments class.
         Dim x As New XmlSerializer(GetType(MailAttachments))
         ' Serialize this instance of the MailAttachments class.
-        x.Serialize(strm, Me)
-        strm.Close()
+        Try
+            x.Serialize(strm, Me)
+        Finally
+            strm.Close()
+        End Try
         Return True
     End Function
 
@@ -162,13 +165,18 @@ Public Class MailAttachment
     End Property
 
     Public Overrides Function ToString() As String
-        ' CLng throws on an empty or non-numeric size, whereas the list totals skip such
+        ' An empty or non-numeric size shows as 0 KB, as the list totals skip such
         ' entries. Example: 1536 shows as "1.5 KB", and values of 1,048,576 or more show in
         ' MB.
-        If CLng(Me.SizeInBytes) >= (1024 * 1024) Then
-            Return Me.FileName + " " & Math.Round(CLng(Me.SizeInBytes) / (1024 * 1024), 2) & " MB"
+        Dim size As Long = 0
+        Try
+            size = CLng(Me.SizeInBytes)
+        Catch ex As Exception
+        End Try
+        If size >= (1024 * 1024) Then
+            Return Me.FileName + " " & Math.Round(size / (1024 * 1024), 2) & " MB"
         Else
-            Return Me.FileName + " " & Math.Round(CLng(Me.SizeInBytes) / (1024), 2) & " KB"
+            Return Me.FileName + " " & Math.Round(size / (1024), 2) & " KB"
         End If
     End Function
 
