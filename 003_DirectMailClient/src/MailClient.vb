@@ -75,6 +75,9 @@ Public Class MailClient
             ' the normal end path. oDirectMUA is cleared first so a later stop request is not sent
             ' to an agent that has already exited.
             Case util.UWM_MA_EXITED
+                If (Me.oDirectMUA IsNot Nothing) Then
+                    Me.oDirectMUA.Dispose()
+                End If
                 Me.oDirectMUA = Nothing
                 If (Me.currentOperation IsNot Nothing) Then
                     Me.currentOperation.bProcessingInMA = False
@@ -201,9 +204,9 @@ Public Class MailClient
                 Me.currentOperation = Nothing
                 RaiseEvent LOCALError(CType(operation.subEmailOperation, util.eLOCALOperations), CType(wParam, util.eMailClientErrors))
             Case util.eMailOperationMode.POP
-                ' A POP error is always reported, but the account's job is finished only for the
-                ' listed codes. Any other code leaves currentOperation set until the agent's exit
-                ' message arrives.
+                ' A POP error is always reported, but while the agent still runs the account's job
+                ' is finished only for the listed codes. Any other code leaves currentOperation set
+                ' until the agent's exit message arrives.
                 Me.POPHandleReceiveError(Me.crtReceiveAccountName, CType(wParam, util.eMailClientErrors), lParam)
 
                 'POP operation complete thats why handled here.
@@ -215,6 +218,14 @@ Public Class MailClient
                         Me.currentOperation = Nothing
                         If Me.CheckIfReceiveIsComplete() Then
                             RaiseEvent POPReceiveComplete(Me.totalNrOfReceivedMessages, operation.bSilentOperation)
+                        End If
+                    Case Else
+                        ' No agent is running, so no later exit message will end this job.
+                        If (Me.oDirectMUA Is Nothing) Then
+                            Me.currentOperation = Nothing
+                            If Me.CheckIfReceiveIsComplete() Then
+                                RaiseEvent POPReceiveComplete(Me.totalNrOfReceivedMessages, operation.bSilentOperation)
+                            End If
                         End If
                 End Select
             Case util.eMailOperationMode.SMTP
@@ -341,7 +352,11 @@ Public Class MailClient
                 If Not operation.oMailMessage Is Nothing Then
                     util.CreateMarkedMessageInfoFile(operation.oMailMessage)
                 Else
-                    Dim currentFolder As MailFolder = Me.folders.ReturnFolderBasedOnAccountAndFolderName(Account, operation.sMailBoxName)
+                    Dim sFolderName As String = operation.sMailBoxName
+                    If (sFolderName IsNot Nothing AndAlso sFolderName.Length >= 2 AndAlso sFolderName.StartsWith("""") AndAlso sFolderName.EndsWith("""")) Then
+                        sFolderName = sFolderName.Substring(1, sFolderName.Length - 2)
+                    End If
+                    Dim currentFolder As MailFolder = Me.folders.ReturnFolderBasedOnAccountAndFolderName(Account, sFolderName)
                     If (currentFolder IsNot Nothing) Then
                         currentFolder.CreateMarkedMessagesList()
                     End If
@@ -534,6 +549,9 @@ exitsub:
         ' if the agent had reported it. The UI then gets the same error events and
         ' currentOperation is released the same way.
         If (error_ <> util.eMailClientErrors.NO_ERROR) Then
+            If (Me.oDirectMUA IsNot Nothing) Then
+                Me.oDirectMUA.Dispose()
+            End If
             Me.oDirectMUA = Nothing
             Me.MAHandleOperationError(Me.currentOperation, CType(error_, Integer), 0)
         End If
@@ -804,7 +822,7 @@ exitsub:
         oMailMessage.imapMessage = False 'Exlicitly setting imap flag to false to save draft to local first
 
         'Saving to local folder
-        Me.folders.Drafts.AddMailMessage(oMailMessage, True, Me, True)
+        bSuccess = Me.folders.Drafts.AddMailMessage(oMailMessage, True, Me, True)
 
         'Saving to IMAP folder if imap message and if internet is available at the time and when the folders are initialized.
         If (isOldImapFlag) Then
@@ -818,6 +836,7 @@ exitsub:
                 RaiseEvent LOCALMessageSavedToLocalDraft()
             End If
         End If
+        Return bSuccess
     End Function
 
 #End Region
