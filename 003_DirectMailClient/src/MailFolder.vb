@@ -895,6 +895,8 @@ End Class
         ' list.
         CurrentMailMessage = Nothing
 
+        Return True
+
 
     End Function
 
@@ -1108,7 +1110,7 @@ End Class
 
             If (x.isDefaultFolder AndAlso y.isDefaultFolder) Then
                 'only one account can be default 
-                Return -1
+                Return x.name.CompareTo(y.name)
             End If
 
             ' Default folders sort before all others; non-default folders are ordered by name.
