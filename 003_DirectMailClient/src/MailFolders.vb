@@ -255,6 +255,7 @@ Imports ProntoLib
 
         Dim convertor As New MailMessagesConverter()
         convertor.ConvertAllMessagesFromXPMLToEML(localFolders, Me.RootDir, Me.windowHandle)
+        Return True
 
     End Function
 
