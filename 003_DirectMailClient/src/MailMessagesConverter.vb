@@ -99,7 +99,10 @@ Public Class MailMessage
             Me.bRead = .bRead
             Me.iFolderID = .iFolderID
             Me.iSequenceNumber = .iSequenceNumber
-            Me.attachmentsList = .attachmentsList
+            If .attachmentsList IsNot Nothing Then
+                Me.attachmentsList = New MailAttachments()
+                Me.attachmentsList.AddRange(.attachmentsList)
+            End If
             Me.bSendMessage = .bSendMessage
             Me.sMessageBody = .sMessageBody
             Me.iMessageSize = .iMessageSize
@@ -386,8 +389,10 @@ Public Class MailMessage
             Dim success As Boolean = DecodingAndEncodingHelper.DecodeMessageBodyFromFile(fileNameAndPath, messageFormat, attachmentsList, sMessageBody)
             ' Each decoded attachment is stamped with this message's ID so it can be traced
             ' back to its .eml file.
+            iMessageSize = If(sMessageBody Is Nothing, 0, sMessageBody.Length)
             For Each attachment As MailAttachment In attachmentsList
                 attachment.EMLMessageID = messageID
+                iMessageSize += CInt(attachment.SizeInBytes)
             Next
             Return success
         Catch ex As Exception
@@ -413,7 +418,9 @@ Public Class MailMessage
             x.Serialize(s, Me)
             s.Close()
         Catch ex As Exception
+            s.Close()
             If File.Exists(tempFile) Then File.Delete(tempFile)
+            Return False
         End Try
         Return True
     End Function
@@ -489,7 +496,7 @@ Public Class MailMessage
             ' An entry starting with "<" has index 0, not > 0, so it is kept whole, as are
             ' entries without "<".
             If email.IndexOf("<") > 0 Then
-                result.Add(email.Substring(0, email.IndexOf("<") - 1))
+                result.Add(email.Substring(0, email.IndexOf("<")).TrimEnd())
             Else
                 result.Add(email)
             End If
@@ -520,7 +527,7 @@ Public Class MailMessagesConverter
         Dim messageBuilder As New StringBuilder()
         messageBuilder.AppendLine("Message-ID: " + oMailMessage.sMessageUID)
         ' The colons are quoted so the culture's time separator is not used in place of ":".
-        messageBuilder.AppendLine("Date: " + oMailMessage.oMessageDate.ToString("ddd, dd MMM yyyy HH':'mm':'ss ") + util.BiasAsHMString(oMailMessage.oMessageDate))
+        messageBuilder.AppendLine("Date: " + oMailMessage.oMessageDate.ToString("ddd, dd MMM yyyy HH':'mm':'ss ", System.Globalization.CultureInfo.InvariantCulture) + util.BiasAsHMString(oMailMessage.oMessageDate))
         messageBuilder.AppendLine("From: " + DecodingAndEncodingHelper.EncodeEmailAddresses(oMailMessage.sMessageFrom))
         messageBuilder.AppendLine("To: " + DecodingAndEncodingHelper.EncodeEmailAddresses(oMailMessage.sMessageTo))
         messageBuilder.AppendLine("CC: " + DecodingAndEncodingHelper.EncodeEmailAddresses(oMailMessage.sCC))
@@ -528,10 +535,9 @@ Public Class MailMessagesConverter
         messageBuilder.AppendLine("Subject: " + DecodingAndEncodingHelper.EncodeSingleText(oMailMessage.sMessageSubject))
         messageBuilder.AppendLine("X-Mailer: Pronto Email Client 3.3")
         bodyParts = LegacyEncodeBody(oMailMessage.sMessageBody, oMailMessage.AttachmentsList, RootDirPath, oMime, oNetCode)
-        ' If MIME encoding fails, only the header lines are returned and the message has no
-        ' body.
+        ' If MIME encoding fails, Nothing is returned so no headers-only message is written.
         If bodyParts Is Nothing Then
-            Return messageBuilder.ToString()
+            Return Nothing
         End If
         ' Element 0 holds the MIME headers (content type and boundary) and element 1 the
         ' encoded body. They follow the header lines above.
@@ -634,10 +640,11 @@ Public Class MailMessagesConverter
             charBytes = Encoding.UTF8.GetBytes(CStr(sText(index)))
             chunk += CStr(sText(index))
             chunkByteCount += charBytes.Length
-            ' Each byte may become three characters ("=XX"). A chunk closes at 22 bytes (66 >
-            ' 64), while 21 bytes (63) still fits. The last character always closes the final
-            ' chunk.
-            If chunkByteCount * 3 > 64 Or index = sText.Length - 1 Then
+            ' Each byte may become three characters ("=XX"). A chunk closes once past 18 bytes
+            ' (57 > 54); one character adds at most 3 bytes, so a chunk stays within 21 bytes
+            ' (63), and with "=?utf-8?Q?" and "?=" within 75. The last character always closes
+            ' the final chunk.
+            If chunkByteCount * 3 > 54 Or index = sText.Length - 1 Then
                 chunkBytes = Encoding.UTF8.GetBytes(chunk.ToString())
                 oNetCode.DecodedData = Encoding.Default.GetString(chunkBytes, 0, chunkBytes.Length)
                 oNetCode.Format = NetcodeFormats.fmtQP
@@ -690,6 +697,7 @@ Public Class MailMessagesConverter
         End If
         encodedMessage = EncodeLegacyMailMessage(legacyMessage, RootPath, oMime, oNetCode)
         If String.IsNullOrEmpty(encodedMessage) Then
+            writer.Close()
             Return Nothing
         End If
         writer.Write(encodedMessage)
@@ -751,10 +759,9 @@ Public Class MailMessagesConverter
                     convertedMessage = Nothing
                     convertedMessage = EmlMessageFromXPML(xpmlFile, Nothing, rootPath, oMime, oNetCode)
                     Try
-                        ' The source is deleted whether or not conversion succeeded, so a
-                        ' failed message is not retried on a later run. Deletion errors are
-                        ' ignored.
-                        File.Delete(xpmlFile)
+                        ' The source is deleted only when conversion succeeded, so a failed
+                        ' message is kept for a later run. Deletion errors are ignored.
+                        If convertedMessage IsNot Nothing Then File.Delete(xpmlFile)
                     Catch ex As Exception
                     End Try
                     If convertedMessage IsNot Nothing Then
@@ -778,8 +785,9 @@ Public Class MailMessagesConverter
         ' Runs once after every message has been added.
         PECDBHandler.Instance.UpdateDBMessageInfoEntries()
         ' The attachments folder is removed only after all messages are encoded, since
-        ' encoding reads attachment files from it. Errors here are ignored.
-        If Directory.Exists(rootPath & "Attachments") Then
+        ' encoding reads attachment files from it; a failed message still needs it. Errors
+        ' here are ignored.
+        If failedCount = 0 AndAlso Directory.Exists(rootPath & "Attachments") Then
             attachmentFiles = Directory.GetFiles(rootPath & "Attachments")
             Try
                 For Each attachmentFile As String In attachmentFiles
