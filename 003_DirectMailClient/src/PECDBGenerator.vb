@@ -8,11 +8,12 @@ Public Class PECDBGenerator
             File.Delete(RootDirectory & DBName)
         End If
         Try
-            Dim oStream As Stream = File.Create(RootDirectory & DBName)
+            Using oStream As Stream = File.Create(RootDirectory & DBName)
             If Not oStream Is Nothing Then
                 oStream.Write(My.Resources.PECDB, 0, My.Resources.PECDB.Length)
                 oStream.Close()
             End If
+            End Using
         Catch ex As Exception
             Return False
         End Try
