@@ -20,7 +20,7 @@ Public Class SearchHelper
         For Each criteria As SearchCriterion In searchCriteria
             Select Case criteria.CriterionTag
                 Case "ALL"
-                    Return True
+                    Continue For
                     'returns all messages matching the rest of the
                     'criteria. This should be the default.
                 Case "TO"
