@@ -115,7 +115,7 @@ Public Class JumpDlg
 
                 ' Example: 1 h 2 min 5 s gives 3725 s, which must not exceed mediaDuration.
                 returnValue = nHour * 3600 + nMin * 60 + nSec
-                If returnValue > mediaDuration Then
+                If returnValue < 0 Or returnValue > mediaDuration Then
                     RaiseEvent OnWrongValue()
                     DialogResult = DialogResult.Abort
                     Hide()
