@@ -54,6 +54,7 @@ Public Class InfoDlg
         nMin = nSec \ 60
         nSec = nSec - (nMin * 60)
         lsInfo.Items.Add(oSet.Strings.Duration + ": " + nHour.ToString("00") + ":" + nMin.ToString("00") + ":" + nSec.ToString("00"))
+        lsInfo.Items.Add(sStereoMode)
     End Sub
 End Class
 
