@@ -95,11 +95,13 @@ Partial Public Class Mp3App
 
         oAudio = New Audio(oFR)
         oAudio.Load("MediaPlayer.xml")
-        ' The player starts at the stored volume and balance.
-        oPlayer.Volume = oAudio.Volume
-        oPlayer.Balance = oAudio.Balance
-        ' Enabled last, because Tick uses oPlayer, oPlsDlg and oAudio.
-        tmPosWatch.Enabled = True
+        If state = PlayerState.Initialized Then
+            ' The player starts at the stored volume and balance.
+            oPlayer.Volume = oAudio.Volume
+            oPlayer.Balance = oAudio.Balance
+            ' Enabled last, because Tick uses oPlayer, oPlsDlg and oAudio.
+            tmPosWatch.Enabled = True
+        End If
 
     End Sub
 
@@ -266,6 +268,7 @@ Partial Public Class Mp3App
     ''' lowercased, so matching ignores case. Other extensions leave consumed untouched.
     ''' </summary>
     Private Sub oMng_On_FileOffered(ByVal SelectedFile As String, ByVal MarkedFiles As ArrayList, ByRef consumed As Boolean) Handles oMng.On_FileOffered
+        If state <> PlayerState.Initialized Then Exit Sub
         Dim sExt As String = Path.GetExtension(SelectedFile.ToLower)
 
         ' Set before anything else so Mp3App_Load skips restoring the last media and does not
@@ -301,7 +304,7 @@ Partial Public Class Mp3App
                     consumed = oPlsDlg.Playlist.Load(SelectedFile, True)
                     If consumed Then
                         ShowMe()
-                        PlayFirstFile()
+                        StartPlayback()
                     End If
                 Catch ex As Exception
                     consumed = False
@@ -318,6 +321,7 @@ Partial Public Class Mp3App
     ''' than treated as the song ending.
     ''' </summary>
     Private Sub oMng_On_RequestSuspend(ByRef deny As Boolean) Handles oMng.On_RequestSuspend
+        If oPlayer Is Nothing Then Exit Sub
         If oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.playing Or _
            oPlayer.Status = Pronto.Audio.MP3Player.enMP3Status.paused Then
             bStopCalled = True
