@@ -119,10 +119,6 @@ Public Class Playlist
     End If
 
 
-    ' The list is emptied even when clearBeforeLoad is False, but only Clear raises Cleared and
-    ' resets the current song.
-    arSongs.Clear()
-
     bOk = True
 
     ' Extended M3U: each #EXTINF line is followed by its path line. The title is everything after
@@ -163,7 +159,7 @@ Public Class Playlist
     Else
       While sLine IsNot Nothing
         ' Plain lists: every line must end in a supported extension, or the whole load fails. The
-        ' check is case-sensitive, and a blank line also fails it.
+        ' check ignores case, and a blank line fails it.
         If sLine.StartsWith("http://") Or EndsWithSupportedExtension(sLine) = -1 Then
           Clear()
 
@@ -209,9 +205,8 @@ Public Class Playlist
   Public Sub AddSong(ByVal oSong As MediaFile, ByVal bSelect As Boolean)
     arSongs.Add(oSong)
 
-    ' IndexOf returns the first equal item, so adding an item already present reports the earlier
-    ' index.
-    Dim nIdx As Integer = arSongs.IndexOf(oSong)
+    ' The new item is always the last one, even if an equal item is already present.
+    Dim nIdx As Integer = arSongs.Count - 1
     ' Any change to the list makes every song eligible for shuffle again.
     RefreshPending()
     RaiseEvent AddedAt(oSong.Name, nIdx)
@@ -238,12 +233,13 @@ Public Class Playlist
 
     RaiseEvent AddedAt(oSong.Name, nIndex)
 
-    ' This resets the current index so SelectAt is not skipped when nIndex equals the old current
-    ' index. Without bSelect, Position then reads 0.
-    nCrtSong = -1
-
+    ' When selecting, this resets the current index so SelectAt is not skipped when nIndex equals
+    ' the old current index. Otherwise the current index moves with its song.
     If bSelect Then
+      nCrtSong = -1
       SelectAt(nIndex)
+    ElseIf nCrtSong >= nIndex Then
+      nCrtSong += 1
     End If
   End Sub
 
@@ -256,6 +252,10 @@ Public Class Playlist
       If nIndex < arSongs.Count Then
         arSongs.RemoveAt(nIndex)
 
+        If nIndex < nCrtSong Then
+          nCrtSong -= 1
+        End If
+
         RefreshPending()
 
         If arSongs.Count = 0 Then
@@ -267,9 +267,9 @@ Public Class Playlist
           RaiseEvent RemovedAt(nIndex)
 
           If bSelectNext Then
-            If nIndex >= 0 Or nIndex >= arSongs.Count Then
+            If nIndex < arSongs.Count Then
               ' Forced to -1 so the same index is reselected and SelectedAt fires. After removing
-              ' the last item, nIndex equals Count and SelectAt ignores it.
+              ' the last item, nIndex equals Count and the first song is selected instead.
               nCrtSong = -1
               SelectAt(nIndex)
             Else
@@ -374,6 +374,8 @@ Public Class Playlist
 
     ' SelectAt raises no event if the drawn index is already current.
     SelectAt(nSong)
+
+    Return True
   End Function
 
   Public Enum sortType
@@ -622,6 +624,8 @@ Public Class Playlist
   End Function
 
   Private Function EndsWithSupportedExtension(ByVal fileExtension As String) As Integer
+
+    fileExtension = fileExtension.ToLower(System.Globalization.CultureInfo.InvariantCulture)
 
     If fileExtension.Trim.EndsWith(".aac") Or _
         fileExtension.Trim.EndsWith(".m4a") Or _
