@@ -244,10 +244,17 @@ Public Class PlsDlg
                 ' Opening a playlist replaces the current list; its name becomes the default name
                 ' offered by Save.
                 Case ".m3u"
-                    sLastPlaylist = IO.Path.GetFileNameWithoutExtension(fullname)
                     sLastPlaylsitPath = oFileDlg.Directory
                     oPlaylist.Clear()
-                    oPlaylist.Load(fullname, False)
+                    Try
+                        oPlaylist.Load(fullname, False)
+                    Catch ex As IO.IOException
+                        oPlaylist.Clear()
+                        sPlaylistStatus = ex.Message
+                        Pronto.StandardDialogs.MsgBox.Show(ex.Message, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
+                        Return
+                    End Try
+                    sLastPlaylist = IO.Path.GetFileNameWithoutExtension(fullname)
                     oPlaylist.SelectFirst()
             End Select
         End If
@@ -284,8 +291,8 @@ Public Class PlsDlg
     ''' Probes by creating and deleting a file. Only an IOException counts as write protection;
     ''' other exceptions propagate to the caller.
     ''' </summary>
-    Private Function IsCardWriteProtected() As Boolean
-        Dim sPath As String = IO.Path.Combine(Pathes.StorageCard, "testcardfile.file")
+    Private Function IsWriteProtected(ByVal sFolder As String) As Boolean
+        Dim sPath As String = IO.Path.Combine(sFolder, "testcardfile.file")
         Dim oStream As IO.FileStream
         Try : oStream = IO.File.Create(sPath)
         Catch ex As IO.IOException
@@ -303,7 +310,7 @@ Public Class PlsDlg
         If result <> SaveAsDlg.enButton.BtSave Then Return
 
         ' Checked before sLastPlaylist changes, so a refused save keeps the previous name.
-        If IsCardWriteProtected() Then
+        If IsWriteProtected(IO.Path.GetDirectoryName(fullname)) Then
             Pronto.StandardDialogs.MsgBox.Show(oSettings.Strings.msg_card_write_protected, Pronto.StandardDialogs.MsgBox.enButtons.OK, Pronto.StandardDialogs.MsgBox.enDefaultBt.BtOK, Nothing)
             Return
         End If
@@ -312,8 +319,8 @@ Public Class PlsDlg
         sLastPlaylist = IO.Path.GetFileNameWithoutExtension(fullname)
 
         Dim sExtension As String = IO.Path.GetExtension(fullname)
-        ' The comparison is case-sensitive, so "list.M3U" is saved as "list.M3U.m3u".
-        If sExtension <> ".m3u" Then
+        ' The comparison ignores case, so "list.M3U" is saved as "list.M3U".
+        If String.Compare(sExtension, ".m3u", True) <> 0 Then
             fullname &= ".m3u"
         End If
 
