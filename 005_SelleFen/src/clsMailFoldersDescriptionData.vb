@@ -37,7 +37,7 @@ Public Class clsMailFoldersDescriptionData
         If File.Exists(util.EMAILCLIENT_DESCRIPTION_DATA_PATH) = True Then
             desc.sTimeStamp = File.GetCreationTime(util.EMAILCLIENT_DESCRIPTION_DATA_PATH).ToString
         End If
-        desc.Save(util.EMAILCLIENT_DESCRIPTION_DATA_PATH)
+        If Not desc.Save(util.EMAILCLIENT_DESCRIPTION_DATA_PATH) Then Return Nothing
         Return desc
 
     End Function
@@ -51,8 +51,11 @@ Public Class clsMailFoldersDescriptionData
             Return False
         End Try
         Dim s As New XmlSerializer(GetType(clsMailFoldersDescriptionData))
-        s.Serialize(f, Me)
-        f.Close()
+        Try
+            s.Serialize(f, Me)
+        Finally
+            f.Close()
+        End Try
         Return True
 
     End Function
@@ -66,7 +69,7 @@ Public Class clsMailFoldersDescriptionData
         Dim simpleColls As New clsMailFoldersDescriptionData
         Dim f As Stream = Nothing
         Try
-            f = File.Open(sXmlFile, FileMode.Open, FileAccess.ReadWrite)
+            f = File.Open(sXmlFile, FileMode.Open, FileAccess.Read)
         Catch ex As IOException
             Return simpleColls
         End Try
