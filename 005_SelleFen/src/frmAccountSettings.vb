@@ -98,14 +98,14 @@ Public Class frmAccountSettings
         Me.txtPassword.Text = IIf(oMailAccount.oIMAPSettings.sIMAPAddr = "", oMailAccount.oPOPSettings.sPOPPass, oMailAccount.oIMAPSettings.sIMAPPass)
         Me.txtPasswordRepeat.Text = IIf(oMailAccount.oIMAPSettings.sIMAPAddr = "", oMailAccount.oPOPSettings.sPOPPass, oMailAccount.oIMAPSettings.sIMAPPass)
         Me.txtIMAPAddress.Text = oMailAccount.oIMAPSettings.sIMAPAddr
-        Me.txtIMAPPort.Text = oMailAccount.oIMAPSettings.sIMAPPort
         chkUseSSL.Checked = oMailAccount.oIMAPSettings.bUseSSL
+        Me.txtIMAPPort.Text = oMailAccount.oIMAPSettings.sIMAPPort
         Me.txtPOPAddress.Text = oMailAccount.oPOPSettings.sPOPAddr
-        Me.txtPOPPort.Text = oMailAccount.oPOPSettings.sPOPPort
         chkPOPUseSSL.Checked = oMailAccount.oPOPSettings.bUseSSL
+        Me.txtPOPPort.Text = oMailAccount.oPOPSettings.sPOPPort
         Me.txtSMTPAddress.Text = oMailAccount.oSMTPSettings.sSMTPAddr
-        Me.txtSMTPPort.Text = oMailAccount.oSMTPSettings.sSMTPPort
         chkSMTPuseSSL.Checked = oMailAccount.oSMTPSettings.bUseSSL
+        Me.txtSMTPPort.Text = oMailAccount.oSMTPSettings.sSMTPPort
         ' Checking the box before the SMTP text is filled matters: if its handler runs on uncheck
         ' it clears the SMTP fields, and the lines below then refill them.
         Me.chkDifferentUserAndPasswordForSMTP.Checked = oMailAccount.oSMTPSettings.bDifferentUserAndPasswordForSMTP
