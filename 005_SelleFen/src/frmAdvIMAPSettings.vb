@@ -110,6 +110,10 @@ Imports Pronto
         End If
 
         Dim oMailFolder As MailFolder = Nothing
+        Dim sOldInbox As String = oAccount.oIMAPSettings.sUserSelectedInboxFolder
+        Dim sOldDrafts As String = oAccount.oIMAPSettings.sUserSelectedDraftsFolder
+        Dim sOldSent As String = oAccount.oIMAPSettings.sUserSelectedSentFolder
+        Dim sOldTrash As String = oAccount.oIMAPSettings.sUserSelectedTrashFolder
         ' All four names are cleared first, because IsFolderAlreadyUsed compares against these
         ' fields. Old saved names would otherwise count as duplicates.
         oAccount.oIMAPSettings.sUserSelectedInboxFolder = ""
@@ -127,6 +131,7 @@ Imports Pronto
             If Not IsFolderAlreadyUsed(oMailFolder.name) Then
                 oAccount.oIMAPSettings.sUserSelectedDraftsFolder = oMailFolder.name
             Else
+                RestoreFolderNames(sOldInbox, sOldDrafts, sOldSent, sOldTrash)
                 lstFoldersForDraft.Focus()
                 MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
@@ -137,6 +142,7 @@ Imports Pronto
             If Not IsFolderAlreadyUsed(oMailFolder.name) Then
                 oAccount.oIMAPSettings.sUserSelectedSentFolder = oMailFolder.name
             Else
+                RestoreFolderNames(sOldInbox, sOldDrafts, sOldSent, sOldTrash)
                 lstFoldersForSent.Focus()
                 MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
@@ -147,6 +153,7 @@ Imports Pronto
             If Not IsFolderAlreadyUsed(oMailFolder.name) Then
                 oAccount.oIMAPSettings.sUserSelectedTrashFolder = oMailFolder.name
             Else
+                RestoreFolderNames(sOldInbox, sOldDrafts, sOldSent, sOldTrash)
                 lstFoldersForTrash.Focus()
                 MsgBox.Show(oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, oEmailClientStrings.msg_YouCannotAsignTheSameFolderForTwoLocations, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
                 Exit Sub
@@ -172,6 +179,13 @@ Imports Pronto
         If oAccount.oIMAPSettings.sUserSelectedTrashFolder = folderName Then Return True
         Return False
     End Function
+
+    Private Sub RestoreFolderNames(ByVal sInbox As String, ByVal sDrafts As String, ByVal sSent As String, ByVal sTrash As String)
+        oAccount.oIMAPSettings.sUserSelectedInboxFolder = sInbox
+        oAccount.oIMAPSettings.sUserSelectedDraftsFolder = sDrafts
+        oAccount.oIMAPSettings.sUserSelectedSentFolder = sSent
+        oAccount.oIMAPSettings.sUserSelectedTrashFolder = sTrash
+    End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         HideMe()
