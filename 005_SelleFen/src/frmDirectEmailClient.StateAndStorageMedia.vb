@@ -58,7 +58,7 @@ Partial Public Class frmDirectEmailClient
     If oFolder Is Nothing Then Return False
 
     With oFolder
-      SelectFolderFromList( _
+      Return SelectFolderFromList( _
           New DirectMailClient.FolderNameInfo(.name, .aliasName, .hierarchySeparator, _
           .type, .accountUID, .accountName))
     End With
@@ -97,7 +97,7 @@ Partial Public Class frmDirectEmailClient
     If oFolder Is Nothing Then Return False
 
     With oFolder
-      RemoveFolderFromList( _
+      Return RemoveFolderFromList( _
           New DirectMailClient.FolderNameInfo(.name, .aliasName, .hierarchySeparator, _
           .type, .accountUID, .accountName))
     End With
