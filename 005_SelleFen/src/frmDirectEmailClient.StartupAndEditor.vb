@@ -273,6 +273,10 @@ Partial Public Class frmDirectEmailClient
             Return False
         Else
             Call Editor_SetEmailSpecificMenuEntries(True)
+            RemoveHandler Pronto.Editor.API.On_ForegroundFileChanged, AddressOf Editor_ForegroundFileChanged
+            RemoveHandler Pronto.Editor.API.On_FileClosed, AddressOf Editor_FileClosed
+            RemoveHandler Pronto.Editor.API.Menu_FileClose_Click, AddressOf Editor_Menu_FileClose_Click
+            RemoveHandler Pronto.Applications.EmailClient.evMailto, AddressOf EmailClient_MailTo
             AddHandler Pronto.Editor.API.On_ForegroundFileChanged, AddressOf Editor_ForegroundFileChanged
             AddHandler Pronto.Editor.API.On_FileClosed, AddressOf Editor_FileClosed
             AddHandler Pronto.Editor.API.Menu_FileClose_Click, AddressOf Editor_Menu_FileClose_Click
@@ -671,8 +675,7 @@ bMailToAvailable = False
 
 
     Private Sub Editor_Menu_FileClose_Click(ByVal File As Pronto.Editor.API.FileParameters, ByRef Handled As Boolean)
-        ' Handled is set to True even when no open email matches the closed file.
-        Handled = True
+        ' Handled is set to True only when an open email matches the closed file.
         If openEmailsList Is Nothing OrElse openEmailsList.Count = 0 Then Exit Sub
         Dim ei As util.OpenEmailInfo
 
@@ -680,6 +683,7 @@ bMailToAvailable = False
 
 
             If ei.Editor_OpenMailParams Is File Then
+                Handled = True
                 Call CloseMessage(ei)
                 Exit For
             End If
