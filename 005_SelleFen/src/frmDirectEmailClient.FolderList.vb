@@ -196,8 +196,9 @@ Partial Public Class frmDirectEmailClient
         End If
         nIndex = 0
         Dim oNewFolderNameInfo As FolderNameInfo
-        ' If any folder fails, including a missing folder directory in GetFiles, the loop stops
-        ' there and the remaining local folders are not re-added.
+        ' A missing or unreadable folder directory in GetFiles only skips the old-format check for
+        ' that folder. Any other failure stops the loop there and the remaining local folders are
+        ' not re-added.
         Try
             ' The next insertion position follows the current selection. Local folders stay at the
             ' top in localFoldersList order only if SelectFolderFromList selects the item just
@@ -207,10 +208,13 @@ Partial Public Class frmDirectEmailClient
                 lstFolders.Items.Insert(nIndex, oNewFolderNameInfo)
                 ' Any *.xpml file in a local folder directory counts as an old-format message and
                 ' enables the conversion menu.
-                Dim sMsgFilesNames As String() = System.IO.Directory.GetFiles(EmailClientAppSettings.Instance.RootDirectoryPath & oFolder.name, "*.xpml")
-                If sMsgFilesNames.Length > 0 Then
-                    bLocalEmailsExist = True
-                End If
+                Try
+                    Dim sMsgFilesNames As String() = System.IO.Directory.GetFiles(EmailClientAppSettings.Instance.RootDirectoryPath & oFolder.name, "*.xpml")
+                    If sMsgFilesNames.Length > 0 Then
+                        bLocalEmailsExist = True
+                    End If
+                Catch ex As System.Exception
+                End Try
                 SelectFolderFromList(oNewFolderNameInfo)
                 nIndex = lstFolders.SelectedIndex + 1
             Next
