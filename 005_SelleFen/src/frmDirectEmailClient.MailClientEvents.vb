@@ -131,7 +131,7 @@ Partial Public Class frmDirectEmailClient
         If SelectedFolder Is Nothing Then Exit Sub
         If SelectedFolder.LocalMessagesCount() <= 0 Then Exit Sub
         Dim trashFolder As MailFolder = oMailClient.folders.Trash(oMailClient.accounts.ReturnAccountBasedOnAccountUID(SelectedFolder.accountUID))
-        If trashFolder Is Nothing Then Return
+        If bDeleteCompletely = False AndAlso trashFolder Is Nothing Then Return
 
         ' The busy indicator is raised only for device-storage folders and is lowered after the
         ' operation below.
