@@ -390,9 +390,6 @@ Partial Public Class frmDirectEmailClient
                         messageWasInOutbox = msg
                     End If
                 Next
-                If messageWasInOutbox IsNot Nothing Then
-                    oMailClient.folders.Outbox.DeleteMailMessage(messageWasInOutbox, oMailClient)
-                End If
             End If
             If currentlyEditedEmail.originalEmailMessage IsNot Nothing Then
                 If currentlyEditedEmail.bReplied Then
@@ -414,7 +411,11 @@ Partial Public Class frmDirectEmailClient
             ' HandleMessageEncodeDone picks the save path from folderID.
             currentlyEditedEmail.openEmailMessage.folderID = oMailClient.folders.Drafts.folderID
             currentlyEditedEmail.openEmailMessage.dateMsg = Clock.LocalTime
-            oMailClient.EncodeMessage(currentlyEditedEmail.openEmailMessage, oMailClient.folders.Drafts.name)
+            If oMailClient.EncodeMessage(currentlyEditedEmail.openEmailMessage, oMailClient.folders.Drafts.name) = False Then
+                Me.ShowMessageIfAppIsActive(localization.msg_OperationFailed, localization.msg_OperationFailed, False)
+            ElseIf messageWasInOutbox IsNot Nothing Then
+                oMailClient.folders.Outbox.DeleteMailMessage(messageWasInOutbox, oMailClient)
+            End If
         Else
             CloseMessage(currentlyEditedEmail, True)
         End If
