@@ -440,7 +440,10 @@ Partial Public Class frmDirectEmailClient
         SelectedMailFolder.LocalSearch(scc, oMailClient)
 
         ' The selected folder is checked again because it can be Nothing after the search.
-        If SelectedMailFolder() Is Nothing Then Exit Sub
+        If SelectedMailFolder() Is Nothing Then
+            StopBrailleBusy()
+            Exit Sub
+        End If
 
         ' Both the full list and the filtered list are sorted by date.
         SelectedMailFolder.SortAllEmailsByDate()
