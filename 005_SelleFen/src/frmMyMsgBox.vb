@@ -63,12 +63,15 @@ Public Class frmMyMsgBox
             If btnOK.Enabled = False Then
                 label = ""
                 content = ""
+            Else
+                content = sSpeechMsg
             End If
         End If
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         HideMe()
+        RaiseEvent MyMsgBoxUserPressedOK()
     End Sub
 
     Private Sub ShowMe()
