@@ -336,6 +336,10 @@ Imports Microsoft.WindowsCE.Forms
                 bCompose = True
             Case util.eNewEmailType.Reply
                 oOpenEmailInfo = CreateReplyMessage(oEmailMessage, replyMode)
+                If oOpenEmailInfo Is Nothing Then
+                    NewEmail = False
+                    Exit Function
+                End If
 
                 oOpenEmailInfo.originalEmailMessage = oEmailMessage
                 ' The original is marked read and saved to the database before the new message is
@@ -346,6 +350,10 @@ Imports Microsoft.WindowsCE.Forms
                 oOpenEmailInfo.bReplied = True
             Case util.eNewEmailType.Forward
                 oOpenEmailInfo = CreateForwardMessage(oEmailMessage)
+                If oOpenEmailInfo Is Nothing Then
+                    NewEmail = False
+                    Exit Function
+                End If
                 bCompose = True
 
                 oOpenEmailInfo.originalEmailMessage = oEmailMessage
@@ -390,18 +398,27 @@ Imports Microsoft.WindowsCE.Forms
     End Function
 
     Private Function CheckAddressAlreadyExists(ByVal strContactDataEmail As String) As Boolean
-        ' This is a plain substring search over the whole field text, so an address that appears
-        ' inside a longer one counts as present.
-        If (txtTo.Text.Length > 0 AndAlso txtTo.Text.IndexOf(strContactDataEmail) > -1) Then
+        ' Each field is split into its addresses, and only a whole address equal to the new one
+        ' counts as present.
+        If (txtTo.Text.Length > 0 AndAlso FieldContainsAddress(txtTo.Text, strContactDataEmail)) Then
             Return True
-        ElseIf (txtCc.Text.Length > 0 AndAlso txtCc.Text.IndexOf(strContactDataEmail) > -1) Then
+        ElseIf (txtCc.Text.Length > 0 AndAlso FieldContainsAddress(txtCc.Text, strContactDataEmail)) Then
             Return True
-        ElseIf (txtBCc.Text.Length > 0 AndAlso txtBCc.Text.IndexOf(strContactDataEmail) > -1) Then
+        ElseIf (txtBCc.Text.Length > 0 AndAlso FieldContainsAddress(txtBCc.Text, strContactDataEmail)) Then
             Return True
         End If
 
         Return False
 
+    End Function
+
+    Private Function FieldContainsAddress(ByVal sField As String, ByVal sAddress As String) As Boolean
+        Dim lstAddresses As Generic.List(Of DirectMailClient.clsEmailAddress) = DirectMailClient.DecodingAndEncodingHelper.SplitEmailLine(sField)
+        If lstAddresses Is Nothing Then Return False
+        For Each oAddress As DirectMailClient.clsEmailAddress In lstAddresses
+            If String.Equals(oAddress.EmailAddress, sAddress) Then Return True
+        Next
+        Return False
     End Function
 
     ''' <summary>
@@ -707,7 +724,7 @@ Imports Microsoft.WindowsCE.Forms
         Dim bShowMsgBox As Boolean = False
 
         With oEmailClientStrings
-            If lstFrom.Items.Count < 1 Then
+            If lstFrom.Items.Count < 1 OrElse TryCast(lstFrom.SelectedItem, DirectMailClient.Email.Tools.Account) Is Nothing Then
                 sMessage = oEmailClientStrings.msg_NoAccountsDefined
                 bShowMsgBox = True
             ElseIf util.IsValidEmailLine(txtTo.Text) = False Then
