@@ -68,6 +68,9 @@ Public Module util
                 End If
             End If
         Next
+        If bFlagSplit = True Then
+            arr.Add(strT)
+        End If
         Return arr.ToArray
     End Function
 
