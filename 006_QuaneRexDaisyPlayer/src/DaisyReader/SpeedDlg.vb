@@ -62,7 +62,10 @@ Partial Public Class SpeedDlg
     End Sub
     Private Sub OnOK()
         'check if the user changed anything
-        Dim nNewSpeed As Integer = CType(Me.lsSpd.SelectedItem, Integer)
+        Dim nNewSpeed As Integer = nCrtSpeed
+        If Me.lsSpd.SelectedItem IsNot Nothing Then
+            nNewSpeed = CType(Me.lsSpd.SelectedItem, Integer)
+        End If
 
         ' Only a changed speed or save flag, against the values given to Init, raises the event.
         If (nNewSpeed <> nCrtSpeed) Or (cbSaveSpeed.Checked <> bRemSpeed) Then
