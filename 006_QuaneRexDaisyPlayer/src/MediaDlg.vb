@@ -51,7 +51,7 @@ Public Class MediaDlg
             End If
         Next
         If inserted Then
-            If newIdx = -1 Then
+            If newIdx = -1 AndAlso Regex.IsMatch(path, "^\\(Flashdisk|HardDisk|Stick|Storage Card)[1-9]*$") AndAlso Directory.Exists(IO.Path.Combine(path, "Daisy")) Then
                 Me.lsBookShelves.Items.Add(New Folder(path))
             End If
             If crtSel < Me.lsBookShelves.Items.Count AndAlso crtSel >= 0 Then
@@ -65,7 +65,7 @@ Public Class MediaDlg
             ' above it shifts the index down by one to keep the same item selected.
             If crtSel = newIdx Then
                 crtSel = 0
-            ElseIf crtSel > newIdx Then
+            ElseIf newIdx >= 0 AndAlso crtSel > newIdx Then
                 crtSel -= 1
             End If
         End If
