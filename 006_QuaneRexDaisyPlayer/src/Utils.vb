@@ -23,7 +23,7 @@ Public Class Logger
         ' across threads.
         oWriter = System.IO.TextWriter.Synchronized( _
             New System.IO.StreamWriter( _
-                    System.IO.File.OpenWrite(sFile)))
+                    System.IO.File.Create(sFile)))
         ' Numbering restarts at 1 for each file that gets opened.
         nCnt = 0
     End Sub
@@ -35,10 +35,10 @@ Public Class Logger
         If oWriter Is Nothing Then
             Return
         End If
-        nCnt += 1
+        Dim nLine As Integer = System.Threading.Interlocked.Increment(nCnt)
         ' The counter is padded to three digits. From 1000 on it simply grows wider, so the
         ' column does not stay aligned.
-        Dim sLine As String = String.Format(sLineFmt, nCnt.ToString("000"), System.Threading.Thread.CurrentThread.ManagedThreadId, sText)
+        Dim sLine As String = String.Format(sLineFmt, nLine.ToString("000"), System.Threading.Thread.CurrentThread.ManagedThreadId, sText)
         oWriter.WriteLine(sLine)
         ' Flushed after every line, so the log holds all lines written so far even if the
         ' process stops without calling Stop.
@@ -50,6 +50,7 @@ Public Class Logger
             Return
         End If
         oWriter.Close()
+        oWriter = Nothing
     End Sub
 End Class
 
