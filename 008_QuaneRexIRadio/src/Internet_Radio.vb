@@ -49,7 +49,9 @@ Public Class InternetRadioStation
     Private Function GetValueString(ByVal S As String, ByVal Key As String) As String
         Dim ValueStart, ValueEnd, KeyLength As Integer
         KeyLength = Key.Length
-        ValueStart = InStr(S, Key, CompareMethod.Text) + KeyLength - 1
+        ValueStart = InStr(S, Key, CompareMethod.Text)
+        If ValueStart = 0 Then Return ""
+        ValueStart = ValueStart + KeyLength - 1
         'Search for the end of the line
         ValueEnd = InStr(S.Substring(ValueStart), vbLf)
         Return S.Substring(ValueStart, ValueEnd - 1)
