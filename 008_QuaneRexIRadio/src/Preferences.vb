@@ -38,7 +38,7 @@ Public Class Preferences
         Return oPref
     End Function
     ''' <summary>
-    ''' Returns True whether or not the write succeeded, because errors are caught here.
+    ''' Returns True if the write succeeded, False if an error was caught here.
     ''' </summary>
     Public Function SaveToFile() As Boolean
         Dim sw As StreamWriter = Nothing
@@ -49,6 +49,7 @@ Public Class Preferences
             s = New XmlSerializer(GetType(Preferences))
             s.Serialize(sw, Me)
         Catch e As Exception
+            Return False
         Finally
             If sw IsNot Nothing Then sw.Close()
         End Try
