@@ -41,6 +41,9 @@ Public Class PresetStations
 
     Public ReadOnly Property CurrentStation() As Station
         Get
+            If currentStationIndex = -1 Then
+                Return Nothing
+            End If
             Return presetStations(currentStationIndex)
         End Get
     End Property
