@@ -93,10 +93,31 @@ Public Class DeviceData
 
 #Region "Methods"
 
+    Private Shared Function JsonEscape(ByVal s As String) As String
+        If s Is Nothing Then Return String.Empty
+        Dim sb As New StringBuilder
+        For Each c As Char In s
+            Select Case c
+                Case """"c : sb.Append("\""")
+                Case "\"c : sb.Append("\\")
+                Case ControlChars.Lf : sb.Append("\n")
+                Case ControlChars.Cr : sb.Append("\r")
+                Case ControlChars.Tab : sb.Append("\t")
+                Case Else
+                    If AscW(c) < 32 Then
+                        sb.Append("\u" & AscW(c).ToString("x4"))
+                    Else
+                        sb.Append(c)
+                    End If
+            End Select
+        Next
+        Return sb.ToString
+    End Function
+
     Public Function JSONGetBrailleData() As String
         Dim stb As New StringBuilder
         stb.Append(String.Format(BRAILLE_DATA_FORMAT, _
-                                 "BrailleData", "BrailleText", BrailleText, "CursorPosition", CursorPosition, _
+                                 "BrailleData", "BrailleText", JsonEscape(BrailleText), "CursorPosition", CursorPosition, _
                                  "SelectionStart", SelectionStart, "SelectionLength", SelectionLength))
         Return stb.ToString
     End Function
