@@ -9,7 +9,7 @@ Public Class Voice_Settings
     Public GoodSampleRate As Integer = 44100
 
     Public VeryGoodBitRate As Integer = 192
-    Public VeryGoodSampleRate As Integer = 48000
+    Public VeryGoodSampleRate As Integer = 44100
 
     ''' <summary>
     ''' This is in milliseconds: 600000 is 10 minutes, the same as the dialog's default and minimum.
