@@ -114,13 +114,19 @@ Imports DirectMailClient
 
         ' Order matters. The drafts folder is cleared first and the file is uploaded to Sent next.
         ' Only then is the Outbox file deleted, because UploadToIMAPFolder reads it. The IMAP
-        ' helpers only log their failures, so completion is still posted and the file is still
-        ' deleted.
+        ' helpers only log their failures, so completion is still posted. If the upload failed,
+        ' the file is moved to Sent Items before completion is posted, instead of being deleted.
         If bMoveToIMAPSentFolder Then
             'delete local file move on-line to IMAP Sent folder  - normal
             DeleteFromIMAPFolder(oAcc, oAcc.oIMAPSettings.sUserSelectedDraftsFolder)
             SendFolderInfo(oAcc.oIMAPSettings.sUserSelectedDraftsFolder) 'anyway it's the Outbox, the AccountsTreeView will not display this info - but the MailBox will
-            UploadToIMAPFolder(oAcc, strFullEmlFileName, oAcc.oIMAPSettings.sUserSelectedSentFolder) '(sEncodedEmailMessageFile uploaded as .eml)
+            If Not UploadToIMAPFolder(oAcc, strFullEmlFileName, oAcc.oIMAPSettings.sUserSelectedSentFolder) Then '(sEncodedEmailMessageFile uploaded as .eml)
+                Try
+                    File.Move(strFullEmlFileName, EmailClientAppSettings.Instance.RootDirectoryPath & "Sent Items\" & emlFileName)
+                Catch exmove As Exception
+                    LogEC.LogIt(exmove.ToString())
+                End Try
+            End If
             SendFolderInfo(oAcc.oIMAPSettings.sUserSelectedSentFolder)
             ' stopOperation is checked only after the message has gone out, so an abort here
             ' cannot cancel the send. It is reset so the next queued message is processed.
@@ -189,6 +195,7 @@ Imports DirectMailClient
             End If
         Catch ex As Exception
             LogEC.LogIt(ex.ToString())
+            DisconnectFromIMAPServer(oIMAP)
             Return False
         End Try
         ' Reached when Connect returned without an error but the state is not Connected.
@@ -212,34 +219,36 @@ Imports DirectMailClient
     End Function
 
     Private Function DeleteFromIMAPFolder(ByVal oAccount As DirectMailClient.Email.Tools.Account, ByVal sIMAPFolderName As String) As Boolean
+        Dim oTmpIMAP As Evvelio.Net.Mail.Imap.ImapClient = Nothing
         Try
             ' Both the folder and the message UID must be set. Only the messages returned by
             ' ImapTools.ReturnAllFoundMarkedMessages for the selected folder are deleted.
             If String.IsNullOrEmpty(sIMAPFolderName) Or String.IsNullOrEmpty(sMessageUID) Then Return False
-            Dim oTmpIMAP As New Evvelio.Net.Mail.Imap.ImapClient(True)
+            oTmpIMAP = New Evvelio.Net.Mail.Imap.ImapClient(True)
             If IsNothing(oTmpIMAP) Then Return False
             If Not ConnectToIMAPServer(oAcc, oTmpIMAP) Then Return False
             Dim oInfo As Evvelio.Net.Mail.Imap.MailboxSelectionInfo = oTmpIMAP.Select(sIMAPFolderName)
             Dim foundMarkedMessages As List(Of Evvelio.Net.Mail.Imap.MessageInfo)
             foundMarkedMessages = ImapTools.ReturnAllFoundMarkedMessages(oTmpIMAP)
             ' A Nothing result counts as success.
-            If IsNothing(foundMarkedMessages) Then Return True
-            If foundMarkedMessages.Count > 0 Then oTmpIMAP.DeleteMessages(foundMarkedMessages.ToArray())
+            If Not IsNothing(foundMarkedMessages) AndAlso foundMarkedMessages.Count > 0 Then oTmpIMAP.DeleteMessages(foundMarkedMessages.ToArray())
             DisconnectFromIMAPServer(oTmpIMAP)
             oTmpIMAP = Nothing
             Return True
         Catch ex2 As Exception
             LogEC.LogIt(ex2.ToString())
+            DisconnectFromIMAPServer(oTmpIMAP)
         End Try
         Return False
     End Function
 
     Private Function UploadToIMAPFolder(ByVal oAccount As DirectMailClient.Email.Tools.Account, ByVal sEncodedEmailMessageFile As String, ByVal sIMAPFolderName As String) As Boolean
+        Dim oTmpIMAP As Evvelio.Net.Mail.Imap.ImapClient = Nothing
         Try
             ' Returns False when no folder is given or the file is missing.
             If String.IsNullOrEmpty(sIMAPFolderName) Then Return False
             If Not File.Exists(sEncodedEmailMessageFile) Then Return False
-            Dim oTmpIMAP As New Evvelio.Net.Mail.Imap.ImapClient(True)
+            oTmpIMAP = New Evvelio.Net.Mail.Imap.ImapClient(True)
             If IsNothing(oTmpIMAP) Then Return False
             If Not ConnectToIMAPServer(oAcc, oTmpIMAP) Then Return False
             Dim oInfo As Evvelio.Net.Mail.Imap.MailboxSelectionInfo = oTmpIMAP.Select(sIMAPFolderName)
@@ -249,15 +258,17 @@ Imports DirectMailClient
             Return True
         Catch ex2 As Exception
             LogEC.LogIt(ex2.ToString())
+            DisconnectFromIMAPServer(oTmpIMAP)
         End Try
         Return False
     End Function
 
     Private Function SendFolderInfo(ByVal sFolderName As String) As Boolean
         If String.IsNullOrEmpty(sFolderName) Then Return False
+        Dim tmpIMAPClient As Evvelio.Net.Mail.Imap.ImapClient = Nothing
         Try
             Dim tmpIMAPFolder As New DirectMailClient.util.IMAPFolderInfoStruct
-            Dim tmpIMAPClient As New Evvelio.Net.Mail.Imap.ImapClient(True)
+            tmpIMAPClient = New Evvelio.Net.Mail.Imap.ImapClient(True)
             If IsNothing(tmpIMAPClient) Then Return False
             If Not ConnectToIMAPServer(oAcc, tmpIMAPClient) Then Return False
             ' Examine opens the folder read-only, so reading the counts does not change message
@@ -294,6 +305,7 @@ Imports DirectMailClient
             Return True
         Catch ex2 As Exception
             LogEC.LogIt(ex2.ToString())
+            DisconnectFromIMAPServer(tmpIMAPClient)
         End Try
         Return False
     End Function
