@@ -123,6 +123,9 @@ Friend Class Ambient
                         ProntoLib.Ambient.RequestPressureAndTemperature()
                 End Select
             Catch
+                RequList.RemoveAt(0)
+                pending = False
+                update()
             End Try
         End If
         If pending Then
