@@ -461,10 +461,15 @@ Partial Public Class AppManager
         Try
             Dim app As AppManager
             For Each app In MyInstances
-                app.SendOfferFile(SelectedFile, MarkedFiles, consumed)
+                Try
+                    app.SendOfferFile(SelectedFile, MarkedFiles, consumed)
+                Catch ex As Exception
+                    Globals.err_file.write("OfferFile " & app.AppForm.GetType.Name & ": " & ex.ToString, False)
+                End Try
                 If consumed Then Exit For
             Next
         Catch ex As Exception
+            Globals.err_file.write("OfferFile: " & ex.ToString, False)
         End Try
         Try
             If Not consumed AndAlso SelectedFile.StartsWith("<") AndAlso SelectedFile.EndsWith(">") Then
@@ -472,7 +477,11 @@ Partial Public Class AppManager
                 Dim s As String = SelectedFile.Substring(1, SelectedFile.Length - 2)
                 Dim app As AppManager
                 For Each app In MyInstances
-                    app.SendOfferFile(s, MarkedFiles, consumed)
+                    Try
+                        app.SendOfferFile(s, MarkedFiles, consumed)
+                    Catch ex As Exception
+                        Globals.err_file.write("OfferFile " & app.AppForm.GetType.Name & ": " & ex.ToString, False)
+                    End Try
                     If consumed Then Exit For
                 Next
             End If
