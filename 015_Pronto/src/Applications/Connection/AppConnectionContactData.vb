@@ -120,8 +120,8 @@ Public Class AppConnectionContactData
     Public Shared Sub UnregisterContactData(ByRef ContactDataAdr As Del_ContactData)
         Dim intC As Integer
         Try
-            For intC = 0 To aryLiContactData.Count
-                If aryLiContactData(intC) Is ContactDataAdr Then
+            For intC = 0 To aryLiContactData.Count - 1
+                If ContactDataAdr IsNot Nothing AndAlso ContactDataAdr.Equals(aryLiContactData(intC)) Then
                     aryLiContactData.RemoveAt(intC)
 
                     Exit Sub
