@@ -456,6 +456,9 @@ OnError:
 	End Function
 
 	Public Shared Function GetBodyInk(ByVal txt As String) As Byte()
+		txt = txt.Replace("\", "\u92?")
+		txt = txt.Replace("{", "\u123?")
+		txt = txt.Replace("}", "\u125?")
 		txt = txt.Replace("ä", "\'e4")
 		txt = txt.Replace("ö", "\'f6")
 		txt = txt.Replace("ü", "\'fc")
@@ -1131,10 +1134,11 @@ OnError:
 				app.Subject = Subject
 				app.Location = Location
 
-				' The body is taken from BodyInk and cut to 5000 characters. If conversion throws,
-				' BodyInk is left unset.
+				' The body is taken from BodyInk, or from Body when the ink holds no text, and cut
+				' to 5000 characters. If conversion throws, BodyInk is left unset.
 				Try
 					Dim body As String = GetBodyInkString_FromBodyInk(BodyInk)
+					If body.Length = 0 Then body = Me.Body
 					If body.Length > 5000 Then body = body.Substring(0, 5000)
 					app.BodyInk = GetBodyInk(body)
 				Catch ex As Exception
@@ -1202,7 +1206,9 @@ OnError:
 						Catch ex As Exception
 
 						End Try
-						If exc.Deleted Then
+						If app2 Is Nothing Then
+							' No occurrence on that date; the exception is skipped.
+						ElseIf exc.Deleted Then
 							app2.Delete()
 						Else
 							exc.App.FillAppointment(app2, True)
