@@ -342,9 +342,9 @@ Public Class clsPhoneContacts
                     Exit Sub
                 End If
             End If
-            If structPhoneNoExamin.strCallPhoneNo.StartsWith("C_NULLNULL") Then
-                structPhoneNoExamin.strCallPhoneNo.Remove(0, C_NULLNULL.Length)
-                structPhoneNoExamin.strCallPhoneNo.Insert(0, C_PLUS)
+            If structPhoneNoExamin.strCallPhoneNo.StartsWith(C_NULLNULL) Then
+                structPhoneNoExamin.strCallPhoneNo = structPhoneNoExamin.strCallPhoneNo.Remove(0, C_NULLNULL.Length)
+                structPhoneNoExamin.strCallPhoneNo = structPhoneNoExamin.strCallPhoneNo.Insert(0, C_PLUS)
             End If
 
             ' Only the last min(5, length) characters are compared first. For "+491701234567",
