@@ -591,7 +591,7 @@ Public Class Audio
       Dim l As Integer
       ' Continuous reading, block reading and single-character spelling send the whole rest of
       ' the text as one piece. Everything else is cut at sentence ends.
-      If d.notify IsNot Nothing AndAlso (d.notify.SpeechMode = SpeechNotifications.enSpeechMode.ContinousRead OrElse d.notify.SpeechMode = SpeechNotifications.enSpeechMode.BlockRead OrElse d.spellIndex >= 0) Then
+      If (d.notify IsNot Nothing AndAlso (d.notify.SpeechMode = SpeechNotifications.enSpeechMode.ContinousRead OrElse d.notify.SpeechMode = SpeechNotifications.enSpeechMode.BlockRead)) OrElse d.spellIndex >= 0 Then
         l = d.text.Length
       Else
         l = get_sentence_end(d.text, d.pos_next)
@@ -873,10 +873,10 @@ Public Class Audio
     ''' Writes six names separated by commas, in the order SetVoices reads them.
     ''' </summary>
     Friend Function GetSettings() As clsSettings
-      settings.SingleVoice = MySingleVoice.DesignData.Name
+      If MySingleVoice IsNot Nothing Then settings.SingleVoice = MySingleVoice.DesignData.Name
       settings.AutoVoices = ""
       For i As enLanguageArea = 0 To enLanguageArea.max
-        settings.AutoVoices &= MyVoices(i).DesignData.Name
+        If MyVoices(i) IsNot Nothing Then settings.AutoVoices &= MyVoices(i).DesignData.Name
         If i < enLanguageArea.max Then settings.AutoVoices &= ","
       Next
       If ParserControlData.verbosity = enVerbosity.All Then
