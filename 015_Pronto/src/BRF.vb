@@ -455,6 +455,7 @@ Friend Class BRF
 						If Not brfWriter Is Nothing Then
 							line = translators.UnicodeBrailleToAscii(brfLine, True, True)
 						End If
+						Dim restLength As Integer = Unicodeline.Length - chars
 						Unicodeline = Unicodeline.Substring(chars).TrimStart 'remove the next line/the rest of the line
 
 						' Every page after the first starts with a form feed.
@@ -473,8 +474,8 @@ Friend Class BRF
 							' writes nothing.
 							Exit While
 						End If
-						' The extra 1 counts the space consumed at the wrap point.
-						cc = cc + chars + 1
+						' The difference counts the spaces consumed at the wrap point.
+						cc = cc + chars + (restLength - Unicodeline.Length)
 						lineInPage = lineInPage + 1
 						If lineInPage > settings.pageLength Then
 							page += 1 : lineInPage = 1
@@ -488,7 +489,7 @@ Friend Class BRF
 			' The last page is filled with empty lines up to pageLength and closed with a form
 			' feed.
 			If Not brfWriter Is Nothing AndAlso settings.formatOnSave Then 'writes full pages:
-				Do While lineInPage <= settings.pageLength
+				Do While lineInPage <= settings.pageLength AndAlso (lineInPage > 1 OrElse page = 1)
 					brfWriter.WriteLine()
 					lineInPage += 1
 				Loop
@@ -604,7 +605,6 @@ Friend Class BRF
 	Private Sub readControls()
 		BRFSettings.StripFormatting = CB_StripFormatting.Checked
 		BRFSettings.AddFormatting = CB_AddFormatting.Checked
-		BRFSettings.CharsPerLine = Integer.Parse(TB_CharsPerLine.Text)
 		Dim i As Integer
 		i = read_int(TB_CharsPerLine.Text)
 		' Out-of-range widths fall back to 40 and page lengths to 26, the same as the
