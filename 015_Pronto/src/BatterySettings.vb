@@ -224,8 +224,8 @@ Friend Class BatterySettings
 
         s &= Power.Charge.ToString
 
-        ' The Warning field is added only for a non-empty warning.
-        If warning <> "" Then
+        ' The Warning field is added for a non-empty warning, and always on devices other than MK2000.
+        If warning <> "" OrElse Config.DeviceType <> ProntoLib.DeviceInfo.ProntoDeviceTypes.MK2000 Then
             s &= ";" & warning
         End If
 
