@@ -126,7 +126,7 @@ Public Class Braille
             Else
                 'this word will be placed at next line
                 '   fill line with spaces
-                sb.Append(" "c, cellcnt - current_line_length)
+                If current_line_length > 0 Then sb.Append(" "c, cellcnt - current_line_length)
                 current_line_length = 0
                 sb.Append(k)
                 current_line_length = k.Length
@@ -343,6 +343,7 @@ Public Class Braille
             End Sub
             Friend Sub Dispose()
                 Try
+                    BlinkTimer.Enabled = False
                     If Me.brl Is Nothing = False Then
                         Me.brl.Dispose()
                         Me.brl = Nothing
@@ -959,13 +960,16 @@ Public Class Braille
 
             ' 256 UTF-16 chars plus the byte order mark make 514 bytes, the size LoadB2UTableFile
             ' reads as Unicode with header.
-            sw = New StreamWriter("calculated.b2u", False, System.Text.Encoding.Unicode)
-            dots = 0
-            Do
-                sw.Write(b2u(dots))
-                dots += 1
-            Loop Until dots > 255
-            sw.Close()
+            Try
+                sw = New StreamWriter("calculated.b2u", False, System.Text.Encoding.Unicode)
+                dots = 0
+                Do
+                    sw.Write(b2u(dots))
+                    dots += 1
+                Loop Until dots > 255
+                sw.Close()
+            Catch ex As Exception
+            End Try
             sw = Nothing
 
         End Sub
