@@ -247,7 +247,7 @@ Namespace BrailleCoding
         Friend Function GetCsv() As String
             ' The codes are written through their ToString, but RestoreList looks them up by
             ' translator name, so the round trip holds only while those match. A name containing
-            ' ';' or a line break splits into the wrong fields.
+            ' a line break splits into the wrong fields.
             Dim retVal As String = String.Format(("{0};{1};{2};{3}" & vbCrLf), name, nameLang, readingBrailleCode, writingBrailleCode)
             Return retVal
         End Function
@@ -357,7 +357,9 @@ Namespace BrailleCoding
                     If fstring <> "" Then
                         Dim i As Integer = 0
                         Dim varString As String
-                        For Each varString In fstring.Split(";".ToCharArray)
+                        Dim parts As String() = fstring.Split(";".ToCharArray)
+                        If parts.Length > 4 Then parts = New String() {String.Join(";", parts, 0, parts.Length - 3), parts(parts.Length - 3), parts(parts.Length - 2), parts(parts.Length - 1)}
+                        For Each varString In parts
                             ' Empty fields are skipped, but the index still advances, so each
                             ' field keeps its position. For example, "x;;a;b" leaves nameLang at
                             ' the device language.
