@@ -299,7 +299,7 @@ Public Class BrailleCodeObject
                                     Dim newReader As BrailleCodeObject = Nothing
                                     If nP.InnerText = "Computer braille" Then
                                         'Find the appropriate computer braille code for this translator
-                                        newReader = BrailleServices.FindSpecificDefault(enBraillePurposes.forWriting, enTranslationDirection.dontCare, New BrailleCultureID(xlator.LCID, enBrailleCodes.unicode))
+                                        newReader = BrailleServices.FindSpecificDefault(enBraillePurposes.forReading, enTranslationDirection.dontCare, New BrailleCultureID(xlator.LCID, enBrailleCodes.unicode))
                                     Else
                                         newReader = BrailleServices.FindBrailleCodeObjectByName(nP.InnerText)
                                     End If
