@@ -100,7 +100,7 @@ Namespace BrailleCoding
             If index = -1 Then
                 ' When defISOname is Nothing or not in the list, the selection falls back to the
                 ' system culture.
-                listbox.SelectedItem = New BrailleServices.languageItem(BrailleServices.SystemCulture.NativeName, BrailleServices.SystemCulture.TwoLetterISOLanguageName)
+                listbox.SelectedItem = New BrailleServices.languageItem(BrailleServices.SystemCulture.TwoLetterISOLanguageName, BrailleServices.SystemCulture.NativeName)
             Else
                 listbox.SelectedIndex = index
             End If
