@@ -366,7 +366,7 @@ Namespace BrailleCoding
                 Return contents
             End If
             If LCID = 0 Then
-                If UseContentLanguage Then LCID = SystemLCID() Else LCID = ContentLCID()
+                If UseContentLanguage Then LCID = ContentLCID() Else LCID = SystemLCID()
             End If
             Dim bc As BrailleCodeObject = FindSpecificDefault(enBraillePurposes.forReading, enTranslationDirection.forwards, New BrailleCultureID(LCID, enBrailleCodes.unicode))
             If bc IsNot Nothing Then
@@ -478,7 +478,7 @@ Namespace BrailleCoding
                     n = n.NextSibling
                 Loop
             Catch ex As Exception
-
+                CBcodeTables.Clear()
             End Try
             Return CBcodeTables
         End Function
