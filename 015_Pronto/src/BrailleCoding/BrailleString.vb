@@ -72,6 +72,11 @@ Namespace BrailleCoding
         ''' create a true physical copy of this object
         ''' </summary>
         Public Function clone() As BrailleString
+            If BrlCuID Is Nothing Then
+                Dim plain As New BrailleString()
+                plain.content = content
+                Return plain
+            End If
             Dim tmp As New BrailleString(content, BrlCuID.clone)
             Return tmp
         End Function
@@ -123,6 +128,7 @@ Namespace BrailleCoding
         ''' </summary>
         Public Shared Operator =(ByVal bs1 As BrailleString, ByVal bs2 As BrailleString) As Boolean
             Dim tb2, tb1 As String
+            If bs1 Is Nothing OrElse bs2 Is Nothing Then Return bs1 Is bs2
             tb1 = bs1.content
             tb2 = bs2.content
             ' Matching culture IDs compare raw content. Otherwise both sides are compared through
