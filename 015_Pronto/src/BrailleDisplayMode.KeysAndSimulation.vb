@@ -501,6 +501,7 @@ Partial Public Class BrailleDisplayMode
                 Dim result As Integer
                 Dim uchar As Char
                 Dim keystroke As String
+                Try
                 Do Until sr.EndOfStream
                     Dim line As String = sr.ReadLine()
 
@@ -516,7 +517,9 @@ Partial Public Class BrailleDisplayMode
                         Case Else ' any other: not ok
                     End Select
                 Loop
-                sr.Close()
+                Finally
+                    sr.Close()
+                End Try
 
                 ' "p" is the Space key in KeyName. It stays the placeholder when the table lacks
                 ' that entry.
@@ -673,7 +676,7 @@ Partial Public Class BrailleDisplayMode
                         bt(0) = bt(0) Or KeyName.toHid(chr)
                     ElseIf chr = "#" AndAlso i + 2 < ks.Length Then
                         ' hex-coded key
-                        bt(pos) = Convert.ToByte(16 * TokenMarker.IndexOf(ks(i + 1)) + TokenMarker.IndexOf(ks(i + 2)))
+                        bt(pos) = Convert.ToByte(16 * TokenMarker.IndexOf(Char.ToUpperInvariant(ks(i + 1))) + TokenMarker.IndexOf(Char.ToUpperInvariant(ks(i + 2))))
                         ' Slots 2-7 hold six keys. Further keys keep overwriting slot 7.
                         If pos < 7 Then pos += 1
                         i += 2
@@ -681,8 +684,8 @@ Partial Public Class BrailleDisplayMode
                         ' dies sind die F11....F24 hexzahlen
                         ' lower value byte goes first (CMTR style!)
                         Dim LSB_first_block As Byte() = New Byte(1) {0, 0}
-                        LSB_first_block(0) = Convert.ToByte(16 * TokenMarker.IndexOf(ks(i + 3)) + TokenMarker.IndexOf(ks(i + 4)))
-                        LSB_first_block(1) = Convert.ToByte(16 * TokenMarker.IndexOf(ks(i + 1)) + TokenMarker.IndexOf(ks(i + 2)))
+                        LSB_first_block(0) = Convert.ToByte(16 * TokenMarker.IndexOf(Char.ToUpperInvariant(ks(i + 3))) + TokenMarker.IndexOf(Char.ToUpperInvariant(ks(i + 4))))
+                        LSB_first_block(1) = Convert.ToByte(16 * TokenMarker.IndexOf(Char.ToUpperInvariant(ks(i + 1))) + TokenMarker.IndexOf(Char.ToUpperInvariant(ks(i + 2))))
                         hid.Add(LSB_first_block)
                         hid.Add(New Byte(1) {0, 0})
                         i += 4
@@ -840,6 +843,7 @@ Partial Public Class BrailleDisplayMode
                 End If
 
                 Dim sr As New System.IO.StreamReader(filename, System.Text.Encoding.Unicode)
+                Try
                 While Not sr.EndOfStream
                     Dim line As String = sr.ReadLine()
                     ' Only lines whose '%' sits at index 4 or later are used; lines without '%'
@@ -858,7 +862,9 @@ Partial Public Class BrailleDisplayMode
                     ' A shortcut listed twice makes Add throw.
                     dict.Add(shortcut, keystroke)
                 End While
-                sr.Close()
+                Finally
+                    sr.Close()
+                End Try
             End Sub
 
             Public Function getKeystroke(ByVal shortcut As String) As String
