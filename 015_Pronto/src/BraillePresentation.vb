@@ -102,8 +102,8 @@ Friend Class BraillePresentation
             End If
         Else
             Braille.BrailleSettings.JumpingMode = CB_Jumping.Checked
-            Braille.BrailleSettings.WholeWordsOnMessages = CB_WholeWordsOnMessages.Checked
         End If
+        Braille.BrailleSettings.WholeWordsOnMessages = CB_WholeWordsOnMessages.Checked
         Braille.SaveUserData()
         Me.Hide()
     End Sub
