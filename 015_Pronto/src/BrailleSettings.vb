@@ -36,9 +36,9 @@ Friend Class BrailleSettings
             TB_SoftLineBreakPosition.Text = .SoftLineBreakPosition.ToString
             TB_SoftLineBreakPosition.Enabled = CB_SoftLineBreaks.Checked
         End With
+        MyBase.Show()
         Me.Focus()
         CB_WholeWords.Focus()
-        MyBase.Show()
     End Sub
 
     Private Sub CB_SoftLineBreaks_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CB_SoftLineBreaks.CheckStateChanged
