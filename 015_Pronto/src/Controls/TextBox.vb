@@ -577,7 +577,7 @@ Namespace Controls
                         ' Moving to a different braille code goes through print: the text is
                         ' decontracted, then contracted again with the new code. With the same
                         ' code the text is kept.
-                        If newBrailleCode.BrlCuID <> Me.CurrentBrailleCodeObject.BrlCuID Then
+                        If newBrailleCode.BrlCuID <> theOriginalText.BrlCuID Then
                             newText = brlCd.Decontract(theOriginalText.content)
                             If newText.Context = enContext.print Then
                                 newText = newBrailleCode.Contract(newText.content, False)
