@@ -33,7 +33,7 @@ Public Class DateTime
                 RetVal.ShortDatePattern = def_ShortDate
                 ' Drops the year and trims separators. For example, "dd.MM.yyyy" becomes "dd.MM."
                 ' and then "dd.MM".
-                RetVal.TinyDatePattern = def_ShortDate.Replace("yy", "").Replace("yy", "").Trim(".,:-;".ToCharArray)
+                RetVal.TinyDatePattern = def_ShortDate.Replace("yy", "").Replace("yy", "").Trim(".,:-;/ ".ToCharArray)
                 RetVal.LongTimePattern = def_LongTime
                 RetVal.ShortTimePattern = def_ShortTime
                 RetVal.S4_UseLongDatePattern = True
