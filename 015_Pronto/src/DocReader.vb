@@ -107,6 +107,7 @@ Public Class DocReader
             End While
         Catch ex As Exception
             elem = New clsError
+            elem.msg = ex.Message
         End Try
 
         If Not elem Is Nothing Then
@@ -223,12 +224,18 @@ Public Class DocReader
         End Sub
 
         ''' <summary>
-        ''' Positioned pairs sort by top, then left, right and bottom. Ties fall back to type rank,
-        ''' then positioned before unpositioned, then creation order. Type must parse as an integer
-        ''' or this throws.
+        ''' Positioned records sort before unpositioned ones. Positioned pairs sort by top, then left,
+        ''' right and bottom. Ties fall back to type rank, then creation order. Type must parse as an
+        ''' integer or this throws.
         ''' </summary>
         Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
             Dim other As clsTxt = obj
+            If hasPosition <> other.hasPosition Then
+                If hasPosition Then
+                    Return -1
+                End If
+                Return 1
+            End If
             If hasPosition And other.hasPosition Then
                 If top < other.top Then
                     Return -1
@@ -271,10 +278,6 @@ Public Class DocReader
             If mytype < othertype Then
                 Return -1
             ElseIf mytype > othertype Then
-                Return 1
-            ElseIf hasPosition And Not other.hasPosition Then
-                Return -1
-            ElseIf Not hasPosition And other.hasPosition Then
                 Return 1
             ElseIf indx < other.indx Then
                 ' ±2 in place of ±1 tells callers that only creation order differed. Sort uses
