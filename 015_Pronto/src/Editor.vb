@@ -166,6 +166,7 @@ Public Class Editor
 			Dim fp As API.FileParameters = CreateFile(TempfileRTF, FullName, False, False)
 
 			System.IO.File.Delete(TempfileRTF)
+			If fp Is Nothing Then Return Nothing
 
 			Dim rich As clsRichEdit_SR = fp.Fparams.textbox
 			Dim cursor As Integer = 0
@@ -372,9 +373,11 @@ Public Class Editor
 			MyInstance.Visible = True
 			MyInstance.BringToFront()
 
+			Dim previous As clsFParam = MyInstance.FParam
 			IgnoreForegroundFileChange = True
 			MyInstance.open_file(Sourcefile, OpenReadonly, False, "")
 			IgnoreForegroundFileChange = False
+			If MyInstance.FParam Is previous Then Return Nothing
 
 			MyInstance.FParam.fullname = NewName
 			Dim fp As New API.FileParameters(MyInstance.FParam)
@@ -1329,7 +1332,7 @@ Public Class Editor
 		FType = EditorSettings.DefaultFileType
 		If FType.IsBraille Then
 			defaultBTable = BrailleServices.FindGeneralDefault(enBraillePurposes.forWriting, BrailleServices.ContentLCID, Nothing, enBrailleContext.NormalContext, enTranslationDirection.dontCare)
-			If defaultBTable.SupportsBRF Then
+			If defaultBTable IsNot Nothing AndAlso defaultBTable.SupportsBRF Then
 			Else
 				FType = New clsEditorFileType 'clear braille flag
 			End If
@@ -2035,13 +2038,13 @@ Public Class Editor
 			Else
 				SaveFileResult = SaveFile(data, False)
 				If SaveFileResult = 0 Then
+					FParam.forceSaveAs = False
 					If FParam.closeAfterSaveAs Then
 						DoFileClose()
 					Else
 						speak_edit_msg()
 						TB.ShowText()
 					End If
-					FParam.forceSaveAs = False
 				ElseIf SaveFileResult = 1 Then
 					SaveAsData = data
 					MsgBox.Show(str.MBOverwriteFile, enButtons.YesNo, enDefaultBt.no, AddressOf MB_OverwriteFile_done)
@@ -2062,7 +2065,13 @@ Public Class Editor
 	Private SaveAsData As clsDlgSaveOrNew_data
 	Private Sub MB_OverwriteFile_done(ByVal result As DialogResult)
 		If result = DialogResult.Yes Then
-			SaveFile(SaveAsData, True)
+			If SaveFile(SaveAsData, True) = 0 Then
+				FParam.forceSaveAs = False
+				If FParam.closeAfterSaveAs Then
+					DoFileClose()
+					Return
+				End If
+			End If
 		Else
 			speak(str.cancelled)
 		End If
