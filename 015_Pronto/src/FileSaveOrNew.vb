@@ -101,7 +101,7 @@ Partial Class FileSaveOrNew
         Do
             ' Each pass turns every copy of one invalid character into "_", which is itself valid,
             ' so the loop ends. For example, "a<b<c" becomes "a_b_c".
-            i = Name.IndexOfAny(System.IO.Path.GetInvalidPathChars)
+            i = Name.IndexOfAny(System.IO.Path.GetInvalidFileNameChars)
             If i < 0 Then Exit Do
             Name = Name.Replace(Name.Chars(i), "_"c)
         Loop
