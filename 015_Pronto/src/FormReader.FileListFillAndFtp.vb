@@ -463,7 +463,7 @@ Partial Public Class FormReader
                 ' example "1048576".
                 ErrMsg = ErrMsg.Replace("_FILES_", FTP_transferredFiles.ToString).Replace("_BYTES_", FTP_transferredBytes.ToString)
                 ErrMsg = ErrMsg.Replace("_FOLDERS_", FTP_transferredFolders.ToString)
-                Pronto.StandardDialogs.MsgBox.ShowMessage(ErrMsg, StandardDialogs.MsgBox.enMessageType.[error])
+                Pronto.StandardDialogs.MsgBox.ShowMessage(ErrMsg, StandardDialogs.MsgBox.enMessageType.hint)
             End If
         End Sub
 
@@ -488,7 +488,7 @@ Partial Public Class FormReader
             ' without starting a status box.
             If Not FTP_Nav_ready Then
                 Tools.FTP.Log_FTP("FTP_DoNavigate: busy")
-                FTP_Err = enFTPerror.DeleteFileFailed
+                FTP_Err = enFTPerror.Busy
             End If
 
             ' Opening an account root only sets the path, so it is allowed without a connected
