@@ -173,8 +173,12 @@ Partial Public Class FormReader
 							End If
 
 							If Config.UI_Style = Config.enUI_Style.conversational Then
-								display &= JanusReformatBNumbers(speech, s, (keychar <> ""), i)
-								If keychar <> "" Then display &= "+" & keychar
+								Dim jdots As String = JanusReformatBNumbers(speech, s, (keychar <> ""), i)
+								display &= jdots
+								If keychar <> "" Then
+									If jdots <> "" Then display &= "+"
+									display &= keychar
+								End If
 							Else
 
 								' Example: "B'a'12" gives "a+B1B2". ReformatNumbers advances i
