@@ -592,14 +592,14 @@ Partial Public Class FormReader
                     echoChar = True
                     echoUnderCursorSpellText = True
             End Select
-            ' When a space is typed with character echo on, the word just finished is spoken
+            ' When a space is typed with word echo on, the word just finished is spoken
             ' instead of the space. SelectionStart > 1 requires at least one character before the
             ' space. TrimEnd drops the space from the spoken word.
-            If echoChar AndAlso c = " "c AndAlso TB.SelectionStart > 1 Then
+            If echoUnderCursorSpellText AndAlso c = " "c AndAlso TB.SelectionStart > 1 Then
                 Dim w As String = Strings.get_word(TB.Text, TB.SelectionStart - 1).TrimEnd
                 If Not ProntoTextBox Is Nothing Then w = ProntoTextBox.Decontract(w)
                 SetContentToSpeak(w, ParserControl.Words, -1, Nothing)
-            ElseIf echoUnderCursorSpellText Then
+            ElseIf echoChar Then
                 ' The offset of -1 points at the character just inserted, left of the caret.
                 setUnderCursorSpellText(0, -1)
             End If
