@@ -181,7 +181,7 @@ Partial Public Class FormReader
             If txt.Length = 0 Or pos = 0 Then Return 0
             ' The cursor may sit past the last character; it is clamped so the index below stays
             ' inside the text.
-            If pos >= txt.Length then pos = txt.Length - 1
+            If pos > txt.Length Then pos = txt.Length
             ' Steps back at least once, so a cursor at a word start reaches the previous word;
             ' characters for which is_word_break is true are skipped.
             Do
