@@ -206,6 +206,7 @@ Partial Class FormReader
                         ' This branch is reached only when brl_cursor_line > 0, so the line index
                         ' never goes below 0.
                         Dim l As Integer = TB_Text.LineLength(Me.brl_cursor_line)
+                        If Me.brl_cursor_line = 0 Then l += Label.Length
                         Me.brl_cursor = 0
                         ' The window starts at the largest multiple of CellCnt strictly below the
                         ' line length, which includes the line's CR/LF. With CellCnt 40: length 85
