@@ -289,7 +289,7 @@ Partial Public Class FormReader
             ' With a prefix of two or more letters, stay on the current item if it still matches.
             ' Example: on "Book", typing "b" then "o" keeps "Book" selected rather than moving
             ' past it.
-            If before.Length > 1 Then
+            If before.Length > 1 AndAlso idx_current >= 0 Then
                 S = aLB.SelectedItem.ToString.ToLower.TrimStart(" "c)
                 If S.StartsWith(before) Then Exit Sub
             End If
@@ -299,7 +299,10 @@ Partial Public Class FormReader
             ' tested here, so a single letter always moves on to the next match.
             Do
                 idx_current += 1
-                If idx_current >= count Then idx_current = 0
+                If idx_current >= count Then
+                    If aLB.SelectedIndex < 0 Then Exit Do ' no hit
+                    idx_current = 0
+                End If
                 ' Returning to the selected index means no other item starts with the prefix; the
                 ' selection stays where it was.
                 If idx_current = aLB.SelectedIndex Then Exit Do ' no hit
