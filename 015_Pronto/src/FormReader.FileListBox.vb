@@ -60,7 +60,7 @@ Partial Public Class FormReader
                 ' e.g. "\sd card" removed while in "\sd card\books". Or a change directly inside
                 ' the current folder. DI_actualpath has no trailing "\", so it compares equal to
                 ' GetDirectoryName, and at root both sides are "\".
-                If (Not Inserted And currentPath.StartsWith(ChangedPath)) OrElse _
+                If (Not Inserted And (currentPath = ChangedPath OrElse currentPath.StartsWith(ChangedPath.TrimEnd("\"c) & "\"))) OrElse _
                       currentPath = IO.Path.GetDirectoryName(ChangedPath) Then
                     RaiseEvent FileListChanged(Path, Inserted)
 
@@ -102,6 +102,7 @@ Partial Public Class FormReader
                 While Not di.Exists And retryCount < 20
                     System.Threading.Thread.Sleep(100)
                     retryCount += 1
+                    di.Refresh()
                 End While
             End If
         End Sub
