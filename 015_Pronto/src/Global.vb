@@ -387,13 +387,12 @@ Friend Class UnicodeEntry
     If names Is Nothing Then
       names = New List(Of verbosityEntry)
     Else
-      ' The loop stops at the first entry that matches by name or by verbosity. Only a verbosity
+      ' The loop stops at the first entry that matches by verbosity. Only a verbosity
       ' match replaces an entry; otherwise a new one is appended.
       For Each e In names
         If e.name = name Then 'Identical names: we have to share the memory
           ' Takes the existing string instance, so equal names share one object.
           name = e.name
-          Exit For
         End If
         If e.verbosity = vv Then
           ' IndexOf on a structure finds the first entry with equal field values.
@@ -813,7 +812,7 @@ Public Class debugsci
   Public Shared Sub write(str As String)
     Dim s As String
     ' The prefix marks these lines in the shared debug output.
-    s = "**Notetaker**" + str + vbCrLf
+    s = ("**Notetaker**" + str + vbCrLf).Replace("%", "%%")
     RETAILMSG(s)
   End Sub
 
