@@ -108,7 +108,7 @@ Private Sub LB_Translator_SelectedIndexChanged(ByVal sender As Object, ByVal e A
     ' neither branch.
     MyActualTranslator = Nothing
     BrailleFileTranslator = Nothing
-    If translator.GetType.Name = "GradeTwo" Then
+    If translator IsNot Nothing AndAlso translator.GetType.Name = "GradeTwo" Then
         MyActualTranslator = CType(translator, GradeTwo)
     ElseIf TypeOf translator Is BrailleCoding.BrailleCodeObject Then
         BrailleFileTranslator = CType(translator, BrailleCoding.BrailleCodeObject)
