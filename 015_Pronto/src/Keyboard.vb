@@ -440,7 +440,7 @@ Public Class Keyboard
                 EatKey = True
             ElseIf KeyCode = (Keys.Alt Or Keys.Escape) Then
                 EatKey = True
-            ElseIf (KeyCode And Keys.Alt) <> 0 And (KeyCode And Keys.Control) = 0 And KeyCode <> Keys.Alt Then
+            ElseIf (KeyCode And Keys.Alt) <> 0 And (KeyCode And Keys.Control) = 0 And KeyCode <> (Keys.Menu Or Keys.Alt) Then
                 ' Any Alt combination without Ctrl is eaten, except Alt pressed by itself.
                 EatKey = True
             Else
