@@ -262,7 +262,7 @@ Friend Class KeyboardSettings
         Dim autorepeat As Boolean = CB_Autorepeat.Checked
         TB_AutoRepeatInitialDelay.Enabled = autorepeat
         TB_AutoRepeatRate.Enabled = autorepeat
-        BT_OneHandSettings.Enabled = CB_OneHand.Checked
+        BT_OneHandSettings.Enabled = CB_OneHand.Checked AndAlso Config.OneHandMode_Enable
         TB_AutoScrollInterval.Enabled = CB_Autoscroll.Checked
     End Sub
 #End Region
