@@ -82,7 +82,7 @@ Friend Class PrinterProfile
         For Each c As Char In s
             If Char.IsDigit(c) Then
                 num = 10 * num + AscW(c) - AscW("0"c)
-                If num > -1 Then Return False
+                If num > AscW(Char.MaxValue) Then Return False
             Else
                 Return False
             End If
