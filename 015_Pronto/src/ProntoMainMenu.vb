@@ -242,8 +242,6 @@ Partial Friend Class ProntoMainMenu
         End If
         updateVisibility()
         MI_Memory.Enabled = Config.EditLocalize
-        ' Runs after updateVisibility, so for a non-fixed G0 system its disabling of the dot items
-        ' overrides what updateVisibility just set.
         If BrailleCoding.BrailleServices.UsingFixedG0System = False Then
             MI_HideDots7and8.Enabled = False
             MI_ShowDots7and8.Enabled = False
@@ -284,10 +282,13 @@ Partial Friend Class ProntoMainMenu
     End Sub
     ''' <summary>
     ''' Exactly one item of each pair is enabled, matching the current setting, so the menu offers
-    ''' only the opposite action.
+    ''' only the opposite action. For a non-fixed G0 system both dot 7/8 items stay disabled.
     ''' </summary>
     Friend Sub updateVisibility()
-        If Braille.BrailleSettings.SixDotsOnly = True Then
+        If BrailleCoding.BrailleServices.UsingFixedG0System = False Then
+            MI_HideDots7and8.Enabled = False
+            MI_ShowDots7and8.Enabled = False
+        ElseIf Braille.BrailleSettings.SixDotsOnly = True Then
             MI_HideDots7and8.Enabled = False
             MI_ShowDots7and8.Enabled = True
         Else
