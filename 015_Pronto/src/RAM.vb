@@ -151,9 +151,6 @@ Public Class RAM
         For Each e As UInteger In list
             If (blocks(e) <> blocks(block)) Then
                 If (blocks(block) > 0) Then
-                    If (blocks(block) = 1 And reps > 0) Then
-                        reps -= 1
-                    End If
                     If (reps = 0) Then
                         'Keine Ausgabe
                     ElseIf (reps = 1) Then
