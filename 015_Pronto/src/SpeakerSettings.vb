@@ -224,6 +224,7 @@ Partial Friend Class SpeakerSettings
         sp.settings.AutoVoiceSel = Me.CB_AutoVoiceSel.Checked
         'get selected voice from voice listbox *and store in config data 
         SelectedVoice = Me.LB_Voice.SelectedItem
+        If SelectedVoice Is Nothing Then SelectedVoice = sp.GetSingleVoice
         sp.SetSingleVoice(SelectedVoice)
         ' The voice is persisted by its ToString text.
         sp.settings.SingleVoice = SelectedVoice.ToString
