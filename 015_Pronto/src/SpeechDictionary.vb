@@ -113,8 +113,9 @@ Friend Class SpeechDictionary
             lue.MatchCase = MatchCase
             lue.WholeWords = StartsWith And EndsWith
             lue.UserEntry = UserEntry
+            al.Sort()
         End If
-        dictionaryChanged = bChanged
+        If bChanged Then dictionaryChanged = True
         Return bChanged
     End Function
     Public Sub PopulateUserList(ByVal lb As ListBox)
@@ -179,7 +180,7 @@ Friend Class SpeechDictionary
                             temp.text = temp.text.Substring(0, idx)
                             Exit While
                         End If
-                        idx += 1
+                        idx += 2
                     End While
                     ' .dic entries are always case-sensitive, whole-word and non-user. A new item
                     ' is built from temp here, so reusing temp across lines is harmless.
@@ -244,7 +245,7 @@ Friend Class SpeechDictionary
                     ' load.
                     Try
                         If Not n_dict.Attributes Is Nothing Then
-                            'Attrib Key not required
+                            'Attrib Key required
                             attr = n_dict.Attributes.Item("Key")
                             If Not attr Is Nothing AndAlso Not attr.InnerText Is Nothing Then
                                 lue.ref = attr.InnerText
@@ -261,6 +262,7 @@ Friend Class SpeechDictionary
                             End If
                         End If
                         lue.text = n_dict.InnerText
+                        If lue.ref Is Nothing Then Throw New ArgumentNullException("Key")
                         If Not lue.MatchCase Then
                             lue.ref = lue.ref.ToLower
                         End If
