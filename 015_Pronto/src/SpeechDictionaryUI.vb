@@ -219,7 +219,7 @@ Public Class SpeechDictionaryUI
     ''' </summary>
     Private Sub FormReader_ON_SpeechOut(ByVal C As Pronto.FormReader.clsControl, ByRef content As String, ByRef template As String, ByRef ContentSpeechControl As ParserControl) _
         Handles FormReader.ON_SpeechOut
-        If C.C Is Me.LB_Dictionary Then
+        If C.C Is Me.LB_Dictionary AndAlso Not currentDict Is Nothing Then
             Dim contentVoice As Audio.clsSpeaker.Voice = Audio.clsSpeaker.common.GetMatchingVoice(currentDict.language)
             Audio.SpeakerTemp.SetSingleVoice(contentVoice)
 
