@@ -523,7 +523,7 @@ Namespace SpeechParser
                                     End If
                                     If lookup <> "" Then
                                         op.output(lookup, enOutputType.DictionaryEntry)
-                                        i += noNumber.Value.Length
+                                        i = eInd + 1
                                         handled = True
                                     End If
                                 End If
@@ -1316,6 +1316,7 @@ Namespace SpeechParser
                                     ti.Validate()
                                     TablesToLoad.Add(ti)
                                 Catch ex As Exception
+                                    Throw ex
                                 End Try
                             Case "SystemSpeechDictionary"
                                 SystemSpeechDictionaryFilename = n.InnerText
@@ -1398,7 +1399,7 @@ Namespace SpeechParser
             checkExistance(RegExList, "\S+", enConstructType.WholeWord, -1)
             checkExistance(RegExList, "(?<=[\p{Ps}\p{Pi}""]+).+?(?=[\p{Pe}\p{Pf}""]+)", enConstructType.StripPunctuation, 0)
             checkExistance(RegExList, "[\p{L}\p{Nd}-[\u0100-\uffff]]|\p{IsBraillePatterns}", enConstructType.NextWordOrNum, 0)
-            checkExistance(alphaMatches, "-?-'[\p{L}-[\u0100-\uffff]]+('[\p{L}-[\u0100-\uffff]]+)*((?<=s)')?", enConstructType.AlphaWord, 0)
+            checkExistance(alphaMatches, "-?'?[\p{L}-[\u0100-\uffff]]+('[\p{L}-[\u0100-\uffff]]+)*((?<=s)')?", enConstructType.AlphaWord, 0)
 
             ' The three templates are read at this point, so they must already be in the data.
             Table = New UnicodeTable(getTemplate(enConstructType.PluralCharacterNoPluralName), getTemplate(enConstructType.CharacterNumber), getTemplate(enConstructType.PluralCharacter))
@@ -1491,13 +1492,11 @@ Namespace SpeechParser
 
                         If nodeLanguage = parserLanguage OrElse nodeLanguage = neutralLanguage Then
                             If p Is Nothing Then
-                                For Each existing As Parser In parsers
-                                    If existing.Language = parserLanguage Then p = existing
+                                For k As Integer = parsers.Count - 1 To 0 Step -1
+                                    If parsers(k).Language = parserLanguage Then parsers.RemoveAt(k)
                                 Next
-                                If p Is Nothing Then
-                                    p = New Parser(parserLanguage, localizationLanguage)
-                                    parsers.Add(p)
-                                End If
+                                p = New Parser(parserLanguage, localizationLanguage)
+                                parsers.Add(p)
                             End If
                             p.GetData(node, parserLanguage)
                         End If
@@ -1980,6 +1979,7 @@ Namespace SpeechParser
                 lastType = enOutputType.None
                 firstType = enOutputType.None
                 Me.parserControlData = parserControlData
+                Me.RemoveLeadingProsody = RemoveLeadingProsody
                 Me.characterMap = characterMap
                 Me.wordMarkerCallback = wordMarkerCallback
             End Sub
