@@ -173,7 +173,7 @@ Public Class SimpleParser
 
         ret_string &= " "
         ' This reports the final space as one character inserted at the end of the result.
-        wordMarkerCallback.Invoke(ret_string.Length, 1, 0)
+        wordMarkerCallback.Invoke(ret_string.Length - 1, 1, 0)
         Return ret_string
 
     End Function
