@@ -519,11 +519,11 @@ Partial Public Class MsgBox
     ''' </summary>
     Public Shared Sub ShowVolatile(ByVal BrlMsg As String, ByVal SpeechMsg As String, ByVal SpeechParserControl As ParserControl, Optional ByVal timeout_ms As Integer = 10000, Optional ByVal callback_fn As MsgBoxDone = Nothing)
         InitObject()
-        MsgBoxObject.init(BrlMsg, SpeechMsg, enButtons.OK, enDefaultBt.BtOK, callback_fn, timeout_ms, False, False, SpeechParserControl)
+        MsgBoxObject.init(BrlMsg, SpeechMsg, enButtons.OK, enDefaultBt.BtOK, callback_fn, timeout_ms, False, True, SpeechParserControl)
     End Sub
     Public Shared Sub ShowVolatile(ByVal BrlMsg As String, Optional ByVal SpeechMsg As String = Nothing, Optional ByVal timeout_ms As Integer = 10000, Optional ByVal callback_fn As MsgBoxDone = Nothing)
         InitObject()
-        MsgBoxObject.init(BrlMsg, SpeechMsg, enButtons.OK, enDefaultBt.BtOK, callback_fn, timeout_ms, False, False)
+        MsgBoxObject.init(BrlMsg, SpeechMsg, enButtons.OK, enDefaultBt.BtOK, callback_fn, timeout_ms, False, True)
     End Sub
 
     Private Shared IsOccupiedByMessage As Boolean = False ' true, if there is a volatile message visible
