@@ -460,7 +460,7 @@ Public Class SelectAndSortItems
                 ' index, which now holds the next item, clamped to the visible range.
                 List.Add(item)
                 item.IsVisible = False
-                If index > VisibleItems() Then index = VisibleItems() - 1
+                If index >= VisibleItems() Then index = VisibleItems() - 1
                 If index < 0 Then index = 0
                 item = List.Item(index)
             Else
