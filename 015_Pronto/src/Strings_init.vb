@@ -39,10 +39,10 @@ Partial Public Class Strings
         Dim items As String()
 
         ' Splits on both ',' and ';' and keeps empty entries, so ",z,v,v" gives four items with
-        ' the first blank. Fewer than four items, as in "a,b;c", makes it split defaultstr
-        ' instead.
+        ' the first blank. Fewer than mincnt items, as in "a,b;c" with mincnt 4, makes it split
+        ' defaultstr instead.
         items = str.Split(",;".ToCharArray)
-        If items.Length < 4 Then
+        If items.Length < mincnt Then
             items = defaultstr.Split(",;".ToCharArray)
         End If
         Return items
@@ -119,7 +119,7 @@ Partial Public Class Strings
         ret = s.Substring(start, p_end - start + 1)
 
 exit_func:
-        len = p_end - start + 1
+        len = ret.Length
         Return ret
     End Function
 
