@@ -45,13 +45,14 @@ Friend Class Suspend
             Exit Sub
         End If
         If Pronto.Tools.Zip.Busy Then
-            SuspendRequestTimer.Enabled = False
+            SuspendRequestTimer.Enabled = True
             Exit Sub
         End If
         Audio.Manager.kill(Audio.enPriority.BACKGROUND, False)
         If busy.status <> enBusyStatus.free Then
             debugsci.write(busy.status_msg)
             SuspendRequestTimer.Enabled = True
+            Exit Sub
         End If
 
         suspending(ProntoWasOn)
