@@ -59,8 +59,8 @@ Namespace Tools
             ' Establish Ascii print string
             Dim bStatus As Integer
             ' Written first with emptying the clipboard, so the braille format added below sits
-            ' next to it. Without decontraction only the braille format is added and the clipboard
-            ' is not emptied.
+            ' next to it. Without decontraction only the braille format is written, and that write
+            ' empties the clipboard.
             If brlTranslator.CanDecontract Then
                 PrintString = brlTranslator.Decontract(brlString).content
                 bStatus = SetData(ClipboardFormats.CF_UNICODETEXT, PrintString)
@@ -70,7 +70,7 @@ Namespace Tools
             If brailleFormat <> 0 Then
                 ' GetBraille parses this exact layout, so both must change together.
                 brailleString = brlTranslator.TranslatorName.content & vbCr & brlTranslator.BrailleCodeName.content & vbCr & brlString
-                bStatus = SetData(brailleFormat, brailleString, False)
+                bStatus = SetData(brailleFormat, brailleString, Not brlTranslator.CanDecontract)
             End If
             Return bStatus
         End Function
