@@ -106,8 +106,11 @@ Public Class Memory
         FileCnt = 0
         DirCnt = 0
         Size = 0
-        GetSizeInfo(di, Size, FileCnt, DirCnt)
-        If DoBusyBeep Then Audio.BusyBeep_Stop(False)
+        Try
+            GetSizeInfo(di, Size, FileCnt, DirCnt)
+        Finally
+            If DoBusyBeep Then Audio.BusyBeep_Stop(False)
+        End Try
     End Sub
     Public Shared Function GetDirSize(ByVal di As DirectoryInfo, Optional ByVal DoBusyBeep As Boolean = True) As Long
         Dim dummy1, dummy2 As Integer
