@@ -47,7 +47,7 @@ Public Class Processes
         ' never see the error.
         Try
             Dim hSnapshot As IntPtr = CreateToolhelp32Snapshot(TH32CS_SNAPPROCESS, 0)
-            If hSnapshot = New IntPtr(1) Then Return list
+            If hSnapshot = New IntPtr(-1) Then Return list
 
             Dim pe As New PROCESSENTRY32
             Dim ContinueLoop As Boolean = False
