@@ -9,8 +9,11 @@ Public Class Registry
         Try
             Dim regkey As Microsoft.Win32.RegistryKey
             regkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(path, True)
-            regkey.DeleteSubKeyTree(key)
-            regkey.Close()
+            Try
+                regkey.DeleteSubKeyTree(key)
+            Finally
+                regkey.Close()
+            End Try
         Catch ex As Exception
         End Try
     End Sub
