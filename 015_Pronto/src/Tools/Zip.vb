@@ -152,7 +152,7 @@ Public Class Zip
             Zip.ZipWrapper.GetZipItem(hz, r, ze)
             Dim item As Zip.ZipArchive_Item = ConvertZipItem(ze, Fullname)
             ' An empty Path matches every entry, so the whole archive is counted.
-            If item.Directory.StartsWith(Path) Then
+            If Path = "" OrElse item.Directory = Path OrElse item.Directory.StartsWith(Path & IO.Path.DirectorySeparatorChar) Then
                 If item.IsFile Then
                     filecnt += 1
                     size += item.Size_Uncompressed
@@ -173,7 +173,7 @@ Public Class Zip
                 Next
                 If Not b Then
                     Dim s As String = item.Directory
-                    Dim i As Integer = s.IndexOf(IO.Path.PathSeparator)
+                    Dim i As Integer = s.IndexOf(IO.Path.DirectorySeparatorChar)
                     If i >= 0 Then s = s.Substring(0, i)
                     al.Add(s)
                 End If
@@ -258,7 +258,7 @@ Public Class Zip
                 ze = New ZipWrapper.Entry()
                 Zip.ZipWrapper.GetZipItem(hz, r, ze)
                 Dim item As Zip.ZipArchive_Item = ConvertZipItem(ze, "")
-                If item.Directory.StartsWith(ss) AndAlso IsEntryNameWithinBase(item.Directory & IO.Path.DirectorySeparatorChar & item.Name) Then
+                If (item.Directory = ss OrElse item.Directory.StartsWith(ss & IO.Path.DirectorySeparatorChar)) AndAlso IsEntryNameWithinBase(item.Directory & IO.Path.DirectorySeparatorChar & item.Name) Then
                     ' Rebuilds the path relative to the extracted folder. Example: ss "docs\sub",
                     ' entry Directory "docs\sub\a", Name "x.txt", DestFile "\Temp\out" gives
                     ' "\Temp\out\a\x.txt".
@@ -616,7 +616,7 @@ Public Class Zip
 
         StopOperation = False
 
-        If Not IO.Directory.Exists(IO.Path.GetDirectoryName(SrcDir)) Then
+        If Not IO.Directory.Exists(SrcDir) Then
             ' WParam 0 maps to PZipError.DirectoryNotFound.
             PostMessage(Message.Create(Me.Hwnd, MSG_ERROR, CType(0, IntPtr), IntPtr.Zero))
             Return False
@@ -976,8 +976,6 @@ Public Class Zip
                 totalUncompressedSize += ze.unc_size
                 If si.FreeSpace > totalUncompressedSize Then
                     SendProgress(ZipWrapper.GetName(ze), ze.index + 1, maxindex, PZipOperation.UnZip)
-
-                    ZipWrapper.UnzipItem(hz, i, New String(ze.name))
                 Else
                     Dim si2 As New StateData
                     si2.Size = ze.unc_size
@@ -989,12 +987,13 @@ Public Class Zip
                         PostMessage(Message.Create(Me.Hwnd, MSG_NOTENOUGHSPACE, CType(si.FreeSpace, IntPtr), CType(ze.unc_size, IntPtr)))
                     End If
                     ZipWrapper.CloseZipU(hz)
+                    canceled = True
                     Exit For
                 End If
 
             Next
 
-            ZipWrapper.CloseZipU(hz)
+            If Not canceled Then ZipWrapper.CloseZipU(hz)
 
             tEnd = CLng(System.Environment.TickCount)
             Dim elapsedTime As Long = (tEnd - tmpstarttime) / 1000
