@@ -104,8 +104,11 @@ Friend Class Updates
         If (System.IO.File.Exists(filename) = True) Then
             ' A byte order mark in the file overrides the system code page.
             Dim rd As StreamReader = New StreamReader(filename, System.Text.Encoding.Default, True)
-            Result = rd.ReadToEnd()
-            rd.Close()
+            Try
+                Result = rd.ReadToEnd()
+            Finally
+                rd.Close()
+            End Try
         End If
         GetText = Result
     End Function
