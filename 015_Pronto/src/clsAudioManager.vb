@@ -103,8 +103,8 @@ Friend Class clsAudioManager
 #Region " release "
 
     ''' <summary>
-    ''' complete=True ends the task, and for HIGHEST it restores background volume to 100. Otherwise
-    ''' the task stays queued as paused and can be restarted later.
+    ''' complete=True ends the task, and for the last live HIGHEST task it restores background volume
+    ''' to 100. Otherwise the task stays queued as paused and can be restarted later.
     ''' </summary>
     Friend Sub released(ByVal num As Integer, _
                         ByVal complete As Boolean)
@@ -115,10 +115,10 @@ Friend Class clsAudioManager
             data.running = False
 
             If complete Then
-                If data.pri = Audio.enPriority.HIGHEST Then
+                data.kill = True
+                If data.pri = Audio.enPriority.HIGHEST AndAlso Not highest_task_left() Then
                     set_background_volume(100)
                 End If
-                data.kill = True
             Else
                 data.paused = True
             End If
@@ -317,6 +317,7 @@ Friend Class clsAudioManager
 
         Audio_on()
         next_task_data.running = True
+        next_task_data.paused = False
         next_task_data.ifc.start(next_task_data.num)
 
     End Sub
@@ -357,6 +358,15 @@ Friend Class clsAudioManager
         Next
 
     End Sub
+
+    Private Function highest_task_left() As Boolean
+        For Each d As clsAudData In AudList
+            If Not d.kill AndAlso d.pri = Audio.enPriority.HIGHEST Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
 
 #End Region
 
