@@ -460,7 +460,7 @@ Friend Class clsRichEdIPC
             ' Zero arguments leave security, handle inheritance, creation flags, environment and
             ' current directory at their defaults.
             RetVal = CreateProcess(ImageName, CommandLine, 0, 0, 0, 0, 0, 0, 0, PInfo)
-            If RetVal = 0 Then
+            If RetVal <> 0 Then
                 'wenn hier es auf WM5-Geräten einen Fehler gibt, dann löscht das interne CS alle Tasks auf WM5-Machinen
                 'siehe: http://www.opennetcf.org/forums/336/ShowPost.aspx   Beitrag über mir
                 ProcessHandle = PInfo.ProcessHandle
