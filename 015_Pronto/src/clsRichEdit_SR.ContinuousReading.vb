@@ -117,6 +117,7 @@ Partial Friend Class clsRichEdit_SR
         End If
 
         If endpos - startpos > COR_Blocklimit Then endpos = startpos + COR_Blocklimit
+        If endpos > _COR_EndPos Then endpos = _COR_EndPos
         Dim txt As String = RichTextBox.GetText(startpos, endpos - startpos)
 
         If IsBrailleFile And Not BrlTranslator Is Nothing Then txt = BrlTranslator.Decontract(txt)
