@@ -61,6 +61,7 @@ Friend Class clsRichEdit_SR
         Else
             word_actual()
         End If
+        Return True
     End Function
     Public Property ReadOnlyFlag() As Boolean
         Get
@@ -768,6 +769,7 @@ Friend Class clsRichEdit_SR
         System.IO.File.Delete(tempFile())
 
         Audio.BusyBeep_Stop()
+        Return result = 0
     End Function
 
     ''' <summary>
@@ -1867,6 +1869,10 @@ Friend Class clsRichEdit_SR
     ''' </summary>
     Public Sub move_marked_block()
         If FileIsProtected() Then Exit Sub
+        If markers.status = clsMarkers.enStatus.invalid Then
+            Audio.SpeakerSystem.speak(Editor.str.Sp_NoValidMarkers)
+            Exit Sub
+        End If
         insert_marked_block()
         del_marked_block()
     End Sub
@@ -2676,8 +2682,8 @@ Friend Class clsRichEdit_SR
         If word.Length > 0 AndAlso Not SpeakHighlighting Then Exit Sub
         ' A word lying fully within the marking gives Marked; one with only one end inside gives
         ' PartiallyMarked.
-        Dim SpeakBeginMarked As Boolean = (markers.start <= pos AndAlso markers.behind > pos)
-        Dim SpeakEndMarked As Boolean = (markers.start <= pos + word.Length - 1 AndAlso markers.behind > pos + word.Length - 1)
+        Dim SpeakBeginMarked As Boolean = (markers.start <= start AndAlso markers.behind > start)
+        Dim SpeakEndMarked As Boolean = (markers.start <= start + word.Length - 1 AndAlso markers.behind > start + word.Length - 1)
         If SpeakBeginMarked And SpeakEndMarked Then
             Audio.SpeakerSystem.speak(Strings.RichtextboxControl.Sp_Marked)
         ElseIf SpeakBeginMarked Or SpeakEndMarked Then
