@@ -38,7 +38,7 @@ Partial Class clsRichEdit_SR
             Dim wi As clsWordInfo = GetWordInfo(WordList, cursor)
             ' Grade 2 input mode applies when typing contracted with the cursor on a word break,
             ' where a new word begins.
-            If TypeContracted AndAlso Strings.is_word_break(wi.orig_txt.Chars(wi.RelPosition(cursor))) Then
+            If TypeContracted AndAlso (wi Is Nothing OrElse Strings.is_word_break(wi.orig_txt.Chars(wi.RelPosition(cursor)))) Then
                 mode = Braille.clsBrlOutDev.enCursorMode.input_grade2
             Else
                 mode = Braille.clsBrlOutDev.enCursorMode.edit
@@ -550,9 +550,6 @@ Partial Class clsRichEdit_SR
                 If .Count <= 1 Then
                     Timer.Enabled = False
                     .Clear()
-                    If Not Notify Is Nothing AndAlso Not Notify.StatusCallback Is Nothing Then
-                        Notify.StatusCallback.Invoke(Audio.clsSpeaker.SpeechNotifications.NotificationTypes.EndOfSpeech, Notify.cookie)
-                    End If
                     If Not Notify Is Nothing AndAlso Not Notify.MarkerCallback Is Nothing Then
                         ' Marker -1 tells the reader that the chunk ended.
                         Notify.MarkerCallback.Invoke(-1, Notify.cookie)
