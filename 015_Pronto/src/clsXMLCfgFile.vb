@@ -54,14 +54,16 @@ Friend Class clsXMLCfgFile
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Shared Function GetXmlFile(ByVal Fullname As String) As clsXMLCfgFile
+        Dim resolved As String = Fullname
+        If Not (Fullname.StartsWith("\") OrElse Fullname.StartsWith(IO.Path.DirectorySeparatorChar)) Then resolved = IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\" & Fullname
         For Each xml As clsXMLCfgFile In XMLFiles
             ' Paths are compared case-insensitively, so "\Cfg\A.xml" and "\cfg\a.xml" share
             ' one instance.
-            If xml.ConfigFileName.ToLower = Fullname.ToLower Then Return xml
+            If xml.ConfigFileName.ToLower = resolved.ToLower Then Return xml
         Next
         Dim x As New clsXMLCfgFile
         ' The return code is not checked: an instance whose file could not be read is still
-        ' cached and starts with an empty dictionary.
+        ' cached and starts with the entries read before the error, if any.
         x.OpenConfigInfo(Fullname)
         XMLFiles.Add(x)
         Return x
@@ -182,6 +184,8 @@ Friend Class clsXMLCfgFile
             End While
         Catch ex As Exception
             Globals.err_file.write("XML-Error in file '" & fname & "' msg: " & ex.Message & " stack; " & ex.StackTrace, False)
+            xmlFile.Close()
+            Throw
         End Try
 
         xmlFile.Close()
@@ -214,6 +218,7 @@ Friend Class clsXMLCfgFile
     Private Function SaveFile(ByVal fname As String) As Integer
         ' Written as UTF-16; the file is overwritten if present.
         Dim xmlFile As New XmlTextWriter(fname, System.Text.Encoding.Unicode)
+        Try
         xmlFile.IndentChar = " "c
         xmlFile.Indentation = 2
         xmlFile.Formatting = Formatting.Indented
@@ -245,7 +250,9 @@ Friend Class clsXMLCfgFile
         End If
 
         xmlFile.WriteEndElement()
+        Finally
         xmlFile.Close()
+        End Try
     End Function
 
     ''' <summary>
@@ -444,7 +451,7 @@ Friend Class clsXMLCfgFile
             removed = True
         Next
         ' remember to save the changes
-        NeedSave = removed
+        If removed Then NeedSave = True
         Return removed
     End Function
 End Class
