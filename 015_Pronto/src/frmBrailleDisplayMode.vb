@@ -65,7 +65,7 @@ Partial Public Class frmBrailleDisplayMode
             ' bound.
             .DataSource = Nothing
             .DataSource = l
-            .SelectedIndex = i
+            If i < l.Count Then .SelectedIndex = i
             .EndUpdate()
         End With
     End Sub
