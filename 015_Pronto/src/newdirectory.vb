@@ -129,6 +129,7 @@ Public Class NewDirectory
             ' On virtual drives the callback gets the bare typed name, not a full path.
             Case 5
                 Callback(DialogResult.OK, TB_Name.Text)
+                Me.Hide()
         End Select
     End Sub
     Private Sub DoButtonCancelClick()
@@ -195,6 +196,7 @@ Public Class NewDirectory
 
         ' Separators are not among the invalid path characters, so only the last segment of the
         ' typed name is kept. For example, "a\b" becomes "b".
+        If name.Trim().Length = 0 Then Return 1
         name = (New System.IO.DirectoryInfo(name)).Name
 
         Dim tmpfullname As String = di.FullName
