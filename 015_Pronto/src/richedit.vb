@@ -355,6 +355,7 @@ Friend Class RichEdit
             If to_pos > TextLength Then to_pos = TextLength
             If to_pos < pos Then to_pos = pos
             Me.SetSel(pos, to_pos)
+            Me.delete_markers(pos, to_pos - pos)
             Me.insert_markers(pos, Text)
             RE.replace_sel_text(Me.hRichWindow, Text) ' insert text
             ' to aware that setsel can not be called previously we track
@@ -852,11 +853,15 @@ Friend Class RichEdit
             Else
                 ' try to save in unicode, but add a BOM at the beginning of the file
                 Dim LoadSaveFlags As Integer = 17
-                RE.Setsel(hRichWindow, 0, 0)
+                Dim sel1 As Integer = 0
+                Dim sel2 As Integer = 0
+                If Selection Then RE.Getsel(hRichWindow, sel1, sel2)
+                RE.Setsel(hRichWindow, sel1, sel1)
                 RE.replace_sel_text(hRichWindow, ChrW(&HFEFF).ToString())
+                If Selection Then RE.Setsel(hRichWindow, sel1, sel2 + 1)
                 erg = RE.save_file_ex(Me.hRichWindow, FName, LoadSaveFlags, Selection)
                 ' remove BOM
-                RE.Setsel(hRichWindow, 0, 1)
+                RE.Setsel(hRichWindow, sel1, sel1 + 1)
                 RE.replace_sel_text(hRichWindow, "")
             End If
         End If
@@ -992,6 +997,7 @@ Friend Class RichEdit
         ' The control now holds new text, so the tracked length is read back and all markers are
         ' rebuilt from it.
         _length = Me.Get_Text_Length
+        cache.text = ""
         Me.init_markers()
 
         ' A -16 result from an empty RTF document is taken as a successful load.
