@@ -185,7 +185,10 @@ Public Class CategoryMngm
                     If newtext = "" Then newtext = cat
                 Next
                 MyCat.Sort()
+                OtherCat = GetOtherCategories(MyCat)
+                OtherCat.Sort()
                 Fill_LB(LB_MyCategories, MyCat, newtext)
+                Fill_LB(LB_OtherUsedCategories, OtherCat, "")
                 EnableButtons()
                 LB_MyCategories.Focus()
             Case Else
