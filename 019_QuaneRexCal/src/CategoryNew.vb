@@ -36,8 +36,8 @@ Public Class CategoryNew
     Public Overloads Sub Show()
         ' Clearing here stops the last entry from reappearing when the hidden form is reused.
         TB_NewCategory.Text = ""
-        TB_NewCategory.Focus()
         MyBase.Show()
+        TB_NewCategory.Focus()
         Me.BringToFront()
     End Sub
 
