@@ -818,10 +818,13 @@ Public Class ImportExport
 
                 End Try
             Else
-                ' Only these seven hex escapes are mapped back, the same seven GetBodyInk
+                ' Only these hex escapes are mapped back, the same ones GetBodyInk
                 ' writes; any other \'xx is dropped.
                 Select Case Tag
                     Case "par" : str = str & vbCr
+                    Case "'5c" : str = str & "\"
+                    Case "'7b" : str = str & "{"
+                    Case "'7d" : str = str & "}"
                     Case "'e4" : str = str & "ä"
                     Case "'f6" : str = str & "ö"
                     Case "'fc" : str = str & "ü"
@@ -844,6 +847,15 @@ Public Class ImportExport
             Dim str As String
             Dim enc As System.Text.Encoding
 
+            ' Backslash and braces go out as hex escapes first, so the escapes added below
+            ' stay intact.
+            txt = txt.Replace("\", "\'5c")
+            txt = txt.Replace("{", "\'7b")
+            txt = txt.Replace("}", "\'7d")
+            ' Line breaks go out as \par, which DoTag turns back into a break.
+            txt = txt.Replace(vbCrLf, "\par ")
+            txt = txt.Replace(vbCr, "\par ")
+            txt = txt.Replace(vbLf, "\par ")
             ' These seven characters go out as the hex escapes DoTag maps back.
             txt = txt.Replace("ä", "\'e4")
             txt = txt.Replace("ö", "\'f6")
@@ -1098,7 +1110,7 @@ Public Class ImportExport
                 calStr.AppendLine("BEGIN:" & Me.type.ToUpper)
                 ' DTSTART is written as floating local time, without Z or TZID.
                 calStr.AppendLine("DTSTART:" & Cal.iDate.Date2CalStr(Me.dtstart, Cal.iDate.enDatType.dateTime, Cal.iDate.enTzType.floating))
-                If Me.rrule <> "" Then calStr.AppendLine(Me.rrule)
+                If Me.rrule <> "" Then calStr.AppendLine("RRULE:" & Me.rrule)
                 If Me.rdate <> "" Then calStr.AppendLine("RDATE:" & Me.rdate)
                 calStr.AppendLine("TZOFFSETFROM:" & tsToString(Me.tzOffsetFrom))
                 calStr.AppendLine("TZOFFSETTO:" & tsToString(Me.tzOffsetTo))
@@ -1386,6 +1398,7 @@ Public Class ImportExport
                             ' still gives the right text.
                             newline2 = System.Text.Encoding.Convert(System.Text.Encoding.UTF8, System.Text.Encoding.Unicode, chContent_Buf, 0, n)
                             Dim newline As String = enc.GetString(newline2, 0, newline2.Length)
+                            If result.Count = 0 Then newline = newline.TrimStart(ChrW(&HFEFF))
                             result.Add(newline)
                             ' The byte after the break is the first byte of the next line; it
                             ' moves to slot 0, and buf_count = 1 is the next free slot.
@@ -1654,17 +1667,17 @@ Public Class ImportExport
                 ' p.srcEnd must already be set; ReadAppointmentsFromFile sets it before
                 ' calling convert2object at END.
                 .iCalStr = getIcalStr(inputLines, p.srcBegin, p.srcEnd)
-                .Subject = getStringOrEmpty(p.summary, isExc)
-                .Location = getStringOrEmpty(p.location, isExc)
+                .Subject = getStringOrEmpty(unescapeText(p.summary), isExc)
+                .Location = getStringOrEmpty(unescapeText(p.location), isExc)
                 .ID = p.uid
-                .Categories = getStringOrEmpty(p.categories, isExc)
+                .Categories = getStringOrEmpty(unescapeText(p.categories), isExc)
                 Dim descr = p.description
-                ' The value is not unescaped, so a trailing escaped newline (the two
-                ' characters \ and n) is cut off as text.
+                ' A trailing escaped newline (the two characters \ and n) is cut off as text
+                ' before the value is unescaped.
                 If Not descr Is Nothing AndAlso descr.EndsWith("\n") Then
                     descr = descr.Substring(0, descr.Length - 2).Trim()
                 End If
-                .Body = getStringOrEmpty(descr, isExc)
+                .Body = getStringOrEmpty(unescapeText(descr), isExc)
                 .Sensitivity = getSensitivity(p.class_, isExc)
                 .BusyStatus = getBusyStatus(p.transp, p.X_MICROSOFT_CDO_BUSYSTATUS, isExc)
 
@@ -1686,12 +1699,15 @@ Public Class ImportExport
                         .iEnd.AddDays(1)
                     End If
                 Else
-                    ' For timed events DURATION is not consulted; without DTEND the end equals
+                    ' For timed events DTEND wins over DURATION; with neither the end equals
                     ' the start.
                     .AllDayEvent = False
                     .iStart = p.dtstart.clone
                     If p.dtend IsNot Nothing Then
                         .iEnd = p.dtend.clone
+                    ElseIf p.duration IsNot Nothing Then
+                        .iEnd = .iStart.clone()
+                        .iEnd.Add(p.duration.timespan)
                     Else
                         .iEnd = .iStart.clone()
                     End If
@@ -1720,7 +1736,7 @@ Public Class ImportExport
                                 .ReminderSet = True
                                 If nextAlarm.action = "AUDIO" Then .ReminderSound = True
                                 If nextAlarm.attach IsNot Nothing Then .ReminderSoundFile = nextAlarm.attach
-                                If nextAlarm.description IsNot Nothing Then .ReminderDescription = nextAlarm.description
+                                If nextAlarm.description IsNot Nothing Then .ReminderDescription = unescapeText(nextAlarm.description)
 
                                 Dim tmp As Integer = nextAlarm.trigger.getMinutesBeforeStart(a)
                                 If tmp < 0 Then tmp = 0
@@ -1748,7 +1764,7 @@ Public Class ImportExport
                     Case Else : ret = Cal.enBusyStatus.Busy
                 End Select
             ElseIf transp IsNot Nothing Then
-                Select Case transp
+                Select Case transp.ToLower
                     Case "transparent" : ret = Cal.enBusyStatus.Free
                     Case "opaque" : ret = Cal.enBusyStatus.Busy
                     Case Else : ret = Cal.enBusyStatus.Busy
@@ -1859,10 +1875,11 @@ Public Class ImportExport
                 Case Cal.enAppType.MonthByNumber
                     app.Rec.Interval = GetIntParam(p.rrule, "INTERVAL", 1)
                     app.Rec.DaysOfWeek = GetDOWParam(p.rrule, "BYDAY", Cal.GetDayOfWeekMask(p.dtstart.local()))
-                    ' Only BYSETPOS sets the instance. A position inside BYDAY, as in 2TU, is
-                    ' not read, and GetDOWParam takes the day alone.
+                    ' BYSETPOS sets the instance; without it a position inside BYDAY, as in
+                    ' 2TU, is used. GetDOWParam takes the day alone.
                     app.Rec.Instance = GetInstanceParam(p.rrule, 0)
                     If app.Rec.Instance = 0 Then
+                        app.Rec.Instance = GetBydayInstance(p.rrule, 0)
                     End If
                 Case Cal.enAppType.Yearly
                     app.Rec.Interval = GetIntParam(p.rrule, "INTERVAL", 1)
@@ -1875,6 +1892,9 @@ Public Class ImportExport
                     app.Rec.MonthOfYear = GetIntParam(p.rrule, "BYMONTH", 1)
                     app.Rec.DaysOfWeek = GetDOWParam(p.rrule, "BYDAY", Cal.GetDayOfWeekMask(p.dtstart.local()))
                     app.Rec.Instance = GetInstanceParam(p.rrule, 0)
+                    If app.Rec.Instance = 0 Then
+                        app.Rec.Instance = GetBydayInstance(p.rrule, 0)
+                    End If
             End Select
 
             until_ = GetDateParam(p.rrule, "UNTIL")
@@ -1948,6 +1968,46 @@ Public Class ImportExport
             Catch ex As Exception
                 Return def
             End Try
+        End Function
+        ''' <summary>
+        ''' Position prefix of the first BYDAY entry, as in 2TU: -1 becomes 5, 1 to 4 are
+        ''' kept; anything else gives def.
+        ''' </summary>
+        Private Shared Function GetBydayInstance(str As String, def As Integer) As Integer
+            Dim tmp As String = GetParam(str, "BYDAY")
+            Dim i = 0
+            Do While i < tmp.Length AndAlso (Char.IsDigit(tmp(i)) OrElse tmp(i) = "-"c OrElse tmp(i) = "+"c)
+                i = i + 1
+            Loop
+            Dim n As Integer
+            If i = 0 OrElse Not Integer.TryParse(tmp.Substring(0, i), n) Then Return def
+            If n = -1 Then Return 5
+            If n >= 1 And n <= 4 Then Return n
+            Return def
+        End Function
+        ''' <summary>
+        ''' Turns \\, \;, \, and \n or \N in a text value into their characters; Nothing stays
+        ''' Nothing.
+        ''' </summary>
+        Private Shared Function unescapeText(src As String) As String
+            If src Is Nothing Then Return Nothing
+            Dim sb As New System.Text.StringBuilder
+            Dim i = 0
+            Do While i < src.Length
+                If src(i) = "\"c AndAlso i + 1 < src.Length Then
+                    Dim c = src(i + 1)
+                    If c = "n"c OrElse c = "N"c Then
+                        sb.Append(vbCrLf)
+                    Else
+                        sb.Append(c)
+                    End If
+                    i = i + 2
+                Else
+                    sb.Append(src(i))
+                    i = i + 1
+                End If
+            Loop
+            Return sb.ToString
         End Function
         ''' <summary>
         ''' UNTIL is parsed without the line's parameters.
