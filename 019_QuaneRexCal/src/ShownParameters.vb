@@ -380,7 +380,7 @@ Public Class ShownParameters
                         If app.AllDayEvent Then
                             l &= str.Sp_AllDay
                             ' Start and end name a date only when it differs from the shown day.
-                            If dt.Date.CompareTo(ShownDateTime.Date) <> 0 Then l &= str.Sp_Starts & " " & str.Sp_time_ON_date & " " & Date2SpeechStr(dt)
+                            If dt.Date.CompareTo(ShownDateTime.Date) <> 0 Then l &= " " & str.Sp_Starts & " " & str.Sp_time_ON_date & " " & Date2SpeechStr(dt)
                         Else
                             l &= str.Sp_Starts & " " & Time2SpeechStr(dt)
                             If dt.Date.CompareTo(ShownDateTime.Date) <> 0 Then l &= " " & str.Sp_time_ON_date & " " & Date2SpeechStr(dt)
@@ -528,6 +528,10 @@ Public Class ShownParameters
         FillItemList(Date_braille, str.ViewItems_DateBrl)
         Date_speech = New ArrayList
         FillItemList(Date_speech, str.ViewItems_DateSpeech)
+        sett.AppointmentsBraille = str.ViewItems_AppBrl
+        sett.AppointmentsSpeech = str.ViewItems_AppSpeech
+        sett.DateBraille = str.ViewItems_DateBrl
+        sett.DateSpeech = str.ViewItems_DateSpeech
         SaveUserSettings()
     End Sub
 
