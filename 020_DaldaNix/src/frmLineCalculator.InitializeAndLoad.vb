@@ -697,6 +697,7 @@ Partial Public Class frmLineCalculator
 		Try
 			Call objclsLineCalculator.WriteLineCalculatorSettings(structLineCalculatorSettingsPara)
 		Catch ex As Exception
+			Throw
 		End Try
 	End Sub
 
