@@ -150,10 +150,11 @@ Public Class frmLineCalculatorSettings
                     structLineCalculatorSettings.intOutputCommaInPlaceOfPoint = 0
                 End If
             Catch ex As Exception
-                ' After a failed parse the dialog falls back to 8 decimals with speaking off. The
-                ' comma flag is not set here, so it keeps whatever the new struct held.
+                ' After a failed parse the dialog falls back to 8 decimals. Both checkbox
+                ' choices are still taken from the form.
                 structLineCalculatorSettings.intPostDecimalPositions = 8
-                structLineCalculatorSettings.intOnCalculationSpeakResultOnly = 0
+                If Me.SpeakResultOnlyCheckBox.Checked Then structLineCalculatorSettings.intOnCalculationSpeakResultOnly = 1 Else structLineCalculatorSettings.intOnCalculationSpeakResultOnly = 0
+                If Me.CommaInPlaceOfPointAsPostDecimalPositionCheckBox.Checked Then structLineCalculatorSettings.intOutputCommaInPlaceOfPoint = 1 Else structLineCalculatorSettings.intOutputCommaInPlaceOfPoint = 0
 
             End Try
         Catch ex As Exception
