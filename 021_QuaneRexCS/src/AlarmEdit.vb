@@ -286,6 +286,7 @@ Public Class AlarmEdit
             SelectItem(.FileList, System.IO.Path.GetFileName(TB_SoundFile.Text))
 
             ' on selection changed play asociated wav
+            RemoveHandler .FileList.SelectedIndexChanged, AddressOf On_FileListSelectionChanged
             AddHandler .FileList.SelectedIndexChanged, AddressOf On_FileListSelectionChanged
 
             .Show()
