@@ -24,6 +24,7 @@ Public Class DirProperties
 
 
     Private IsProtected As Boolean = False
+    Private fillPending As Boolean = False
 
     Public Event done()
     Private Sub MyNew()
@@ -40,8 +41,11 @@ Public Class DirProperties
 
     '###################################################################
     Private Sub DirProperties_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
-        ' The controls are loaded here on every activation, not in Show.
-        fill_controls()
+        ' The controls are loaded here on the first activation after Show, not in Show.
+        If fillPending Then
+            fillPending = False
+            fill_controls()
+        End If
     End Sub
     Public Overloads Sub Show(ByVal fp As Pronto.FormReader.clsFileListBox.clsFileProps, ByVal flb As Pronto.FormReader.clsFileListBox, _
             ByVal renameOnly As Boolean, ByVal speakName As Boolean, ByVal IsWriteprotected As Boolean)
@@ -164,6 +168,7 @@ Public Class DirProperties
             FormReader.SetInitialFocus(TB_Name)
         End If
         ' Calls the inherited parameterless Show, not this overload.
+        fillPending = True
         Show()
 
     End Sub
