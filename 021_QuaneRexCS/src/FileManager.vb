@@ -816,7 +816,9 @@ Public Class FileManager
             If fp.isVirtualItem Then Continue For
             If Not fp.isFolder Then Continue For
 
-            If path.StartsWith(fp.di.FullName) Then Return True
+            Dim folderPath As String = fp.di.FullName
+            If Not folderPath.EndsWith("\") Then folderPath &= "\"
+            If path.StartsWith(folderPath) Then Return True
         Next
         Return False
     End Function
@@ -1198,8 +1200,7 @@ Public Class FileManager
         End If
     End Sub
     ''' <summary>
-    ''' Both callers pass True for overwr. In the local branch, exceptions from the recursive copy
-    ''' or move are swallowed and the item still counts as pasted.
+    ''' Both callers pass True for overwr.
     ''' </summary>
     Private Sub PasteFolder2(ByVal fp As clsFileListBox.clsFileProps, ByVal di_target As IO.DirectoryInfo, ByVal overwr As Boolean)
         Dim FailureMemory As Boolean = False
@@ -1241,6 +1242,8 @@ Public Class FileManager
                     End If
                 Catch ex As Exception
                     'File not found, or file corrupt
+                    FailureMemory = True
+                    ShowMessage(str.Msg_ZipError, enMessageType.error)
                 End Try
             End If
         Else
@@ -1277,6 +1280,8 @@ Public Class FileManager
                     End If
                 Catch ex As Exception
                     'Exception occured -> Maybe Out of Memory
+                    ShowMessage(Pronto.Strings.General.Msg_OutOfMemory, enMessageType.error)
+                    FailureMemory = True
                 End Try
             End If
         End If
