@@ -13,6 +13,7 @@ Partial Public Class FileProperties
     Private flb As Pronto.FormReader.clsFileListBox
     Private IsProtected_Name As Boolean = False
     Private IsProtected_Attr As Boolean = False
+    Private fillPending As Boolean = False
     Public Event done()
     '========================================================
     Sub New()
@@ -40,6 +41,7 @@ Partial Public Class FileProperties
 
         Me.fp = fp
         Me.flb = flb
+        fillPending = True
         Dim formname As String = Nothing
       
         If renameOnly Then
@@ -116,8 +118,11 @@ Partial Public Class FileProperties
     End Sub
     '========================================================
     Private Sub clsProperties_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated
-        ' Runs on every activation, so edits not yet applied are reset to the values held in fp.
-        fill_controls()
+        ' The controls are loaded on the first activation after init.
+        If fillPending Then
+            fillPending = False
+            fill_controls()
+        End If
     End Sub
     '========================================================
     Private Sub BtOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BT_OK.Click
@@ -196,7 +201,7 @@ Partial Public Class FileProperties
             ' unchanged.
             str = TB_Name.Text.Trim()
             '-- check for invalid filename:
-            If str.IndexOfAny(IO.Path.GetInvalidPathChars()) >= 0 Then
+            If str.IndexOfAny(IO.Path.GetInvalidFileNameChars()) >= 0 Then
                 Return 1
             End If
 
