@@ -70,6 +70,10 @@ Partial Class Search
         AsyncSearch.stop_searching()
     End Sub
 
+    Private Sub Search_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+        If AsyncSearch.WasInterrupted() Then Update_LB_Found()
+    End Sub
+
     ''' <summary>
     ''' Shows only the status line until the first batch arrives, and disables Jump because nothing
     ''' selectable is listed yet.
@@ -221,6 +225,7 @@ Partial Class Search
         Private folder As String
         Private pattern As String
         Private _stop As Boolean = False
+        Private _interrupted As Boolean = False
         Private StartPending As Boolean = False
         ''' <summary>
         ''' Tick is raised on the UI thread, so NewData reaches the form there.
@@ -247,11 +252,19 @@ Partial Class Search
         End Sub
 
         Sub stop_searching()
-            If Me.finished = False Then Me._stop = True
+            If Me.finished = False Then
+                Me._stop = True
+                Me._interrupted = True
+            End If
         End Sub
+
+        Function WasInterrupted() As Boolean
+            Return Me._interrupted
+        End Function
 
         Private Sub start()
             Me._stop = False
+            Me._interrupted = False
             Me.finished = False
             Me.StartPending = False
             Me.HasChanged = False
@@ -268,12 +281,16 @@ Partial Class Search
         End Sub
 
         Sub FoundItem(ByVal FileInfo As FileInfo)
-            Items.Add(New clsMyItem(FileInfo))
+            SyncLock Items
+                Items.Add(New clsMyItem(FileInfo))
+            End SyncLock
             Me.HasChanged = True
         End Sub
 
         Sub FoundItem(ByVal DirInfo As DirectoryInfo)
-            Items.Add(New clsMyItem(DirInfo))
+            SyncLock Items
+                Items.Add(New clsMyItem(DirInfo))
+            End SyncLock
             Me.HasChanged = True
         End Sub
 
@@ -284,9 +301,14 @@ Partial Class Search
                 Me.start()
             ElseIf Me.HasChanged Then
                 Me.HasChanged = False
-                RaiseEvent NewData(Items, Me.finished)
+                Dim isFinished As Boolean = Me.finished
+                Dim snapshot As List(Of clsMyItem)
+                SyncLock Items
+                    snapshot = New List(Of clsMyItem)(Items)
+                End SyncLock
+                RaiseEvent NewData(snapshot, isFinished)
                 ' The timer runs until the final, finished batch has been delivered.
-                If Me.finished Then timer.Enabled = False
+                If isFinished Then timer.Enabled = False
             End If
         End Sub
 
