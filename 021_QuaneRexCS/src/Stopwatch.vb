@@ -37,6 +37,7 @@ Partial Public Class Stopwatch
     Private _status As enStatus
     Private Signalling As enSignalling
     Private SpeakNext As Boolean = False
+    Private LastTickSeconds As Long = 0
 
     Private Property status() As enStatus
         Get
@@ -152,6 +153,7 @@ Partial Public Class Stopwatch
         ' state.
         If status = enStatus.free Then
             EquivalentStartTime = Pronto.DateTime.GetLocalTime
+            LastTickSeconds = 0
             status = enStatus.running
         End If
     End Sub
@@ -321,19 +323,21 @@ Partial Public Class Stopwatch
 
         TimeInfo2 = Pronto.DateTime.GetLocalTime.Subtract(EquivalentStartTime)
         DoShowTime(TimeInfo2)
+        Dim CurSeconds As Long = CLng(Math.Floor(TimeInfo2.TotalSeconds))
+        Dim PrevSeconds As Long = LastTickSeconds
+        LastTickSeconds = CurSeconds
 
-        ' A whole minute has passed. The TotalSeconds test keeps a zero span out of this branch.
+        ' A minute boundary was crossed since the previous tick, even if no tick fell on second zero.
         ' Any signal mode other than No speaks the minute count here, and it gets no beep.
-        If TimeInfo2.Seconds = 0 And TimeInfo2.TotalSeconds <> 0 Then
+        If CurSeconds \ 60 > PrevSeconds \ 60 Then
             If Signalling <> enSignalling.No Then
                 ' Convert.ToInt32 rounds rather than truncates, so 2.02 minutes is spoken as "2".
                 TimeInfo2Minutes = Convert.ToInt32(TimeInfo2.TotalMinutes).ToString
                 Pronto.Audio.SpeakerSystem.speak(TimeInfo2Minutes, Nothing, False)
             End If
         Else
-            ' This is a multiple of ten seconds within the minute. Second zero reaches here only
-            ' when the span is exactly zero.
-            If 10 * (TimeInfo2.Seconds \ 10) = TimeInfo2.Seconds Then
+            ' A ten-second boundary within the minute was crossed since the previous tick.
+            If CurSeconds \ 10 > PrevSeconds \ 10 Then
                 If Signalling = enSignalling.TenSeconds OrElse _
                     Signalling = enSignalling.Seconds Then
                     ' A 100 ms pause is queued before each beep.
