@@ -83,6 +83,10 @@ Partial Public Class ZipDlg
         ' This walks up one path segment at a time until an existing directory is found. With no
         ' separator left, it falls back to "\".
         Do
+            If dir = "" Then
+                dir = "\"
+                Exit Do
+            End If
             di = New System.IO.DirectoryInfo(dir)
             If di.Exists Then Exit Do
             Dim i As Integer = dir.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
