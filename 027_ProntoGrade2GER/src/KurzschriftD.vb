@@ -19,7 +19,9 @@ Public Class KurzschriftD
             Pre_Init_Decontract()
 
         Catch ex As Exception
-
+            boInit = False
+            RemoveHandler AppManager.On_FileSaved, AddressOf APPManager_On_FileSaved
+            Throw
         End Try
     End Sub
 
@@ -56,7 +58,7 @@ Public Class KurzschriftD
             End Try
             StringVersion_Reset_Contract()
         Catch ex As Exception
-
+            StringVersion_Reset_Contract()
         End Try
     End Sub
 
@@ -74,7 +76,7 @@ Public Class KurzschriftD
             StringVersion_Reset_Decontract()
 
         Catch ex As Exception
-
+            StringVersion_Reset_Decontract()
         End Try
     End Sub
 
