@@ -629,7 +629,7 @@ Module KurzschriftDHelper
                 intShorthandExceptionalsCollectionPointer = 0
             ElseIf strFileNameOnly = C_FILE_DECONTRACT_EXCEPTIONALS_WORDPARTS Then
                 intFileID_StringExeptionalsWordparts_DecontractInput = FileNumber
-                If ReaderDecontractExeptionalsWordparts Is Nothing Then ReaderDecontractExeptionalsWordparts = New IO.StreamReader(strFilePath & C_FILE_DECONTRACT_EXCEPTIONALS_WORDPARTS_PRONTOFILENAME) 'open existing ProntoTextFile
+                If Not ReaderDecontractExeptionalsWordparts Is Nothing Then ReaderDecontractExeptionalsWordparts.Close()
                 ' Each open starts at the first line of the word-part .dic file under strFilePath.
                 ReaderDecontractExeptionalsWordparts = File.OpenText(strFilePath & C_FILE_DECONTRACT_EXCEPTIONALS_WORDPARTS_PRONTOFILENAME)
             ElseIf strFileNameOnly = C_FILE_DECONTRACT_SOURCE_SHORTHAND Then
@@ -668,7 +668,7 @@ Module KurzschriftDHelper
             strFileNameOnly = System.IO.Path.GetFileName(FileName)
             If strFileNameOnly = C_FILE_EXEPTIONALS Then
                 intFileID_StringExeptionals_Input = FileNumber
-                If ReaderExeptionals Is Nothing Then ReaderExeptionals = New IO.StreamReader(strFilePath & C_FILE_EXEPTIONALS_PRONTOFILENAME) 'open existing ProntoTextFile
+                If Not ReaderExeptionals Is Nothing Then ReaderExeptionals.Close()
                 ' Each open starts a new reader at the first line of the .dic file under
                 ' strFilePath.
                 ReaderExeptionals = File.OpenText(strFilePath & C_FILE_EXEPTIONALS_PRONTOFILENAME)
@@ -977,7 +977,7 @@ Module KurzschriftDHelper
                             intShorthandSourcePositionPointer = -1 'nach der letzten Zeile gibt es keine Zeilenende mehr 
                             Return strShorthandSource.Substring(intTMP)
                         Else
-                            intShorthandSourcePositionPointer = zeilenendeIndex + 1 'nach dem Zeilenende und V 3.3.4c ist der nächste Buchstabe der Anfang der nächsten Zeile
+                            intShorthandSourcePositionPointer = zeilenendeIndex + 2 'nach dem Zeilenende und V 3.3.4c ist der nächste Buchstabe der Anfang der nächsten Zeile
                             Return strShorthandSource.Substring(intTMP, zeilenendeIndex - intTMP)
                         End If
                     End If
