@@ -42,7 +42,7 @@ Partial Module bks2txt_bas
 1:
         ' b has no leading blanks and always ends in a space, so whenever b is non-empty tf is
         ' greater than 1.
-        Wortteil = "" : tf = InStr(b, " ") 'auseinanderziehen der Übersetzung
+        Wortteil = "" : tf = InStr(b, " ") : xx = 0 'auseinanderziehen der Übersetzung
 
         If tf > 1 Then 'NUN Alle Wörter durchgehen
             wort = RTrim(Left$(b, tf - 1))
@@ -261,7 +261,7 @@ Partial Module bks2txt_bas
                 ' front at the end, and WKS = 6 adds "§".
                 If Left$(wort, 3) = "00#" Then wort = Mid$(wort, 3) : WKS = 5 'ZEILENEINRÜCKUNG §§
 
-                If Left$(wort, 3) = "0#" Then wort = Mid$(wort, 2) : WKS = 6 'ZEILENEINRÜCKUNG §
+                If Left$(wort, 2) = "0#" Then wort = Mid$(wort, 2) : WKS = 6 'ZEILENEINRÜCKUNG §
 
                 ' Of these cases, only "$", "_" and ">" remove their own character. For "(", "="
                 ' and "<" the character is removed after label 9.
@@ -631,7 +631,7 @@ Partial Module bks2txt_bas
                                                     Case "&ss" : Vs = "gebesser" : wort = Mid$(wort, 4)
 
                                                     Case Else
-                                                        If Drei.value = "igy" Then Vs = "IGEL" : WKS = 1
+                                                        If Drei.value = "igy" Then Vs = "IGEL" : WKS = 1 : wort = Mid$(wort, 4) : GoTo 29
                                                         Zwei.value = wort
                                                         Select Case Zwei.value
 
@@ -738,6 +738,7 @@ Partial Module bks2txt_bas
                     ' until wort is empty.
                     x = 0 : WLen = Len(wort)
 
+                    Zehn.value = wort
                     Neun.value = wort
                     Acht.value = wort
                     Sieben.value = wort
