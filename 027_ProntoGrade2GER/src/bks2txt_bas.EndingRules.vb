@@ -64,20 +64,6 @@ Partial Module bks2txt_bas
         End If
 
 
-        ' These endings and the length WLen are taken before the infix expansions below run. The
-        ' Select Case blocks therefore test the ending as it was before those expansions.
-        WLen = Len(ÜW)
-        Zwei.Value = Right(ÜW, 2)
-        Drei.Value = Right(ÜW, 3)
-        vier.Value = Right(ÜW, 4)
-        Fünf.Value = Right(ÜW, 5)
-        Sechs.Value = Right(ÜW, 6)
-        Sieben.Value = Right(ÜW, 7)
-        Acht.Value = Right(ÜW, 8)
-        Neun.Value = Right(ÜW, 9)
-        Zehn.Value = Right(ÜW, 10)
-
-
         WLen = Len(ÜW)
         ÜW = ProntoRe_place(ÜW, "barkb", "barkeitb")
         ÜW = ProntoRe_place(ÜW, "bmm", "bnis")
@@ -111,6 +97,19 @@ Partial Module bks2txt_bas
         ÜW = ProntoRe_place(ÜW, "-mm", "-ex")
         ÜW = ProntoRe_place(ÜW, "-ss", "-ent")
         ÜW = ProntoRe_place(ÜW, "", "-ent")
+
+        ' These endings and the length WLen are taken after the infix expansions above run. The
+        ' Select Case blocks therefore test the ending of the expanded word.
+        WLen = Len(ÜW)
+        Zwei.Value = Right(ÜW, 2)
+        Drei.Value = Right(ÜW, 3)
+        vier.Value = Right(ÜW, 4)
+        Fünf.Value = Right(ÜW, 5)
+        Sechs.Value = Right(ÜW, 6)
+        Sieben.Value = Right(ÜW, 7)
+        Acht.Value = Right(ÜW, 8)
+        Neun.Value = Right(ÜW, 9)
+        Zehn.Value = Right(ÜW, 10)
 
         ' Example: "einhlichkeit" keeps everything up to "nh" and gains "eit", giving
         ' "einheitlichkeit".
@@ -251,7 +250,7 @@ Partial Module bks2txt_bas
         End If
         Select Case Drei.Value
             Case "rlt"
-                ÜW = Left(ÜW, WLen - 1) & "letzt"
+                ÜW = Left(ÜW, WLen - 2) & "letzt"
                 Exit Sub
             Case "chm"
                 ÜW = ÜW & "al"
