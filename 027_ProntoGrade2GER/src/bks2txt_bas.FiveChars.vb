@@ -920,7 +920,7 @@ Partial Module bks2txt_bas
                 x = 6
 
             ' Mid(…, 2) drops the leading apostrophe, so "'club" becomes "club".
-            Case "'caps", "'ceph", "'club", "cour"
+            Case "'caps", "'ceph", "'club", "'cour"
                 ÜW = Mid(Fünf.value, 2)
                 x = 6
             Case "'capt"
