@@ -37,7 +37,7 @@ Partial Module bks2txt_bas
                 ÜW = Drei.value
                 x = 4
                 FES()
-            Case "bag", "bla", "ble", "bli", "blo", "blu", "bus"
+            Case "bag", "bla", "ble", "bli", "blo", "blu"
                 ÜW = Drei.value
                 x = 4
             Case "ba$"
@@ -92,7 +92,7 @@ Partial Module bks2txt_bas
                 x = 4
                 FeUS()
             Case "b1m"
-                ÜW = "evvelio"
+                ÜW = "baum"
                 x = 4
             Case "b14"
                 ÜW = "bauch"
