@@ -74,7 +74,7 @@ Module bks2txt_frm
             b = TrennWort & b 'Trennwort und Eingabewort zusammen
             TrennWort = ""
             WLen = Len(b)
-            If Right(b, 1) = "-" And WLen > 1 Then
+            If Right(b, 1) = "-" And WLen > 1 And Not EOF(Datin) Then
                 ' A hyphen preceded by a space is kept as text, not treated as a word break.
                 If Mid(b, WLen - 1, 1) <> " " Then
                     tf = InStrRev(b, " ") 'Letztes Leerz. suchen
