@@ -59,10 +59,10 @@ Public Class Ambient
             ' samples, so Recalibrate does nothing until readings arrive.
             Try
                 Dim LoadData As New XmlSerializer(GetType(CompassCalibrationData))
-                Dim sr As New StreamReader(Utilities.UserDirectory + Path)
-                Dim Obj As CompassCalibrationData = LoadData.Deserialize(sr)
-                sr.Close()
-                Return Obj
+                Using sr As New StreamReader(Utilities.UserDirectory + Path)
+                    Dim Obj As CompassCalibrationData = LoadData.Deserialize(sr)
+                    Return Obj
+                End Using
             Catch ex As Exception
                 Return New CompassCalibrationData
             End Try
