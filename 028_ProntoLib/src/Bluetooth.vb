@@ -131,6 +131,7 @@ Public Class Bluetooth
         visibleTimer.Interval = 1000
         GetLocalAddress()
         LoadDevices()
+        ReadLocalNameFromXML()
         AddHandler ProntoInputEx.OnBTEvent, AddressOf OnBTEvent
     End Sub
 
@@ -295,7 +296,13 @@ Public Class Bluetooth
                 linkKey = New Byte(15) {}
                 If NativeMethods.BthGetLinkKey(btal, linkKey) = 0 Then
                     MakeTrusted(btal, linkKey)
-                    RaiseEvent OnPairingComplete(bt_devices(btal), True)
+                    device = Nothing
+                    System.Threading.Monitor.Enter(bt_devices)
+                    bt_devices.TryGetValue(btal, device)
+                    System.Threading.Monitor.Exit(bt_devices)
+                    If device IsNot Nothing Then
+                        RaiseEvent OnPairingComplete(device, True)
+                    End If
                 End If
             Case NativeConstants.BT_EVENT_ID.BTE_KEY_REVOKED
                 btal = btEvent.linkKeyEvent.bta
@@ -447,7 +454,7 @@ Public Class Bluetooth
 
         Dim xd As New System.Xml.XmlDocument()
         Dim xnList As System.Xml.XmlNode
-        Dim sr As System.IO.StreamReader
+        Dim sr As System.IO.StreamReader = Nothing
         Dim xn As System.Xml.XmlNode
         Dim xnDevice As System.Xml.XmlNode
         Dim device As BluetoothDevice
@@ -479,9 +486,12 @@ Public Class Bluetooth
                     End If
                 Next
             End If
-            sr.Close()
         Catch ex As Exception
             'no configuration file yet
+        Finally
+            If sr IsNot Nothing Then
+                sr.Close()
+            End If
         End Try
         System.Threading.Monitor.Exit(bt_devices)
     End Sub
@@ -686,7 +696,7 @@ Public Class Bluetooth
     Private Shared Sub visibleTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles visibleTimer.Tick
 
         crtVisibleTime = crtVisibleTime - 1
-        If crtVisibleTime = 0 Then
+        If crtVisibleTime <= 0 Then
             visibleTimer.Enabled = False
             NativeMethods.BthWriteScanEnableMask(2)
         End If
@@ -740,7 +750,7 @@ Public Class Bluetooth
         System.Threading.Monitor.Enter(bt_devices)
 
         Dim xd As New System.Xml.XmlDocument()
-        Dim sr As System.IO.StreamReader
+        Dim sr As System.IO.StreamReader = Nothing
         Dim xn As System.Xml.XmlNode
 
         Try
@@ -753,9 +763,12 @@ Public Class Bluetooth
                     End If
                 Next
             End If
-            sr.Close()
         Catch ex As Exception
             'no configuration file yet
+        Finally
+            If sr IsNot Nothing Then
+                sr.Close()
+            End If
         End Try
         System.Threading.Monitor.Exit(bt_devices)
     End Sub
