@@ -11,16 +11,17 @@ Public Class Clipboard
     ''' <summary>
     ''' These imports keep the misspelled names; they must match the declarations to compile.
     ''' </summary>
-    Private Declare Function OpenCliboard Lib "coredll" (ByVal hwnd As IntPtr) As UInteger
-    Private Declare Function CloseCliboard Lib "coredll" () As UInteger
+    Private Declare Function OpenCliboard Lib "coredll" Alias "OpenClipboard" (ByVal hwnd As IntPtr) As UInteger
+    Private Declare Function CloseCliboard Lib "coredll" Alias "CloseClipboard" () As UInteger
     Private Declare Function SetClipboardData Lib "coredll" (ByVal format As UInteger, ByVal hMem As IntPtr) As IntPtr
     Private Declare Function LocalAlloc Lib "coredll" (ByVal flags As UInteger, ByVal nBytes As UInteger) As IntPtr
+    Private Declare Function LocalFree Lib "coredll" (ByVal hMem As IntPtr) As IntPtr
     Private Declare Function RegisterClipboardFormat Lib "coredll" (ByVal formatName As String) As UInteger
     Private Const LMEM_FIXED As UInteger = &H0
     Private Const LMEM_ZEROINIT As UInteger = &H40
     Private Const LPTR As UInteger = (LMEM_FIXED Or LMEM_ZEROINIT)
 
-    Private Shared brlFormat As UInteger = 0
+    Private Shared brlFormat As UInteger = RegisterClipboardFormat(CLIPBOARD_FORMAT_BRAILLE)
 
     Private Sub New()
         brlFormat = RegisterClipboardFormat(CLIPBOARD_FORMAT_BRAILLE)
@@ -62,6 +63,7 @@ Public Class Clipboard
             If res = h Then
                 Return True
             End If
+            LocalFree(h)
         End If
         ' Reached when the clipboard cannot be opened or the block was not accepted.
         Return False
