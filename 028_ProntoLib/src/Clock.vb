@@ -77,6 +77,7 @@ Partial Public Class Clock
 
     Public Shared Property AlarmTime() As Date
         Get
+            If at.wYear = 0 Then Return New DateTime(0)
             Return New Date(at.wYear, at.wMonth, at.wDay, at.wHour, _
                             at.wMinute, at.wSecond, at.wMilliseconds)
         End Get
@@ -197,7 +198,7 @@ Partial Public Class Clock
         Dim ci As New Globalization.CultureInfo(Culture, True)
         Dim dtf As Globalization.DateTimeFormatInfo = ci.DateTimeFormat
         ' The short date and short time patterns are joined by one space.
-        Return Format(D, dtf.ShortDatePattern & " " & dtf.ShortTimePattern)
+        Return D.ToString(dtf.ShortDatePattern & " " & dtf.ShortTimePattern, ci)
     End Function
 
     ''' <summary>
