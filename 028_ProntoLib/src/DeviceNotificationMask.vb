@@ -46,10 +46,11 @@ Public Class DeviceNotificationMask
             Try
                 ' All eight flags fit one byte, so the values 0-255 are valid. Anything else
                 ' makes CByte throw, which is reported as the generic failure. The cached
-                ' field changes before the driver call, so if that call throws, the getter
-                ' already returns the new value.
-                devicemsk.notification_mask = CByte(value)
-                DriverAPI.NotificationMask = devicemsk
+                ' field changes only after the driver call succeeds.
+                Dim newmsk As NativeStructures.DEVICE_MASK = devicemsk
+                newmsk.notification_mask = CByte(value)
+                DriverAPI.NotificationMask = newmsk
+                devicemsk = newmsk
             Catch ex As Exception
                 Throw New Exception("Failed to set notification mask!")
             End Try
@@ -68,8 +69,10 @@ Public Class DeviceNotificationMask
             Try
                 ' Only the low four bits are defined, giving a maximum of 15. The cached
                 ' notification_mask is sent along unchanged.
-                devicemsk.s_keys_mask = CByte(value)
-                DriverAPI.NotificationMask = devicemsk
+                Dim newmsk As NativeStructures.DEVICE_MASK = devicemsk
+                newmsk.s_keys_mask = CByte(value)
+                DriverAPI.NotificationMask = newmsk
+                devicemsk = newmsk
             Catch ex As Exception
                 Throw New Exception("Failed to set s-keys mask!")
             End Try
