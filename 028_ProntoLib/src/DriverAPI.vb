@@ -24,9 +24,8 @@ Partial Public Class DriverAPI
 
 #Region "Event registration"
     ''' <summary>
-    ''' Registers a message queue with the driver. Nothing is returned: the driver call's result is
-    ''' ignored and exceptions are swallowed, so callers cannot tell whether registration took
-    ''' effect.
+    ''' Registers a message queue with the driver. Nothing is returned: a failed driver call raises
+    ''' an exception carrying the ioctl code, and the buffer is freed on every path.
     ''' </summary>
     Friend Shared Sub RegisterIO(ByVal MsgQueue As IntPtr, ByVal Options As Integer)
         Dim regIoInputBuffer As IntPtr
@@ -41,7 +40,11 @@ Partial Public Class DriverAPI
             ' release first.
             Marshal.StructureToPtr(regIoStruct, regIoInputBuffer, False)
             Dim success As Boolean = NativeMethods.DeviceIoControl(drvHnd, NativeConstants.IOCTL.registerIO, regIoInputBuffer, regIoStructSize, IntPtr.Zero, 0, IntPtr.Zero, IntPtr.Zero)
+            If Not success Then
+                Throw New Exception(String.Format("DeviceIoControl failed for ioctl: {0}", NativeConstants.IOCTL.registerIO))
+            End If
         Catch ex As Exception
+            Throw
         Finally
             ' The buffer is released as soon as the call returns, so the driver can keep only its
             ' contents, not its address.
@@ -131,8 +134,8 @@ Partial Public Class DriverAPI
 #Region "Power Properties"
 
     ''' <summary>
-    ''' Reads a boolean power line from the driver. If the call fails or throws, pwr keeps its
-    ''' default, so a failed read returns False and cannot be told apart from "off".
+    ''' Reads a boolean power line from the driver. If the call fails, an exception carrying the
+    ''' ioctl code is raised, so a failed read is never reported as "off".
     ''' </summary>
     Private Shared Function GetSignalLevel(ByVal IOCTL As Int32) As Boolean
         Dim pwr As New NativeStructures.POWER_PARAMS
@@ -143,8 +146,11 @@ Partial Public Class DriverAPI
             Dim success As Boolean = NativeMethods.DeviceIoControl(drvHnd, IOCTL, IntPtr.Zero, 0, OutputBuffer, OutputBufferSize, IntPtr.Zero, IntPtr.Zero)
             If success Then
                 pwr = CType(Marshal.PtrToStructure(OutputBuffer, pwr.GetType), NativeStructures.POWER_PARAMS)
+            Else
+                Throw New Exception(String.Format("DeviceIoControl failed for ioctl: {0}", IOCTL))
             End If
         Catch ex As Exception
+            Throw
         Finally
             Marshal.FreeHGlobal(OutputBuffer)
         End Try
@@ -152,8 +158,8 @@ Partial Public Class DriverAPI
     End Function
 
     ''' <summary>
-    ''' Sends a boolean power line setting. Failures are not reported: the driver result is ignored
-    ''' and exceptions are swallowed.
+    ''' Sends a boolean power line setting. A failed driver call raises an exception carrying the
+    ''' ioctl code.
     ''' </summary>
     Private Shared Function SetSignalLevel(ByVal IOCTL As Int32, ByVal Value As Boolean) As Boolean
         Dim pwr As New NativeStructures.POWER_PARAMS
@@ -163,7 +169,11 @@ Partial Public Class DriverAPI
         Try
             Marshal.StructureToPtr(pwr, InputBuffer, False)
             Dim success As Boolean = NativeMethods.DeviceIoControl(drvHnd, IOCTL, InputBuffer, InputBufferSize, IntPtr.Zero, 0, IntPtr.Zero, IntPtr.Zero)
+            If Not success Then
+                Throw New Exception(String.Format("DeviceIoControl failed for ioctl: {0}", IOCTL))
+            End If
         Catch ex As Exception
+            Throw
         Finally
             Marshal.FreeHGlobal(InputBuffer)
         End Try
@@ -701,9 +711,19 @@ Partial Public Class DriverAPI
 #Region "Focus channel"
 
         Public Shared Sub SetFocusChannel(ByVal chan As BrailleDisplayMode.Channels)
-            ' The channel value itself is marshaled as the input structure, so the driver receives
+            ' The channel value itself is sent as the input buffer, so the driver receives
             ' it at the size of the enum's underlying type.
-            SetStructVal(Of BrailleDisplayMode.Channels)(NativeConstants.IOCTL.brailleDisplaySetFocusChannel, chan)
+            Dim inputBufferSize As Integer = Marshal.SizeOf([Enum].GetUnderlyingType(GetType(BrailleDisplayMode.Channels)))
+            Dim inputBuffer As IntPtr = Marshal.AllocHGlobal(inputBufferSize)
+            Try
+                Marshal.Copy(BitConverter.GetBytes(Convert.ToInt64(chan)), 0, inputBuffer, inputBufferSize)
+                Dim success As Boolean = NativeMethods.DeviceIoControl(drvHnd, NativeConstants.IOCTL.brailleDisplaySetFocusChannel, inputBuffer, inputBufferSize, IntPtr.Zero, 0, IntPtr.Zero, IntPtr.Zero)
+                If Not success Then
+                    Throw New Exception(String.Format("DeviceIoControl failed for ioctl: {0}", NativeConstants.IOCTL.brailleDisplaySetFocusChannel))
+                End If
+            Finally
+                Marshal.FreeHGlobal(inputBuffer)
+            End Try
         End Sub
 
 #End Region
