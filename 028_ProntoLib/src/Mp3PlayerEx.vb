@@ -115,7 +115,7 @@ Public Class Mp3PlayerEx
             Case Else         : sWinHandle = Me.Hwnd.ToInt64.ToString & " 0"
         End Select
 
-        System.Diagnostics.Process.Start(sXaSrvPath, sWinHandle)
+        Dim oProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(sXaSrvPath, sWinHandle)
 
         ' wait for player startup
         Threading.Thread.Sleep(100)
@@ -130,7 +130,14 @@ Public Class Mp3PlayerEx
         Next
 
         ' throw exception in case of failure
-        If Me.pSrvHnd.ToInt32 = 0 Then Throw New Exception("XASrv window not found!")
+        If Me.pSrvHnd.ToInt32 = 0 Then
+            If oProc IsNot Nothing Then
+                Try : oProc.Kill() : Catch : End Try
+                oProc.Dispose()
+            End If
+            Throw New Exception("XASrv window not found!")
+        End If
+        If oProc IsNot Nothing Then oProc.Dispose()
 
         ' set initials
         Me.oVolRange = New Range(0, 100)
