@@ -85,6 +85,7 @@ Friend Class MultiSpeaker
     End Class
     Private speechQueue As New Queue(Of MultiSpeaker.TextData)
     Private speaking As Boolean
+    Private lastWordMarkerValue As Integer = -1
 
     Public Sub New()
         Dim sp As Speaker
@@ -94,18 +95,23 @@ Friend Class MultiSpeaker
         ' Each of these five presets gets an entry, so the Dictionary indexer finds them even
         ' before SetSubSpeaker runs.
         spData = New MultiSpeaker.SpeakerData(MultiSpeakerPreset.ARABIC, sp)
+        AddHandler spData.OnSpeakerEvent, AddressOf OnSpeakerEvent
         voices(MultiSpeakerPreset.ARABIC) = spData
         sp = New Speaker
         spData = New MultiSpeaker.SpeakerData(MultiSpeakerPreset.GREEK, sp)
+        AddHandler spData.OnSpeakerEvent, AddressOf OnSpeakerEvent
         voices(MultiSpeakerPreset.GREEK) = spData
         sp = New Speaker
         spData = New MultiSpeaker.SpeakerData(MultiSpeakerPreset.HEBREW, sp)
+        AddHandler spData.OnSpeakerEvent, AddressOf OnSpeakerEvent
         voices(MultiSpeakerPreset.HEBREW) = spData
         sp = New Speaker
         spData = New MultiSpeaker.SpeakerData(MultiSpeakerPreset.RUSSIAN, sp)
+        AddHandler spData.OnSpeakerEvent, AddressOf OnSpeakerEvent
         voices(MultiSpeakerPreset.RUSSIAN) = spData
         sp = New Speaker
         spData = New MultiSpeaker.SpeakerData(MultiSpeakerPreset.WESTERN, sp)
+        AddHandler spData.OnSpeakerEvent, AddressOf OnSpeakerEvent
         voices(MultiSpeakerPreset.WESTERN) = spData
 
         speaking = False
@@ -169,10 +175,12 @@ Friend Class MultiSpeaker
             End If
 
             spD = New MultiSpeaker.SpeakerData(preset, newSpeaker)
-            ' Only voices loaded here forward their events. The speakers created in the
-            ' constructor have no handler attached.
+            ' Voices loaded here forward their events, like the speakers created in the
+            ' constructor.
             AddHandler spD.OnSpeakerEvent, AddressOf OnSpeakerEvent
             voices(preset) = spD
+        Else
+            newSpeaker.Dispose()
         End If
 
         Return ret
@@ -187,6 +195,7 @@ Friend Class MultiSpeaker
             ret = False
         Else
             ret = False
+            lastWordMarkerValue = -1
             ProcessText(text)
             If speechQueue.Count > 0 Then
                 ret = True
@@ -235,10 +244,8 @@ Friend Class MultiSpeaker
                 End If
 
             Case MultiSpeaker.EventType.WMK
-                ' Static in an instance method keeps this value per instance across calls, and it
-                ' is never reset. A marker equal to the last forwarded value is dropped even when
-                ' it comes from a later Speak call.
-                Static lastWordMarkerValue As Integer = -1
+                ' The last forwarded value is reset by each Speak call. A marker equal to the last
+                ' forwarded value within the same Speak call is dropped.
                 Dim crtTextData As MultiSpeaker.TextData
                 If speechQueue.Count > 0 Then
                     crtTextData = speechQueue.Peek()
@@ -343,7 +350,14 @@ Friend Class MultiSpeaker
         End If
 
 
-        ' No range returns HEBREW, so script detection never routes text to that voice.
+        'HEBREW
+        If 1424 <= charCode AndAlso charCode <= 1535 Then
+            Return MultiSpeakerPreset.HEBREW
+        End If
+        If 64285 <= charCode AndAlso charCode <= 64335 Then
+            Return MultiSpeakerPreset.HEBREW
+        End If
+
         Return MultiSpeakerPreset.WESTERN
     End Function
     Private Sub ProcessQueue()
@@ -375,8 +389,16 @@ Friend Class MultiSpeaker
                 crtSpeakerData.Speaker.Speak(crtTextData.TextChunk.ToString, Nothing)
             End If
         Catch ex As Exception
-            ' The failing chunk is dropped, but the next one is not started from here.
+            ' The failing chunk is dropped and the next one is started, or callers get the end.
             speechQueue.Dequeue()
+            If speechQueue.Count > 0 Then
+                ProcessQueue()
+            Else
+                Dim args As New MultiSpeaker.SpeakerDataEventArgs
+                args.Type = MultiSpeaker.EventType.EOS
+                RaiseEvent OnMultiSpeakerEvent(Me, args)
+                speaking = False
+            End If
         End Try
     End Sub
 
