@@ -61,7 +61,7 @@ Public Class Reflection
     ' Overloads produce the same "Class.Method" key, so only the last one enumerated stays in the
     ' table.
     Dim key As String = mi.DeclaringType.Name & "." & mi.Name
-    ' The table is keyed by the key's hash code, not by the string itself.
-    methodHashtable(key.GetHashCode()) = mi
+    ' The table is keyed by the "Class.Method" string itself.
+    methodHashtable(key) = mi
   End Sub
 End Class
