@@ -191,7 +191,7 @@ Public Class SoundChip
         Public Shared Sub LoadProfileFromXML(ByVal ProfileName As PROFILES)
             Try
                 Dim filePath As String = System.IO.Path.Combine(Utilities.UserDirectory, "AudioProfiles.XML")
-                Dim xmlReader As New Xml.XmlTextReader(filePath)
+                Using xmlReader As New Xml.XmlTextReader(filePath)
                 If System.IO.File.Exists(filePath) = False Then
                     CreateAudioProfilesXML()
                 End If
@@ -256,7 +256,7 @@ Public Class SoundChip
                         End If
                     End If
                 End While
-                xmlReader.Close()
+                End Using
                 'WRITE XML PROFILE REPLACING THE ACTIVE CONFIG
                 WriteAdvancedAudioXML()
                 'INITIALIZE NEW PROFILE
@@ -340,7 +340,7 @@ Public Class SoundChip
                     Exit Try
                 End If
                 'READ
-                Dim xmlReader As New Xml.XmlTextReader(filePath)
+                Using xmlReader As New Xml.XmlTextReader(filePath)
                 ' As in LoadProfileFromXML, attributes are read by position and must stay in
                 ' the order WriteAdvancedAudioXML writes them. An exception stops the read and
                 ' leaves the remaining fields unchanged.
@@ -384,7 +384,7 @@ Public Class SoundChip
                         End If
                     End If
                 End While
-                xmlReader.Close()
+                End Using
             Catch ex As Exception
             End Try
         End Sub
@@ -520,7 +520,7 @@ Public Class SoundChip
                     WriteRegister(&H104, ReplaceBits(DAP_BEHC_Reg, BassEnhancement_CutOffFrequency, 3, 6))
                     'LEVEL DOWN
                     DAP_BEHS_Reg = ReadRegister(&H106)      'DAP_BEHS
-                    RampSignalValue(&H106, 6, 7, &H7F, CShort(BassEnhancementLevel), -5, 1)
+                    RampSignalValue(&H106, 6, 7, &H7F, CShort(Math.Round((100 - BassEnhancement_Level) * 1.27)), 5, 1)
                 Else
                     Dim DAP_BEHS_Reg As Short = ReadRegister(&H106)      'DAP_BEHS
                     DAP_Start = GetBitsValue(DAP_BEHS_Reg, 6, 7)
@@ -788,7 +788,7 @@ Public Class SoundChip
                 writer.WriteStartElement("config")
                 writer.WriteStartElement("InternalMicrophone")
                 writer.WriteAttributeString("Volume", Convert.ToString(Microphone_Volume))
-                writer.WriteAttributeString("Gain", Convert.ToString(MIC_Gain))
+                writer.WriteAttributeString("Gain", Convert.ToString(If(MIC_Gain = MICROPHONE_GAIN.dB_0 AndAlso MicGainTMP <> MICROPHONE_GAIN.dB_0, MicGainTMP, MIC_Gain)))
                 writer.WriteAttributeString("ThroughDAP", Convert.ToString(ADC_Through_DAP))
                 writer.WriteEndElement()
                 writer.WriteStartElement("USBMicrophone")
@@ -814,7 +814,7 @@ Public Class SoundChip
                 Exit Try
             End If
             'READ
-            Dim xmlReader As New Xml.XmlTextReader(filePath)
+            Using xmlReader As New Xml.XmlTextReader(filePath)
             While xmlReader.Read
                 If xmlReader.NodeType = Xml.XmlNodeType.Element Then
                     If xmlReader.Name = "InternalMicrophone" Then
@@ -831,7 +831,7 @@ Public Class SoundChip
                     End If
                 End If
             End While
-            xmlReader.Close()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -842,7 +842,9 @@ Public Class SoundChip
         End If
         MicrophoneGain = MIC_Gain
         MicrophoneVolume = Microphone_Volume
-        ADCThroughDAP = ADC_Through_DAP
+        Dim ThroughDAP As Boolean = ADC_Through_DAP
+        If ThroughDAP Then ADC_Through_DAP = False
+        ADCThroughDAP = ThroughDAP
     End Sub
 
     'MICROPHONE GAIN BOOST
@@ -903,7 +905,7 @@ Public Class SoundChip
                 ' Volume 0 turns range reduction on and sets ADC gain to 0. It also parks the
                 ' current mic gain in MicGainTMP and drops the gain to dB_0.
                 ADCGain = 0
-                MicGainTMP = MicrophoneGain
+                If MicrophoneGain <> MICROPHONE_GAIN.dB_0 Then MicGainTMP = MicrophoneGain
                 MicrophoneGain = MICROPHONE_GAIN.dB_0
             Else
                 'getting back the MicGain value
@@ -916,11 +918,11 @@ Public Class SoundChip
                     End If
                     MicGainTMP = MICROPHONE_GAIN.dB_0
                 End If
-                If Microphone_Volume_Tmp >= 5 And Microphone_Volume_Tmp <= 25 Then
+                If Microphone_Volume_Tmp <= 25 Then
                     ADCVolumeRangeReduction = True
-                    ' Volumes 5..25 map to ADC gain 0..4 with range reduction on. For example
+                    ' Volumes 1..25 map to ADC gain 0..4 with range reduction on. For example
                     ' 15 gives 2, and 12 gives CByte(1.4) = 1.
-                    ADCGain = CByte((Microphone_Volume_Tmp - 5) / 5)
+                    ADCGain = CByte(Math.Max(0.0, (Microphone_Volume_Tmp - 5) / 5))
                 Else
                     ADCVolumeRangeReduction = False
                     ' Above 25 the range reduction is off and the gain is (volume - 25) / 5.
@@ -930,7 +932,7 @@ Public Class SoundChip
             End If
             'UNMUTE INPUT SIGNAL
             ADCMute = False
-            Microphone_Volume = Value
+            Microphone_Volume = Microphone_Volume_Tmp
             WriteMicrophoneXML()
         End Set
     End Property
