@@ -253,7 +253,7 @@ Public Class SoundRecorder
     End Sub
 
     ''' <summary>
-    ''' The disposed flag makes native teardown run once, but base Dispose still runs on every call.
+    ''' The disposed flag makes native teardown and base Dispose run once.
     ''' </summary>
     Public Overloads Sub Dispose()
         If Not disposed Then
@@ -266,12 +266,17 @@ Public Class SoundRecorder
                 Case Else
             End Select
             disposed = True
+            MyBase.Dispose()
+            GC.SuppressFinalize(Me)
         End If
-        MyBase.Dispose()
     End Sub
 
     Protected Overrides Sub Finalize()
-        Me.Dispose()
+        If Not disposed Then
+            SRStop()
+            SRTerminate()
+            disposed = True
+        End If
         MyBase.Finalize()
     End Sub
 
