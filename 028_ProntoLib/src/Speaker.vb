@@ -237,6 +237,8 @@ Public Class Speaker
                     ' Raised on success too, with NoError, so the caller learns the outcome of
                     ' every restart.
                     RaiseEvent OnError(startRes)
+                Else
+                    RaiseEvent OnError(CType(m.WParam.ToInt32, TTSError))
                 End If
         End Select
     End Sub
@@ -317,18 +319,18 @@ Public Class Speaker
                     multiSpeaker.Dispose()
                     multiSpeaker = Nothing
                 End If
-            Case Else
-                ' A non-zero handle converts to True. WM_CLOSE is posted, not sent, so Dispose
-                ' does not wait for the server to exit.
-                If srvWnd.ToInt32 Then
-                    Dim m As New Message
-                    m.HWnd = srvWnd
-                    m.Msg = WM_CLOSE
-                    MessageWindow.PostMessage(m)
-                    srvWnd = IntPtr.Zero
-                End If
-                CloseHandle(srvEvent)
         End Select
+
+        ' A non-zero handle converts to True. WM_CLOSE is posted, not sent, so Dispose
+        ' does not wait for the server to exit.
+        If srvWnd.ToInt32 Then
+            Dim m As New Message
+            m.HWnd = srvWnd
+            m.Msg = WM_CLOSE
+            MessageWindow.PostMessage(m)
+            srvWnd = IntPtr.Zero
+        End If
+        CloseHandle(srvEvent)
 
         MyBase.Dispose()
         GC.SuppressFinalize(Me)
@@ -383,9 +385,10 @@ Public Class Speaker
         Dim CP As Integer = 0
         Dim res As TTSError = TTSError.NoError
 
+        Dim reader As XmlTextReader = Nothing
         Try
             ' XmlTextReader to parse the XML file.
-            Dim reader As New XmlTextReader(xmlFile)
+            reader = New XmlTextReader(xmlFile)
             ' With no resolver, external references in the file are not fetched.
             reader.XmlResolver = Nothing
 
@@ -437,6 +440,10 @@ Public Class Speaker
             Loop
         Catch e As Exception
             res = TTSError.InvalidConfigFile
+        Finally
+            If reader IsNot Nothing Then
+                reader.Close()
+            End If
         End Try
 
         If (Not res = TTSError.NoError) Then
@@ -656,7 +663,7 @@ Public Class Speaker
                 Case " "c
                     ' A space followed by another space adds nothing, so a run of spaces yields
                     ' one marker, placed after the last space.
-                    If i + 1 < sText.Length - 1 Then
+                    If i + 1 < sText.Length Then
                         If sText.Chars(i + 1) = " "c Then
                             Continue For
                         End If
