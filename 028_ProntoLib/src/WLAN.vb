@@ -149,6 +149,7 @@ Partial Public Class WLAN
         Private Sub Dispose(ByVal surpressFinalize As Boolean)
             If Not disposed Then
                 Card.Terminate()
+                syncCtrl.Dispose()
                 disposed = True
             End If
             If surpressFinalize Then
@@ -268,6 +269,7 @@ Partial Public Class WLAN
             _infrastructure = (net.Infrastructure = InfrastructureMode.Infrastructure)
             _channel = net.Channel
             _signalStrength = net.SignalStrength
+            _signalQuality = DBToStrength(net.SignalStrength)
         End Sub
 
         Friend Sub New(ByVal ssid As String, ByVal authMode As AuthenticationMode, ByVal authKey As String, ByVal keyIndex As Integer, ByVal privacyMode As EncryptionMode, ByVal infrastructure As Boolean)
@@ -539,7 +541,7 @@ Partial Public Class WLAN
                 Next
 
                 SyncLock sync
-                    If Not _networks.ContainsKey(_connectedMac) Then
+                    If Not _networks.ContainsKey(_defaultMac) Then
                         _defaultMac = 0
                     End If
                 End SyncLock
@@ -586,7 +588,7 @@ Partial Public Class WLAN
                     xmlDoc.AppendChild(xmlDoc.CreateElement("config"))
 
 
-                    If _networks.ContainsKey(_connectedMac) Then
+                    If _networks.ContainsKey(_defaultMac) Then
                         Dim attr As XmlAttribute
                         Dim apEntry As XmlElement = xmlDoc.CreateElement(xI_DEFAULT_EL_NAME)
 
