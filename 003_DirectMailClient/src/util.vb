@@ -779,13 +779,13 @@ Public Module util
     <CLSCompliant(False)>
     Public Function MessageSequenceFromFile(ByVal sFileName As String) As Evvelio.Net.Mail.Imap.MessageSequence
         ' Gives Nothing when the file is missing, when opening it raises an IOException, or
-        ' when it does not deserialise. The file is opened for writing as well as reading.
+        ' when it does not deserialise. The file is opened for reading only.
         Dim oMessageSequence As Evvelio.Net.Mail.Imap.MessageSequence = Nothing
         Dim fileStream As System.IO.Stream = Nothing
 
         If File.Exists(sFileName) Then
             Try
-                fileStream = File.Open(sFileName, FileMode.Open, FileAccess.ReadWrite)
+                fileStream = File.Open(sFileName, FileMode.Open, FileAccess.Read)
             Catch e As System.IO.IOException
                 Return oMessageSequence
             End Try
@@ -815,8 +815,11 @@ Public Module util
         ' FileMode.Create has already emptied the file, so a serialisation exception leaves it
         ' truncated and reaches the caller.
         Dim xmlSerializer As New System.Xml.Serialization.XmlSerializer(GetType(Evvelio.Net.Mail.Imap.MessageSequence))
-        xmlSerializer.Serialize(fileStream, oMessageSequence)
-        fileStream.Close()
+        Try
+            xmlSerializer.Serialize(fileStream, oMessageSequence)
+        Finally
+            fileStream.Close()
+        End Try
         Return True
     End Function
 
@@ -827,7 +830,7 @@ Public Module util
 
         If File.Exists(sFileName) Then
             Try
-                fileStream = File.Open(sFileName, FileMode.Open, FileAccess.ReadWrite)
+                fileStream = File.Open(sFileName, FileMode.Open, FileAccess.Read)
             Catch e As System.IO.IOException
                 Return oSearchCriteriaList
             End Try
