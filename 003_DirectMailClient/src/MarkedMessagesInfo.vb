@@ -15,7 +15,7 @@ Public Class MarkedMessagesInfo
         Dim oMarkedMessagesInfo As MarkedMessagesInfo = Nothing
         If File.Exists(sFileName) Then
             Try
-                sFileStream = File.Open(sFileName, FileMode.Open, FileAccess.ReadWrite)
+                sFileStream = File.Open(sFileName, FileMode.Open, FileAccess.Read)
             Catch ioe As IOException
                 Return oMarkedMessagesInfo
             End Try
@@ -42,8 +42,11 @@ Public Class MarkedMessagesInfo
         End Try
 
         Dim x As New System.Xml.Serialization.XmlSerializer(GetType(MarkedMessagesInfo))
-        x.Serialize(sFileStream, Me)
-        sFileStream.Close()
+        Try
+            x.Serialize(sFileStream, Me)
+        Finally
+            sFileStream.Close()
+        End Try
         Return True
     End Function
 
