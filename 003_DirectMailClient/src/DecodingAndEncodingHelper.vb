@@ -598,7 +598,7 @@ Public Class DecodingAndEncodingHelper
             sbHeader.AppendLine("Message-ID: " & oMailMessage.messageID)
             ' The colons are quoted literals so that a culture's own time separator cannot
             ' replace them.
-            sbHeader.AppendLine("Date: " & oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss ") & util.BiasAsHMString(oMailMessage.dateMsg))
+            sbHeader.AppendLine("Date: " & oMailMessage.dateMsg.ToString("ddd, dd MMM yyyy HH':'mm':'ss ", System.Globalization.CultureInfo.InvariantCulture) & util.BiasAsHMString(oMailMessage.dateMsg))
             sbHeader.AppendLine("From: " & EncodeEmailAddresses(oMailMessage.from))
             sbHeader.AppendLine("To: " & EncodeEmailAddresses(oMailMessage.toField))
             ' CC and BCC lines are always written. With an empty field the line is just "CC: "
