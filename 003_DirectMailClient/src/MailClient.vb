@@ -155,7 +155,7 @@ Public Class MailClient
                     End If
                     ' The completion event fires once the last queued message has started sending,
                     ' or when the agent passes 50039 in WParam.
-                    If (Me.iCurrentMessageToSend >= Me.iTotalMessagesToSend Or CType(m.WParam, Integer) = 50039) Then
+                    If (Me.iCurrentMessageToSend >= Me.iTotalMessagesToSend Or CType(m.WParam, Integer) = util.eMailClientErrors.OPERATION_STOP) Then
                         RaiseEvent SMTPSendCompleted(sentMail, Me.iSentMessages, Me.iTotalMessagesToSend)
                     End If
                 End If
@@ -214,7 +214,7 @@ Public Class MailClient
                     ' Only these codes count toward the account-completion check. Without that
                     ' check the POPReceiveComplete event would never fire after a failed last
                     ' account.
-                    Case 50001 To 50006, 50017
+                    Case 50001 To 50006, util.eMailClientErrors.NO_INTERNET_CONNECTION
                         Me.currentOperation = Nothing
                         If Me.CheckIfReceiveIsComplete() Then
                             RaiseEvent POPReceiveComplete(Me.totalNrOfReceivedMessages, operation.bSilentOperation)

@@ -466,7 +466,7 @@ Public Class MailMessage
         Try
             success = DecodingAndEncodingHelper.EncodeMailMessageToFile(Me, folderPath, fileName, attachmentsAreCorrupted)
         Catch
-            Return 50014
+            Return util.eMailClientErrors.OUT_OF_MEMORY
         End Try
 
         If success = True Then
@@ -477,13 +477,13 @@ Public Class MailMessage
                     sizeInBytes = emlFileInfo.Length
                 End If
             Catch ex As Exception
-                errorCode = 50012
+                errorCode = util.eMailClientErrors.OPERATION_FAILED
             End Try
         Else
             If attachmentsAreCorrupted = True Then
-                errorCode = 50014
+                errorCode = util.eMailClientErrors.OUT_OF_MEMORY
             Else
-                errorCode = 50012
+                errorCode = util.eMailClientErrors.OPERATION_FAILED
             End If
         End If
 

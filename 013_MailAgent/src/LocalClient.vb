@@ -45,13 +45,13 @@ Imports DirectMailClient
         Dim attachFilePath As String = EmailClientAppSettings.Instance.RootDirectoryPath & "Temporary\" & util.ConvertStringToValidFileName(Me.messageUID) & ".xml"
         Dim attachments As MailAttachments = MailAttachments.AttachmentsListFromFile(attachFilePath)
         If attachments Is Nothing Then
-            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50001), IntPtr.Zero))
+            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.DATA_UNAVAILABLE), IntPtr.Zero))
             Return False
         End If
         ' An empty list counts as success and saves nothing.
         If attachments.Count > 0 Then
             If Not DecodingAndEncodingHelper.SaveAttachments(attachments, Me.mailbox_name, True) Then
-                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50012), IntPtr.Zero))
+                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
                 Return False
             End If
         End If
@@ -72,21 +72,21 @@ Imports DirectMailClient
             LogEC.LogIt(ex.ToString)
         End Try
         If attachments Is Nothing Then
-            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50001), IntPtr.Zero))
+            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.DATA_UNAVAILABLE), IntPtr.Zero))
             Return False
         End If
 
         ' CInt throws on a non-numeric part number.
         Dim attachment As MailAttachment = attachments.Item(CInt(Me.partNbr))
         If attachment Is Nothing Then
-            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50001), IntPtr.Zero))
+            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.DATA_UNAVAILABLE), IntPtr.Zero))
             Return False
         End If
         ' The list is cut down to the chosen attachment, so SaveAttachments writes only that one.
         attachments.Clear()
         attachments.Add(attachment)
         If Not DecodingAndEncodingHelper.SaveAttachments(attachments, Me.mailbox_name, False) Then
-            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50012), IntPtr.Zero))
+            Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
             Return False
         End If
         Return True
@@ -102,7 +102,7 @@ Imports DirectMailClient
             '2 create the MailMessage object; parse the file and load the object
             encodingMessage = MailMessage.FromFile(tmpXMLFile)
             If encodingMessage Is Nothing Then
-                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50001), IntPtr.Zero))
+                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.DATA_UNAVAILABLE), IntPtr.Zero))
                 Return False
             End If
 
@@ -113,10 +113,10 @@ Imports DirectMailClient
             LogEC.LogIt(m.ToString)
             ' Out of memory gets its own code, 50014, so the caller can tell it from the general
             ' failure 50012.
-            errorCode = 50014
+            errorCode = util.eMailClientErrors.OUT_OF_MEMORY
         Catch ex As Exception
             LogEC.LogIt(ex.ToString)
-            errorCode = 50012
+            errorCode = util.eMailClientErrors.OPERATION_FAILED
         Finally
             ' Only a nonzero code removes the temp file. The early return for an unparsable file
             ' leaves errorCode at 0, so that file is kept.
@@ -143,7 +143,7 @@ Imports DirectMailClient
             Try
                 lreader = MailMessage.FromFile(tmpXMLFile)
                 If lreader Is Nothing Then
-                    Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50001), IntPtr.Zero))
+                    Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.DATA_UNAVAILABLE), IntPtr.Zero))
                     Return False
                 End If
                 ' An IMAP message is decoded into Temporary, unless Outbox or Drafts already holds
@@ -162,11 +162,11 @@ Imports DirectMailClient
                     ' SaveToTempXML fails, the source is already gone.
                     IO.File.Delete(tmpXMLFile)
                     If Not lreader.SaveToTempXML(tempDir) Then
-                        Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50012), IntPtr.Zero))
+                        Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
                         Return False
                     End If
                 Else
-                    Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50012), IntPtr.Zero))
+                    Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
                     ' These returns leave ok True, so the Finally block keeps the temp file; only
                     ' exceptions delete it.
                     Return False
@@ -174,11 +174,11 @@ Imports DirectMailClient
             Catch m As OutOfMemoryException
                 LogEC.LogIt(m.ToString)
                 ok = False
-                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50014), IntPtr.Zero))
+                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.OUT_OF_MEMORY), IntPtr.Zero))
             Catch ex As Exception
                 LogEC.LogIt(ex.ToString)
                 ok = False
-                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(50012), IntPtr.Zero))
+                Microsoft.WindowsCE.Forms.MessageWindow.PostMessage(Microsoft.WindowsCE.Forms.Message.Create(clientWnd, util.UWM_MA_LOCAL_ERROR, New IntPtr(util.eMailClientErrors.OPERATION_FAILED), IntPtr.Zero))
             End Try
         Finally
             If ok = False Then
