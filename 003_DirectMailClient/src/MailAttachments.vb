@@ -72,7 +72,7 @@ Public Class MailAttachments
 
     Public Function GetAllAttachmentsSizeInMegaBytes() As Double
         ' Example: 3,670,016 bytes / 1,048,576 = 3.5 MB, rounded to two decimals.
-        Return Math.Round(GetAllAttachmentsSizeInBytes() / (1024 * 1024), 2)
+        Return Math.Round(GetAllAttachmentsSizeInBytes() / util.ONE_MB_IN_BYTES, 2)
     End Function
 
 End Class
@@ -173,10 +173,10 @@ Public Class MailAttachment
             size = CLng(Me.SizeInBytes)
         Catch ex As Exception
         End Try
-        If size >= (1024 * 1024) Then
-            Return Me.FileName + " " & Math.Round(size / (1024 * 1024), 2) & " MB"
+        If size >= util.ONE_MB_IN_BYTES Then
+            Return Me.FileName + " " & Math.Round(size / util.ONE_MB_IN_BYTES, 2) & " MB"
         Else
-            Return Me.FileName + " " & Math.Round(size / (1024), 2) & " KB"
+            Return Me.FileName + " " & Math.Round(size / util.ONE_KB_IN_BYTES, 2) & " KB"
         End If
     End Function
 

@@ -144,7 +144,7 @@ Public Class Account
 		Get
 			' Example: 10 MB gives 10 * 1048576 = 10485760 bytes. The product is Integer
 			' arithmetic before widening to Long, so it stays in range only up to 2047 MB.
-			Return MaximumSizeOfAttachmentsInMB * 1048576 ' convert MB to bytes
+			Return MaximumSizeOfAttachmentsInMB * util.ONE_MB_IN_BYTES ' convert MB to bytes
 		End Get
 	End Property
 	''' <summary>
@@ -154,7 +154,7 @@ Public Class Account
 	Public ReadOnly Property MaximumEmailSizeInBytes As Long
 		Get
 			'add 50% of allowed maximum
-			Return CLng((iMaximumSizeOfAttachementsForAMessageMB + iMaximumSizeOfAttachementsForAMessageMB * 0.5) * 1048576.0)
+			Return CLng((iMaximumSizeOfAttachementsForAMessageMB + iMaximumSizeOfAttachementsForAMessageMB * 0.5) * util.ONE_MB_IN_BYTES)
 		End Get
 	End Property
 
