@@ -227,7 +227,7 @@ Imports DirectMailClient
             oTmpIMAP = New Evvelio.Net.Mail.Imap.ImapClient(True)
             If IsNothing(oTmpIMAP) Then Return False
             If Not ConnectToIMAPServer(oAcc, oTmpIMAP) Then Return False
-            Dim oInfo As Evvelio.Net.Mail.Imap.MailboxSelectionInfo = oTmpIMAP.Select(sIMAPFolderName)
+            oTmpIMAP.Select(sIMAPFolderName)
             Dim foundMarkedMessages As List(Of Evvelio.Net.Mail.Imap.MessageInfo)
             foundMarkedMessages = ImapTools.ReturnAllFoundMarkedMessages(oTmpIMAP)
             ' A Nothing result counts as success.
@@ -251,7 +251,7 @@ Imports DirectMailClient
             oTmpIMAP = New Evvelio.Net.Mail.Imap.ImapClient(True)
             If IsNothing(oTmpIMAP) Then Return False
             If Not ConnectToIMAPServer(oAcc, oTmpIMAP) Then Return False
-            Dim oInfo As Evvelio.Net.Mail.Imap.MailboxSelectionInfo = oTmpIMAP.Select(sIMAPFolderName)
+            oTmpIMAP.Select(sIMAPFolderName)
             oTmpIMAP.UploadMessage(sIMAPFolderName, sEncodedEmailMessageFile)
             DisconnectFromIMAPServer(oTmpIMAP)
             oTmpIMAP = Nothing
@@ -295,7 +295,6 @@ Imports DirectMailClient
             Dim msg As Microsoft.WindowsCE.Forms.Message = Microsoft.WindowsCE.Forms.Message.Create(clientWnd, _
                 DirectMailClient.util.WM_COPYDATA, New IntPtr(CInt(DirectMailClient.util.eMyMailClient.Pronto)), structPtr)
             Microsoft.WindowsCE.Forms.MessageWindow.SendMessage(msg)
-            Dim intFromTest As Integer = msg.Result.ToInt32()
             ' SendMessage is synchronous, so both unmanaged buffers can be freed once it returns.
             ' They must not be freed before it returns.
             System.Runtime.InteropServices.Marshal.FreeHGlobal(struct.lpData)
