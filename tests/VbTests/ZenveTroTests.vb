@@ -249,12 +249,12 @@ Public Class ZenveTroTests
     End Sub
 
     <Fact>
-    Public Sub SongInfo_ShowsTitleListPositionAndDuration()
+    Public Sub SongInfo_ShowsTitleListPositionDurationAndChannels()
         OpenAndPlay(W, "a.mp3")
         Click(app, "miSongInfo")
         Dim info As ListBox = CType(M(M(app, "oInfoDlg"), "lsInfo"), ListBox)
-        WaitFor(Function() info.Items.Count = 3)
-        Assert.Equal({"Title: a", "Position: 1/1", "Duration: 00:00:06"}, OnUi(Function() info.Items.Cast(Of String).ToArray))
+        WaitFor(Function() info.Items.Count = 4)
+        Assert.Equal({"Title: a", "Position: 1/1", "Duration: 00:00:06", "Mono"}, OnUi(Function() info.Items.Cast(Of String).ToArray))
         Click(M(app, "oInfoDlg"), "btClose")
     End Sub
 
