@@ -202,6 +202,13 @@ Public Class ZenveTroTests
     End Sub
 
     <Fact>
+    Public Sub OfferedPlaylist_PlaysItsFirstSong()
+        File.WriteAllLines(D & "/offer.m3u", {"b.mp3", "a.mp3"})
+        OfferFiles("offer.m3u")
+        Assert.Equal(1, CInt(M(Playlist, "Position")))
+    End Sub
+
+    <Fact>
     Public Sub RewindJumpsAndFastForward_MoveThePosition_BadTimeIsRefused()
         OpenAndPlay(W, "a.mp3")
         WaitFor(Function() CInt(Song("Duration")) = 6 AndAlso CInt(Song("Position")) >= 2)
