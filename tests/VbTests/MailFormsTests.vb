@@ -40,6 +40,25 @@ Public Class MailFormsTests
         Assert.Equal("one", account.oPOPSettings.sPOPPass)
     End Sub
 
+    ''' <summary>An account with Secure on a port that is not the standard one opens with that port.</summary>
+    <Fact>
+    Public Sub AccountSettings_ShowsTheStoredSecurePort()
+        Assert.True(start.Shown, "the main menu was not shown")
+        Dim account As New Account
+        With account.oIMAPSettings
+            .bActive = True : .sIMAPAddr = "localhost" : .sIMAPPort = "1993" : .bUseSSL = True
+        End With
+        Dim port As String = Nothing
+        Pronto.Globals.ProntoMenu.Invoke(New MethodInvoker(
+            Sub()
+                Dim f As New SelleFen.frmAccountSettings(New SelleFen.clsEmailClientStrings)
+                f.InitAccountSettingsForm(account, New Accounts, False)
+                port = f.Controls("txtIMAPPort").Text
+                f.Dispose()
+            End Sub))
+        Assert.Equal("1993", port)
+    End Sub
+
     Private Shared client As Form
 
     ''' <summary>
