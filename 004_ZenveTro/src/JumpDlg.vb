@@ -25,7 +25,7 @@ Public Class JumpDlg
 
     Public Sub Init()
         ' If lang is not english, localize strings in form
-        oFR = New Pronto.FormReader(CType(Me, Form), False)
+        oFR = New Pronto.FormReader(Me, False)
         oFR.LocalizeControls("MediaPlayer.xml", Nothing)
         ' Set OK and Cancel button
         oFR.SetDefaultButton(btnOK)

@@ -28,7 +28,7 @@ Public Class InfoDlg
 
     Private Sub Init(ByVal oSettings As Options)
         oSet = oSettings
-        oFR = New Pronto.FormReader(CType(Me, Form), False)
+        oFR = New Pronto.FormReader(Me, False)
         ' Control texts come from the SongInfo section of MediaPlayer.xml.
         oFR.LocalizeControls("MediaPlayer.xml", sMainSection)
         oFR.SetDefaultButton(btClose)
