@@ -73,7 +73,7 @@ Partial Public Class Mp3App
         oFR.LocalizeStrings(oSet.Strings, "MediaPlayer.xml", "Strings")
 
         Try
-            oPlayer = New Pronto.Audio.MP3Player(Pronto.Audio.MP3Player.MP3Technology.DIRECTSHOW, CType(0, Pronto.Audio.enPriority))
+            oPlayer = New Pronto.Audio.MP3Player(Pronto.Audio.MP3Player.MP3Technology.DIRECTSHOW, Pronto.Audio.enPriority.BACKGROUND)
         Catch Ex As Exception
             state = PlayerState.Unintialized
         End Try
@@ -258,7 +258,7 @@ Partial Public Class Mp3App
             MsgBox.Show(oSet.Strings.msg_server_not_initialized, _
                         oSet.Strings.msg_server_not_initialized, _
                         MsgBox.enButtons.OK, _
-                        CType(0, MsgBox.enDefaultBt), _
+                        MsgBox.enDefaultBt.no, _
                         Nothing)
         End If
     End Sub
@@ -518,7 +518,7 @@ Partial Public Class Mp3App
         If File.Exists(oPlsDlg.Playlist.CurrentSong.Path) Then
             oPlayer.Play(oPlsDlg.Playlist.CurrentSong.Path, False)
         Else
-            MsgBox.Show(oSet.Strings.msg_file_not_found, MsgBox.enButtons.OK, CType(2, MsgBox.enDefaultBt), Nothing)
+            MsgBox.Show(oSet.Strings.msg_file_not_found, MsgBox.enButtons.OK, MsgBox.enDefaultBt.BtOK, Nothing)
         End If
     End Sub
 
