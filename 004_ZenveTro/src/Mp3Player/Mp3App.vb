@@ -627,7 +627,6 @@ Partial Public Class Mp3App
     ''' &lt;Name&gt; 3/12". It is written but not spoken.
     ''' </summary>
     Private Sub ShowCurrentSong()
-        Dim sCrap As String
         Dim oSB As New Text.StringBuilder
 
         If Me.oPlsDlg.Playlist.CurrentSong Is Nothing Then Exit Sub
@@ -643,9 +642,7 @@ Partial Public Class Mp3App
         oSB.Append("/")
         oSB.Append(oPlsDlg.Playlist.Length.ToString)
 
-        sCrap = oSB.ToString
-
-        ReportText(sCrap)
+        ReportText(oSB.ToString)
     End Sub
 
     ''' <summary>
