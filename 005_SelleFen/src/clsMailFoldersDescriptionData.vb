@@ -66,23 +66,23 @@ Public Class clsMailFoldersDescriptionData
     ''' </summary>
     Public Shared Function FromFile(ByVal sXmlFile As String) As clsMailFoldersDescriptionData
 
-        Dim simpleColls As New clsMailFoldersDescriptionData
+        Dim desc As New clsMailFoldersDescriptionData
         Dim f As Stream = Nothing
         Try
             f = File.Open(sXmlFile, FileMode.Open, FileAccess.Read)
         Catch ex As IOException
-            Return simpleColls
+            Return desc
         End Try
 
         Try
             Dim s As New XmlSerializer(GetType(clsMailFoldersDescriptionData))
-            simpleColls = TryCast(s.Deserialize(f), clsMailFoldersDescriptionData)
+            desc = TryCast(s.Deserialize(f), clsMailFoldersDescriptionData)
         Catch ex As Exception
             f.Close()
-            Return simpleColls
+            Return desc
         End Try
         f.Close()
-        Return simpleColls
+        Return desc
 
     End Function
 
