@@ -623,18 +623,18 @@ Public Class Playlist
 
   End Function
 
-  Private Function EndsWithSupportedExtension(ByVal fileExtension As String) As Integer
+  Private Function EndsWithSupportedExtension(ByVal sPath As String) As Integer
 
-    fileExtension = fileExtension.ToLower(System.Globalization.CultureInfo.InvariantCulture)
+    sPath = sPath.ToLower(System.Globalization.CultureInfo.InvariantCulture)
 
-    If fileExtension.Trim.EndsWith(".aac") Or _
-        fileExtension.Trim.EndsWith(".m4a") Or _
-        fileExtension.Trim.EndsWith(".mp3") Or _
-        fileExtension.Trim.EndsWith(".mp4") Or _
-        fileExtension.Trim.EndsWith(".wav") Or _
-        fileExtension.Trim.EndsWith(".wma") Or _
-        fileExtension.Trim.EndsWith(".flac") Or _
-        fileExtension.Trim.EndsWith(".ogg") Then
+    If sPath.Trim.EndsWith(".aac") Or _
+        sPath.Trim.EndsWith(".m4a") Or _
+        sPath.Trim.EndsWith(".mp3") Or _
+        sPath.Trim.EndsWith(".mp4") Or _
+        sPath.Trim.EndsWith(".wav") Or _
+        sPath.Trim.EndsWith(".wma") Or _
+        sPath.Trim.EndsWith(".flac") Or _
+        sPath.Trim.EndsWith(".ogg") Then
 
       Return 1
     Else
