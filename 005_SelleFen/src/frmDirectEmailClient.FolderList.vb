@@ -177,21 +177,21 @@ Partial Public Class frmDirectEmailClient
         Dim oSelectedFolder As FolderNameInfo = Nothing
         Dim nSelectedIndex As Integer = -1
         Dim nIndex As Integer
-        Dim oIMAPFolderNameInfoList As New List(Of FolderNameInfo)
+        Dim oLocalFolderNameInfoList As New List(Of FolderNameInfo)
         If lstFolders.Items.Count > 0 Then
             oSelectedFolder = SelectedMailFolderNameInfo()
             If Not oSelectedFolder Is Nothing Then
                 nSelectedIndex = lstFolders.SelectedIndex
             End If
-            For Each imapFolderNameInfo As FolderNameInfo In lstFolders.Items
-                If imapFolderNameInfo.Type = FolderType.LOCAL Then
-                    oIMAPFolderNameInfoList.Add(imapFolderNameInfo)
+            For Each localFolderNameInfo As FolderNameInfo In lstFolders.Items
+                If localFolderNameInfo.Type = FolderType.LOCAL Then
+                    oLocalFolderNameInfoList.Add(localFolderNameInfo)
                 End If
             Next
         End If
-        If oIMAPFolderNameInfoList.Count > 0 Then
-            For Each imapFolderNameInfo As FolderNameInfo In oIMAPFolderNameInfoList
-                lstFolders.Items.Remove(imapFolderNameInfo)
+        If oLocalFolderNameInfoList.Count > 0 Then
+            For Each localFolderNameInfo As FolderNameInfo In oLocalFolderNameInfoList
+                lstFolders.Items.Remove(localFolderNameInfo)
             Next
         End If
         nIndex = 0
