@@ -223,7 +223,7 @@ Partial Public Class frmDirectEmailClient
         ' Only a destination with strictly more free space than the message size is written to.
         ' The directory is the path up to the last backslash: for "\Card\edit\a.eml" the space of
         ' "\Card\edit" is checked.
-        If (ReturnFreeDiskSpace(Me.messageDestinationPathAndFileName.Substring(0, Me.messageDestinationPathAndFileName.LastIndexOf("\"))) > CType(messageToSave, MailMessage).sizeInBytes) Then
+        If (ReturnFreeDiskSpace(Me.messageDestinationPathAndFileName.Substring(0, Me.messageDestinationPathAndFileName.LastIndexOf("\"))) > messageToSave.sizeInBytes) Then
 
             Try
 
@@ -233,13 +233,13 @@ Partial Public Class frmDirectEmailClient
                 ' under rootDirectory. Other IMAP messages are copied from the Temporary
                 ' directory. Or evaluates both sides, so oMailClient.folders.Outbox must exist
                 ' even for non-IMAP messages.
-                If (CType(messageToSave, MailMessage).imapMessage = False Or CType(messageToSave, MailMessage).folderID = oMailClient.folders.Outbox.folderID) Then
+                If (messageToSave.imapMessage = False Or messageToSave.folderID = oMailClient.folders.Outbox.folderID) Then
 
-                    IO.File.Copy(oMailClient.rootDirectory + pecDBHandler.Instance.GetFolderNameFromID(CType(messageToSave, MailMessage).folderID) + "\" + CType(messageToSave, MailMessage).emlFileName, Me.messageDestinationPathAndFileName)
+                    IO.File.Copy(oMailClient.rootDirectory + pecDBHandler.Instance.GetFolderNameFromID(messageToSave.folderID) + "\" + messageToSave.emlFileName, Me.messageDestinationPathAndFileName)
 
                 Else
 
-                    IO.File.Copy(oMailClient.rootDirectory + "Temporary\" + CType(messageToSave, MailMessage).emlFileName, Me.messageDestinationPathAndFileName)
+                    IO.File.Copy(oMailClient.rootDirectory + "Temporary\" + messageToSave.emlFileName, Me.messageDestinationPathAndFileName)
 
                 End If
 
