@@ -742,7 +742,7 @@ Public Module Cal
 
         Private Shared Function Text(ByVal s As String) As String
             If s Is Nothing Then Return ""
-            Return s.Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n")
+            Return s.Replace("\", "\\").Replace(vbCrLf, "\n").Replace(vbCr, "\n").Replace(vbLf, "\n")
         End Function
 
         Private Function RRule() As String
