@@ -192,6 +192,23 @@ Public Class CalTests
     End Sub
 
     ''' <summary>
+    ''' An .ics as other calendars write it: UTF-8 with a byte order mark, a DURATION instead of
+    ''' DTEND, an escaped comma and TRANSP in capitals.
+    ''' </summary>
+    <Fact>
+    Public Sub ReadFromFile_IcsWithByteOrderMarkAndDuration()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "caltest-bom.ics")
+        IO.File.WriteAllText(file, String.Join(vbCrLf, "BEGIN:VCALENDAR", "VERSION:2.0", "BEGIN:VEVENT", "UID:bom-1",
+            "DTSTART:20300305T100000", "DURATION:PT45M", "SUMMARY:lunch\, town", "TRANSP:TRANSPARENT", "END:VEVENT", "END:VCALENDAR", ""), New Text.UTF8Encoding(True))
+        Dim apps As New List(Of App)
+        Assert.Equal(0, ImportExport.ReadFromFile(file, New List(Of myTimeZone), apps, New List(Of App)))
+        Assert.Equal(1, apps.Count)
+        Assert.Equal(New Date(2030, 3, 5, 10, 45, 0), apps(0).end_)
+        Assert.Equal("lunch, town", apps(0).Subject)
+        Assert.Equal(enBusyStatus.Free, apps(0).BusyStatus)
+    End Sub
+
+    ''' <summary>
     ''' Alarms come in time order from the occurrences' reminders; when none falls in the next
     ''' days the first later one is still armed.
     ''' </summary>
