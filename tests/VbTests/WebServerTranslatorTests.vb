@@ -80,6 +80,12 @@ Public Class WebServerTranslatorTests
         Assert.Throws(Of SocketException)(Function() HttpGet(host, "/"))
     End Sub
 
+    <Fact>
+    Public Sub RemoteViewer_BrailleLineWithQuoteAndBackslash_StaysJson()
+        Dim data As New QuaneRexWebServer.DeviceData With {.BrailleText = "say ""hi"" C:\"}
+        Assert.Contains("""BrailleText"":""say \""hi\"" C:\\""", data.JSONGetBrailleData())
+    End Sub
+
     ''' <summary>
     ''' A translator as the loader makes it, pointed at the stand-in service by the setting
     ''' PRONTO_TRANSLATOR_URL, given a command as AppManager.OfferFile hands it on.
