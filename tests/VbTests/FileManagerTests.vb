@@ -178,6 +178,19 @@ Public Class FileManagerTests
         UpOneLevel(fm, "work")
     End Sub
 
+    ''' <summary>A folder pasted into a sibling whose name starts with the folder's name.</summary>
+    <Fact>
+    Public Sub Paste_FolderIntoSiblingWithLongerName()
+        Dim d As String = FreshFolder("paste")
+        Directory.CreateDirectory(Path.Combine(d, "a"))
+        Directory.CreateDirectory(Path.Combine(d, "ab"))
+        Dim fm As QuaneRexCS.FileManager = ShowFileManager(d)
+        SelectItem(fm, "a") : DoUi(Sub() CallPrivate(fm, "DoCopy"))
+        GoTo_(fm, Path.Combine(d, "ab"))
+        DoUi(Sub() CallPrivate(fm, "DoPaste"))
+        Assert.True(WaitFor(Function() Directory.Exists(Path.Combine(d, "ab", "a"))), "not pasted: " & CStr(OnUi(Function() MessageShown())))
+    End Sub
+
     Private Shared Function Run(ByVal exe As String, ByVal args As String, ByVal dir As String) As Integer
         Dim psi As New ProcessStartInfo(exe, args) With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
