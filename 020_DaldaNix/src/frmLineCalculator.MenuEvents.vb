@@ -14,7 +14,7 @@ Partial Public Class frmLineCalculator
 
 
 #Region " Mathematic Menu events "
-    Private Sub MenuItem17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_FahrenheitInCelsius.Click
+    Private Sub MI_FahrenheitInCelsius_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_FahrenheitInCelsius.Click
         ' Menu handlers swallow every exception, so a failed conversion or memory action never
         ' leaves the click handler.
         Try
@@ -25,7 +25,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InchInCentimetre.Click
+    Private Sub MI_InchInCentimetre_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InchInCentimetre.Click
         Try
             OnConversion(clsLineCalculator.ENUM_MATHCONVERSION_TYP.INCH_IN_CENTIMETERE)
         Catch ex As Exception
@@ -97,7 +97,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem19_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_RadiansInDegree.Click
+    Private Sub MI_RadiansInDegree_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_RadiansInDegree.Click
         Try
             OnConversion(clsLineCalculator.ENUM_MATHCONVERSION_TYP.RADIANS_IN_DEGREE)
         Catch ex As Exception
@@ -105,7 +105,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem20_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_DegreeInRadians.Click
+    Private Sub MI_DegreeInRadians_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_DegreeInRadians.Click
         Try
             OnConversion(clsLineCalculator.ENUM_MATHCONVERSION_TYP.DEGEREE_IN_RADIANS)
         Catch ex As Exception
@@ -117,7 +117,7 @@ Partial Public Class frmLineCalculator
 
 #Region " MemoryList "
 
-    Private Sub MenuItem24_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertXEntry.Click
+    Private Sub MI_InsertXEntry_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertXEntry.Click
         Try
             ' Slot numbers 1, 2 and 3 match the X, Y and Z menu entries. The insert, store and
             ' speak handlers all follow this order.
@@ -127,7 +127,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem43_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertYEntry.Click
+    Private Sub MI_InsertYEntry_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertYEntry.Click
         Try
             OnInsertReplaceVarInCalculatorLine(2)
         Catch ex As Exception
@@ -135,7 +135,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem44_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertZEntry.Click
+    Private Sub MI_InsertZEntry_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertZEntry.Click
         Try
             OnInsertReplaceVarInCalculatorLine(3)
         Catch ex As Exception
@@ -143,7 +143,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertInX.Click
+    Private Sub MI_InsertInX_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertInX.Click
         Try
             OnInsertCalculatorLineInReplaceVar(1)
         Catch ex As Exception
@@ -151,7 +151,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem45_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertInY.Click
+    Private Sub MI_InsertInY_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertInY.Click
         Try
             OnInsertCalculatorLineInReplaceVar(2)
         Catch ex As Exception
@@ -159,7 +159,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem51_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertInZ.Click
+    Private Sub MI_InsertInZ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_InsertInZ.Click
         Try
             OnInsertCalculatorLineInReplaceVar(3)
         Catch ex As Exception
@@ -167,7 +167,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem28_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_SpeakX.Click
+    Private Sub MI_SpeakX_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_SpeakX.Click
         Try
             OnSpeakReplaceVar(1)
         Catch ex As Exception
@@ -175,7 +175,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem52_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_SpeakY.Click
+    Private Sub MI_SpeakY_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_SpeakY.Click
         Try
             OnSpeakReplaceVar(2)
         Catch ex As Exception
@@ -183,7 +183,7 @@ Partial Public Class frmLineCalculator
         End Try
     End Sub
 
-    Private Sub MenuItem53_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_SpeakZ.Click
+    Private Sub MI_SpeakZ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_SpeakZ.Click
         Try
             OnSpeakReplaceVar(3)
         Catch ex As Exception
@@ -195,7 +195,7 @@ Partial Public Class frmLineCalculator
 
 #Region " Clipboard "
 
-    Private Sub MenuItem55_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_CopyResultIntoClipboard.Click
+    Private Sub MI_CopyResultIntoClipboard_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_CopyResultIntoClipboard.Click
         Try
             OnCopyResultIntoClipboard()
         Catch ex As Exception

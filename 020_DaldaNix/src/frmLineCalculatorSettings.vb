@@ -166,7 +166,7 @@ Public Class frmLineCalculatorSettings
     ''' <summary>
     ''' Menu entries only move focus to the matching control; they change no value.
     ''' </summary>
-    Private Sub MenuItem2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_PostDecimalPositions.Click
+    Private Sub MI_PostDecimalPositions_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_PostDecimalPositions.Click
         'steuert form
 
 
@@ -176,7 +176,7 @@ Public Class frmLineCalculatorSettings
         End Try
     End Sub
 
-    Private Sub MenuItem4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_CommaInPlaceOfPointForPostDecimalPosition.Click
+    Private Sub MI_CommaInPlaceOfPointForPostDecimalPosition_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_CommaInPlaceOfPointForPostDecimalPosition.Click
 
         Try
 
@@ -186,7 +186,7 @@ Public Class frmLineCalculatorSettings
         End Try
     End Sub
 
-    Private Sub MenuItem3_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_SpeakResultOnlyCheckBox.Click
+    Private Sub MI_SpeakResultOnlyCheckBox_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MI_SpeakResultOnlyCheckBox.Click
         'steuert form
 
         Try
