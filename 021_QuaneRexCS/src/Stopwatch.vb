@@ -137,7 +137,7 @@ Partial Public Class Stopwatch
         DoShowStatus()
     End Sub
 
-    Private Sub BtOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Cancel.Click
+    Private Sub BtCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BT_Cancel.Click
         ' The form is hidden, not closed, so it keeps its state and Timer1 keeps ticking. ShowMe
         ' can bring it back.
         Me.Hide()
