@@ -738,7 +738,7 @@ Partial Public Class DaisyApp
 
 #Region "select media dialog"
     Private WithEvents dlgSet As MediaDlg = New MediaDlg()
-    Private Sub miSettings_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miSelectStorageMedia.Click
+    Private Sub miSelectStorageMedia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miSelectStorageMedia.Click
         dlgSet.Show()
         dlgSet.RefreshList(oOpt.Bookshelf)
     End Sub
