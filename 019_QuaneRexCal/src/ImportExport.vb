@@ -1350,7 +1350,6 @@ Public Class ImportExport
             Dim fil As New System.IO.FileStream(fname, IO.FileMode.Open)
             Dim flength As Long = fil.Length
             Dim anz_gelesene_bytes As Long = 0
-            Dim res As New List(Of String)
             Dim enc As System.Text.Encoding = System.Text.Encoding.Unicode
             Dim chContent_Buf As Byte()
             Dim buf_anz As Integer = 500
