@@ -72,4 +72,13 @@ Public Class Grade2GerTests
         Assert.Equal("z3t", ger.DoContract("zeit"))
     End Sub
 
+    <Fact>
+    Public Sub Words_DecontractToTheirFullForm()
+        Dim ger As Pronto.GradeTwo = Kurzschrift()
+        Assert.Equal("baum", ger.DoDecontract("b1m"))
+        Assert.Equal("allerletzt", ger.DoDecontract("allerlt"))
+        Assert.Equal("lebensnotwendig", ger.DoDecontract("lebensnw"))
+        Assert.Equal("igelfell", ger.DoDecontract("igyfell"))
+    End Sub
+
 End Class
