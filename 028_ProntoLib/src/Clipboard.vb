@@ -8,11 +8,8 @@ Public Class Clipboard
     ''' </summary>
     Public Const CLIPBOARD_FORMAT_BRAILLE As String = "BrailleData"
 
-    ''' <summary>
-    ''' These imports keep the misspelled names; they must match the declarations to compile.
-    ''' </summary>
-    Private Declare Function OpenCliboard Lib "coredll" Alias "OpenClipboard" (ByVal hwnd As IntPtr) As UInteger
-    Private Declare Function CloseCliboard Lib "coredll" Alias "CloseClipboard" () As UInteger
+    Private Declare Function OpenClipboard Lib "coredll" (ByVal hwnd As IntPtr) As UInteger
+    Private Declare Function CloseClipboard Lib "coredll" () As UInteger
     Private Declare Function SetClipboardData Lib "coredll" (ByVal format As UInteger, ByVal hMem As IntPtr) As IntPtr
     Private Declare Function LocalAlloc Lib "coredll" (ByVal flags As UInteger, ByVal nBytes As UInteger) As IntPtr
     Private Declare Function LocalFree Lib "coredll" (ByVal hMem As IntPtr) As IntPtr
@@ -41,13 +38,13 @@ Public Class Clipboard
             Throw New ArgumentException("dots null or 0 length")
         End If
         Dim res As IntPtr
-        If OpenCliboard(IntPtr.Zero) Then
+        If OpenClipboard(IntPtr.Zero) Then
             ' Fill in the header
             ' The document size comes first
             Dim h As IntPtr = LocalAlloc(LPTR, 4 + dots.Length)
             ' The clipboard is closed before throwing so it is not left open.
             If h = IntPtr.Zero Then
-                CloseCliboard()
+                CloseClipboard()
                 Throw New Exception("Failed to allocate memory for the dots")
             End If
 
@@ -59,7 +56,7 @@ Public Class Clipboard
             ' Success is detected by getting the same block back; any other handle, including
             ' zero, counts as failure.
             res = SetClipboardData(brlFormat, h)
-            CloseCliboard()
+            CloseClipboard()
             If res = h Then
                 Return True
             End If
