@@ -116,7 +116,7 @@ Public Class Bluetooth
     ''' These delegates are created once and reused for every Invoke call.
     ''' </summary>
     Private Shared dlgOnDiscoverDevicesComplete As FireOnDiscoverDevicesCompleteType = AddressOf FireOnDiscoverDevicesComplete
-    Private Shared dlgOmPairingComplete As FireOnPairingCompleteType = AddressOf FireOnPairingCompelte
+    Private Shared dlgOnPairingComplete As FireOnPairingCompleteType = AddressOf FireOnPairingComplete
     Private Shared dlgOnPairingRequest As FireOnPairingRequestType = AddressOf FireOnPairingRequest
     Private Shared dlgOnDeviceListChanged As FireOnDeviceListChangedType = AddressOf FireOnDeviceListChanged
 
@@ -388,7 +388,7 @@ Public Class Bluetooth
         RaiseEvent OnDiscoverDevicesComplete(DevicesInRangeCnt, TrustedDevicesInRangeCnt)
     End Sub
 
-    Private Shared Sub FireOnPairingCompelte(ByVal Device As BluetoothDevice, ByVal Result As Boolean)
+    Private Shared Sub FireOnPairingComplete(ByVal Device As BluetoothDevice, ByVal Result As Boolean)
 
         RaiseEvent OnPairingComplete(Device, Result)
     End Sub
@@ -1039,7 +1039,7 @@ Public Class Bluetooth
             End If
 
             If Not lRes = 0 Then
-                uit_translator.Invoke(dlgOmPairingComplete, New Object() {Device, False})
+                uit_translator.Invoke(dlgOnPairingComplete, New Object() {Device, False})
             End If
         End Sub
 
@@ -1085,7 +1085,7 @@ Public Class Bluetooth
                 NativeMethods.BthRevokePIN(btal)
                 btal = ba.ToLong()
                 NativeMethods.BthRevokeLinkKey(btal)
-                uit_translator.Invoke(dlgOmPairingComplete, New Object() {Me, False})
+                uit_translator.Invoke(dlgOnPairingComplete, New Object() {Me, False})
             End If
         End Sub
 
