@@ -126,7 +126,7 @@ Public Class Mp3PlayerEx
         For nTry As Integer = 1 To 500
             Me.pSrvHnd = FindWindow("Dialog", sWinHandle)
             If Me.pSrvHnd.ToInt32 <> 0 Then Exit For
-            Threading.Thread.Sleep(EQ_BANDS)
+            Threading.Thread.Sleep(10)
         Next
 
         ' throw exception in case of failure
