@@ -74,7 +74,7 @@ Partial Public Class WLAN
 
 
         'Power on wlan card if it is off
-        'Returns true if the card is initialized, false otherwise
+        'Returns False only when the card was already on and initialized, so no InitializedChanged follows
         Dim initialized As Boolean = False
 
         'If the card is already on  return initialized status
