@@ -379,4 +379,18 @@ Public Class EditorTests
            End Sub)
         Assert.Equal("The house ", ForegroundText())
     End Sub
+    '''<summary>Save As that closes the file afterwards leaves the next file's forced Save As in place, so that file's original is not written over.</summary>
+    <Fact>
+    Public Sub SaveAsAndClose_KeepsTheNextFilesForcedSaveAs()
+        IO.File.Delete("/Temp/saveas_b.txt")
+        NewFile("saveas_a.txt", "A")
+        Ui(Sub() FParam().forceSaveAs = True)
+        NewFile("saveas_b.txt", "B")
+        Dim data As New clsDlgSaveOrNew_data With {.result = DialogResult.OK}
+        data.init("\Temp\", "saveas_b", New clsEditorFileType(enEditorFileType.AnsiText), BrailleCoding.BrailleServices.ContentLCID)
+        Ui(Sub() FParam().closeAfterSaveAs = True)
+        CallOn(Ed, "frmFileSaveOrNew_done", data, False)
+        Assert.Equal("\Flashdisk\saveas_a.txt", FParam().fullname)
+        Assert.True(FParam().forceSaveAs)
+    End Sub
 End Class
