@@ -393,4 +393,17 @@ Public Class EditorTests
         Assert.Equal("\Flashdisk\saveas_a.txt", FParam().fullname)
         Assert.True(FParam().forceSaveAs)
     End Sub
+    '''<summary>In the Save As dialog's name box, delete word left at the end of "my letter b" removes only "b".</summary>
+    <Fact>
+    Public Sub SaveAsNameBox_DeleteWordLeftRemovesOneWord()
+        NewFile("wordleft.txt", "W")
+        CallOn(Ed, "DoFileSaveAs")
+        Dim dlg = CType(CallOn(Ed, "frmFileSaveOrNew"), FileSaveOrNew)
+        Dim box As Object = CType(M(M(dlg, "FormReader"), "Controls"), ArrayList).Cast(Of Object).First(Function(c) M(c, "C") Is dlg.TB_Name)
+        Ui(Sub() dlg.TB_Name.Text = "my letter b")
+        Ui(Sub() dlg.TB_Name.SelectionStart = 11)
+        CallOn(box, "del_word_left")
+        Assert.Equal("my letter ", dlg.TB_Name.Text)
+        Ui(Sub() dlg.BT_Cancel.PerformClick())
+    End Sub
 End Class
