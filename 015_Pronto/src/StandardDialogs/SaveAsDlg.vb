@@ -151,7 +151,7 @@ Public Class SaveAsDlg
     Private Sub DoButtonSave(ByVal button As enButton)
         ' The typed name is trimmed and joined with a backslash. A root directory "\" gives "\a",
         ' and "\My Documents" with " a " gives "\My Documents\a".
-        Dim fname As String = "\" & Me.TB_Name.Text.Trim
+        Dim fname As String = "\" & String.Join("_", Me.TB_Name.Text.Trim.Split(System.IO.Path.GetInvalidFileNameChars))
         ' append name typed into name textbox to path in path textbox
         If Not (Me.Directory = "\") Then
             'still subdirectory in path textbox:
