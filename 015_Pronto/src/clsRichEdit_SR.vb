@@ -1008,7 +1008,7 @@ Friend Class clsRichEdit_SR
 
         Dim ret As Boolean = True
         Dim ch As Char = Chr(0)
-        Dim wie_start_flag As Boolean = False
+        Dim space_flag As Boolean = False
 
         Dim spell_char, move_word_flag As Boolean
         ' Commands that clear these flags keep the current character or word spelling level. Every
@@ -1053,9 +1053,9 @@ Friend Class clsRichEdit_SR
         ElseIf ie_data.brl_keys_only AndAlso (ie_data.device_keys = NT_keys.dot8) AndAlso Keyboard.settings.B8_IsCarriageReturn Then
             insert_line_feed()
 
-        ElseIf brl_char_input(ie_data, ch, wie_start_flag, ret) Then
+        ElseIf brl_char_input(ie_data, ch, space_flag, ret) Then
             'nop
-        ElseIf qu_char_input(qu_keydata, qu_char, ch, wie_start_flag, ret) Then
+        ElseIf qu_char_input(qu_keydata, qu_char, ch, space_flag, ret) Then
             'nop
 
 
@@ -1304,15 +1304,15 @@ Friend Class clsRichEdit_SR
             If move_word_flag Then SpellLevelWord = 0
         End If
 
-        ' Flag "wie_start_flag" immer wenn text eingegeben werden soll
+        ' Flag "space_flag" immer wenn text eingegeben werden soll
         If ret Then
-            If ch <> Chr(0) OrElse wie_start_flag Then
+            If ch <> Chr(0) OrElse space_flag Then
                 If Not FileIsProtected() Then
                     If ch <> Chr(0) Then
                         ' Contracted typing needs both directions of the grade 2 translator.
                         If Not IsBrailleFile AndAlso TypeContracted AndAlso clsGrade2Translator.CanDecontract() AndAlso clsGrade2Translator.CanContract() Then
                             ' There is no echo when the word went to the Grade2InputWord listener.
-                            If insert_char_contracted(ch, wie_start_flag) Then
+                            If insert_char_contracted(ch, space_flag) Then
                                 speak_with_keyboard_echo(cursor - 1)
                             End If
                         Else
@@ -1325,10 +1325,10 @@ Friend Class clsRichEdit_SR
                             speak_with_keyboard_echo(cursor - 1)
                         End If
                     End If
-                    ' wie_start_flag asks for a space after the character, or for a lone space
+                    ' space_flag asks for a space after the character, or for a lone space
                     ' when ch is Chr(0). insert_char_contracted clears it when the space was
                     ' already sent with the word.
-                    If wie_start_flag Then
+                    If space_flag Then
                         If EditorSettings.InputMode = 1 Then
                             overwrite_char(" "c)
                         Else
