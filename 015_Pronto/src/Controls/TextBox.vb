@@ -788,9 +788,9 @@ Namespace Controls
 
         Public Overloads Property SelectionLength() As Integer
             Get
-                Dim copySelectionl As Integer = MyBase.SelectionLength
-                If Me.CultureID.Context = enContext.print OrElse copySelectionl = 0 Then
-                    Return copySelectionl
+                Dim copySelectionLength As Integer = MyBase.SelectionLength
+                If Me.CultureID.Context = enContext.print OrElse copySelectionLength = 0 Then
+                    Return copySelectionLength
                 Else
                     Dim outPos() As Integer = Nothing
                     Me.DecontractWithIndexes(outPos, Nothing, Nothing, Nothing, 0)
