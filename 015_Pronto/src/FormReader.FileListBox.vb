@@ -641,13 +641,13 @@ Partial Public Class FormReader
                 End If
 
                 Dim tmp As clsFileProps
-                Dim oldNected As clsFileProps
-                oldNected = CType(olditem, clsFileProps)
+                Dim oldProps As clsFileProps
+                oldProps = CType(olditem, clsFileProps)
 
                 For Each tmp In Me.FileList.Items
                     ' Matches by name, folder flag and zip flag, not by full path, so an equally
                     ' named entry elsewhere also matches.
-                    If tmp.name = oldNected.name And tmp.isFolder = oldNected.isFolder And tmp.isZipItem = oldNected.isZipItem Then
+                    If tmp.name = oldProps.name And tmp.isFolder = oldProps.isFolder And tmp.isZipItem = oldProps.isZipItem Then
                         Me.FileList.SelectedItem = tmp
                         Return True
                     End If
