@@ -1005,13 +1005,13 @@ Public Class Keyboard
         ''' </summary>
         Private Shared Sub ON_KeystrokeTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles KeystrokeTimer.Tick
             If WaitingKeystrokes.Count > 0 Then
-                Dim geto As Object = WaitingKeystrokes.Item(0)
+                Dim keystroke As Object = WaitingKeystrokes.Item(0)
                 WaitingKeystrokes.RemoveAt(0)
 
-                If TypeOf geto Is clsDeviceKeys Then
-                    send_new_iedata2(geto)
-                ElseIf TypeOf geto Is clsPS2Keys Then
-                    send_new_PS2data2(geto)
+                If TypeOf keystroke Is clsDeviceKeys Then
+                    send_new_iedata2(keystroke)
+                ElseIf TypeOf keystroke Is clsPS2Keys Then
+                    send_new_PS2data2(keystroke)
                 End If
             End If
             If WaitingKeystrokes.Count <= 0 Then
