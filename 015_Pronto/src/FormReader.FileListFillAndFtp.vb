@@ -10,7 +10,7 @@ Partial Public Class FormReader
             Dim subdir As System.IO.DirectoryInfo
             Dim dircount As Integer
             Dim itms() As System.IO.FileInfo
-            Dim sts As List(Of clsFileProps) = New List(Of clsFileProps)
+            Dim entries As List(Of clsFileProps) = New List(Of clsFileProps)
             Dim maxItr As Integer
             Dim fli As System.IO.FileInfo
             Dim currFilelistItem As clsFileProps
@@ -60,7 +60,7 @@ Partial Public Class FormReader
             dircount = 0
             For Each subdir In dirs
                 If FileFilter.ShowThis(subdir) Then
-                    sts.Add(New clsFileProps(subdir))
+                    entries.Add(New clsFileProps(subdir))
                 End If
                 dircount += 1
                 Braille.Busy.updatePercent(100 * dircount \ maxItr)
@@ -68,7 +68,7 @@ Partial Public Class FormReader
 
             For Each fli In itms
                 If FileFilter.ShowThis(fli) Then
-                    sts.Add(New clsFileProps(fli))
+                    entries.Add(New clsFileProps(fli))
                 End If
                 dircount += 1
                 Braille.Busy.updatePercent(100 * dircount \ maxItr)
@@ -78,18 +78,18 @@ Partial Public Class FormReader
             If FileFilter.ShowFTPFolders And di_path = "\" Then
                 ' Account entries appear only in the root listing, and they are sorted together
                 ' with the local items.
-                sts.AddRange(Tools.FTP.GetFolderList)
+                entries.AddRange(Tools.FTP.GetFolderList)
             End If
 
             ' The sort order is held in a shared field on clsFileProps, so it is set right before
             ' each Sort.
             clsFileProps.FileSorting = FileSorting
-            sts.Sort()
+            entries.Sort()
 
             FileList.BeginUpdate()
             FileList.Items.Clear()
 
-            For Each currFilelistItem In sts
+            For Each currFilelistItem In entries
                 FileList.Items.Add(currFilelistItem)
             Next
             FileList.EndUpdate()
