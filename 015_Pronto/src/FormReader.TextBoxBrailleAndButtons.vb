@@ -97,14 +97,14 @@ Partial Class FormReader
                     NewCursorPos = -StartPos(BrlDev.BrlDevNum)
                 Else
 
-                    If Not CType(TB, Global.System.Windows.Forms.TextBox).Multiline Then
+                    If Not TB.Multiline Then
                         ' Example: Label "Name: " (6), SelectionStart 3, StartPos 0 gives cell 9.
-                        NewCursorPos = Label.Length + CType(TB, Global.System.Windows.Forms.TextBox).SelectionStart - StartPos(BrlDev.BrlDevNum)
+                        NewCursorPos = Label.Length + TB.SelectionStart - StartPos(BrlDev.BrlDevNum)
                     Else
                         ' Example: the line starts at 50, SelectionStart is 57 and StartPos is 0,
                         ' giving cell 7. Line terminators count in LineStart, because each cached
                         ' line keeps its CR or CRLF.
-                        NewCursorPos = CType(TB, Global.System.Windows.Forms.TextBox).SelectionStart - TB_Text.LineStart(brl_cursor_line) - StartPos(BrlDev.BrlDevNum)
+                        NewCursorPos = TB.SelectionStart - TB_Text.LineStart(brl_cursor_line) - StartPos(BrlDev.BrlDevNum)
                         If brl_cursor_line = 0 Then NewCursorPos += Label.Length
                     End If
                 End If
@@ -141,9 +141,9 @@ Partial Class FormReader
             Public Sub JumpWindowRight_TB(ByVal BrlDev As clsBrlOutDev)
                 'Treat TextBox and MultilineTextBox different
 
-                If Not CType(TB, Global.System.Windows.Forms.TextBox).Multiline Then
+                If Not TB.Multiline Then
                     'TextBox (single line):
-                    Me.JumpWindowRight(BrlDev, CType(TB, Global.System.Windows.Forms.TextBox).ReadOnly)
+                    Me.JumpWindowRight(BrlDev, TB.ReadOnly)
                     bind_textcursor()
 
                 Else
@@ -164,7 +164,7 @@ Partial Class FormReader
                             ' Moving to a new line puts the caret at its start and resets the
                             ' window, so the line is shown from cell 0.
                             Me.brl_cursor = 0
-                            CType(TB, Global.System.Windows.Forms.TextBox).SelectionStart = pos
+                            TB.SelectionStart = pos
                             Me.ResetStartPos()
                             Me.LastCmd = clsBrlOutIfc.enLastCmd.WindowRight
                         Else
@@ -172,7 +172,7 @@ Partial Class FormReader
                         End If
                     End If
                     If JumpToNxtLine Then
-                        Me.JumpWindowRight(BrlDev, CType(TB, Global.System.Windows.Forms.TextBox).ReadOnly)
+                        Me.JumpWindowRight(BrlDev, TB.ReadOnly)
                         bind_textcursor()
                     End If
 
@@ -182,7 +182,7 @@ Partial Class FormReader
             Public Sub JumpWindowLeft_TB(ByVal BrlDev As clsBrlOutDev)
                 'Treat TextBox and MultilineTextBox different
 
-                If Not CType(TB, Global.System.Windows.Forms.TextBox).Multiline Then
+                If Not TB.Multiline Then
                     'TextBox (single line):
                     Me.JumpWindowLeft(BrlDev)
                     bind_textcursor()
