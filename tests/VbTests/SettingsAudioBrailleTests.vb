@@ -235,6 +235,23 @@ Public Class SettingsAudioBrailleTests
         End Try
     End Sub
 
+    ''' <summary>Saving as BRF with formatting: a text that fills its last page ends with the form feed, no blank page.</summary>
+    <Fact>
+    Public Sub Brf_FullLastPage_NoBlankPageAdded()
+        Dim src As String = IO.Path.GetTempFileName(), brf As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(src, ChrW(&H2801) & vbCrLf & ChrW(&H2803) & vbCrLf, Text.Encoding.Unicode)
+        Dim add As Boolean = Pronto.BRF.BRFSettings.AddFormatting, lines As Integer = Pronto.BRF.BRFSettings.LinesPerPage
+        Try
+            Pronto.BRF.BRFSettings.AddFormatting = True
+            Pronto.BRF.BRFSettings.LinesPerPage = 2
+            Assert.True(Pronto.BRF.saveFile(src, brf, Nothing, Nothing))
+            Assert.Equal("A" & vbLf & "B" & vbLf & ChrW(12), IO.File.ReadAllText(brf).Replace(vbCr, ""))
+        Finally
+            Pronto.BRF.BRFSettings.AddFormatting = add
+            Pronto.BRF.BRFSettings.LinesPerPage = lines
+        End Try
+    End Sub
+
     ''' <summary>Read cursor: without blinking the interval box is off; the setting is kept.</summary>
     <Fact>
     Public Sub ReadCursor_BlinkingOff_DisablesInterval_IsKept()
