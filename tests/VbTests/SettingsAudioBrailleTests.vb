@@ -252,6 +252,12 @@ Public Class SettingsAudioBrailleTests
         End Try
     End Sub
 
+    ''' <summary>Messages on the display: a first word longer than the line starts on the first line.</summary>
+    <Fact>
+    Public Sub FormatNoWordWrap_LongFirstWord_NoBlankLine()
+        Assert.Equal("abcdefghijkl x ", Pronto.Braille.FormatNoWordWrap("abcdefghijkl x", 10))
+    End Sub
+
     ''' <summary>Read cursor: without blinking the interval box is off; the setting is kept.</summary>
     <Fact>
     Public Sub ReadCursor_BlinkingOff_DisablesInterval_IsKept()
