@@ -226,7 +226,7 @@ Friend Class BRF
 		'copy a file in BRF-format into a unicode file 
 		'while optionally stripping and/or analyzing old formatting
 		settings = getBRFparameters()
-		Dim HasFailed As Boolean
+		Dim succeeded As Boolean
 		Dim reader As System.IO.StreamReader = Nothing
 		Dim writer As System.IO.StreamWriter = Nothing
 		Try
@@ -376,14 +376,14 @@ Friend Class BRF
 
 			' True means the conversion ran to the end. Any exception skips this line and
 			' returns False.
-			HasFailed = True
+			succeeded = True
 		Catch ex As Exception
 
 		Finally
 			If Not reader Is Nothing Then reader.Close()
 			If Not writer Is Nothing Then writer.Close()
 		End Try
-           Return HasFailed
+           Return succeeded
        End Function
 
 	Public Shared Function saveFile(ByVal unicodeBrlFile As String, ByVal brfFile As String, ByRef settings As BrailleCoding.BRFparameters, _
@@ -393,7 +393,7 @@ Friend Class BRF
 		'utilized part of that code for converting only one page at cursor position
 		settings = getBRFparameters()
 
-		Dim HasFailed As Boolean
+		Dim succeeded As Boolean
 		Dim unicodeReader As System.IO.StreamReader = Nothing
 		Dim brfWriter As System.IO.StreamWriter = Nothing
 		Try
@@ -495,13 +495,13 @@ Friend Class BRF
 				Loop
 				brfWriter.Write(ChrW(&HC))
 			End If
-			HasFailed = True
+			succeeded = True
 		Catch ex As Exception
 		Finally
 			If Not unicodeReader Is Nothing Then unicodeReader.Close()
 			If Not brfWriter Is Nothing Then brfWriter.Close()
 		End Try
-		Return HasFailed
+		Return succeeded
 	End Function
 
        Public Shared Function getBRFparameters() As BrailleCoding.BRFparameters
