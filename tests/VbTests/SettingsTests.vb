@@ -132,6 +132,27 @@ Public Class SettingsTests
     End Sub
 
     ''' <summary>
+    ''' The appointments' XML backup: a note holding braces and a backslash comes back from the
+    ''' backup as it was.
+    ''' </summary>
+    <Fact>
+    Public Sub OutlookBackup_NoteWithBraces_ComesBackAsItWas()
+        Dim file As String = "/Temp/appointments-note.xml"
+        Dim s As InTheHand.WindowsMobile.PocketOutlook.OutlookSession = Pronto.Applications.Outlook.OutlookSession
+        Dim note As String = CStr(OnUi(Function()
+                                           s.Appointments.Items.Clear()
+                                           Dim a = s.Appointments.Items.AddNew()
+                                           a.Subject = "forms" : a.Body = "bring {forms} from C:\tax" : a.Start = New Date(2026, 12, 21, 9, 0, 0) : a.End = a.Start.AddHours(1)
+                                           a.Update()
+                                           Pronto.Applications.Outlook.StreamAppointments.BackupDatabase(file)
+                                           s.Appointments.Items.Clear()
+                                           Pronto.Applications.Outlook.StreamAppointments.RestoreDatabase(file)
+                                           Return Pronto.Applications.Outlook.GetBodyInkString(s.Appointments.Items(0))
+                                       End Function))
+        Assert.Equal("bring {forms} from C:\tax", note)
+    End Sub
+
+    ''' <summary>
     ''' Auto-suspend by keys: 1500 minutes typed and OK are refused with a spoken message, though a
     ''' box was left shown behind the menu (the refusal's box comes to the front); OK returns to the
     ''' dialog, and 25 minutes typed then are kept (Power.PowerSettings) and close it.
