@@ -115,7 +115,6 @@ Partial Public Class FormReader
             JumpBackAfterHelp_MenuItem = Nothing
         End If
 
-        ' Bug 1452
         GotInfo()
         WaitTime = 10
 

@@ -65,7 +65,6 @@ Public Class clsPhoneContacts
         Try
             Dim strSearchPhoneNo As String
             ' ** BEGIN LOCALIZATION
-            ' ** Changes due to Item 3168 reviewed
 
             Dim intNoCirclesDone As Integer = 0
             Dim boDone As Boolean = False
@@ -266,7 +265,6 @@ Public Class clsPhoneContacts
     ''' </summary>
     Private Shared Function CheckRestrict(ByRef strName As String) As Integer
         ' ** BEGIN LOCALIZATION
-        ' ** Changes due to Item 3168 reviewed
 
         If TheContacts.Count = 0 Then
             Return TheContacts.Count
@@ -278,7 +276,6 @@ Public Class clsPhoneContacts
         Next
 
         ' ** BEGIN LOCALIZATION
-        ' ** Changes due to Item 3168 reviewed
 
         Return TheContacts.Count
         ' ** END LOCALIZATION
@@ -316,7 +313,6 @@ Public Class clsPhoneContacts
         End If
 
         ' ** BEGIN LOCALIZATION
-        ' ** Changes due to Item 3168 reviewed
 
         Return True
         ' ** END LOCALIZATION
