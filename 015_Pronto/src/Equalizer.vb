@@ -112,8 +112,7 @@ Friend Class Equalizer
 
     Private Sub TB_Read(ByVal TB As Pronto.Controls.TextBox, ByRef value As Integer)
         Try
-            Dim v As Integer = Convert.ToInt32(TB.Text)
-            value = v
+            value = Convert.ToInt32(TB.Text)
         Catch ex As Exception
 
         End Try

@@ -115,8 +115,7 @@ Partial Friend Class Mixer
 
     Private Sub TB_Read(ByVal TB As Controls.TextBox, ByRef value As Integer)
         Try
-            Dim NewPitch As Integer = Convert.ToInt32(TB.Text)
-            value = NewPitch
+            value = Convert.ToInt32(TB.Text)
         Catch ex As System.Exception
         End Try
     End Sub
