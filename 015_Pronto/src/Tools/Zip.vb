@@ -246,9 +246,9 @@ Public Class Zip
                 End If
             Next
         Else
-            Dim ss As String = ZipItem.Directory
-            If ss <> "" Then ss &= IO.Path.DirectorySeparatorChar
-            ss &= ZipItem.Name
+            Dim folder As String = ZipItem.Directory
+            If folder <> "" Then folder &= IO.Path.DirectorySeparatorChar
+            folder &= ZipItem.Name
 
             Dim r As Integer
             ' Starts at UnzipFolder_LastIndex so a retry continues at the entry that failed
@@ -258,36 +258,36 @@ Public Class Zip
                 ze = New ZipWrapper.Entry()
                 Zip.ZipWrapper.GetZipItem(hz, r, ze)
                 Dim item As Zip.ZipArchive_Item = ConvertZipItem(ze, "")
-                If (item.Directory = ss OrElse item.Directory.StartsWith(ss & IO.Path.DirectorySeparatorChar)) AndAlso IsEntryNameWithinBase(item.Directory & IO.Path.DirectorySeparatorChar & item.Name) Then
-                    ' Rebuilds the path relative to the extracted folder. Example: ss "docs\sub",
+                If (item.Directory = folder OrElse item.Directory.StartsWith(folder & IO.Path.DirectorySeparatorChar)) AndAlso IsEntryNameWithinBase(item.Directory & IO.Path.DirectorySeparatorChar & item.Name) Then
+                    ' Rebuilds the path relative to the extracted folder. Example: folder "docs\sub",
                     ' entry Directory "docs\sub\a", Name "x.txt", DestFile "\Temp\out" gives
                     ' "\Temp\out\a\x.txt".
-                    Dim sss As String = DestFile & item.Directory.Substring(ss.Length)
-                    If sss <> "" Then sss &= IO.Path.DirectorySeparatorChar
-                    sss &= item.Name
-                    Dim direxists As Boolean = IO.Directory.Exists(sss)
-                    If IO.File.Exists(sss) And overwrite Then
+                    Dim target As String = DestFile & item.Directory.Substring(folder.Length)
+                    If target <> "" Then target &= IO.Path.DirectorySeparatorChar
+                    target &= item.Name
+                    Dim direxists As Boolean = IO.Directory.Exists(target)
+                    If IO.File.Exists(target) And overwrite Then
                         Try
-                            IO.File.Delete(sss)
+                            IO.File.Delete(target)
                         Catch ex As Exception
 
                         End Try
                     End If
                     ' An existing file is kept and its entry skipped when overwrite is False or
                     ' the delete failed.
-                    If Not IO.File.Exists(sss) Then
-                        back = ZipWrapper.UnzipItem(hz, r, sss)
+                    If Not IO.File.Exists(target) Then
+                        back = ZipWrapper.UnzipItem(hz, r, target)
                         ' A nonzero result stops the loop. The index and file are recorded for a
                         ' retry, and partial output plus a folder this call created are removed.
                         If back <> 0 Then
                             ZipItem.UnzipFolder_LastIndex = r
-                            ZipItem.UnzipFolder_LastFile = sss
+                            ZipItem.UnzipFolder_LastFile = target
                             Try
-                                If IO.File.Exists(sss) Then
-                                    IO.File.Delete(sss)
+                                If IO.File.Exists(target) Then
+                                    IO.File.Delete(target)
                                 End If
                                 If Not direxists Then
-                                    IO.Directory.Delete(IO.Path.GetDirectoryName(sss))
+                                    IO.Directory.Delete(IO.Path.GetDirectoryName(target))
                                 End If
                             Catch ex2 As Exception
 
