@@ -281,9 +281,9 @@ Public Class Loader
             ' instead.
             Dim fi() As FileInfo = di.GetFiles("ProntoApp*.dll")
             If fi.GetLength(0) > 0 Then
-                Dim fat As FileInfo
-                For Each fat In fi
-                    s &= fat.Name & " " & GetVersionOfAssembly(fat.FullName) & vbCrLf
+                Dim plugin As FileInfo
+                For Each plugin In fi
+                    s &= plugin.Name & " " & GetVersionOfAssembly(plugin.FullName) & vbCrLf
                 Next
             End If
         End If
