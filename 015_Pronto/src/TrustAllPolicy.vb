@@ -10,8 +10,8 @@ Public Class TrustAllPolicy
     ''' it.
     ''' </summary>
     Public Function CheckValidationResult(ByVal srvPoint As ServicePoint, ByVal certificate As X509Certificate, ByVal request As WebRequest, ByVal certificateProblem As Integer) As Boolean Implements ICertificatePolicy.CheckValidationResult
-        Dim acceptAll As Boolean = (certificateProblem = 0)
+        Dim trusted As Boolean = (certificateProblem = 0)
         ' Trust only certificates without problems
-        Return acceptAll
+        Return trusted
     End Function
 End Class
