@@ -569,31 +569,31 @@ Partial Public Class FormReader
                                   Optional ByVal ContentSpeechControl As ParserControl = Nothing,
                                   Optional ByVal UseReadingVoiceForContent As Boolean = False)
 
-            Dim sjcs As ParserControl
+            Dim speechControl As ParserControl
             If ContentSpeechControl Is Nothing Then
-                sjcs = ParserControl.Normal
+                speechControl = ParserControl.Normal
             Else
                 ' The control is cloned so changing verbosity below never alters the caller's
                 ' object.
-                sjcs = ContentSpeechControl.clone
+                speechControl = ContentSpeechControl.clone
             End If
             If FormReader.Active Then
                 Dim ContentForSpeaking As String
                 ' When spelling, event handlers see only the one character at the spell index.
-                If sjcs.IsSpelling AndAlso
+                If speechControl.IsSpelling AndAlso
                   ContentSpellIndex >= 0 AndAlso ContentSpellIndex < Content.Length Then
                     ContentForSpeaking = Content(ContentSpellIndex)
                 Else
                     ContentForSpeaking = Content
                 End If
                 Dim before As String = ContentForSpeaking
-                FormReader.RaiseEvent_ON_SpeechOut(ContentForSpeaking, Template, sjcs)
+                FormReader.RaiseEvent_ON_SpeechOut(ContentForSpeaking, Template, speechControl)
                 ' If a handler changed the text, the old spell index no longer fits it and
                 ' spelling is cancelled.
                 If ContentForSpeaking <> before Then Content = ContentForSpeaking : ContentSpellIndex = -1
             End If
             ' A lone space at full verbosity is spelled so that it is heard at all.
-            If Content = " " AndAlso sjcs.verbosity = enVerbosity.All Then sjcs.verbosity = enVerbosity.Spell
+            If Content = " " AndAlso speechControl.verbosity = enVerbosity.All Then speechControl.verbosity = enVerbosity.Spell
 
             ' A template without a content token speaks the content first.
             If Template.IndexOf("_CONTENT_") < 0 Then Template = "_CONTENT_" & Template
@@ -616,7 +616,7 @@ Partial Public Class FormReader
                     Dim labelBrl As New BrailleCultureID(labelLCID, enBrailleCodes.unicode)
                     Template = speakCulturedText(Template, "_LABEL_", Label, -1, UseReadingVoiceForLabel, labelBrl, ParserControl.Normal)
                 ElseIf contentPosition >= 0 Then
-                    Template = speakCulturedText(Template, "_CONTENT_", Content, ContentSpellIndex, UseReadingVoiceForContent, ContentBrlCuID, sjcs)
+                    Template = speakCulturedText(Template, "_CONTENT_", Content, ContentSpellIndex, UseReadingVoiceForContent, ContentBrlCuID, speechControl)
                 Else
                     Exit While
                 End If
