@@ -346,9 +346,9 @@ Friend Class clsExtBrlKeys
     Public Sub OnDisplayKeys(ByVal Keys As Integer, ByVal TimeStamp As Long)
         ' Bits 8-13 are cleared and replaced by Keys shifted left 8. Keys = 3 becomes 0x0300, i.e.
         ' D1 and D2. Other bits keep their earlier value.
-        Dim kyz As Integer = Keys * 256
+        Dim shiftedKeys As Integer = Keys * 256
         BrailleKeys = BrailleKeys And &HC0FFS
-        BrailleKeys = BrailleKeys Or kyz
+        BrailleKeys = BrailleKeys Or shiftedKeys
         ntkeys.OnBrailleKeyChange(BrailleKeys, SensorKeys, TimeStamp)
     End Sub
 
