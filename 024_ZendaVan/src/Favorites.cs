@@ -70,9 +70,9 @@ namespace ZendaVan
       DirectoryInfo dirInfo = new DirectoryInfo(path);
 
       // first read subdirs
-      System.Collections.IComparer dirComparerer = new DirectoryComparer();
+      System.Collections.IComparer dirComparer = new DirectoryComparer();
       DirectoryInfo[] subdirInfos = dirInfo.GetDirectories();
-      Array.Sort(subdirInfos, dirComparerer);
+      Array.Sort(subdirInfos, dirComparer);
       foreach (DirectoryInfo subdirInfo in subdirInfos)
       {
         MenuItem mi = new MenuItem();

@@ -41,7 +41,7 @@ namespace ZendaVan
             get { return CurrentTitle; }
         }
 
-        public bool StreamAudioFile(string file, bool definatelyAudioStream)
+        public bool StreamAudioFile(string file, bool definitelyAudioStream)
         {
             string playUrl = null;
             MP3Player.MP3Technology playerType = MP3Player.MP3Technology.XAUDIO;
@@ -96,7 +96,7 @@ namespace ZendaVan
             // confirms it is audio, and then with WMP.
             if (playUrl == null && file.StartsWith("http:"))
             {
-                if (definatelyAudioStream)
+                if (definitelyAudioStream)
                 {
                     playUrl = file;
                     playerType = MP3Player.MP3Technology.DIRECTSHOW;

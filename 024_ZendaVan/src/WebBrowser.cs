@@ -1512,7 +1512,7 @@ namespace ZendaVan
 								break;
 
 							case "dl_progress" :
-								OnDLProgess(node);
+								OnDLProgress(node);
 								break;
 
 							case "downloaded" :
@@ -2016,7 +2016,7 @@ namespace ZendaVan
 			DLProgressDlg.Show();
 		}
 
-		private void OnDLProgess(XmlNode node)
+		private void OnDLProgress(XmlNode node)
 		{
 			bool allow_cancel = false;
 			double percent = 0.0;
