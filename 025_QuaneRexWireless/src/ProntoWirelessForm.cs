@@ -1253,7 +1253,7 @@ namespace QuaneRexWireless
             }
         }
 
-        void ManualConect()
+        void ManualConnect()
         {
             // Unlike btnManual_Click, this keeps the scan timer running while the dialog is open.
             StartScanTimer();
