@@ -39,7 +39,7 @@ namespace ProntoGrade2_ENG
 		string endWord = "!%),.:;?]\"’”";
 		string allowedInNumber = ",.:;";
 		string begWord =  "[(\"¡¿‘“";
-		string spanishCharacers = "ÁáÉéÍíÓÚúÑñÜü¡¿";
+		string spanishCharacters = "ÁáÉéÍíÓÚúÑñÜü¡¿";
 		string extendedCharacters = "¢£‘’“”";
 
 		string sentenceDelimiters ="⠲⠦⠖\n\r\f";
@@ -797,7 +797,7 @@ namespace ProntoGrade2_ENG
 					{
 						if (brailleCulture.TwoLetterISOLanguageName == "es")
 						{
-							if (spanishCharacers.IndexOf(c) == -1)
+							if (spanishCharacters.IndexOf(c) == -1)
 								return false;
 						}
 						else
