@@ -26,7 +26,7 @@ Public Class ProntoTranslatorForm
     Private outLang As String = OUT_LANG
     Private initialized As Boolean = False
 
-    Private braileTables As Dictionary(Of String, String())
+    Private brailleTables As Dictionary(Of String, String())
 
     Private existingBrailleTables As List(Of String)
 
@@ -131,28 +131,28 @@ Public Class ProntoTranslatorForm
     End Sub
 
     Private Sub AddAllBrailleTables()
-        Me.braileTables = New Dictionary(Of String, String())
+        Me.brailleTables = New Dictionary(Of String, String())
 
-        Me.braileTables.Add("ar", New String() {"arabic.u2b"})
-        Me.braileTables.Add("hr", New String() {"croatian.u2b"})
-        Me.braileTables.Add("da", New String() {"danish.u2b", "europa.u2b"})
-        Me.braileTables.Add("nl", New String() {"dutch.u2b"})
-        Me.braileTables.Add(OUT_LANG, New String() {"us.u2b"})
-        Me.braileTables.Add("fi", New String() {"finnish.u2b", "europa.u2b"})
-        Me.braileTables.Add("fr", New String() {"tbfr2007.u2b", "france.u2b", "europa.u2b"})
-        Me.braileTables.Add(IN_LANG, New String() {"europa.u2b"})
-        Me.braileTables.Add("el", New String() {"greek.u2b"})
-        Me.braileTables.Add("he", New String() {"hebarb.u2b", "hebarb8-p.u2b", "eurhebarab.u2b"})
-        Me.braileTables.Add("hu", New String() {"hu.u2b"})
-        Me.braileTables.Add("it", New String() {"italian.u2b", "europa.u2b"})
-        Me.braileTables.Add("no", New String() {"norwegian.u2b", "europa.u2b"})
-        Me.braileTables.Add("pl", New String() {"polish.u2b"})
-        Me.braileTables.Add("pt", New String() {"portugal.u2b"})
-        Me.braileTables.Add("ro", New String() {"europa.u2b"})
-        Me.braileTables.Add("ru", New String() {"russian.u2b"})
-        Me.braileTables.Add("es", New String() {"spain.u2b", "europa.u2b"})
-        Me.braileTables.Add("sv", New String() {"swedish.u2b", "europa.u2b"})
-        Me.braileTables.Add("tr", New String() {"turk.u2b"})
+        Me.brailleTables.Add("ar", New String() {"arabic.u2b"})
+        Me.brailleTables.Add("hr", New String() {"croatian.u2b"})
+        Me.brailleTables.Add("da", New String() {"danish.u2b", "europa.u2b"})
+        Me.brailleTables.Add("nl", New String() {"dutch.u2b"})
+        Me.brailleTables.Add(OUT_LANG, New String() {"us.u2b"})
+        Me.brailleTables.Add("fi", New String() {"finnish.u2b", "europa.u2b"})
+        Me.brailleTables.Add("fr", New String() {"tbfr2007.u2b", "france.u2b", "europa.u2b"})
+        Me.brailleTables.Add(IN_LANG, New String() {"europa.u2b"})
+        Me.brailleTables.Add("el", New String() {"greek.u2b"})
+        Me.brailleTables.Add("he", New String() {"hebarb.u2b", "hebarb8-p.u2b", "eurhebarab.u2b"})
+        Me.brailleTables.Add("hu", New String() {"hu.u2b"})
+        Me.brailleTables.Add("it", New String() {"italian.u2b", "europa.u2b"})
+        Me.brailleTables.Add("no", New String() {"norwegian.u2b", "europa.u2b"})
+        Me.brailleTables.Add("pl", New String() {"polish.u2b"})
+        Me.brailleTables.Add("pt", New String() {"portugal.u2b"})
+        Me.brailleTables.Add("ro", New String() {"europa.u2b"})
+        Me.brailleTables.Add("ru", New String() {"russian.u2b"})
+        Me.brailleTables.Add("es", New String() {"spain.u2b", "europa.u2b"})
+        Me.brailleTables.Add("sv", New String() {"swedish.u2b", "europa.u2b"})
+        Me.brailleTables.Add("tr", New String() {"turk.u2b"})
     End Sub
 
     Private Sub GetBrailleTables()
@@ -164,7 +164,7 @@ Public Class ProntoTranslatorForm
 
         For Each fileInfo As IO.FileInfo In files
             filename = fileInfo.Name
-            For Each entry As KeyValuePair(Of String, String()) In Me.braileTables
+            For Each entry As KeyValuePair(Of String, String()) In Me.brailleTables
                 If entry.Value.Contains(filename.ToLower()) Then
                     Me.existingBrailleTables.Add(entry.Key)
                 End If
