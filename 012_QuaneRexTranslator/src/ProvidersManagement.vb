@@ -40,7 +40,7 @@ Public Class TranslationProvider
 End Class
 
 Public Class TrustAllCertificatePolicy : Implements System.Net.ICertificatePolicy
-    Private p, u As String
+    Private password, userName As String
     Public Function CheckValidationResult( _
             ByVal srvPoint As System.Net.ServicePoint, _
             ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, _
@@ -51,12 +51,12 @@ Public Class TrustAllCertificatePolicy : Implements System.Net.ICertificatePolic
     End Function
     Public WriteOnly Property Pass() As String
         Set(ByVal value As String)
-            p = value
+            password = value
         End Set
     End Property
     Public WriteOnly Property User() As String
         Set(ByVal value As String)
-            u = value
+            userName = value
         End Set
     End Property
 End Class
