@@ -188,8 +188,8 @@ namespace Evvelio.Net.Storage.Ftp {
 						int bytes = System.Math.Min(Socket.Available, DataConnection.BUFFER_SIZE);
 						if(bytes > 0) {
 							hasvalues = true;
-							int num = Socket.Receive(tempBuf, bytes, SocketFlags.None);
-							for(int i = 0; i < num; i++) {
+							int received = Socket.Receive(tempBuf, bytes, SocketFlags.None);
+							for(int i = 0; i < received; i++) {
 								internalBuffer.Enqueue(tempBuf[i]);
 							}
 
