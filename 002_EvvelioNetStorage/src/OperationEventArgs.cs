@@ -25,8 +25,7 @@ namespace Evvelio.Net.Storage
         public override string ToString()
         {
             // Prints on two lines, e.g. "Error: NoError" and then "message: ".
-            String s = String.Format("Error: {0}\nmessage: {1}", this.Error, this.Message);
-            return s;
+            return String.Format("Error: {0}\nmessage: {1}", this.Error, this.Message);
         }
     }
 }

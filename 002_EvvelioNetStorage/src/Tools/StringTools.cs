@@ -11,8 +11,7 @@ namespace Evvelio.Net.Storage.Tools
             // Replaces each run of characters not allowed in Windows file names, including line
             // breaks, with one underscore, e.g. "a:/b" becomes "a_b".
             Regex regex = new Regex("[\\\\/:\"*?<>|\r\n]+");
-            string input = regex.Replace(filename, "_");
-            return input;
+            return regex.Replace(filename, "_");
         }
 
         public static bool ContainsUnicodeCharacter(string input)
