@@ -126,8 +126,7 @@ namespace DrasaNia
         /// </summary>
         public string GetPassword()
         {
-            string pw = PasswordTextBox.Text;
-            return pw;
+            return PasswordTextBox.Text;
         }
 
         #region Events
