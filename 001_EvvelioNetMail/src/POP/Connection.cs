@@ -443,7 +443,7 @@ namespace Evvelio.Net.Mail.POP
 					Thread.Sleep( 100 );
 				else
 				{
-					byte b = (byte)buffer.Get();
+					byte b = buffer.Get();
 					byteRetArray.Add( b );
 
 					bool hasLF = false;

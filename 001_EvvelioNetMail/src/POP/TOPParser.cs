@@ -28,7 +28,7 @@ namespace Evvelio.Net.Mail.POP
         /// and headers parsed.
         /// </summary>
         private int endOfResponse;
-        private char[] crlf = {(char)13,(char)10}; 
+        private char[] crlf = {'\r','\n'}; 
         private StringBuilder responseData;
         
         public POPMessageInfo MessageInfo { get; private set; }
