@@ -12,7 +12,7 @@ namespace Evvelio.Net.Storage.Ftp.API
 
             switch (ftpErrorCode)
             {
-                case -3:
+                case FtpResult.ID_TIMEOUT:
                     error = Error.Timeout;
                     break;
 
