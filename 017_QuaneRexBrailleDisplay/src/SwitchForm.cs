@@ -300,13 +300,13 @@ namespace QuaneRexBrailleDisplay
         StringBuilder sbNewChannel = new StringBuilder(appStrings.switchTo);
         sbNewChannel.Append(this.channel);
 
-        var data1 = this.fr[this.btnContinueON];
-        data1.braille = sbOldChannel.ToString();
-        data1.speech = sbOldChannel.ToString();
+        var continueOnData = this.fr[this.btnContinueON];
+        continueOnData.braille = sbOldChannel.ToString();
+        continueOnData.speech = sbOldChannel.ToString();
 
-        var data2 = this.fr[this.btnSwitch];
-        data2.braille = sbNewChannel.ToString();
-        data2.speech = sbNewChannel.ToString();
+        var switchData = this.fr[this.btnSwitch];
+        switchData.braille = sbNewChannel.ToString();
+        switchData.speech = sbNewChannel.ToString();
 
         this.fr.SetDefaultButton(this.btnContinueON);
         // Dismissing the dialog keeps the current channel.
@@ -461,9 +461,9 @@ namespace QuaneRexBrailleDisplay
       {
         this.txtMessage.Text = appStrings.noAvailableDevices;
 
-        var data1 = this.fr[this.btnOK];
-        data1.braille = fr.RTLize(appStrings.okMessage);
-        data1.speech = fr.RTLize(appStrings.okMessage);
+        var data = this.fr[this.btnOK];
+        data.braille = fr.RTLize(appStrings.okMessage);
+        data.speech = fr.RTLize(appStrings.okMessage);
 
         return;
       }
