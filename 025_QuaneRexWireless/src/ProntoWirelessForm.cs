@@ -46,7 +46,7 @@ namespace QuaneRexWireless
         public enum TIMERS_ENUM
         {
             TIMER_SCAN,
-            ITMER_RESCAN,
+            TIMER_RESCAN,
             TIMER_AUTHERROR,
             TIMER_AUTHCONNECT
         };
@@ -1146,7 +1146,7 @@ namespace QuaneRexWireless
                 // The repeated scan starts after a 2 s delay, with its attempt counter reset to 0.
                 // The list-change handler treats 0 as the start of a new run.
                 rescanIndex = 0;
-                StartTimer(TIMERS_ENUM.ITMER_RESCAN);
+                StartTimer(TIMERS_ENUM.TIMER_RESCAN);
                 ManualScan();
                 tmrReScan.Enabled = true;
             });
@@ -1725,7 +1725,7 @@ namespace QuaneRexWireless
                     tmrScan.Enabled = true;
                     break;
 
-                case TIMERS_ENUM.ITMER_RESCAN:
+                case TIMERS_ENUM.TIMER_RESCAN:
                     tmrReScan.Enabled = true;
                     break;
 
