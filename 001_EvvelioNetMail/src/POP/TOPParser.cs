@@ -144,9 +144,9 @@ namespace Evvelio.Net.Mail.POP
         {
             try
             {
-                var trimedData = TrimHeaderData(data);
-                MessageInfo.Message = trimedData;
-                var lineData = Regex.Split(trimedData, "\r\n");
+                var trimmedData = TrimHeaderData(data);
+                MessageInfo.Message = trimmedData;
+                var lineData = Regex.Split(trimmedData, "\r\n");
                 GetData(lineData);
             }
             catch (Exception)
