@@ -83,7 +83,7 @@ namespace DralaFen
             protocol.BrailleKeysReceived += new Action<byte[]>(protocol_BrailleKeysReceived);
             protocol.DisplayKeysReceived += new Action<byte>(protocol_DisplayKeysReceived);
             protocol.JoystickReceived += new Action<byte>(protocol_JoystickReceived);
-            protocol.SensorKyesReceived += new Action<byte>(protocol_SensorKyesReceived);
+            protocol.SensorKeysReceived += new Action<byte>(protocol_SensorKeysReceived);
             protocol.DotsReceived += new Action<byte[]>(protocol_DotsReceived);
         } // FormBrailleMonitor
         private void ShowForm()
@@ -503,7 +503,7 @@ namespace DralaFen
             }
         }
 
-        private void protocol_SensorKyesReceived(byte keys)
+        private void protocol_SensorKeysReceived(byte keys)
         {
             StringBuilder builder = new StringBuilder();
             // A nonzero value is logged as the key number; 0 means released.

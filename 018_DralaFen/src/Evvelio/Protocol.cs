@@ -14,7 +14,7 @@ namespace DralaFen.Evvelio
         public event Action<Byte[]> BrailleKeysReceived;
         public event Action<Byte> DisplayKeysReceived;
         public event Action<Byte> JoystickReceived;
-        public event Action<Byte> SensorKyesReceived;
+        public event Action<Byte> SensorKeysReceived;
         public event Action<Byte[]> DotsReceived;
 
         public Protocol()
@@ -70,9 +70,9 @@ namespace DralaFen.Evvelio
 
                 case InfoBlock.InfoType.SENS_KEYS:
                     {
-                        if (SensorKyesReceived != null)
+                        if (SensorKeysReceived != null)
                         {
-                            SensorKyesReceived(it.Data[0]);
+                            SensorKeysReceived(it.Data[0]);
                         }
                         return;
                     }
