@@ -13,11 +13,11 @@ Public Module util
     End Sub
 
     Public Sub SerialDebugWrite(ByVal value As String)
-        NKDbgPrintfW(value)
+        NKDbgPrintfW(value.Replace("%", "%%"))
     End Sub
 
     Public Sub SerialDebugWriteLine(ByVal value As String)
-        NKDbgPrintfW(value & vbCrLf)
+        NKDbgPrintfW((value & vbCrLf).Replace("%", "%%"))
     End Sub
 
     Public Const WM_SETTEXT As Integer = &HC
