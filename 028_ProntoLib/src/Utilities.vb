@@ -61,11 +61,11 @@ Public Class Utilities
   End Property
 
   Public Shared Sub DbgWrite(ByVal value As String)
-    NativeMethods.NKDbgPrintfW(value)
+    NativeMethods.NKDbgPrintfW(value.Replace("%", "%%"))
   End Sub
 
   Public Shared Sub DbgWriteLine(ByVal value As String)
-    NativeMethods.NKDbgPrintfW(value + vbCrLf)
+    NativeMethods.NKDbgPrintfW((value + vbCrLf).Replace("%", "%%"))
   End Sub
 
   Public Shared Function IntTryParse(ByVal paramater As String) As Boolean
