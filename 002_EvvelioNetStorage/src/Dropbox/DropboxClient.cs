@@ -250,7 +250,7 @@ namespace Evvelio.Net.Storage.Dropbox {
 			// the same name.
 			string sourceName = source.Path.Substring(lastSlashIndex+1);
 			string destinationPath = String.Format("{0}/{1}", destination.Path, sourceName);
-			NKDbgPrintfW("Destination path: "+destinationPath + "\n");
+			NKDbgPrintfW(("Destination path: "+destinationPath + "\n").Replace("%", "%%"));
 			if(String.Compare(source.Path, destinationPath, true) == 0)
 				throw new InvalidOperationException("source and destination have the same path.");
 			HttpWebRequest httpRequest = fileops.GetCopyRequest(source.Path, destinationPath); 
