@@ -11,7 +11,7 @@ namespace Evvelio.Net.Storage.Tools
         public static extern void NKDbgPrintfW(string str);
 
         public static void WriteRetailsMessage(string str) {
-            DebugHelper.NKDbgPrintfW(str + "\r\n");
+            DebugHelper.NKDbgPrintfW((str + "\r\n").Replace("%", "%%"));
         }
     }
 }
