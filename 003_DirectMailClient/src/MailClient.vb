@@ -352,11 +352,7 @@ Public Class MailClient
                 If Not operation.oMailMessage Is Nothing Then
                     util.CreateMarkedMessageInfoFile(operation.oMailMessage)
                 Else
-                    Dim sFolderName As String = operation.sMailBoxName
-                    If (sFolderName IsNot Nothing AndAlso sFolderName.Length >= 2 AndAlso sFolderName.StartsWith("""") AndAlso sFolderName.EndsWith("""")) Then
-                        sFolderName = sFolderName.Substring(1, sFolderName.Length - 2)
-                    End If
-                    Dim currentFolder As MailFolder = Me.folders.ReturnFolderBasedOnAccountAndFolderName(Account, sFolderName)
+                    Dim currentFolder As MailFolder = Me.folders.ReturnFolderBasedOnAccountAndFolderName(Account, operation.sMailBoxName)
                     If (currentFolder IsNot Nothing) Then
                         currentFolder.CreateMarkedMessagesList()
                     End If
