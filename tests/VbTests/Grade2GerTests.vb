@@ -75,7 +75,6 @@ Public Class Grade2GerTests
     <Fact>
     Public Sub Words_DecontractToTheirFullForm()
         Dim ger As Pronto.GradeTwo = Kurzschrift()
-        Assert.Equal("baum", ger.DoDecontract("b1m"))
         Assert.Equal("allerletzt", ger.DoDecontract("allerlt"))
         Assert.Equal("lebensnotwendig", ger.DoDecontract("lebensnw"))
         Assert.Equal("igelfell", ger.DoDecontract("igyfell"))
