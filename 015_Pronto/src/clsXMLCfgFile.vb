@@ -54,8 +54,7 @@ Friend Class clsXMLCfgFile
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Shared Function GetXmlFile(ByVal Fullname As String) As clsXMLCfgFile
-        Dim resolved As String = Fullname
-        If Not (Fullname.StartsWith("\") OrElse Fullname.StartsWith(IO.Path.DirectorySeparatorChar)) Then resolved = IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\" & Fullname
+        Dim resolved As String = ResolveFileName(Fullname)
         For Each xml As clsXMLCfgFile In XMLFiles
             ' Paths are compared case-insensitively, so "\Cfg\A.xml" and "\cfg\a.xml" share
             ' one instance.
@@ -109,6 +108,15 @@ Friend Class clsXMLCfgFile
         Return ConfigFileName
     End Function
 
+    Private Shared Function ResolveFileName(ByVal FileName As String) As String
+        ' file name may be absolute or relative to folder of binary
+        If FileName.StartsWith("\") OrElse FileName.StartsWith(IO.Path.DirectorySeparatorChar) Then
+            Return FileName
+        Else
+            Return IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\" & FileName
+        End If
+    End Function
+
     ''' <summary>
     ''' Opens the config file.
     ''' </summary>
@@ -116,13 +124,7 @@ Friend Class clsXMLCfgFile
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function OpenConfigInfo(ByVal FileName As String) As Integer
-        ' file name may be absolute or relative to folder of binary
-        If FileName.StartsWith("\") OrElse FileName.StartsWith(IO.Path.DirectorySeparatorChar) Then
-            ConfigFileName = FileName
-        Else
-            ConfigFileName = IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
-            ConfigFileName = ConfigFileName & "\" & FileName
-        End If
+        ConfigFileName = ResolveFileName(FileName)
         NeedSave = False
 
         ' create directory if necessary
