@@ -711,19 +711,9 @@ Partial Public Class DriverAPI
 #Region "Focus channel"
 
         Public Shared Sub SetFocusChannel(ByVal chan As BrailleDisplayMode.Channels)
-            ' The channel value itself is sent as the input buffer, so the driver receives
-            ' it at the size of the enum's underlying type.
-            Dim inputBufferSize As Integer = Marshal.SizeOf([Enum].GetUnderlyingType(GetType(BrailleDisplayMode.Channels)))
-            Dim inputBuffer As IntPtr = Marshal.AllocHGlobal(inputBufferSize)
-            Try
-                Marshal.Copy(BitConverter.GetBytes(Convert.ToInt64(chan)), 0, inputBuffer, inputBufferSize)
-                Dim success As Boolean = NativeMethods.DeviceIoControl(drvHnd, NativeConstants.IOCTL.brailleDisplaySetFocusChannel, inputBuffer, inputBufferSize, IntPtr.Zero, 0, IntPtr.Zero, IntPtr.Zero)
-                If Not success Then
-                    Throw New Exception(String.Format("DeviceIoControl failed for ioctl: {0}", NativeConstants.IOCTL.brailleDisplaySetFocusChannel))
-                End If
-            Finally
-                Marshal.FreeHGlobal(inputBuffer)
-            End Try
+            ' The channel's value is marshaled as an Integer, the enum's underlying type, since
+            ' Marshal rejects an enum as the input structure.
+            SetStructVal(Of Integer)(NativeConstants.IOCTL.brailleDisplaySetFocusChannel, CInt(chan))
         End Sub
 
 #End Region
