@@ -473,10 +473,10 @@ namespace nsoftware.BribeNex
             }
         }
         /// <summary>
-        /// Unlike the other callbacks this is private and takes plain ints, so the report handler
-        /// cannot return error values.
+        /// Unlike the other callbacks this takes plain ints, so the report handler cannot return
+        /// error values.
         /// </summary>
-        private void FireReport(int requestId, int SNMPVersion, ipw61s community, ipw61s user, int securityLevel, ipw61s sourceAddress, int sourcePort, int errorIndex, int errorStatus, ipw61s errorDescription)
+        void ipw61aq.bo(int requestId, int SNMPVersion, ipw61s community, ipw61s user, int securityLevel, ipw61s sourceAddress, int sourcePort, int errorIndex, int errorStatus, ipw61s errorDescription)
         {
             if (reportHandler != null)
             {

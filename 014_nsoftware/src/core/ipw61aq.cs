@@ -15,9 +15,10 @@ namespace nsoftware.core {
 		/// </summary>
 		void bo(int code1, int code2, nsoftware.core.j2cs.ipw61s text1, nsoftware.core.j2cs.ipw61s text2, int code3, nsoftware.core.j2cs.ipw61s text3, int code4, int code5, int code6, int[] values1, int[] values2, nsoftware.core.j2cs.ipw61s text4);
 		void bo(int code1, int code2, nsoftware.core.j2cs.ipw61s text1, nsoftware.core.j2cs.ipw61s text2, int code3, nsoftware.core.j2cs.ipw61s text3, int code4, int[] values1, int[] values2, nsoftware.core.j2cs.ipw61s text4);
+		void bo(int code1, int code2, nsoftware.core.j2cs.ipw61s text1, nsoftware.core.j2cs.ipw61s text2, int code3, nsoftware.core.j2cs.ipw61s text3, int code4, int code5, int code6, nsoftware.core.j2cs.ipw61s text4);
 		/// <summary>
-		/// bp, bq and the ten-parameter bo share one parameter list, so only the name selects among
-		/// them.
+		/// bp, bq and the ten-parameter bo with arrays share one parameter list, so only the name
+		/// selects among them.
 		/// </summary>
 		void bp(int code1, int code2, nsoftware.core.j2cs.ipw61s text1, nsoftware.core.j2cs.ipw61s text2, int code3, nsoftware.core.j2cs.ipw61s text3, int code4, int[] values1, int[] values2, nsoftware.core.j2cs.ipw61s text4);
 		void bo(int code, nsoftware.core.j2cs.ipw61s text, nsoftware.core.j2cs.ipw61s[] texts);

@@ -942,6 +942,10 @@ internal class ipw61an : ipw61ds {
 				packet.z = errorStatus[0];
 			}
 		}
+		public override void jw(ipw61a packet) {
+			if (component != null)
+				component.bo(packet.y, packet.k(), packet.ab, packet.zk, packet.aq, packet.zb, packet.zc, packet.aa, packet.z, ipw61dg.c0(packet.z));
+		}
 		public override void c8(int code, j2cs.ipw61s message) {
 			if (component != null)
 				component.bo(code, message);
