@@ -22,7 +22,7 @@ class UrlParts
             {
                 this.Port = 80;
             }
-            if (this.Scheme.g(""))
+            if (this.Scheme.g("https"))
             {
                 this.Port = 443;
             }

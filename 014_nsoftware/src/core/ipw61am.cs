@@ -147,7 +147,7 @@ internal class ipw61am : ipw61bw {
                 this.bq(this.urlServer);
                 this.dv(this.urlPort);
             }
-            else if (this.urlScheme.i("") && this.sz) {
+            else if (this.urlScheme.i("https") && this.sz) {
                 this.bq(this.urlServer);
                 this.dv(this.urlPort);
             }
