@@ -17,7 +17,7 @@ namespace nsoftware.core {
 
     public ipw61s GetValue() {
       if (this.value.g("*")) {
-        this.value = ipw61s.l(this.value, DateField.FormatNow(ipw61s.e("")));
+        this.value = ipw61s.l(this.value, DateField.FormatNow(ipw61s.e("ddd, d MMM yyyy HH:mm:ss zzz")));
       }
 
       ipw61s result = this.value;
