@@ -168,9 +168,6 @@ namespace nsoftware.core {
             for (int i = 0; i < value.s(); i++) {
                 char ch =value.p(i);
                 if (ch == '\\' || ch == '\"') {
-                    // A backslash or quote at the first or last position is dropped instead of
-                    // escaped.
-                    if (i == 0 || i + 1 == value.s()) continue;
                     buf.a('\\');
                 }
                 buf.a(ch);
