@@ -35,11 +35,11 @@ namespace nsoftware.core
                 ipw61s value = (ipw61s)attributeValues.d(index);
                 if (name.s() > 0)
                 {
-                    builder.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.e(""), name), ipw61s.e("=\"")), value), ipw61s.e("\""))));
+                    builder.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.l(ipw61s.e(" xmlns:"), name), ipw61s.e("=\"")), value), ipw61s.e("\""))));
                 }
                 else
                 {
-                    builder.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(""), value), ipw61s.e("\""))));
+                    builder.i(ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(" xmlns=\""), value), ipw61s.e("\""))));
                 }
             }
 

@@ -889,7 +889,7 @@ namespace nsoftware.core
                 ipw61s uri = cx(index);
                 if (uri.s() > 0)
                 {
-                    namespaces.i("");
+                    namespaces.i(" xmlns");
                     ipw61s prefix = cz(index);
                     if (prefix.s() > 0 && !(prefix.i("")))
                     {
