@@ -134,6 +134,20 @@ namespace CsTests
         }
 
         [Fact]
+        public void IcmpportReadsTheEchoReplyOfLocalhost()
+        {
+            var replies = new List<string>();
+            using (Icmpport icmp = new Icmpport(Key))
+            {
+                icmp.OnDataIn += (s, e) => replies.Add(e.MessageType + " " + e.MessageData);
+                icmp.RemoteHost = "127.0.0.1";
+                icmp.Active = true;
+                icmp.DataToSendB = Encoding.ASCII.GetBytes("ping");
+            }
+            Assert.Equal(new[] { "0 ping" }, replies);
+        }
+
+        [Fact]
         public void MimeEncodesAndDecodesTheSameParts()
         {
             string attachment = Path.Combine(Path.GetTempPath(), "nsoftware-" + Guid.NewGuid().ToString("N") + ".bin");

@@ -211,7 +211,7 @@ internal class ipw61e0 : ipw61dy {
         throw new CSystemException(error);
       }
 
-      int replyAddress = (int)replyBuffer;
+      long replyAddress = replyBuffer.ToInt64();
 
       int replyStructSize = System.Runtime.InteropServices.Marshal.SizeOf(typeof(icmp_echo_reply));
 
