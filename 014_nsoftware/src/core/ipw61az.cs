@@ -662,6 +662,8 @@ namespace nsoftware.core
 			DepthHeader(postheaders);
 			if ((_overwrite))
 				postheaders.i("Overwrite: ").i("T").i(ipw61s.c(ipw61bp.g));
+			else
+				postheaders.i("Overwrite: ").i("F").i(ipw61s.c(ipw61bp.g));
 
 			if ((_locktoken.s() > 0))
 				postheaders.i("If: (<").i(ipw61s.c(_locktoken)).i(ipw61s.c(ipw61s.l(ipw61s.e(">)"), ipw61bp.g)));
