@@ -148,6 +148,17 @@ namespace CsTests
         }
 
         [Fact]
+        public void XmlpIgnoresAnUnknownElementPrefixWhenToldTo()
+        {
+            var elements = new List<string>();
+            Xmlp xml = new Xmlp(Key);
+            xml.Config("IgnoreBadElementPrefixes=true");
+            xml.OnStartElement += (s, e) => elements.Add(e.Element);
+            xml.Input("<list><q:item/></list>");
+            Assert.Equal(new[] { "list", "item" }, elements);
+        }
+
+        [Fact]
         public void MimeEncodesAndDecodesTheSameParts()
         {
             string attachment = Path.Combine(Path.GetTempPath(), "nsoftware-" + Guid.NewGuid().ToString("N") + ".bin");

@@ -760,7 +760,7 @@ namespace nsoftware.core {
 			int index = this.p.o((i > 0) ? name.d(0, i) : "");
 			if (index < 0) {
 				if ((this.flags & 0x2) != 0) {
-					throw new ipw61ee(202);
+					return;
 				}
 				else {
 					this.j(new ipw61ee(202));
