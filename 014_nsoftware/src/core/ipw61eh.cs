@@ -976,10 +976,10 @@ namespace nsoftware.core {
 			stanza.x(ipw61s.e("/"));
 			bool received;
 			
-			if (isElement(ipw61s.e("iq")) && !lastId.i(ipw61s.c(stanza.t(ipw61s.e("id"))))) {
-				received = stanza.t(ipw61s.e("type")).i("result");
+			if (isElement(ipw61s.e("iq"))) {
+				received = lastId.i(ipw61s.c(stanza.t(ipw61s.e("id"))));
 			} else {
-				received = true;
+				received = !isElement(ipw61s.e("presence")) && !isElement(ipw61s.e("message"));
 			}
 			
 			return received;
