@@ -389,14 +389,32 @@ namespace nsoftware.core {
 
 	internal string b2(string address) {
 		b1(address);
+		WaitForResolve();
 		string result = d;
 		return result;
 	}
 
 	internal string b6(string hostName) {
 		b5(hostName);
+		WaitForResolve();
 		string result = e;
 		return result;
+	}
+
+	/// <summary>
+	/// Waits until no resolve is pending, so a lookup that returns its result returns it once it
+	/// is in.
+	/// </summary>
+	private void WaitForResolve() {
+		ipw61g.d(s);
+		try {
+			e6();
+			while(pendingRequests.Count > 0) {
+				hc();
+			}
+		} finally {
+			ipw61g.c(s);
+		}
 	}
 
 	/// <summary>
