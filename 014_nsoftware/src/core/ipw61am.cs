@@ -1051,7 +1051,7 @@ internal class ipw61am : ipw61bw {
         header.i((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(", uri=\""), this.fp()), ipw61s.e("\"")))));
         header.i((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(", nonce=\""), this.digestNonce), ipw61s.e("\"")))));
         byte[] count = ipw61am.ToHex(ipw61b2.c(++this.nonceCount, 4));
-        header.i((ipw61s.c(ipw61s.l(ipw61s.e(""), ipw61b2.h(count)))));
+        header.i((ipw61s.c(ipw61s.l(ipw61s.e(", nc="), ipw61b2.h(count)))));
         ipw61s cnonce = this.digestCnonce.k("*") ? ipw61s.e((this.digestCnonce.o(1)))  : this.digestCnonce;
         header.i((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(", cnonce=\""), cnonce), ipw61s.e("\"")))));
         header.i((ipw61s.c(ipw61s.l(ipw61s.l(ipw61s.e(", response=\""), this.ComputeDigestResponse(cnonce)), ipw61s.e("\"")))));
