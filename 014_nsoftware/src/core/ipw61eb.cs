@@ -82,6 +82,7 @@ namespace nsoftware.core
 			}
 			for (int ctr = 1; ctr <= et(); ctr++)
 			{
+				tmpstr.i(" ");
 				tmpstr.i(ipw61s.c(cv(ctr)));
 				tmpstr.i("=\"");
 				tmpstr.i(ipw61s.c(cw(ctr)));
