@@ -1481,7 +1481,7 @@ namespace nsoftware.BribeNex {
 		/// This dispatches OnStatus with the HTTP version, status code and description of the
 		/// status line. It follows the same exception rule as the other dispatchers.
 		/// </summary>
-		void __nfd732f46fe844bfcee9f8e7c(ipw61s HTTPVersion, int statusCode, ipw61s description) {
+		void ipw61cd.ax(ipw61s HTTPVersion, int statusCode, ipw61s description) {
 			if (statusHandler != null) {
 
 				SoapStatusEventArgs e = new SoapStatusEventArgs();

@@ -566,6 +566,12 @@ internal class ipw61aw : ipw61am {
     }
   }
 
+  public override void cw(ipw61s httpVersion, int statusCode, ipw61s description) {
+    if (eventSink != null) {
+      eventSink.ax(httpVersion, statusCode, description);
+    }
+  }
+
   public override void cu(ipw61s location, Boolean[] accept) {
     if (eventSink != null) {
       eventSink.aw(location, accept);
