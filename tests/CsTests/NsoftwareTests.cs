@@ -1,5 +1,6 @@
 // Tests of 014_nsoftware (nsoftware.BribeNex): Mime decode and encode, Netcode quoted-printable
-// and base64, Htmlmailer HTML to text, Ipport line framing, and the runtime-key check.
+// and base64, Htmlmailer HTML to text, Ipport line framing, Icmpport echo, Xmlp parsing and the
+// runtime-key check.
 //
 // Every component's constructor runs the runtime-key check, which refuses the placeholder key
 // the mail client passes and shows its evaluation notice as a modal MessageBox. The fixture
@@ -156,6 +157,16 @@ namespace CsTests
             xml.OnStartElement += (s, e) => elements.Add(e.Element);
             xml.Input("<list><q:item/></list>");
             Assert.Equal(new[] { "list", "item" }, elements);
+        }
+
+        [Fact]
+        public void XmlpReportsAnElementsAttributes()
+        {
+            var attributes = new List<string>();
+            Xmlp xml = new Xmlp(Key);
+            xml.OnStartElement += (s, e) => { for (int i = 1; i <= xml.AttrCount; i++) attributes.Add(xml.AttrName[i] + "=" + xml.AttrValue[i]); };
+            xml.Input("<list xmlns:q='urn:q'><item id='1' q:kind='a'/></list>");
+            Assert.Equal(new[] { "id=1", "kind=a" }, attributes);
         }
 
         [Fact]

@@ -629,7 +629,7 @@ namespace nsoftware.core {
 		}
 
 		private void endAttribute() {
-			if ((this.namespaceAware && (this.attributeName.k("") || this.attributeName.g(""))) || (this.attributeName.g(""))) {
+			if ((this.namespaceAware && (this.attributeName.k("xmlns:") || this.attributeName.g("xmlns"))) || (this.attributeName.g(""))) {
 				ipw61s prefix = ipw61s.e(this.attributeName.o(this.attributeName.j(":") + 1));
 				ipw61s uri = this.tokenBuffer.g();
 				this.p.q(prefix);
