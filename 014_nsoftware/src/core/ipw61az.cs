@@ -220,7 +220,7 @@ namespace nsoftware.core
 				int locknum;
 				for (locknum = 1; (locknum <= eg()); locknum++)
 				{
-					outvalues.i("").i(ipw61s.c(ipw61s.l(c5(locknum), ipw61s.e("=\""))))
+					outvalues.i(" ").i(ipw61s.c(ipw61s.l(c5(locknum), ipw61s.e("=\""))))
 						.i(ipw61s.c(ipw61s.l(cy(locknum), ipw61s.e("\""))));
 				}
 			}
