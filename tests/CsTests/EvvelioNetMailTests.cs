@@ -261,6 +261,32 @@ namespace CsTests
         }
 
         [Fact]
+        public void ImapStartTlsConnectFailsWhenTheServerDoesNotOfferIt()
+        {
+            var listener = new System.Net.Sockets.TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            var server = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var client = listener.AcceptTcpClient())
+                {
+                    var reader = new StreamReader(client.GetStream());
+                    var writer = new StreamWriter(client.GetStream()) { AutoFlush = true, NewLine = "\r\n" };
+                    writer.WriteLine("* OK ready");
+                    string tag = reader.ReadLine().Split(' ')[0];   // the CAPABILITY command
+                    writer.WriteLine("* CAPABILITY IMAP4rev1 AUTH=PLAIN");
+                    writer.WriteLine(tag + " OK done");
+                    return reader.ReadLine();   // what comes next, if anything
+                }
+            });
+            ImapClient imap = new ImapClient(true);
+            imap.Host = new ServerInfo { Host = EvvelioNetMailFixture.Server, Port = ((IPEndPoint)listener.LocalEndpoint).Port, Security = ServerInfo.SecurityMode.STARTTLS };
+            Assert.Throws<ImapException>(() => imap.Connect());
+            Assert.True(server.Wait(TimeSpan.FromSeconds(10)));
+            Assert.Null(server.Result);   // the connection was closed without another command
+            listener.Stop();
+        }
+
+        [Fact]
         public void MailboxesAreCreatedListedSubscribedRenamedAndDeleted()
         {
             string tag = Guid.NewGuid().ToString("N").Substring(0, 8);

@@ -201,7 +201,7 @@ namespace Evvelio.Net.Mail.Imap
 				ThrowHelper.ArgumentNull("stream");
 
             if ((serverCaps & Capability.Caps.STARTTLS) != Capability.Caps.STARTTLS)
-                return;
+                ThrowHelper.Connection("STARTTLS capability missing.");
 
             processor.Execute(imap.StartTLS());
 
