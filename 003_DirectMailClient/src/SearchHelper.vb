@@ -42,7 +42,7 @@ Public Class SearchHelper
                     End If
                     'cc area
                 Case "BCC"
-                    If oMailMessage.cc.ToLower.Contains(criteria.CriterionDataString.ToLower) = False Then
+                    If oMailMessage.bcc.ToLower.Contains(criteria.CriterionDataString.ToLower) = False Then
                         Return False
                     End If
                     'bcc area
