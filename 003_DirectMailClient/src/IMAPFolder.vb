@@ -2,6 +2,8 @@ Option Explicit On
 Option Strict On
 Imports Evvelio.Net.Mail.Imap
 Imports System.IO
+Imports System.Xml
+Imports System.Xml.Schema
 Imports System.Xml.Serialization
 Imports System.Collections.Generic
 
@@ -75,11 +77,15 @@ Public Class IMAPFolderXMLEntry
 End Class
 
 ''' <summary>
-''' Keeps infos about the messages of an IMAP folder that should be kept on the disk
+''' Keeps infos about the messages of an IMAP folder that should be kept on the disk. XmlSerializer
+''' writes only the items of a list class, so ReadXml and WriteXml keep the account and folder as
+''' attributes of the root; the root keeps its name, so files saved before still load.
 ''' </summary>
 <CLSCompliant(False)>
+<XmlRoot("ArrayOfIMAPMessageEntry")>
 Public Class ImapMessagesInFolderXML
     Inherits List(Of IMAPMessageEntry)
+    Implements IXmlSerializable
 
     Public AccountUID As String = ""
     Public FolderName As String
@@ -123,6 +129,32 @@ Public Class ImapMessagesInFolderXML
         xmlStream.Close()
         Return oImapMessagesInfo
     End Function
+
+    Public Function GetSchema() As XmlSchema Implements IXmlSerializable.GetSchema
+        Return Nothing
+    End Function
+
+    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+        AccountUID = If(reader.GetAttribute("AccountUID"), "")
+        FolderName = reader.GetAttribute("FolderName")
+        Dim bEmpty As Boolean = reader.IsEmptyElement
+        reader.ReadStartElement()
+        If bEmpty Then Return
+        Dim xmlSerializer As New XmlSerializer(GetType(IMAPMessageEntry))
+        Do While reader.MoveToContent() = XmlNodeType.Element
+            Add(CType(xmlSerializer.Deserialize(reader), IMAPMessageEntry))
+        Loop
+        reader.ReadEndElement()
+    End Sub
+
+    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+        writer.WriteAttributeString("AccountUID", AccountUID)
+        If FolderName IsNot Nothing Then writer.WriteAttributeString("FolderName", FolderName)
+        Dim xmlSerializer As New XmlSerializer(GetType(IMAPMessageEntry))
+        For Each entry As IMAPMessageEntry In Me
+            xmlSerializer.Serialize(writer, entry)
+        Next
+    End Sub
 
 End Class
 
