@@ -197,7 +197,7 @@ Public Class frmAttachments
                 ' The original list is written to Temporary as a file named after the
                 ' file-name-safe message ID with .xml. This happens before the event is raised, so
                 ' handlers run after the file exists.
-                Me.originalAttachmentsList.SaveAttachmentsList(EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + DirectMailClient.util.ConvertStringToValidFileName(selectedAttachment.EMLMessageID) & ".xml")
+                Me.originalAttachmentsList.SaveAttachmentsList(EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + DirectMailClient.util.ConvertStringToValidFileName(oOpenEmail.openEmailMessage.messageID) & ".xml")
                 If bSaveAllAttachments = True Then
                     RaiseEvent SaveAllAttachments(oOpenEmail.openEmailMessage, fullname)
                 Else
@@ -413,7 +413,7 @@ Public Class frmAttachments
     Private Sub OnSaveOverwrite(ByVal dlgRes As DialogResult)
         If dlgRes = DialogResult.Yes Then
             Dim selectedAttachment As MailAttachment = TryCast(lstAttachments.SelectedItem, MailAttachment)
-            Me.originalAttachmentsList.SaveAttachmentsList(EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + DirectMailClient.util.ConvertStringToValidFileName(selectedAttachment.EMLMessageID) & ".xml")
+            Me.originalAttachmentsList.SaveAttachmentsList(EmailClientAppSettings.Instance.RootDirectoryPath + "Temporary\" + DirectMailClient.util.ConvertStringToValidFileName(oOpenEmail.openEmailMessage.messageID) & ".xml")
 
             If bSaveAllAttachments = True Then
                 RaiseEvent SaveAllAttachments(oOpenEmail.openEmailMessage, sFullFilenameOrPath)

@@ -143,4 +143,36 @@ Public Class MailFormsTests
         Assert.Contains("----- Forwarded Text -----", sent)
         Assert.Contains("filename=""note.txt""", sent)
     End Sub
+
+    ''' <summary>Save All in a received message's attachments, with none of them selected in the list, saves
+    ''' them in the folder chosen.</summary>
+    <Fact>
+    Public Sub Attachments_SaveAllWithNoneSelected_SavesThemInTheChosenFolder()
+        Assert.True(start.Shown, "the main menu was not shown")
+        Dim subject As String = "save all " & Guid.NewGuid.ToString("N")
+        MailFixture.Deliver(MailFixture.EmlWithAttachment(subject, "<" & Guid.NewGuid.ToString("N") & "@example.org>"))
+        Receive()
+        Dim view As Form = CType(M(client, "formViewEmail"), Form)
+        Dim attachments As Form = CType(M(client, "formAttachments"), Form)
+        MailFixture.PressingEvaluationNotice(
+            Sub()
+                DoUi(Sub() Inbox().CurrentMailMessage = Inbox().messages.First(Function(x) x.subject = subject))
+                Click(client, "miOpen")
+                Assert.True(WaitFor(Function() CType(M(client, "openEmailsList"), List(Of SelleFen.util.OpenEmailInfo)).Any(Function(o) o.openEmailMessage.subject = subject AndAlso o.Editor_OpenMailParams Is Pronto.Editor.API.GetForegroundFile()), 60), "the message did not open")
+            End Sub)
+        Click(client, "mi_email_Header")
+        Assert.True(WaitFor(Function() view.Visible, 5), "Header did not show the message's header")
+        Click(view, "btnAttachments")
+        Assert.True(WaitFor(Function() attachments.Visible, 5), "the attachments did not come")
+        DoUi(Sub() CType(Ctl(attachments, "lstAttachments"), ListBox).SelectedIndex = -1)
+        Click(attachments, "btnSaveAllAttachments")
+        Dim dlg As Object = M(attachments, "oSaveFileDlg")
+        Dim folder As String = "SaveAll" & Guid.NewGuid.ToString("N")
+        IO.Directory.CreateDirectory("/Temp/" & folder)
+        DoUi(Sub() CType(dlg, Pronto.StandardDialogs.SaveAsDlg).Directory = "\Temp\" & folder)
+        Click(dlg, "BT_Save")
+        MailFixture.PressingEvaluationNotice(
+            Sub() Assert.True(WaitFor(Function() IO.File.Exists("/Temp/" & folder & "/note.txt"), 60), "the attachments were not saved"))
+        Assert.Equal("Attached note", IO.File.ReadAllText("/Temp/" & folder & "/note.txt"))
+    End Sub
 End Class
