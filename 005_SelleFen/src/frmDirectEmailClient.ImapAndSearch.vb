@@ -404,6 +404,8 @@ Partial Public Class frmDirectEmailClient
 
 
     Private Sub formAttachments_SaveAllAttachments(ByVal msg As MailMessage, ByVal destinationPath As String) Handles formAttachments.SaveAllAttachments
+        ' A save the user asks for resumes no open or forward when it ends.
+        currentUserOperation = eUSEROperations.NONE
         oMailClient.SaveAllAttachments(msg, destinationPath)
     End Sub
 

@@ -144,35 +144,77 @@ Public Class MailFormsTests
         Assert.Contains("filename=""note.txt""", sent)
     End Sub
 
-    ''' <summary>Save All in a received message's attachments, with none of them selected in the list, saves
-    ''' them in the folder chosen.</summary>
-    <Fact>
-    Public Sub Attachments_SaveAllWithNoneSelected_SavesThemInTheChosenFolder()
-        Assert.True(start.Shown, "the main menu was not shown")
-        Dim subject As String = "save all " & Guid.NewGuid.ToString("N")
+    ''' <summary>
+    ''' Receives a message with the attachment note.txt, opens it (read-only, in the Editor) and shows its
+    ''' attachments through Header and the header's Attachments.
+    ''' </summary>
+    Private Function ShowAttachments(ByVal subject As String) As Form
         MailFixture.Deliver(MailFixture.EmlWithAttachment(subject, "<" & Guid.NewGuid.ToString("N") & "@example.org>"))
         Receive()
-        Dim view As Form = CType(M(client, "formViewEmail"), Form)
-        Dim attachments As Form = CType(M(client, "formAttachments"), Form)
         MailFixture.PressingEvaluationNotice(
             Sub()
                 DoUi(Sub() Inbox().CurrentMailMessage = Inbox().messages.First(Function(x) x.subject = subject))
                 Click(client, "miOpen")
-                Assert.True(WaitFor(Function() CType(M(client, "openEmailsList"), List(Of SelleFen.util.OpenEmailInfo)).Any(Function(o) o.openEmailMessage.subject = subject AndAlso o.Editor_OpenMailParams Is Pronto.Editor.API.GetForegroundFile()), 60), "the message did not open")
+                Assert.True(WaitFor(Function() Opened(subject) = 1, 60), "the message did not open")
             End Sub)
+        Dim view As Form = CType(M(client, "formViewEmail"), Form)
+        Dim attachments As Form = CType(M(client, "formAttachments"), Form)
         Click(client, "mi_email_Header")
         Assert.True(WaitFor(Function() view.Visible, 5), "Header did not show the message's header")
         Click(view, "btnAttachments")
-        Assert.True(WaitFor(Function() attachments.Visible, 5), "the attachments did not come")
-        DoUi(Sub() CType(Ctl(attachments, "lstAttachments"), ListBox).SelectedIndex = -1)
+        Assert.True(WaitFor(Function() Focused() Is Ctl(attachments, "lstAttachments"), 5), "the attachments did not come")
+        Return attachments
+    End Function
+
+    ''' <summary>How many times the client holds a message with this subject open.</summary>
+    Private Shared Function Opened(ByVal subject As String) As Integer
+        Return CType(M(client, "openEmailsList"), List(Of SelleFen.util.OpenEmailInfo)).Where(Function(o) o.openEmailMessage.subject = subject).Count
+    End Function
+
+    ''' <summary>Save All into a new folder under /Temp, the evaluation notice answered; the message box that follows is closed.</summary>
+    Private Sub SaveAll(ByVal attachments As Form)
         Click(attachments, "btnSaveAllAttachments")
         Dim dlg As Object = M(attachments, "oSaveFileDlg")
-        Dim folder As String = "SaveAll" & Guid.NewGuid.ToString("N")
-        IO.Directory.CreateDirectory("/Temp/" & folder)
-        DoUi(Sub() CType(dlg, Pronto.StandardDialogs.SaveAsDlg).Directory = "\Temp\" & folder)
+        Dim folder As String = "/Temp/SaveAll" & Guid.NewGuid.ToString("N")
+        IO.Directory.CreateDirectory(folder)
+        DoUi(Sub() CType(dlg, Pronto.StandardDialogs.SaveAsDlg).Directory = folder.Replace("/", "\"))
         Click(dlg, "BT_Save")
         MailFixture.PressingEvaluationNotice(
-            Sub() Assert.True(WaitFor(Function() IO.File.Exists("/Temp/" & folder & "/note.txt"), 60), "the attachments were not saved"))
-        Assert.Equal("Attached note", IO.File.ReadAllText("/Temp/" & folder & "/note.txt"))
+            Sub() Assert.True(WaitFor(Function() IO.File.Exists(folder & "/note.txt"), 60), "the attachments were not saved"))
+        Assert.Equal("Attached note", IO.File.ReadAllText(folder & "/note.txt"))
+        Assert.True(WaitFor(Function() Shown().Contains("Files saved"), 10), "Files saved was not shown")
+        ProntoDevice.DeviceKeys.RunLine("joystick center")
+    End Sub
+
+    ''' <summary>Leaves the attachments with Cancel and the header with Close, which closes the message.</summary>
+    Private Sub CloseMessage(ByVal attachments As Form, ByVal subject As String)
+        Dim view As Form = CType(M(client, "formViewEmail"), Form)
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is attachments, 5))
+        Click(attachments, "btnCancel")
+        Assert.True(WaitFor(Function() Pronto.FormReader.ActiveForm IsNot Nothing AndAlso Pronto.FormReader.ActiveForm.pF Is view, 5))
+        Click(view, "btnClose")
+        Assert.True(WaitFor(Function() Opened(subject) = 0, 10), "the message stayed open")
+    End Sub
+
+    ''' <summary>Save All with none of the attachments selected in the list saves them in the folder chosen.</summary>
+    <Fact>
+    Public Sub Attachments_SaveAllWithNoneSelected_SavesThemInTheChosenFolder()
+        Assert.True(start.Shown, "the main menu was not shown")
+        Dim subject As String = "save all " & Guid.NewGuid.ToString("N")
+        Dim attachments As Form = ShowAttachments(subject)
+        DoUi(Sub() CType(Ctl(attachments, "lstAttachments"), ListBox).SelectedIndex = -1)
+        SaveAll(attachments)
+        CloseMessage(attachments, subject)
+    End Sub
+
+    ''' <summary>Save All of an opened message's attachments says the files are saved and opens the message no second time.</summary>
+    <Fact>
+    Public Sub Attachments_SaveAll_SaysFilesSaved_OpensTheMessageNoSecondTime()
+        Assert.True(start.Shown, "the main menu was not shown")
+        Dim subject As String = "saved " & Guid.NewGuid.ToString("N")
+        Dim attachments As Form = ShowAttachments(subject)
+        SaveAll(attachments)
+        Assert.Equal(1, CInt(OnUi(Function() Opened(subject))))
+        CloseMessage(attachments, subject)
     End Sub
 End Class
