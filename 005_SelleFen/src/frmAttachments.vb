@@ -172,7 +172,6 @@ Public Class frmAttachments
     End Sub
     Private Sub oSaveFileDlg_done(ByVal result As Pronto.StandardDialogs.SaveAsDlg.enButton, ByVal fullname As String) Handles oSaveFileDlg.done
         If result = StandardDialogs.SaveAsDlg.enButton.BtSave AndAlso String.IsNullOrEmpty(fullname) = False Then
-            Dim selectedAttachment As MailAttachment = TryCast(lstAttachments.SelectedItem, MailAttachment)
             If bSaveAllAttachments = True Then
                 ' In save-all mode only the chosen folder is kept, because each attachment is
                 ' written under its own FileName. IsAttachmentFileAlreadyExists combines this
