@@ -47,11 +47,11 @@ Public Class Sorting
             Select Case sort.SortCriteria(1)
                 Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.name
                     M = 0
-                Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.[date]
+                Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.size
                     M = 1
                 Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.extension
                     M = 2
-                Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.size
+                Case Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.[date]
                     M = 3
             End Select
         End If
@@ -90,11 +90,11 @@ Public Class Sorting
             Case 0
                 sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.name
             Case 1
-                sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.[date]
+                sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.size
             Case 2
                 sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.extension
             Case 3
-                sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.size
+                sort.SortCriteria(1) = Pronto.FormReader.clsFileListBox.FileSortSettings.enSortCriteria.[date]
         End Select
         sort.backwards = CB_Backwards.Checked
     End Sub

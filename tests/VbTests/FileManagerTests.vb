@@ -191,6 +191,34 @@ Public Class FileManagerTests
         Assert.True(WaitFor(Function() Directory.Exists(Path.Combine(d, "ab", "a"))), "not pasted: " & CStr(OnUi(Function() MessageShown())))
     End Sub
 
+    ''' <summary>Sorting by size (the list's second entry) puts the small, newer file first, and reopens on size.</summary>
+    <Fact>
+    Public Sub Sorting_BySize_ListsSmallestFirst()
+        Dim d As String = FreshFolder("sort")
+        File.WriteAllText(Path.Combine(d, "a.txt"), "a larger file")
+        File.WriteAllText(Path.Combine(d, "b.txt"), "b")
+        File.SetLastWriteTime(Path.Combine(d, "a.txt"), Date.Now.AddDays(-1))
+        Dim fm As QuaneRexCS.FileManager = ShowFileManager(d)
+        Dim dlg As Form = CType(M(fm, "frmSorting"), Form)
+        Dim lb As ListBox = CType(M(dlg, "LB_SortCriterion"), ListBox)
+        Try
+            DoUi(Sub() CType(M(fm, "MI_Sorting"), MenuItem).PerformClick())
+            DoUi(Sub()
+                     lb.SelectedIndex = 1
+                     Click(dlg, "BT_OK")
+                 End Sub)
+            Assert.Equal("size", CStr(OnUi(Function() lb.Items(1))))
+            Assert.True(WaitFor(Function() ListNames(fm) = "b.txt,a.txt"), CStr(OnUi(Function() ListNames(fm))))
+            DoUi(Sub() CType(M(fm, "MI_Sorting"), MenuItem).PerformClick())
+            Assert.Equal(1, CInt(OnUi(Function() lb.SelectedIndex)))
+        Finally
+            DoUi(Sub()
+                     lb.SelectedIndex = 0
+                     Click(dlg, "BT_OK")
+                 End Sub)
+        End Try
+    End Sub
+
     Private Shared Function Run(ByVal exe As String, ByVal args As String, ByVal dir As String) As Integer
         Dim psi As New ProcessStartInfo(exe, args) With {.WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
