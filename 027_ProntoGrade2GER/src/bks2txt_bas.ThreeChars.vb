@@ -92,7 +92,7 @@ Partial Module bks2txt_bas
                 x = 4
                 FeUS()
             Case "b1m"
-                ÜW = "evvelio"
+                ÜW = "baum"
                 x = 4
             Case "b14"
                 ÜW = "bauch"

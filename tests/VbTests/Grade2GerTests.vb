@@ -78,6 +78,7 @@ Public Class Grade2GerTests
         Assert.Equal("allerletzt", ger.DoDecontract("allerlt"))
         Assert.Equal("lebensnotwendig", ger.DoDecontract("lebensnw"))
         Assert.Equal("igelfell", ger.DoDecontract("igyfell"))
+        Assert.Equal("baum", ger.DoDecontract("b1m"))
     End Sub
 
 End Class
