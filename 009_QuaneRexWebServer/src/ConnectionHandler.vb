@@ -206,9 +206,9 @@ Public Class ConnectionHandler
             ' Support for parms for create REST service
             Select Case RequestType
                 Case "GET"
-                    ' Nothing means the request has no "?", and the request is then served as a
-                    ' file.
-                    Dim parms As String() = GetParams(sBuffer)
+                    ' Nothing means the request line has no "?", and the request is then served as
+                    ' a file.
+                    Dim parms As String() = GetParams(sBuffer.Substring(0, iStartPos))
                     ' no parameters all page update
                     If parms Is Nothing Then
 

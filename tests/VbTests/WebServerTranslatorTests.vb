@@ -45,10 +45,10 @@ Public Class WebServerTranslatorTests
     End Function
 
     ''' <summary>One request on its own connection; returns everything the server sent before closing.</summary>
-    Private Shared Function HttpGet(ByVal host As String, ByVal path As String) As String
+    Private Shared Function HttpGet(ByVal host As String, ByVal path As String, Optional ByVal headers As String = "") As String
         Using client As New TcpClient(host, 80)
             client.ReceiveTimeout = 10000
-            Dim request As Byte() = Encoding.ASCII.GetBytes("GET " & path & " HTTP/1.1" & vbCrLf & "Host: " & host & vbCrLf & vbCrLf)
+            Dim request As Byte() = Encoding.ASCII.GetBytes("GET " & path & " HTTP/1.1" & vbCrLf & "Host: " & host & vbCrLf & headers & vbCrLf)
             client.GetStream().Write(request, 0, request.Length)
             Return New StreamReader(client.GetStream(), Encoding.UTF8).ReadToEnd()
         End Using
@@ -70,6 +70,8 @@ Public Class WebServerTranslatorTests
             Dim page As String = HttpGet(host, "/")
             Assert.StartsWith("HTTP/1.1 200 OK", page)
             Assert.EndsWith(File.ReadAllText("/Pronto/WebServer/index.htm"), page)
+            ' a "?" in a header (here the referrer's query) does not make the page a parameter request
+            Assert.EndsWith(File.ReadAllText("/Pronto/WebServer/index.htm"), HttpGet(host, "/", "Referer: http://" & host & "/?brailleData" & vbCrLf))
             ' The braille line shows the status text; one request gets one reply.
             WaitFor("the braille line", Function() HttpGet(host, "/?brailleData").Contains(status))
             Dim reply As String = HttpGet(host, "/?brailleData")
