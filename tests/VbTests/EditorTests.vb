@@ -406,4 +406,29 @@ Public Class EditorTests
         Assert.Equal("my letter ", dlg.TB_Name.Text)
         Ui(Sub() dlg.BT_Cancel.PerformClick())
     End Sub
+    '''<summary>Typing "hi " in the Save As name box: character echo spells h and i, word echo says "hi" at the space.</summary>
+    <Fact>
+    Public Sub SaveAsNameBox_EchoesCharactersOrTheWordAsSet()
+        NewFile("echo.txt", "W")
+        Dim shown As Long = LogLength()
+        CallOn(Ed, "DoFileSaveAs")
+        Dim dlg = CType(CallOn(Ed, "frmFileSaveOrNew"), FileSaveOrNew)
+        Assert.True(WaitFor(Function() SpokenSince(shown).Contains("textbox.")), "the name box was not presented")
+        Dim echo As Integer = Keyboard.settings.KeyboardEcho
+        Try
+            For Each mode In {clsRichEdit_SR.enKbdEcho.charact, clsRichEdit_SR.enKbdEcho.word}
+                Keyboard.settings.KeyboardEcho = mode
+                Dim log As Long = LogLength()
+                For Each key In {"dots 1 2 5", "wait 500", "dots 2 4", "wait 500", "space", "wait 500"}
+                    ProntoDevice.DeviceKeys.RunLine(key)
+                Next
+                Dim said As String() = If(mode = clsRichEdit_SR.enKbdEcho.word, {"hi"}, {"h", "i"})
+                Assert.True(WaitFor(Function() said.All(Function(w) SpokenSince(log).Contains(w)), 5), mode.ToString & " echo: " & String.Join(" | ", SpokenSince(log)))
+                Assert.Equal(mode = clsRichEdit_SR.enKbdEcho.charact, SpokenSince(log).Contains("h"))
+            Next
+        Finally
+            Keyboard.settings.KeyboardEcho = echo
+            Ui(Sub() dlg.BT_Cancel.PerformClick())
+        End Try
+    End Sub
 End Class
