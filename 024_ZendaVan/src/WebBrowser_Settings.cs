@@ -20,7 +20,7 @@ namespace ZendaVan
         /// <summary>
         /// Defaults to 2, matching the third entry of PlayAudioOptions.
         /// </summary>
-        public int PlayAudio = 2; //0 - no, 1 - yes, 2 - ask me
+        public int PlayAudio = 2; //0 - yes, 1 - no, 2 - ask me
         private NotifyOwner NotifyFunc;
 
         public WebBrowser_Settings(NotifyOwner notifyFunc)
