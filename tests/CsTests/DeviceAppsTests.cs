@@ -194,6 +194,11 @@ namespace CsTests
 					Assert.NotNull(WaitItem(m, "ListBoxEvents", "Joystick up"));
 					Assert.NotNull(WaitItem(m, "ListBoxEvents", "Dots received"));
 					Assert.Equal("\u2813\u2805", p.Ui(() => Ctl<TextBox>(m, "TextBoxDotsReceived").Text));
+					// blocks ending in an ESC data byte, the next block in the same chunk: cells 27 (sent once), sensor 27 (doubled)
+					link.Send(new byte[] { 27, 1, 27, 27, 0x27, 27, 27, 27, 0x34, 8 });
+					Assert.NotNull(WaitItem(m, "ListBoxEvents", "Joystick right"));
+					Assert.NotNull(WaitItem(m, "ListBoxEvents", "Cells count 27"));
+					Assert.NotNull(WaitItem(m, "ListBoxEvents", "Sensor key 27"));
 				}
 				Assert.NotNull(WaitItem(m, "ListBoxEvents", "Device disconnected"));
 				Assert.Contains("[Disconnected]", p.Ui(() => m.Text));

@@ -103,7 +103,7 @@ namespace DralaFen.Evvelio
 		{
 			State next = state;
 			crtIB.Data.Add(b);
-			next = b.IsEsc() ? State.IBDiscardEsc : ProcessCompleteInfoBlock();
+			next = b.IsEsc() && !crtIB.Complete ? State.IBDiscardEsc : ProcessCompleteInfoBlock();
 			return next;
 		}
 
