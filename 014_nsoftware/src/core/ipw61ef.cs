@@ -242,7 +242,7 @@ namespace nsoftware.core
 						}
 						catch(System.IO.IOException)
 						{
-							n(new ipw61e5(304, ipw61s.l(ipw61s.l(ipw61s.e("Cannot write to file \""), l()), ipw61s.e("\"."))));
+							throw new ipw61e5(304, ipw61s.l(ipw61s.l(ipw61s.e("Cannot write to file \""), l()), ipw61s.e("\".")));
                         
 						}
                     
