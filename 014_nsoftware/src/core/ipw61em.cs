@@ -636,14 +636,13 @@ namespace nsoftware.core
             if (slash <= 0)
             {
                 parts[0] = ipw61s.e("channel");
-                slash = 0;
             }
             else if (slash > 0)
             {
                 parts[0] = ipw61s.e(path.d(0, slash));
             }
 
-            int at = path.n("@", slash);
+            int at = path.n("@", slash + 1);
             if (at < 0)
             {
                 parts[1] = ipw61s.e(path.o(slash + 1));
