@@ -369,6 +369,7 @@ namespace nsoftware.core {
 
           ipw61s best = ipw61s.e("");
           int bestPreference = 65535;
+          int found = 0;
           for (int i = 0; i < answerCount; i++) {
             nsoftware.core.j2cs.ipw61r recordName = new nsoftware.core.j2cs.ipw61r();
             offset = this.ReadName(packet, offset, recordName);
@@ -394,6 +395,7 @@ namespace nsoftware.core {
               }
 
               this.FireResponse(id, queryName.g(), exchange.g(), preference, ttl, rcode, ipw61s.e("OK"), flag);
+              found++;
             }
 
             offset += dataLength;
@@ -401,6 +403,10 @@ namespace nsoftware.core {
 
           this.mailServer = best;
           this.status = ipw61s.e("OK");
+          if (found == 0) {
+            this.status = ipw61s.e("No mail servers were found.");
+            this.FireResponse(id, queryName.g(), ipw61s.e(""), 0, 0, 100, this.status, flag);
+          }
         }
       }
     }
