@@ -927,7 +927,7 @@ Public Class Bluetooth
             End Try
             Try
                 xa = xn.Attributes.GetNamedItem("linkkey")
-                _linkKey = System.Text.Encoding.Default.GetBytes(xa.Value)
+                _linkKey = Convert.FromBase64String(xa.Value)
                 NativeMethods.BthSetLinkKey(ba.ToLong(), _linkKey)
             Catch ex As Exception
                 'no linkKey
@@ -1135,9 +1135,9 @@ Public Class Bluetooth
             av.Value = ba.ToLong.ToString("X12")
             xn.Attributes.Append(av)
             av = xd.CreateAttribute("linkkey")
-            ' The linkkey attribute is the 16 key bytes read as Encoding.Default text. The loading
-            ' constructor decodes it with the same encoding, so both sides must change together.
-            av.Value = System.Text.Encoding.Default.GetString(_linkKey, 0, _linkKey.Length)
+            ' The linkkey attribute is the 16 key bytes in Base64. The loading constructor decodes
+            ' it the same way, so both sides must change together.
+            av.Value = Convert.ToBase64String(_linkKey, 0, _linkKey.Length)
             xn.Attributes.Append(av)
             av = xd.CreateAttribute("cod")
             av.Value = cod.ToString()
