@@ -148,11 +148,7 @@ Public Class SoundRecorder
 
     Public WriteOnly Property PlaybackRate() As Integer
         Set(ByVal value As Integer)
-            ' SRSetPlaybackRate takes the value ByRef as a Double, so it is copied into a local
-            ' first.
-            Dim rate As Double
-            rate = value
-            SRSetPlaybackRate(rate)
+            player.Rate = value
         End Set
     End Property
 
