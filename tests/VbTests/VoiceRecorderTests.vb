@@ -201,6 +201,16 @@ Public Class VoiceRecorderTests
         AssertWav("/Storage Card/CardID.wav", 88200)
     End Sub
 
+    ''' <summary>An existing card ID is recorded anew once the user answers OK.</summary>
+    <Fact>
+    Public Sub RecordCardID_ExistingReplacedAfterOK()
+        WriteWav("/Storage Card/CardID.wav")
+        Click(app, "miRecCardID")
+        Answer("BtOK", app)
+        WaitFor(Function() Status() = "free")
+        AssertWav("/Storage Card/CardID.wav", 88200)
+    End Sub
+
     ''' <summary>An alarm sound goes to \Pronto\Beep with the number after the largest one there.</summary>
     <Fact>
     Public Sub RecordAlarm_TakesNumberAfterLargest()

@@ -164,7 +164,7 @@ Public Class Voice
 
     Private Sub OverrideCardID(ByVal res As DialogResult)
         Select Case res
-            Case Windows.Forms.DialogResult.Yes
+            Case Windows.Forms.DialogResult.OK
                 record_file(sCardID, True)
             Case Else
                 ' don't do anything 
