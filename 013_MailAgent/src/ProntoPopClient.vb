@@ -270,8 +270,6 @@ Imports DirectMailClient
                                                                       String.IsNullOrEmpty(popMsgInfo.MessageID)) Then
                     bAlreadyReceived = True
                     Return DirectMailClient.util.eMailClientErrors.NO_ERROR
-                ElseIf Not AddToListOfMessagesLeftOnServer(popMsgInfo) Then
-                    iRslt = CType(DirectMailClient.util.eMailClientErrors.ERROR_RECEIVING_EMAILS, DirectMailClient.util.eMailClientErrors)
                 End If
             Else
                 ' The list only matters while messages are kept on the server. With that
@@ -316,6 +314,10 @@ Imports DirectMailClient
 
             'Send the message Info Object to the DmailP2P app
             If Not SendMessageInfo(oEmailMessage) Then Return DirectMailClient.util.eMailClientErrors.QUEUE_FAILED
+            ' Only a message that reached the device is listed as received.
+            If oAcc.oPOPSettings.bLeaveReceivedMessagesOnTheServer AndAlso Not AddToListOfMessagesLeftOnServer(popMsgInfo) Then
+                iRslt = CType(DirectMailClient.util.eMailClientErrors.ERROR_RECEIVING_EMAILS, DirectMailClient.util.eMailClientErrors)
+            End If
             ' Headers-only messages are never deleted, so the full message stays on the server
             ' for a later download.
             If Not bMessageWasTooLarge AndAlso Not oAcc.oPOPSettings.bLeaveReceivedMessagesOnTheServer Then
