@@ -50,7 +50,9 @@ Public Class TimeZoneInformation
     Private Sub WriteTransition(ByVal offset As Integer, ByVal t As System.TimeZoneInfo.TransitionTime)
         Dim v() As Short
         If t.IsFixedDateRule Then
-            v = New Short() {0, CShort(t.Month), 0, CShort(t.Day), CShort(t.TimeOfDay.Hour), CShort(t.TimeOfDay.Minute), 0, 0}
+            ' This year's date (the rule is this year's) by its day of the week and week of the month.
+            Dim d As New System.DateTime(System.DateTime.UtcNow.Year, t.Month, t.Day)
+            v = New Short() {0, CShort(t.Month), CShort(d.DayOfWeek), CShort(If(d.AddDays(7).Month <> d.Month, 5, (d.Day + 6) \ 7)), CShort(t.TimeOfDay.Hour), CShort(t.TimeOfDay.Minute), 0, 0}
         Else
             v = New Short() {0, CShort(t.Month), CShort(t.DayOfWeek), CShort(t.Week), CShort(t.TimeOfDay.Hour), CShort(t.TimeOfDay.Minute), 0, 0}
         End If
