@@ -1038,14 +1038,13 @@ Public Module util
             d = tz.DaylightDate
 
             Dim dstStart As DateTime
-            ' Both transitions are placed in refDate's year, with wDay used as the day of the
-            ' month.
-            dstStart = New DateTime(refDate.Year, d.wMonth, d.wDay, d.wHour, d.wMinute, d.wSecond, d.wMilliseconds)
+            ' Both transitions are placed in refDate's year.
+            dstStart = TransitionDate(refDate.Year, d)
 
             d = tz.StandardDate
 
             Dim stdStart As DateTime
-            stdStart = New DateTime(refDate.Year, d.wMonth, d.wDay, d.wHour, d.wMinute, d.wSecond, d.wMilliseconds)
+            stdStart = TransitionDate(refDate.Year, d)
 
             ' When daylight saving starts after standard time within the year, as in the
             ' southern hemisphere, the period wraps the year end. The test then checks for
@@ -1063,6 +1062,19 @@ Public Module util
             Return False
         End Get
     End Property
+
+    ''' <summary>
+    ''' With wYear 0, the usual recurring form, wDay is the week of the month (1 to 5, 5 the last) of the
+    ''' weekday wDayOfWeek; otherwise wDay is the day of the month.
+    ''' </summary>
+    Private Function TransitionDate(ByVal year As Integer, ByVal d As ProntoLib.NativeStructures.SYSTIME) As DateTime
+        Dim day As Integer = d.wDay
+        If d.wYear = 0 Then
+            day = 1 + (d.wDayOfWeek - New DateTime(year, d.wMonth, 1).DayOfWeek + 7) Mod 7 + 7 * (d.wDay - 1)
+            If day > DateTime.DaysInMonth(year, d.wMonth) Then day -= 7
+        End If
+        Return New DateTime(year, d.wMonth, day, d.wHour, d.wMinute, d.wSecond, d.wMilliseconds)
+    End Function
 
     ''' <summary>
     ''' Windows bias is in minutes, with UTC = local + bias, so zones east of UTC have a
