@@ -884,7 +884,7 @@ namespace nsoftware.core
             {
                 // The restart offset becomes the write position in the local file. A non-numeric
                 // offset leaves the default.
-                this.dataConnection.c = int.Parse(nsoftware.core.j2cs.ipw61s.c(this.restartOffset));
+                this.dataConnection.c = long.Parse(nsoftware.core.j2cs.ipw61s.c(this.restartOffset));
             }
             catch (global::System.Exception)
             {
@@ -935,7 +935,7 @@ namespace nsoftware.core
             this.dataConnection.g = base.g;
             try
             {
-                this.dataConnection.op = int.Parse(nsoftware.core.j2cs.ipw61s.c(this.restartOffset));
+                this.dataConnection.op = long.Parse(nsoftware.core.j2cs.ipw61s.c(this.restartOffset));
             }
             catch (global::System.Exception)
             {
