@@ -379,9 +379,9 @@ public class Ftp : Component, ipw61u {
   }
 
   [DefaultValue(0)]
-  public int FileSize {
+  public long FileSize {
   get {
-  int iValue = obj.e4();
+  long iValue = obj.e4();
   return iValue;
   }
   }

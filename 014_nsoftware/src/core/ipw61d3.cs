@@ -516,14 +516,14 @@ namespace nsoftware.core
         /// Returns the size from the SIZE reply, or 0 on any failure, so 0 cannot be told apart
         /// from an error.
         /// </summary>
-        public int e4()
+        public long e4()
         {
             nsoftware.core.j2cs.ipw61g.d(base.s);
-            int result;
+            long result;
             try
             {
                 this.DoAction(20);
-                result = int.Parse(base.f.o(4));
+                result = long.Parse(base.f.o(4));
             }
             catch (global::System.Exception)
             {
