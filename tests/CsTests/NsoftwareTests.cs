@@ -144,8 +144,9 @@ namespace CsTests
                 icmp.RemoteHost = "127.0.0.1";
                 icmp.Active = true;
                 icmp.DataToSendB = Encoding.ASCII.GetBytes("ping");
+                icmp.SetDataToSend(Encoding.ASCII.GetBytes("ping pong"), 0, 4);
             }
-            Assert.Equal(new[] { "0 ping" }, replies);
+            Assert.Equal(new[] { "0 ping", "0 ping" }, replies);
         }
 
         [Fact]

@@ -178,7 +178,7 @@ internal class ipw61e0 : ipw61dy {
       throw new ipw61ds(109);
     }
     byte[] source;
-    if (offset > 0) { 
+    if (offset > 0 || length < data.Length) { 
       source = data;
       data = new byte[length];
 
