@@ -1,6 +1,6 @@
 // Tests of 014_nsoftware (nsoftware.BribeNex): Mime decode and encode, Netcode quoted-printable
-// and base64, Htmlmailer HTML to text, Ipport line framing, Icmpport echo, Xmlp parsing and the
-// runtime-key check.
+// and base64, Htmlmailer HTML to text, Ipport line framing, Icmpport echo, Dns status, Xmlp
+// parsing and the runtime-key check.
 //
 // Every component's constructor runs the runtime-key check, which refuses the placeholder key
 // the mail client passes and shows its evaluation notice as a modal MessageBox. The fixture
@@ -147,6 +147,31 @@ namespace CsTests
                 icmp.SetDataToSend(Encoding.ASCII.GetBytes("ping pong"), 0, 4);
             }
             Assert.Equal(new[] { "0 ping", "0 ping" }, replies);
+        }
+
+        [Fact]
+        public void DnsKeepsTheServersError()
+        {
+            // A local server answers each query as "name error" (3) with no records.
+            var server = new System.Net.Sockets.UdpClient(new System.Net.IPEndPoint(System.Net.IPAddress.Loopback, 0));
+            var answer = System.Threading.Tasks.Task.Run(() =>
+            {
+                var from = new System.Net.IPEndPoint(System.Net.IPAddress.Any, 0);
+                byte[] query = server.Receive(ref from);
+                query[2] |= 0x80;
+                query[3] = 0x83;
+                server.Send(query, query.Length, from);
+            });
+            using (Dns dns = new Dns(Key))
+            {
+                dns.DNSServer = "127.0.0.1";
+                dns.DNSPort = ((System.Net.IPEndPoint)server.Client.LocalEndPoint).Port;
+                dns.Timeout = 10;
+                dns.Query("nothing.example");
+                Assert.Equal(3, dns.StatusCode);
+            }
+            answer.Wait();
+            server.Close();
         }
 
         [Fact]

@@ -706,7 +706,7 @@ namespace nsoftware.core {
                     }
                 }
 
-                if (answerCount + authorityCount + additionalCount == 0) {
+                if (status == 0 && answerCount + authorityCount + additionalCount == 0) {
                     this.status = 100;
                     this.statusDescription = ipw61s.e("No records were found.");
                 }
