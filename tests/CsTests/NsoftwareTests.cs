@@ -150,7 +150,7 @@ namespace CsTests
         }
 
         [Fact]
-        public void DnsKeepsTheServersError()
+        public void DnsKeepsTheServersErrorAndRefusesAFourthRecordSource()
         {
             // A local server answers each query as "name error" (3) with no records.
             var server = new System.Net.Sockets.UdpClient(new System.Net.IPEndPoint(System.Net.IPAddress.Loopback, 0));
@@ -169,6 +169,7 @@ namespace CsTests
                 dns.Timeout = 10;
                 dns.Query("nothing.example");
                 Assert.Equal(3, dns.StatusCode);
+                Assert.Throws<BribeNexDnsException>(() => dns.RecordSource = (DnsRecordSources)3);
             }
             answer.Wait();
             server.Close();

@@ -298,7 +298,7 @@ namespace nsoftware.core {
         /// <summary>Sets the source where records are retrieved from.</summary>
         /// <returns>void</returns>
         public void cv(int source) {
-            if (source < 0 || source > 3) {
+            if (source < 0 || source > 2) {
                 ipw61s message = ipw61s.e("Invalid record source.");
                 throw new ipw61bn(222, message);
             }
