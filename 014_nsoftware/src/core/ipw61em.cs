@@ -769,7 +769,7 @@ namespace nsoftware.core
                 int index = 0;
                 if ((index = namespacePrefixes.n(prefix)) >= 0)
                 {
-                    ii(index, uri);
+                    ii(index + 1, uri);
                 }
                 else
                 {
