@@ -374,6 +374,7 @@ namespace nsoftware.core
 			}
 			else
 			{
+				_resourcenames.j(name, index);
 				_resourcevalues.j(value, index);
 			}
 		}
