@@ -319,12 +319,14 @@ namespace CsTests
             string box = "Append" + Guid.NewGuid().ToString("N").Substring(0, 8);
             string id = EvvelioNetMailFixture.NewId();
             string file = Path.Combine(fx.Folder, "append.eml");
+            byte[] bytes = Enumerable.Range(0, 256).Select(i => (byte)i).ToArray();
             File.WriteAllText(file, "From: a@example.org\r\nSubject: =?utf-8?Q?Gr=C3=BC=C3=9Fe?=\r\nMessage-ID: " + id +
                 "\r\nMIME-Version: 1.0\r\nContent-Type: multipart/mixed; boundary=\"b1\"\r\n\r\n--b1\r\n" +
                 "Content-Type: text/plain; charset=utf-8\r\nContent-Transfer-Encoding: quoted-printable\r\n\r\nGr=C3=BC=C3=9Fe\r\n" +
                 "--b1\r\nContent-Type: text/plain; name=\"notes.txt\"\r\nContent-Disposition: attachment; filename=\"notes.txt\"\r\n" +
                 "Content-Transfer-Encoding: base64\r\n\r\n" + Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes("attached text")) +
-                "\r\n--b1--\r\n");
+                "\r\n--b1\r\nContent-Type: application/octet-stream; name=\"all.bin\"\r\nContent-Disposition: attachment; filename=\"all.bin\"\r\n" +
+                "Content-Transfer-Encoding: base64\r\n\r\n" + Convert.ToBase64String(bytes) + "\r\n--b1--\r\n");
 
             ImapClient imap = fx.Imap();
             Assert.Throws<ImapException>(() => imap.UploadMessage(box, file));   // no such mailbox
@@ -335,10 +337,13 @@ namespace CsTests
             Assert.Equal("Grüße", Tools.DecodeText(msg.Envelope.Subject));
             Assert.Equal("Grüße", imap.GetMessageBody(msg));
 
-            MessageAttachment att = Assert.IsType<MessageAttachment>(Assert.Single(msg.Attachements));
+            Assert.Equal(2, msg.Attachements.Count);
+            MessageAttachment att = Assert.IsType<MessageAttachment>(msg.Attachements[0]);
             Assert.Equal("notes.txt", att.Filename);
             imap.DownloadMessageAttachement(msg, 0, fx.Folder + Path.DirectorySeparatorChar);
             Assert.Equal("attached text", File.ReadAllText(Path.Combine(fx.Folder, "notes.txt")));
+            imap.DownloadMessageAttachement(msg, 1, fx.Folder + Path.DirectorySeparatorChar);
+            Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(fx.Folder, "all.bin")));
 
             imap.CopyMessages(new[] { msg }, "INBOX");
             imap.Select("INBOX");

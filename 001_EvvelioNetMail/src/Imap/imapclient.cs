@@ -343,13 +343,14 @@ namespace Evvelio.Net.Mail.Imap
 			
 			Mime m = new Mime(att.ContentTransferEncoding);
 			
-			using(StreamWriter sw = new StreamWriter(new FileStream(file, FileMode.Create, FileAccess.Write), System.Text.Encoding.Default))
+			// Latin-1 turns each byte into one char and back, so the decoded bytes reach the file unchanged.
+			using(StreamWriter sw = new StreamWriter(new FileStream(file, FileMode.Create, FileAccess.Write), System.Text.Encoding.GetEncoding(28591)))
 			{
 				using (MemoryStream ms = new MemoryStream())
 				{
 					DownloadSection(message.SequenceNumber, att.SectionId, ms);
 						
-					string data = m.Decode(ms.GetBuffer(), (int)ms.Length, System.Text.Encoding.Default.WebName);
+					string data = m.Decode(ms.GetBuffer(), (int)ms.Length, "iso-8859-1");
                     
 					sw.Write(data);
 					ms.Close();
