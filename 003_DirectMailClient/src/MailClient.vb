@@ -79,6 +79,10 @@ Public Class MailClient
                     Me.oDirectMUA.Dispose()
                 End If
                 Me.oDirectMUA = Nothing
+                ' All the agent queued is there once it has exited; it is taken in and processed
+                ' while its operation is still current, which ProcessMessage reads.
+                Me.oMAP2PMessageQueue_DataOnQueueChanged(Me, EventArgs.Empty)
+                Me.ProcessMessagesQueue()
                 If (Me.currentOperation IsNot Nothing) Then
                     Me.currentOperation.bProcessingInMA = False
                     If (CType(m.WParam, Int32) <> 0) Then
