@@ -230,7 +230,8 @@ Public Class FileManagerTests
 
     ''' <summary>
     ''' Zip a folder with a password (ZipDlg's OK) and unzip it with Info-ZIP's unzip; a zip made by
-    ''' zip lists as a folder, a wrong (empty) password brings up PasswordDlg, the right one extracts.
+    ''' zip lists as a folder, a wrong (empty) password brings up PasswordDlg, the right one extracts;
+    ''' the passwords keep their case.
     ''' </summary>
     <Fact>
     Public Sub Zip_MadeByProgramOpensWithUnzip_MadeByZipListsAndExtracts()
@@ -242,12 +243,12 @@ Public Class FileManagerTests
 
         SelectItem(fm, "src")
         Dim made As String = Path.Combine(d, "made.zip")
-        DoUi(Sub() CallPrivate(fm, "frmZip_done", DialogResult.OK, made, "secret"))
+        DoUi(Sub() CallPrivate(fm, "frmZip_done", DialogResult.OK, made, "Secret"))
         Assert.True(WaitFor(Function() CInt(M(M(fm, "ZipProgress"), "State")) = 2 AndAlso File.Exists(made)), "zip did not end")
-        Assert.Equal(0, Run("unzip", "-P secret -o made.zip -d out", d))
+        Assert.Equal(0, Run("unzip", "-P Secret -o made.zip -d out", d))
         Assert.Equal("beta", File.ReadAllText(Path.Combine(d, "out", "src", "sub", "b.txt")))
 
-        Assert.Equal(0, Run("zip", "-P pw -r byzip.zip src", d))
+        Assert.Equal(0, Run("zip", "-P Pw -r byzip.zip src", d))
         DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).refresh(False, False))
         SelectItem(fm, "byzip.zip")
         DoUi(Sub() CType(M(fm, "FL_ifc"), Pronto.FormReader.clsFileListBox).step_in())
@@ -261,7 +262,7 @@ Public Class FileManagerTests
         Dim pwd As Form = CType(M(fm, "frmPassword"), Form)
         Assert.True(WaitFor(Function() pwd.Visible), "no password prompt")
         DoUi(Sub()
-                 Ctl(pwd, "TB_Password").Text = "pw"
+                 Ctl(pwd, "TB_Password").Text = "Pw"
                  Click(pwd, "BT_OK")
              End Sub)
         Assert.True(WaitFor(Function() CInt(M(M(fm, "ZipProgress"), "State")) = 2), "unzip did not end")

@@ -1024,15 +1024,15 @@ Public Class Zip
     End Function
 
     ''' <summary>
-    ''' The password is lowercased and sent as ASCII with a trailing zero byte, e.g. "Ab1" becomes 4
-    ''' bytes: a, b, 1, 0. An empty string compares equal to Nothing and yields Nothing.
+    ''' The password is sent as ASCII with a trailing zero byte, e.g. "Ab1" becomes 4 bytes: A, b,
+    ''' 1, 0. An empty string compares equal to Nothing and yields Nothing.
     ''' </summary>
     Private Shared Function ConvertStringToByteArray(ByVal stringToConvert As String) As Byte()
         If stringToConvert = Nothing Then
             Return Nothing
         Else
             Dim tmp As String
-            tmp = stringToConvert.ToLower
+            tmp = stringToConvert
             Dim ret As Byte() = System.Text.Encoding.ASCII.GetBytes(tmp)
             ' Grows the array by one element for the terminator.
             ReDim Preserve ret(ret.Length)
