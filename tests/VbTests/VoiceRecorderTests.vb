@@ -160,7 +160,7 @@ Public Class VoiceRecorderTests
         Assert.Equal("1800000", UserSetting("RecordTime"))
     End Sub
 
-    ''' <summary>Play: the file selected in the list plays, and the recorder is free again after it.</summary>
+    ''' <summary>Play: the file selected in the list plays, with the auto power-off held off meanwhile, and the recorder is free again after it.</summary>
     <Fact>
     Public Sub PlayShownFile_PlaysSelectedFile()
         NewFolder("a.wav", "b.wav")
@@ -170,6 +170,7 @@ Public Class VoiceRecorderTests
         SelectFile("a.wav")
         Click(app, "MI_PlayShownFile")
         Assert.Equal("special_playback", Status())
+        Assert.True(CBool(M(M(app, "PreventFromShutdown_Timer"), "Enabled")), "auto power-off not held off")
         WaitFor(Function() Status() = "free")
         Assert.Contains(" SOUND " & Folder & "/a.wav", LoggedSince(log))
     End Sub
