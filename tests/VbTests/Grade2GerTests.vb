@@ -79,6 +79,8 @@ Public Class Grade2GerTests
         Assert.Equal("lebensnotwendig", ger.DoDecontract("lebensnw"))
         Assert.Equal("igelfell", ger.DoDecontract("igyfell"))
         Assert.Equal("baum", ger.DoDecontract("b1m"))
+        ' A bracketed word after a number is finished like any other ("bmm" -> "bnis").
+        Assert.Equal("12 [erlebnis]", ger.DoDecontract("#,; '=erlebmm'="))
     End Sub
 
 End Class
