@@ -1031,9 +1031,7 @@ Public Class Zip
         If stringToConvert = Nothing Then
             Return Nothing
         Else
-            Dim tmp As String
-            tmp = stringToConvert
-            Dim ret As Byte() = System.Text.Encoding.ASCII.GetBytes(tmp)
+            Dim ret As Byte() = System.Text.Encoding.ASCII.GetBytes(stringToConvert)
             ' Grows the array by one element for the terminator.
             ReDim Preserve ret(ret.Length)
             ret(ret.Length - 1) = 0
